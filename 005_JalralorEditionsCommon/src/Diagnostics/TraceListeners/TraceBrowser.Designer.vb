@@ -1,0 +1,50 @@
+Namespace Diagnostics.TraceListeners
+
+    Partial Class TraceBrowser
+        Inherits System.Windows.Forms.WebBrowser
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Public Sub New(ByVal container As System.ComponentModel.IContainer)
+            MyClass.New()
+
+            If (container IsNot Nothing) Then
+                container.Add(Me)
+            End If
+
+        End Sub
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Public Sub New()
+            MyBase.New()
+
+            InitializeComponent()
+
+            Me.IsWebBrowserContextMenuEnabled = False
+            Me.WebBrowserShortcutsEnabled = False
+            Me.AllowNavigation = False
+            Me.AllowWebBrowserDrop = False
+            pioAppendMessage = New Appender(AddressOf AppendMessage)
+            pioAppendText = New Appender(AddressOf AppendText)
+        End Sub
+
+        <System.Diagnostics.DebuggerNonUserCode()> _
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            Try
+                If disposing AndAlso components IsNot Nothing Then
+                    components.Dispose()
+                End If
+            Finally
+                MyBase.Dispose(disposing)
+            End Try
+        End Sub
+
+        Private components As System.ComponentModel.IContainer
+
+        <System.Diagnostics.DebuggerStepThrough()> _
+        Private Sub InitializeComponent()
+            components = New System.ComponentModel.Container()
+        End Sub
+
+    End Class
+
+End Namespace
