@@ -1,0 +1,3 @@
+' Stand-in for Microsoft Office (Outlook object model): not the real product; only the members this project calls.
+Namespace Microsoft.Office.Interop.Outlook
+End Namespace
