@@ -1,6 +1,49 @@
 Namespace Devices
 
     ''' <summary>
+    ''' Serializable snapshot of the machine name, the memory and OS data, and the file system.
+    ''' </summary>
+    <System.Serializable()> _
+    Public Class Computer
+        Private pioComputerInfos As ComputerInfos
+        Private pioFileSystem As Jalralor.Editions.Common.ApplicationServices.FileSystem
+        Private pisName As String = ""
+
+        Public Sub New(ByVal computer As Microsoft.VisualBasic.Devices.Computer)
+            With computer
+                Me.pioComputerInfos = New ComputerInfos(computer)
+                Me.pioFileSystem = New Jalralor.Editions.Common.ApplicationServices.FileSystem(computer)
+                Me.pisName = .Name
+            End With
+        End Sub
+        ''' <summary>
+        ''' Info and FileSystem are empty objects rather than Nothing. Name stays empty.
+        ''' </summary>
+        Public Sub New()
+            Me.pioComputerInfos = New ComputerInfos
+            Me.pioFileSystem = New Jalralor.Editions.Common.ApplicationServices.FileSystem
+        End Sub
+
+        Public ReadOnly Property Info() As ComputerInfos
+            Get
+                Return Me.pioComputerInfos
+            End Get
+        End Property
+        Public ReadOnly Property FileSystem() As Jalralor.Editions.Common.ApplicationServices.FileSystem
+            Get
+                Return Me.pioFileSystem
+            End Get
+        End Property
+
+        Public ReadOnly Property Name() As String
+            Get
+                Return Me.pisName
+            End Get
+        End Property
+
+    End Class
+
+    ''' <summary>
     ''' Serializable snapshot of memory and OS details. Values are copied once in the constructor
     ''' and never refreshed.
     ''' </summary>

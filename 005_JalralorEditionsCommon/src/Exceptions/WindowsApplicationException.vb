@@ -107,10 +107,10 @@ Namespace Exceptions
         ''' </summary>
         Public Sub AddDataValues(Of T)(args As T, baseKey As String)
 
-            Dim property1 As Reflection.PropertyInfo
+            Dim property1 As System.Reflection.PropertyInfo
 
             Dim targetType As Type = args.GetType
-            Dim properties() As Reflection.PropertyInfo = targetType.GetProperties
+            Dim properties() As System.Reflection.PropertyInfo = targetType.GetProperties
             Dim value As Object
 
             Select Case args.GetType.ToString
@@ -159,7 +159,7 @@ Namespace Exceptions
             AddDataValues(Of T)(args, "")
         End Sub
 
-        Private Function piGetValue(Of T)(args As T, _property As Reflection.PropertyInfo) As Object
+        Private Function piGetValue(Of T)(args As T, _property As System.Reflection.PropertyInfo) As Object
             ' A null property value comes back as the text "Nothing", so it is stored as that
             ' string rather than skipped.
             Dim outputValue As Object = _property.GetValue(args, Nothing)

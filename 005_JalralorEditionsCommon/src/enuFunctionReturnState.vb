@@ -1,0 +1,11 @@
+''' <summary>
+''' Return states of the encryption functions and of JALRALORException.JALRALORErrorNumber.
+''' The numbers are those of enuJALRALORCommonReturn.
+''' </summary>
+Public Enum enuFunctionReturnState
+    _General_Traitement_OK = enuJALRALORCommonReturn._Traitement_OK
+    JALRALOR_Editions_Common_Cryptography__SimpleEncryption__Decrypt__ProvidedStringNotBase64 = enuJALRALORCommonReturn.JALRALOR_Editions_Common_Cryptography__SimpleEncryption__Decrypt__ProvidedStringNotBase64
+    JALRALOR_Editions_Common_Cryptography__SimpleEncryption__Encrypt__ProvidedStringNotValidToEncrypt = enuJALRALORCommonReturn.JALRALOR_Editions_Common_Cryptography__SimpleEncryption__Encrypt__ProvidedStringNotValidToEncrypt
+    JALRALOR_Editions_Common_Cryptography__Encryption__Symmetric__Decrypt__Error = enuJALRALORCommonReturn.JALRALOR_Editions_Common_Cryptography__Encryption__Symmetric__Decrypt__Error
+    JALRALOR_Editions_Common_Cryptography__Encryption__Symmetric__Encrypt__Error = enuJALRALORCommonReturn.JALRALOR_Editions_Common_Cryptography__Encryption__Symmetric__Encrypt__Error
+End Enum
