@@ -125,7 +125,11 @@ Namespace Diagnostics.TraceListeners
 		Public Sub New(ByVal initializeData As String)
 			' The WebBrowser control needs a single-threaded apartment. This must happen before
 			' the TraceBrowser is created on the next line.
-			Thread.CurrentThread.SetApartmentState(ApartmentState.STA)
+			Try
+				Thread.CurrentThread.SetApartmentState(ApartmentState.STA)
+			Catch ex As ThreadStateException
+				' Mono refuses the call on a running thread; its WebBrowser needs no apartment.
+			End Try
 			pioTraceBrowser = New TraceBrowser
 			pioTraceBrowser.Init()
 		End Sub

@@ -338,6 +338,20 @@ Namespace Diagnostics.TraceListeners
                 Exit Sub
             End If
 
+            ' Without a browser engine (Mono) there is no Document: the row is kept as HTML text,
+            ' which GetHtml returns inside the empty document's table.
+            If Me.Document Is Nothing Then
+                pinLineNumber += 1
+                pioRowsHtml.Append("<tr class=""" & messageType.ToString() & """>")
+                If Me.LineNumberFormat.Length > 0 Then pioRowsHtml.Append(TextSpan(SpanType.LineNumber, String.Format(Me.LineNumberFormat, pinLineNumber)))
+                If Me.DateTimeFormat.Length > 0 Then pioRowsHtml.Append(TextSpan(SpanType.DateTime, String.Format(Me.DateTimeFormat, dateTime.ToLocalTime)))
+                pioRowsHtml.Append(TextSpan(SpanType.Source, String.Format(Me.SourceFormat, source)))
+                If Me.ThreadIdFormat.Length > 0 Then pioRowsHtml.Append(TextSpan(SpanType.ThreadId, String.Format(Me.ThreadIdFormat, threadId)))
+                If Me.MessageTypeFormat.Length > 0 Then pioRowsHtml.Append(TextSpan(SpanType.MessageType, String.Format(Me.MessageTypeFormat, messageType)))
+                pioRowsHtml.Append(TextSpan(SpanType.MessageText, message)).AppendLine("</tr>")
+                Exit Sub
+            End If
+
             ' Messages arriving before Init completes are discarded, not queued.
             If Not Me.Initialized Then Exit Sub
 
@@ -381,6 +395,7 @@ Namespace Diagnostics.TraceListeners
                 Exit Sub
             End If
 
+            If Me.Document Is Nothing Then AppendMessage(messageType, message, dateTime, source, threadId, callstack) : Exit Sub
             If Not Me.Initialized Then Exit Sub
 
             Dim sameType As Boolean = False
@@ -451,6 +466,7 @@ Namespace Diagnostics.TraceListeners
         ''' <returns>The Html as a string. Returns an empty string if cannot get Html.</returns>
         Public Function GetHtml() As String
             ' Returns the first HTML element's outer markup, or "" when the document has none.
+            If Me.Document Is Nothing Then Return DefaultEmptyDocument.Replace("<table></table>", "<table>" & pioRowsHtml.ToString() & "</table>")
             If Me.Document.GetElementsByTagName("HTML").Count = 0 Then Return ""
             Return Me.Document.GetElementsByTagName("HTML")(0).OuterHtml
         End Function
@@ -478,6 +494,13 @@ Namespace Diagnostics.TraceListeners
             Return span
         End Function
 
+        ''' <summary>
+        ''' InsertSpan's cell as HTML text, for the rows kept while there is no Document.
+        ''' </summary>
+        Private Function TextSpan(ByVal spanType As SpanType, ByVal value As String) As String
+            Return "<td class=""" & spanType.ToString() & """>" & System.Net.WebUtility.HtmlEncode(If(value, "").TrimStart()) & "</td>"
+        End Function
+
 #End Region
 
 #End Region
@@ -488,6 +511,10 @@ Namespace Diagnostics.TraceListeners
         ''' Number of the last appended line.
         ''' </summary>
         Protected pinLineNumber As Integer = 0
+        ''' <summary>
+        ''' Rows appended while there is no Document (no browser engine).
+        ''' </summary>
+        Private pioRowsHtml As New System.Text.StringBuilder()
 
 #End Region
 
