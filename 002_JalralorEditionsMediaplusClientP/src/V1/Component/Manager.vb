@@ -367,10 +367,10 @@ Namespace V1.Component
 
                 readyState = Me.InitCurrentAU(currentAuReadyState)
 
-                If readyState.State <> Base.Component.ReadyState.EnuReadyState.Ok Then
+                If readyState.ReadyState <> Base.Component.ReadyState.EnuReadyState.Ok Then
 
                     ' Manage the state when the init of the current AU has failed `
-                    Select Case currentAuReadyState.State
+                    Select Case currentAuReadyState.ReadyState
 
                         Case Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain
                             Me.ResumeApplicationLayout()
@@ -478,7 +478,7 @@ Namespace V1.Component
 
                 readyState = Me.GetNextAU()
 
-                Select Case readyState.State
+                Select Case readyState.ReadyState
 
                     Case Base.Component.ReadyState.EnuReadyState.AUListComplete
                         Me.ManageExit(False, enuExitMode.AuListCompleted)
@@ -525,7 +525,7 @@ Namespace V1.Component
 
                 ' PreTest
                 readyState = Me.CurrentAU.PreTest()
-                Select Case readyState.State
+                Select Case readyState.ReadyState
 
                     Case Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndExit
                         Me.ResumeApplicationLayout()
@@ -585,7 +585,7 @@ Namespace V1.Component
 
                     Case Else
                         readyState = Me.CurrentAU.Test(result)
-                        Select Case readyState.State
+                        Select Case readyState.ReadyState
 
                             Case Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndExit
                                 Me.ResumeApplicationLayout()
@@ -688,7 +688,7 @@ Namespace V1.Component
                 If Me.CurrentAU IsNot Nothing Then
                     Do
                         readyState = Me.CurrentAU.TestComplete()
-                        Select Case readyState.State
+                        Select Case readyState.ReadyState
                             Case Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndExit
                                 Me.ResumeApplicationLayout()
                                 Me.FormsManager.MessageBox.ShowDialog(readyState.MessageBoxContent)
@@ -742,7 +742,7 @@ Namespace V1.Component
                                 Me.FormsManager.MessageBox.ShowDialog(readyState.MessageBoxContent)
 
                         End Select
-                    Loop While readyState.State = Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndCallTestComplete
+                    Loop While readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndCallTestComplete
                 End If
 
                 Trace.TraceInformation(String.Format("Returned value : {0}", True))
@@ -895,7 +895,7 @@ Namespace V1.Component
                 If Me.SharedArgs.AuList.CurrentAU Is Nothing Then
                     returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.AUListComplete)
 
-                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
                     Trace.Unindent()
                     Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -904,7 +904,7 @@ Namespace V1.Component
 
                 returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.Ok)
 
-                Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
 
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
@@ -943,10 +943,10 @@ Namespace V1.Component
 
                 ' PreInit
                 auReadyState = Me.CurrentAU.PreInit()
-                If auReadyState.State <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If auReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.AUError)
 
-                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
                     Trace.Unindent()
                     Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -955,10 +955,10 @@ Namespace V1.Component
 
                 ' Init
                 auReadyState = Me.CurrentAU.Init()
-                If auReadyState.State <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If auReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.AUError)
 
-                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
                     Trace.Unindent()
                     Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -967,10 +967,10 @@ Namespace V1.Component
 
                 ' InitComplete
                 auReadyState = Me.CurrentAU.InitComplete
-                If auReadyState.State <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If auReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.AUError)
 
-                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                    Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
                     Trace.Unindent()
                     Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -979,7 +979,7 @@ Namespace V1.Component
 
                 returnedvalue = New Base.Component.ReadyState(Base.Component.ReadyState.EnuReadyState.Ok)
 
-                Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.State))
+                Trace.TraceInformation(String.Format("Returned value : {0}", returnedvalue.ReadyState))
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -1601,7 +1601,7 @@ Namespace V1.Component
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
             Trace.Indent()
 
-            Dim tmp As String = Common.Net.WebUtility.HtmlDecode(Me.SharedArgs.AuList.CurrentAU.Result.Message)
+            Dim tmp As String = System.Net.WebUtility.HtmlDecode(Me.SharedArgs.AuList.CurrentAU.Result.Message)
             regEx = New Regex("<(.|\n)+?>")
             Me.SharedArgs.AuList.CurrentAU.Result.Message = regEx.Replace(tmp, "")
 

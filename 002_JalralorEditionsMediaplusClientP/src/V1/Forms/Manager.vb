@@ -15,7 +15,7 @@ Namespace V1.Forms
 
 		' Gestionnaire(s) de formulaire(s)
 		Private pioMainFormManager As MainFormManager
-		Private pioHtmlPlayerManager As HtmlPlayerManager
+		Private pioHtmlPlayerManager As HtmlPlayerManager67
 		Private pioMessageBoxManager As MessageBoxManager
 		Private pioResources As ResourceManager
 		Private pioTimer As Timer
@@ -36,7 +36,7 @@ Namespace V1.Forms
 			Trace.TraceInformation(String.Format("Parameter {0} : {1}", "resourceAssembly.FullName", resourceAssembly.FullName))
 
 			' Instantiate managers
-			pioHtmlPlayerManager = New HtmlPlayerManager(resourceAssembly)
+			pioHtmlPlayerManager = New HtmlPlayerManager67(resourceAssembly)
 			' The managers must exist before the AddHandler calls below, which attach to their
 			' forms' buttons.
 			pioMainFormManager = New MainFormManager(resourceAssembly)

@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 
 Namespace V1.Forms
 ''' <summary>
-''' Runs a WaitDialog on its own background thread with its own message loop, so the dialog keeps
+''' Runs a WaitDialog67 on its own background thread with its own message loop, so the dialog keeps
 ''' animating while the calling thread works.
 ''' </summary>
 Public Class WaitDialogManager
@@ -33,7 +33,7 @@ Public Class WaitDialogManager
 
 #Region " Methods "
 
-    Private pioWaitDialog As WaitDialog = Nothing
+    Private pioWaitDialog As WaitDialog67 = Nothing
     Private pioCurrentThread As System.Threading.Thread = Nothing
 
     Private sTitle As String
@@ -120,7 +120,7 @@ Public Class WaitDialogManager
         System.Diagnostics.Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType().ToString, Reflection.MethodBase.GetCurrentMethod.ToString()))
     End Sub
 
-    Public ReadOnly Property Form As WaitDialog
+    Public ReadOnly Property Form As WaitDialog67
         Get
             Return pioWaitDialog
         End Get
@@ -131,7 +131,7 @@ Public Class WaitDialogManager
         If pioWaitDialog Is Nothing Then
 
             isStarted = True
-            pioWaitDialog = New Forms.WaitDialog(sTitle, stext, iTimeToDisplay, iMinimumDisplayTime)
+            pioWaitDialog = New Forms.WaitDialog67(sTitle, stext, iTimeToDisplay, iMinimumDisplayTime)
             ' Lets the shared CloseWaitDialog reach the manager that last displayed a dialog.
             InternalWaitManager = Me
             pioWaitDialog.ShowSplashScreen()
