@@ -18,7 +18,7 @@ Imports CT = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.Component
 Imports ST = System.Threading
 Imports System.Reflection
 
-<ComClass(ClassId, InterfaceId, EventsId)> _
+<ComClass(Manager.ClassId, Manager.InterfaceId, Manager.EventsId)> _
 Public Class Manager
     Inherits System.MarshalByRefObject
     Implements IDisposable
@@ -311,7 +311,7 @@ Public Class Manager
     End Function
 
     Public Function IsInUserProfileFolder() As Boolean
-        Return My.Application.Info.DirectoryPath.ToLower.StartsWith(Environment.GetEnvironmentVariable("USERPROFILE").ToLower)
+        Return My.Application.Info.DirectoryPath.ToLower.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile).ToLower)
     End Function
 
     Public Function GetResults() As String
