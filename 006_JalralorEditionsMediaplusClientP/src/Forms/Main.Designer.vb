@@ -35,6 +35,7 @@ Partial Class Main
         Me.cboPackageFolder = New System.Windows.Forms.ComboBox
         Me.cboComponentFolder = New System.Windows.Forms.ComboBox
         Me.cmdStart = New System.Windows.Forms.Button
+        Me.Button1 = New System.Windows.Forms.Button
         Me.txtAuListMES = New System.Windows.Forms.TextBox
         Me.Label2 = New System.Windows.Forms.Label
         Me.Label3 = New System.Windows.Forms.Label
@@ -165,6 +166,15 @@ Partial Class Main
         Me.cmdStart.Text = "Start"
         Me.cmdStart.UseVisualStyleBackColor = True
         '
+        'Button1
+        '
+        Me.Button1.Location = New System.Drawing.Point(30, 347)
+        Me.Button1.Name = "Button1"
+        Me.Button1.Size = New System.Drawing.Size(123, 32)
+        Me.Button1.TabIndex = 26
+        Me.Button1.Text = "Résultats"
+        Me.Button1.UseVisualStyleBackColor = True
+        '
         'txtAuListMES
         '
         Me.txtAuListMES.Location = New System.Drawing.Point(44, 137)
@@ -213,6 +223,7 @@ Partial Class Main
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(599, 387)
         Me.Controls.Add(Me.cmdStart)
+        Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.Label6)
         Me.Controls.Add(Me.Label5)
         Me.Controls.Add(Me.cboPackageFolder)
@@ -242,6 +253,7 @@ Partial Class Main
     Friend WithEvents cboPackageFolder As System.Windows.Forms.ComboBox
     Friend WithEvents cboComponentFolder As System.Windows.Forms.ComboBox
     Friend WithEvents cmdStart As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
     Friend WithEvents txtAuListMES As System.Windows.Forms.TextBox
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents Label3 As System.Windows.Forms.Label

@@ -80,7 +80,7 @@ Public Class Main
         Return sArgs
     End Function
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         'Récupération des SharedArgs sérialisés 
         'et dans ByRef jalralorSharedArgs vous trouvez la mise à jour du client
         Dim jalralorSharedArgs As V1.Component.SharedArgs = Nothing
