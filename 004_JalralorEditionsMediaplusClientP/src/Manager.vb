@@ -2,7 +2,7 @@ Imports System.Runtime.InteropServices
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 
-<Guid(Manager.ClassId), ComClass(Manager.ClassId, Manager.InterfaceId, Manager.EventsId), ClassInterface(ClassInterfaceType.None)> _
+<ComClass(Manager.ClassId, Manager.InterfaceId, Manager.EventsId)> _
 Public Class Manager
     Inherits MarshalByRefObject
     Implements IManager
@@ -28,9 +28,9 @@ Public Class Manager
 #Region "Declaration"
     Private pisSerializedException As String = ""
     Private WithEvents pioComponentManager As Component.IManager
-    Private pioTraceManager As Diagnostics.TraceManager
+    Private pioTraceManager As Interop.Diagnostics.TraceManager
     Private pisSerializedArgs As String = ""
-    Private pioDownloadBrower As Downloader.DownloadBrower
+    Private pioDownloadBrower As Interop.Downloader.DownloadBrower
     Private pioProcess As System.Diagnostics.Process = Nothing
     Private Const CONST_PROCESS_INSTALLER As String = "JalralorInstaller"
 #End Region
@@ -72,7 +72,7 @@ Public Class Manager
 #End Region
         Try
             If pioDownloadBrower Is Nothing Then
-                pioDownloadBrower = New Downloader.DownloadBrower
+                pioDownloadBrower = New Interop.Downloader.DownloadBrower
                 AddHandler pioDownloadBrower.NavigateError, AddressOf pioDownloadBrower_NavigateError
             End If
             pioDownloadBrower.URL = Url
@@ -307,7 +307,7 @@ Public Class Manager
     End Function
 
     Public Function IsInUserProfileFolder() As Boolean Implements IManager.IsInUserProfileFolder
-        Return My.Application.Info.DirectoryPath.ToLower.StartsWith(Environment.GetEnvironmentVariable("USERPROFILE").ToLower)
+        Return My.Application.Info.DirectoryPath.ToLower.StartsWith(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile).ToLower)
     End Function
 
     Public Function GetResults() As String Implements IManager.GetResults
@@ -430,7 +430,7 @@ Public Class Manager
     End Sub
 
     Public Sub InitDiagnostics(ByVal statemask As Integer) Implements IManager.InitDiagnostics
-        pioTraceManager = New Diagnostics.TraceManager(statemask)
+        pioTraceManager = New Interop.Diagnostics.TraceManager(statemask)
         pioShowSytemInformation()
     End Sub
 
@@ -442,7 +442,7 @@ Public Class Manager
 #End Region
         Dim retVal As Boolean = False
         Try
-            retVal = Diagnostics.TrustedSite.IsUrlInTrustedSiteList(url)
+            retVal = Interop.Diagnostics.TrustedSite.IsUrlInTrustedSiteList(url)
             ' Log
 #Region "Log"
             Trace.TraceInformation(String.Format("Returned value : {0}", retVal))
@@ -576,14 +576,14 @@ Public Class Manager
 
 #Region "Private Methods"
     Private Sub pioShowSytemInformation()
-        If pioTraceManager.State = Diagnostics.TraceManager.enuManagerState.Disable Then
+        If pioTraceManager.State = Interop.Diagnostics.TraceManager.enuState.None Then
             Return
         End If
         Try
             Trace.WriteLine("BEGIN System Information")
             Trace.Indent()
 
-            If pioTraceManager.State = Diagnostics.TraceManager.enuManagerState.Disable Then Exit Try
+            If pioTraceManager.State = Interop.Diagnostics.TraceManager.enuState.None Then Exit Try
             Trace.TraceInformation(String.Format("OS Name : {0}", My.Computer.Name))
             Trace.TraceInformation(String.Format("OS Platform : {0}", My.Computer.Info.OSFullName))
             Trace.TraceInformation(String.Format("OS Version : {0}", My.Computer.Info.OSVersion))
