@@ -112,7 +112,7 @@ Namespace Component.XmlConfig
         <XmlAttribute()>
         Public Property Enable As Boolean
 
-        ''' <summary>File name of the assembly, in the program folder.</summary>
+        ''' <summary>File name of the assembly, in the component folder.</summary>
         Public Property DllName As String = ""
 
         ''' <summary>Full name of the type implementing V1.Component.IContextInitializer.</summary>
