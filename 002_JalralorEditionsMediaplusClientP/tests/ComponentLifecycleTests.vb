@@ -118,11 +118,25 @@ Public Class ComponentLifecycleTests
         Assert.Equal(-1, quitMode)
     End Sub
 
+    <Fact>
+    Public Sub TheNewInterfaceShowsItsMainFormInThePluginLanguage()
+        Start(TimerMode.Manual, siteVersion:="6.9.0")
+
+        Assert.True(MainForm.Visible)
+        Assert.Equal("Valider", MainForm.Controls("btnValidate").Text)
+        Click("btnExercice")
+        Click("btnValidate")
+
+        Assert.Equal(100, Assert.Single(asked).AuList(0).Result.Score)
+        Assert.Contains("2.InitComplete", TestComponent.Manager.Log)
+    End Sub
+
     ''' <summary>
     ''' SharedArgs as the WinApp builds them, serialized, then PreStart and Start.
     ''' </summary>
-    Private Sub Start(mode As TimerMode, Optional globalTime As Integer = 0, Optional firstUnitTime As Integer = 600)
+    Private Sub Start(mode As TimerMode, Optional globalTime As Integer = 0, Optional firstUnitTime As Integer = 600, Optional siteVersion As String = "")
         Dim args As New ComponentArgs
+        args.SiteInformation.Version = siteVersion
         args.Timer.Mode = mode
         args.Timer.GlobalTimeAllocated = globalTime
         For Each name As String In {"AU1", "AU2"}
