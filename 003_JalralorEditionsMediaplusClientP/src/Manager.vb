@@ -730,7 +730,8 @@ Public Class Manager
     End Sub
 
     Private Function isWindows8Computer() As Boolean
-        Return (Environment.OSVersion.Version.Major = 6) And (Environment.OSVersion.Version.Minor >= 2)
+        ' Under Mono, OSVersion is the kernel's version: a Unix system counts as a current one, as Windows 8 and later do.
+        Return (Environment.OSVersion.Platform = PlatformID.Unix) Or ((Environment.OSVersion.Version.Major = 6) And (Environment.OSVersion.Version.Minor >= 2))
     End Function
 
     Private Function GetFolderInBase(ByVal baseFolder As String, ByVal subFolder As String) As String
