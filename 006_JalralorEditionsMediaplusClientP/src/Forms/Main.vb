@@ -25,17 +25,22 @@ Public Class Main
     Private Sub cmdStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdStart.Click
         Dim sArgs As String = ""
 
-        Select Case TabControl1.SelectedIndex
-            Case 0
-                ' This runs outside the Try, so errors from range parsing or from reading
-                ' config.xml are not caught by the handlers below.
-                sArgs = InitManualMode()
+        Try
+            Select Case TabControl1.SelectedIndex
+                Case 0
+                    ' Errors from range parsing or from reading config.xml are shown below,
+                    ' before any component is started.
+                    sArgs = InitManualMode()
 
-            Case 1
-                ' Line breaks are removed so that pasted multi-line text becomes the single
-                ' serialized string.
-                sArgs = txtSerializedArgs.Text.Trim().Replace(ChrW(13), "").Replace(ChrW(10), "")
-        End Select
+                Case 1
+                    ' Line breaks are removed so that pasted multi-line text becomes the single
+                    ' serialized string.
+                    sArgs = txtSerializedArgs.Text.Trim().Replace(ChrW(13), "").Replace(ChrW(10), "")
+            End Select
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+            Return
+        End Try
 
         Try
             'Init interop
@@ -89,6 +94,12 @@ Public Class Main
         sResults = MyApp.Interop.GetResults
 
         BinaryFormatter.Deserialize(Of V1.Component.SharedArgs)(jalralorSharedArgs, sResults)
+
+        Dim sText As String = ""
+        For Each jalralorAu As V1.AssignedUnit.SharedArgs In jalralorSharedArgs.AuList
+            sText &= String.Format("{0} : {1} {2}", jalralorAu.ClasseName, jalralorAu.Result.Score, jalralorAu.Result.Message) & vbNewLine
+        Next
+        MsgBox(sText, MsgBoxStyle.Information, "Résultats")
     End Sub
 
     Private Sub SetAuList(ByRef sharedArgs As V1.Component.SharedArgs)
