@@ -17,7 +17,7 @@ Public Class ComponentLifecycleTests
 
     Private Const AuListCompleted As Integer = 3, User As Integer = 1, TimerFinished As Integer = 2
 
-    Private ReadOnly component As New TestComponent.Manager
+    Private component As New TestComponent.Manager
     Private ReadOnly asked As New List(Of ComponentArgs)
     Private ReadOnly dialogs As New List(Of String)
     Private quitArgs As ComponentArgs
@@ -116,6 +116,19 @@ Public Class ComponentLifecycleTests
         Assert.Contains("1.TestComplete", TestComponent.Manager.Log)
         Assert.DoesNotContain("1.Test", TestComponent.Manager.Log)
         Assert.Equal(-1, quitMode)
+    End Sub
+
+    <Fact>
+    Public Sub TheMainFormComesBackWhereTheLearnerLeftIt()
+        IO.File.Delete(IO.Path.Combine(FileIO.SpecialDirectories.CurrentUserApplicationData, "UserConfiguration.xml"))
+        Start(TimerMode.Manual)
+        MainForm.Location = New Drawing.Point(20, 30)
+        component.Dispose()
+
+        component = New TestComponent.Manager
+        Start(TimerMode.Manual)
+
+        Assert.Equal(New Drawing.Point(20, 30), MainForm.Location)
     End Sub
 
     <Fact>
