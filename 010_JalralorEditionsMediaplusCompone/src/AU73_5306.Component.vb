@@ -9,13 +9,14 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.AssignedUnit
 
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 ''' <summary>
 ''' This exercise step shows the calendar in month view, then grades the open print dialog on
 ''' two things: monthly style and working days only.
 ''' </summary>
 Friend Class AU7x5306
-    Inherits My.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region " Propriétés "
 

@@ -27,7 +27,7 @@ Friend Class AU7x5105
     ''' </summary>
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
 
     ''' <summary>
     ''' Baseline paragraphs captured in InitComplete and compared in Test.

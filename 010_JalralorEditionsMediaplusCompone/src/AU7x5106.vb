@@ -65,7 +65,7 @@ Friend Class AU7x5106
     ''' </summary>
     Private pioUserParameters As New UserParameters()
     Private pioJalralorManager As New JalralorFolderManager()
-    Private pioCommon As New Common()
+    Private pioCommon As New Tools.Common()
     Private pioDialogBox As New DialogBox()
 
     Public Overrides ReadOnly Property Guid As Global.System.Guid

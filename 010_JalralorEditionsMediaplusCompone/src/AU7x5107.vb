@@ -1,4 +1,4 @@
-Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports Jalralor.Editions.Common.Exceptions.WindowsApplicationException
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
@@ -64,7 +64,7 @@ Friend Class AU7x5107
 
     Try
 
-      With My.Component.PreInit
+      With CType(Nothing, My.Component.PreInit)
 
         Dim oReadyState As Plugin.Base.AssignedUnit.ReadyState
 
@@ -90,7 +90,7 @@ Friend Class AU7x5107
         .SaveParamUser(pioUserParameters, Resources)
 
         'Affichage d'un explorer
-        pioCommon.displayExplorer(Outlook.OlDefaultFolders.olFolderInbox, Outlook.OlWindowState.olMaximized, Resources)
+        pioCommon.displayExplorer(OutlookInterop.OlDefaultFolders.olFolderInbox, OutlookInterop.OlWindowState.olMaximized, Resources)
 
         'Finalisation
         .FinalTasks(Resources)
@@ -145,7 +145,7 @@ Friend Class AU7x5107
       ' Inbox.
       pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder)
 
-      With My.Component.Init
+      With CType(Nothing, My.Component.Init)
 
         .FinalTasks(Resources)
       End With
@@ -184,10 +184,10 @@ Friend Class AU7x5107
 
     TraceHelp.DebutTrace(Me.GetType().ToString(), "InitComplete")
 
-    Dim myMail As Outlook.MailItem
+    Dim myMail As OutlookInterop.MailItem
     Try
       ' creer l'email
-      myMail = DirectCast(My.Component.ApplicationManager.Application.CreateItem(Outlook.OlItemType.olMailItem), Outlook.MailItem)
+      myMail = DirectCast(My.Component.ApplicationManager.Application.CreateItem(OutlookInterop.OlItemType.olMailItem), OutlookInterop.MailItem)
 
       ' ajouter le corps du mail en variable globale
       myMail.Body = Resources.GetStringValue("var_mailbody")
@@ -198,12 +198,12 @@ Friend Class AU7x5107
       myMail.To = pioJalralorManager.getUserNames(Resources, Resources.GetStringValue("mail-5_property_from"))
 
       ' taguer le mail
-      myMail.UserProperties.Add("JALRALOR", Outlook.OlUserPropertyType.olText, Type.Missing, Type.Missing)
+      myMail.UserProperties.Add("JALRALOR", OutlookInterop.OlUserPropertyType.olText, System.Type.Missing, System.Type.Missing)
       ' afficher le mail
       myMail.Display()
 
       myMail.GetInspector.Activate()
-      myMail.GetInspector.WindowState = Outlook.OlWindowState.olMaximized
+      myMail.GetInspector.WindowState = OutlookInterop.OlWindowState.olMaximized
 
       ' The handle is taken after the mail is displayed and maximized; PreTest checks the active
       ' window against it.
@@ -236,11 +236,11 @@ Friend Class AU7x5107
 
     TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
-    Dim myFolder As Outlook.MAPIFolder
-    Dim myMailItem As Outlook.MailItem
+    Dim myFolder As OutlookInterop.MAPIFolder
+    Dim myMailItem As OutlookInterop.MailItem
 
     Try
-      With My.Component.PreTest
+      With CType(Nothing, My.Component.PreTest)
 
         Dim oReadyState As Plugin.Base.AssignedUnit.ReadyState
 
@@ -259,7 +259,7 @@ Friend Class AU7x5107
 
         'Récupération de l'email préparé
         ' grace a la methode 'getObjectTaggedFromInspector' de la dll commune jalralor folders
-        myMailItem = DirectCast(pioCommon.getObjectTaggedFromInspector("JALRALOR", Outlook.OlItemType.olMailItem), Outlook.MailItem)
+        myMailItem = DirectCast(pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookInterop.OlItemType.olMailItem), OutlookInterop.MailItem)
 
         oReadyState = .isObjectOpened(myMailItem, Resources)
 
@@ -272,7 +272,7 @@ Friend Class AU7x5107
         If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
 
         ' Puts the mail window back to the maximized state it had in InitComplete.
-        myMailItem.GetInspector.WindowState = Outlook.OlWindowState.olMaximized
+        myMailItem.GetInspector.WindowState = OutlookInterop.OlWindowState.olMaximized
 
       End With
 
@@ -305,7 +305,7 @@ Friend Class AU7x5107
   Public Overrides Function Test(ByRef result As Result) As Plugin.Base.AssignedUnit.ReadyState
 
     TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
-    Dim oMailItem As Outlook.MailItem
+    Dim oMailItem As OutlookInterop.MailItem
 
     ' A new Result is set before the Try, so the caller never keeps a score from an earlier run,
     ' even when the test throws.
@@ -314,7 +314,7 @@ Friend Class AU7x5107
     Try
       ' The prepared mail is found again by the JALRALOR user property added in InitComplete;
       ' the tag text must match in InitComplete, PreTest and Test.
-      oMailItem = DirectCast(pioCommon.getObjectTaggedFromInspector("JALRALOR", Outlook.OlItemType.olMailItem), Outlook.MailItem)
+      oMailItem = DirectCast(pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookInterop.OlItemType.olMailItem), OutlookInterop.MailItem)
 
       ' Order of checks: no attachment gives response A, more than one gives C, and only a
       ' single attachment has its name compared. Outlook collections start at 1, so
@@ -371,11 +371,11 @@ Friend Class AU7x5107
   Public Overrides Function TestComplete() As Plugin.Base.AssignedUnit.ReadyState
 
     TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
-    Dim oFolder As Outlook.MAPIFolder
-    Dim myMailItem As Outlook.MailItem
+    Dim oFolder As OutlookInterop.MAPIFolder
+    Dim myMailItem As OutlookInterop.MailItem
 
     Try
-      With My.Component.TestComplete
+      With CType(Nothing, My.Component.TestComplete)
         Dim oReadyState As Plugin.Base.AssignedUnit.ReadyState
 
         'taches standards

@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Common.My.Resources
 Imports Microsoft.Office.Interop.Outlook
 Imports System.Reflection
-Imports PE = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component
+Imports PE = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component
 Imports Tool = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 

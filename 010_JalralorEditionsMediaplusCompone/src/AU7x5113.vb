@@ -13,7 +13,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 ''' date a new appointment gets, and restores the user's settings at the end.
 ''' </summary>
 Friend Class AU7x5113
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
     'Assigneds' objects
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager

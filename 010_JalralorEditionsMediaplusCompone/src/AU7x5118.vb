@@ -1,10 +1,11 @@
-Imports Microsoft.Office.Interop
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports System.Collections.Generic
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports AssignedUnit = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
 ' Class that defines the customization.
@@ -95,7 +96,7 @@ Friend Class AU7x5118
 
             ' The default Contacts folder is opened in a maximised explorer before the final
             ' tasks.
-            Me.pioCommon.displayExplorer(Outlook.OlDefaultFolders.olFolderContacts, Outlook.OlWindowState.olMaximized, Me.Resources)
+            Me.pioCommon.displayExplorer(OutlookInterop.OlDefaultFolders.olFolderContacts, OutlookInterop.OlWindowState.olMaximized, Me.Resources)
 
             My.Component.PreInit.FinalTasks(Me.Resources)
         Catch ex As WindowsApplicationException
@@ -117,7 +118,7 @@ Friend Class AU7x5118
     End Function
 
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim oFolder As Outlook.MAPIFolder = Nothing
+        Dim oFolder As OutlookInterop.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
         Dim FilInfos As FileInfos
         Dim FoldInfos, FoldInfosDest As FolderInfos
@@ -128,9 +129,9 @@ Friend Class AU7x5118
             FoldInfos.SourceFolder = Me.Paths.SourceFilePath
             FoldInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
-            Me.pioJalralorManager.createJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
+            Me.pioJalralorManager.createJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
 
-            oFolder = Me.pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
+            oFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
 
             Dim i As Integer
             ' Each missing category name is added to the session's master list and its flag is
@@ -176,14 +177,14 @@ Friend Class AU7x5118
 
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         Dim contactCategoryOptionCategoryView As Microsoft.Office.Core.CommandBarControl = Nothing
-        Dim oView As Outlook.View = Nothing
+        Dim oView As OutlookInterop.View = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Try
             ' The view is looked up by name in the default Contacts folder's Views collection
             ' and then applied to the active explorer.
-            oView = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Views.Item(Me.Resources.GetStringValue("category_viewname"))
+            oView = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderContacts).Views.Item(Me.Resources.GetStringValue("category_viewname"))
             My.Component.ApplicationManager.Application.ActiveExplorer.CurrentView = oView
 
             ' When no control with this id is found, the click is skipped and the view set
@@ -208,7 +209,7 @@ Friend Class AU7x5118
     End Function
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim oJalralorFolder As Outlook.MAPIFolder = Nothing
+        Dim oJalralorFolder As OutlookInterop.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
 
         Try
@@ -223,7 +224,7 @@ Friend Class AU7x5118
             My.Component.ApplicationManager.Activate(False)
 
             'Le dossier existe?
-            oJalralorFolder = Me.pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
+            oJalralorFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
             AUReadyState = My.Component.PreTest.JalralorFolderExists(oJalralorFolder, Me.Resources)
             If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
 
@@ -264,9 +265,9 @@ Friend Class AU7x5118
     End Function
 
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim oContact1 As Outlook.ContactItem = Nothing
-        Dim oContact2 As Outlook.ContactItem = Nothing
-        Dim oJalralorFolder As Outlook.MAPIFolder = Nothing
+        Dim oContact1 As OutlookInterop.ContactItem = Nothing
+        Dim oContact2 As OutlookInterop.ContactItem = Nothing
+        Dim oJalralorFolder As OutlookInterop.MAPIFolder = Nothing
         ' Every failure path sets the score to 0, so there is no partial score.
         Const _SCORE_ As Integer = 100
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
@@ -277,7 +278,7 @@ Friend Class AU7x5118
 
         Try
 
-            oJalralorFolder = Me.pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
+            oJalralorFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
 
             ' Contacts 9 to 14 are checked before contacts 15 and 16. A change to any of them
             ' gives response B, even when contacts 15 and 16 are also wrong.
@@ -327,8 +328,8 @@ Friend Class AU7x5118
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
-        Dim oInspector As Outlook.Inspector = Nothing
-        Dim oFolder As Outlook.MAPIFolder = Nothing, oItem As Object
+        Dim oInspector As OutlookInterop.Inspector = Nothing
+        Dim oFolder As OutlookInterop.MAPIFolder = Nothing, oItem As Object
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
         Try
             Dim AUReadyState As AssignedUnit.ReadyState
@@ -337,12 +338,12 @@ Friend Class AU7x5118
             If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
 
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Me.Resources)
-            oFolder = Me.pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
+            oFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
             ' Categories are cleared on every contact in the practice folder, not only on
             ' contacts 15 and 16. Items that are not contacts are skipped.
             For Each oItem In oFolder.Items
-                If TypeOf oItem Is Outlook.ContactItem Then
-                    CType(oItem, Outlook.ContactItem).Categories = ""
+                If TypeOf oItem Is OutlookInterop.ContactItem Then
+                    CType(oItem, OutlookInterop.ContactItem).Categories = ""
                 End If
             Next
             oFolder = Nothing
@@ -391,8 +392,8 @@ Friend Class AU7x5118
     ''' contact-9 is not equal to "Name1", so the result is True. It stops at the first
     ''' mismatch.
     ''' </summary>
-    Private Function otherChangesCategory(ByVal ofolder As Outlook.MAPIFolder) As Boolean
-        Dim oContact As Outlook.ContactItem = Nothing
+    Private Function otherChangesCategory(ByVal ofolder As OutlookInterop.MAPIFolder) As Boolean
+        Dim oContact As OutlookInterop.ContactItem = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
         Try
 
@@ -428,7 +429,7 @@ Friend Class AU7x5118
     ''' Returns True when category 3 is one of the contact's categories. Categories must not be
     ''' Nothing; Test checks this before calling.
     ''' </summary>
-    Private Function hasCategory(ByVal oContact As Outlook.ContactItem) As Boolean
+    Private Function hasCategory(ByVal oContact As OutlookInterop.ContactItem) As Boolean
         TraceHelp.DebutTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
         Dim categoryList() As String
         Dim i As Integer

@@ -201,7 +201,7 @@ Friend Class AU7x5201
             My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.Views("JALRALOR").Apply()
 
             'Positionne le filtre lu pour afficher "Pour : moi" avec réponse
-            ctrlCol = DirectCast(My.Component.ApplicationManager.Application.ActiveExplorer().CommandBars.FindControl(Type.Missing, 31289, Type.Missing, Type.Missing), Microsoft.Office.Core.CommandBarPopup).Controls
+            ctrlCol = DirectCast(My.Component.ApplicationManager.Application.ActiveExplorer().CommandBars.FindControl(System.Type.Missing, 31289, System.Type.Missing, System.Type.Missing), Microsoft.Office.Core.CommandBarPopup).Controls
             ' The control is run only when the popup's collection is not empty.
             ' CommandBarControls.Item is 1-based.
             If Not ctrlCol Is Nothing AndAlso ctrlCol.Count > 0 Then

@@ -1,6 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
+Imports AssignedUnit = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
-Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook
@@ -46,7 +47,7 @@ Friend Class AU7x5206
     Dim pioJalralorManager As New Tools.JalralorFolderManager
     Dim pioCommon As New Tools.Common
     Dim pioDialogBox As New Tools.DialogBox
-    Dim oJalralorFolder As Outlook.MAPIFolder = Nothing
+    Dim oJalralorFolder As OutlookInterop.MAPIFolder = Nothing
 
     ''' <summary>
     ''' EntryID of the folder added in Init; TestComplete uses it to find and delete that
@@ -153,7 +154,7 @@ Friend Class AU7x5206
             '----------------------
             'Lance l'explorateur outlook si ce n'est pas deja fait
             '----------------------
-            pioCommon.displayExplorer(Outlook.OlDefaultFolders.olFolderInbox, Outlook.OlWindowState.olMaximized, Resources)
+            pioCommon.displayExplorer(OutlookInterop.OlDefaultFolders.olFolderInbox, OutlookInterop.OlWindowState.olMaximized, Resources)
 
             '----------------------
             'Verifie que toutes les boites de dialogues sont bien fermees
@@ -181,28 +182,28 @@ Friend Class AU7x5206
     End Function
 
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim oFileInfos As Component.FileInfos
-        Dim foldType As Outlook.MAPIFolder = Nothing
+        Dim oFileInfos As Client.Plugin.Base.Component.FileInfos
+        Dim foldType As OutlookInterop.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
-        Dim oFolderInfos, oOtherFolderInfos As Component.FolderInfos
+        Dim oFolderInfos, oOtherFolderInfos As Client.Plugin.Base.Component.FolderInfos
         Try
-            oFolderInfos = New Component.FolderInfos
+            oFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
-            oFileInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
-            Component.FileSystem.FileCopy(oFolderInfos)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
 
-            pioJalralorManager.createJalralorFolder(Outlook.OlDefaultFolders.olFolderInbox, Resources)
+            pioJalralorManager.createJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderInbox, Resources)
 
-            oJalralorFolder = pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderInbox, Resources)
+            oJalralorFolder = pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderInbox, Resources)
             pioJalralorManager.createJalralorItems(oJalralorFolder, Resources, Paths)
 
             '############################
             'Supprimer le query le cas echeant
-            For Each foldType In My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Folders
+            For Each foldType In My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox).Folders
                 ' The name match ignores case, so a leftover folder whose name differs only in
                 ' case is also deleted before a new one is added.
                 If foldType.Name.ToLower = Resources.GetStringValue("var_folder_name").ToLower Then
@@ -212,7 +213,7 @@ Friend Class AU7x5206
 
             ' Creates the target folder again under the Inbox, and its EntryID is kept for
             ' TestComplete.
-            foldType = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).Folders.Add(Resources.GetStringValue("var_folder_name"))
+            foldType = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox).Folders.Add(Resources.GetStringValue("var_folder_name"))
 
             pisFolderId = foldType.EntryID
 
@@ -243,7 +244,7 @@ Friend Class AU7x5206
 
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         Dim myControl As Microsoft.Office.Core.CommandBarControl = Nothing
-        Dim oRulesList As New List(Of Outlook.Rule)
+        Dim oRulesList As New List(Of OutlookInterop.Rule)
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
 
         Try
@@ -264,7 +265,7 @@ Friend Class AU7x5206
                 ' The list of names is taken after the matching rules were deleted. A matching
                 ' rule left from an earlier attempt is therefore not kept as pre-existing, and
                 ' TestComplete removes it again.
-                For Each oRule As Outlook.Rule In My.Component.ApplicationManager.Application.GetNamespace("MAPI").DefaultStore.GetRules
+                For Each oRule As OutlookInterop.Rule In My.Component.ApplicationManager.Application.GetNamespace("MAPI").DefaultStore.GetRules
                     tListInitRules.Add(oRule.Name)
                 Next
             End If
@@ -290,9 +291,9 @@ Friend Class AU7x5206
     End Function
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim myFolder As Outlook.MAPIFolder = Nothing
-        Dim MapiFolder As Outlook.MAPIFolder
-        Dim mailItem As Outlook.MailItem = Nothing
+        Dim myFolder As OutlookInterop.MAPIFolder = Nothing
+        Dim MapiFolder As OutlookInterop.MAPIFolder
+        Dim mailItem As OutlookInterop.MailItem = Nothing
 
         MapiFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -323,7 +324,7 @@ Friend Class AU7x5206
             '----------------------
             'Verifie que le dossier "JALRALOR" existe (pas de dialogue ouvert)
             '----------------------
-            MapiFolder = pioCommon.getFolderByName(My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox), Resources.GetStringValue("var_folder_name"))
+            MapiFolder = pioCommon.getFolderByName(My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox), Resources.GetStringValue("var_folder_name"))
             ' PreTest is Ready only if a subfolder named var_folder_name exists directly under
             ' the Inbox.
             oReadyState = My.Component.PreTest.JalralorFolderExists(MapiFolder, Resources)
@@ -364,7 +365,7 @@ Friend Class AU7x5206
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
-            Dim oRulesList As List(Of Outlook.Rule)
+            Dim oRulesList As List(Of OutlookInterop.Rule)
 
 
             oRulesList = getListJALRALORRules(My.Component.ApplicationManager.Application.GetNamespace("MAPI").DefaultStore.GetRules)
@@ -423,7 +424,7 @@ Friend Class AU7x5206
                 deleteRules()
             End If
 
-            Dim myFolder As Outlook.MAPIFolder
+            Dim myFolder As OutlookInterop.MAPIFolder
 
             ' The folder is found by the EntryID saved in Init, so it is still found after a
             ' rename.
@@ -470,12 +471,12 @@ Friend Class AU7x5206
     Private Sub deleteJALRALORRules(ByVal oRules As Microsoft.Office.Interop.Outlook.Rules)
         TraceHelp.DebutTrace(Me.GetType.ToString, "deleteJALRALORRules")
 
-        Dim oRulesList As List(Of Outlook.Rule) = getListJALRALORRules(oRules)
+        Dim oRulesList As List(Of OutlookInterop.Rule) = getListJALRALORRules(oRules)
 
         ' The list is built first so that removal does not change the collection being
         ' enumerated. Save(False) stores the change after each removal without showing
         ' progress.
-        For Each orule As Outlook.Rule In oRulesList
+        For Each orule As OutlookInterop.Rule In oRulesList
             oRules.Remove(orule.Name)
             oRules.Save(False)
         Next
@@ -484,8 +485,8 @@ Friend Class AU7x5206
     End Sub
 
     Private Function getListJALRALORRules(ByVal oRules As Microsoft.Office.Interop.Outlook.Rules) As List(Of Microsoft.Office.Interop.Outlook.Rule)
-        Dim oRulesList As New List(Of Outlook.Rule)
-        Dim orule As Outlook.Rule = Nothing
+        Dim oRulesList As New List(Of OutlookInterop.Rule)
+        Dim orule As OutlookInterop.Rule = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "getListJALRALORRules")
 
         For Each orule In oRules
@@ -504,7 +505,7 @@ Friend Class AU7x5206
     ''' condition must also equal var_searchcriteria, ignoring case. Only element 0 is checked:
     ''' words {"other", criterion} do not match.
     ''' </summary>
-    Private Function isJALRALORRule(ByVal orule As Outlook.Rule) As Boolean
+    Private Function isJALRALORRule(ByVal orule As OutlookInterop.Rule) As Boolean
         Dim pbRes As Boolean = False
         TraceHelp.DebutTrace(Me.GetType.ToString, "isJALRALORRule")
 
@@ -534,7 +535,7 @@ Friend Class AU7x5206
     ''' already have been created by InitComplete.
     ''' </summary>
     Private Sub deleteRules()
-        Dim oRules As Outlook.Rules
+        Dim oRules As OutlookInterop.Rules
         Dim oRulesListName As New List(Of String)
         TraceHelp.DebutTrace(Me.GetType.ToString, "deleteRules")
 
@@ -542,7 +543,7 @@ Friend Class AU7x5206
 
         ' Names are copied out before any removal so the Rules collection is not changed while
         ' it is being enumerated.
-        For Each orule As Outlook.Rule In oRules
+        For Each orule As OutlookInterop.Rule In oRules
             oRulesListName.Add(orule.Name)
         Next
 

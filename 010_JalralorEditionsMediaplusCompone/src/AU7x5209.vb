@@ -248,10 +248,10 @@ Friend Class AU7x5209
             ' The "JALRALOR" user property marks this draft. PreTest and Test find it again with
             ' getObjectTaggedFromInspector("JALRALOR", ...), so the name must stay identical in
             ' all three places.
-            ocItem.UserProperties.Add("JALRALOR", OlUserPropertyType.olText, Reflection.Missing.Value, Reflection.Missing.Value)
+            ocItem.UserProperties.Add("JALRALOR", OlUserPropertyType.olText, System.Reflection.Missing.Value, System.Reflection.Missing.Value)
             ' The message is displayed first, then its inspector is brought to the front and
             ' maximized, so the learner works in that window.
-            ocItem.Display(Reflection.Missing.Value)
+            ocItem.Display(System.Reflection.Missing.Value)
             ocItem.GetInspector.Activate()
             ocItem.GetInspector.WindowState = OlWindowState.olMaximized
 

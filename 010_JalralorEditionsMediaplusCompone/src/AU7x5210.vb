@@ -1,4 +1,4 @@
-Imports Interop = Microsoft.Office.Interop
+Imports OfficeInterop = Microsoft.Office.Interop
 
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 
@@ -74,7 +74,7 @@ Class AU7x5210
             ' Vérifie que l'application gérée soit opérationnelle
             Dim state As AssignedUnit.ReadyState
 
-            state = My.Component.PreInit.IsValidApplication(My.Resources)
+            state = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check stops PreInit at the first state other than ReadyToInit and hands that
             ' state back unchanged, so later steps only run on a ready application.
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
@@ -83,7 +83,7 @@ Class AU7x5210
 
             ' --------------------------------------
             ' Vérifie qu'aucune boîte de dialogue ne soit ouverte
-            state = My.Component.PreInit.IsDialogBoxClosed(My.Resources)
+            state = My.Component.PreInit.IsDialogBoxClosed(Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
@@ -91,24 +91,24 @@ Class AU7x5210
             ' --------------------------------------
             ' Décrémente la valeur du paramétre utilisateur 'viewdesktopalert'
             ' et recherche la fenêtre de boîte de dialogue.
-            My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, My.Resources)
+            My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             ' --------------------------------------
             ' Execute les tâches courantes
-            state = My.Component.PreInit.CommonTasks(My.Resources.ApplicationProcessName, My.Resources)
+            state = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
 
             ' The saved values live in pioUserParameters, which TestComplete passes to
             ' RestoreParamUser, so this same instance must last from PreInit to TestComplete.
-            My.Component.PreInit.SaveParamUser(pioUserParameters, My.Resources)
+            My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
 
             'Affiche l'explorer
-            Me.pioCommon.displayExplorer(Interop.Outlook.OlDefaultFolders.olFolderInbox, Interop.Outlook.OlWindowState.olMaximized, My.Resources)
+            Me.pioCommon.displayExplorer(OfficeInterop.Outlook.OlDefaultFolders.olFolderInbox, OfficeInterop.Outlook.OlWindowState.olMaximized, Resources)
 
             'Réaffiche l'interface
-            My.Component.PreInit.FinalTasks(My.Resources)
+            My.Component.PreInit.FinalTasks(Resources)
 
         Catch ex As WindowsApplicationException
 
@@ -143,7 +143,7 @@ Class AU7x5210
 
     Public Overrides Function Init() As AssignedUnit.ReadyState
 
-        Dim pioFolder As Interop.Outlook.MAPIFolder = Nothing
+        Dim pioFolder As OfficeInterop.Outlook.MAPIFolder = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
 
@@ -154,25 +154,25 @@ Class AU7x5210
             ' The picture is copied from the component's source folder into the learner's personal
             ' folder before the test items are created.
             pioFolderInfo.SourceFolder = Paths.SourceFilePath
-            pioFolderInfo.DestinationFolder = Paths.FullPersonalPath(My.Resources)
+            pioFolderInfo.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' Source and destination file names come from resources, so the copied file can be
             ' renamed without changing this code.
-            Dim pioFileInfo As New Client.Plugin.Base.Component.FileInfos(My.Resources.GetStringValue("File_SourceName_1"), My.Resources.GetStringValue("File_DestinationName_1"))
+            Dim pioFileInfo As New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             pioFolderInfo.FileInfosList.Add(pioFileInfo)
 
             Client.Plugin.Base.Component.FileSystem.FileCopy(pioFolderInfo)
 
             'Création des eléments de test dans le dossier dédié
-            pioJalralorManager.createJalralorFolder(Interop.Outlook.OlDefaultFolders.olFolderInbox, My.Resources)
+            pioJalralorManager.createJalralorFolder(OfficeInterop.Outlook.OlDefaultFolders.olFolderInbox, Resources)
             ' The folder is fetched again after creation, and that same folder receives the items
             ' and is then shown.
-            pioFolder = pioJalralorManager.getJalralorFolder(Interop.Outlook.OlDefaultFolders.olFolderInbox, My.Resources)
-            pioJalralorManager.createJalralorItems(pioFolder, My.Resources, Paths)
+            pioFolder = pioJalralorManager.getJalralorFolder(OfficeInterop.Outlook.OlDefaultFolders.olFolderInbox, Resources)
+            pioJalralorManager.createJalralorItems(pioFolder, Resources, Paths)
 
             pioCommon.displayFolder(pioFolder)
 
-            My.Component.Init.FinalTasks(My.Resources)
+            My.Component.Init.FinalTasks(Resources)
 
         Catch ex As WindowsApplicationException
 
@@ -202,13 +202,13 @@ Class AU7x5210
 
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
 
-        Dim pioCurrentMail As Interop.Outlook.MailItem = Nothing
+        Dim pioCurrentMail As OfficeInterop.Outlook.MailItem = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "InitComplete")
 
         Try
 
-            pioCommon.emptyTheFolder(My.Resources, Paths)
+            pioCommon.emptyTheFolder(Resources, Paths)
 
         Catch ex As WindowsApplicationException
 
@@ -239,8 +239,8 @@ Class AU7x5210
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
 
-        Dim pioFolder As Interop.Outlook.MAPIFolder = Nothing
-        Dim pioCurrentMail As Interop.Outlook.MailItem = Nothing
+        Dim pioFolder As OfficeInterop.Outlook.MAPIFolder = Nothing
+        Dim pioCurrentMail As OfficeInterop.Outlook.MailItem = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
 
@@ -249,7 +249,7 @@ Class AU7x5210
 
             ' --------------------------------------
             ' Execute les tâches courantes
-            state = My.Component.PreTest.CommonTasks(My.Resources)
+            state = My.Component.PreTest.CommonTasks(Resources)
             ' Same early-return rule as PreInit: the first state other than ReadyToInit is
             ' returned and the later checks are skipped.
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
@@ -258,7 +258,7 @@ Class AU7x5210
 
             ' --------------------------------------
             'Vérifie la paremétrage pour disposer de l'explorateur en mode 'affichage détaillé'
-            state = My.Component.PreTest.hasExplorer(My.Resources)
+            state = My.Component.PreTest.hasExplorer(Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
@@ -267,28 +267,28 @@ Class AU7x5210
 
             ' --------------------------------------
             'Obtient le dossier contenant les éléments de test
-            pioFolder = pioJalralorManager.getJalralorFolder(Interop.Outlook.OlDefaultFolders.olFolderInbox, My.Resources)
+            pioFolder = pioJalralorManager.getJalralorFolder(OfficeInterop.Outlook.OlDefaultFolders.olFolderInbox, Resources)
 
             'Vérifie la présence du dossier
-            state = My.Component.PreTest.JalralorFolderExists(pioFolder, My.Resources)
+            state = My.Component.PreTest.JalralorFolderExists(pioFolder, Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
 
             'Vérifie si le dossier est actif
-            state = My.Component.PreTest.isJalralorFolderActive(pioFolder, My.Resources)
+            state = My.Component.PreTest.isJalralorFolderActive(pioFolder, Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
 
             'Vérifie le nombre de mails dans le dossier
-            state = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(pioFolder, My.Resources)
+            state = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(pioFolder, Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
 
             'Vérifie l'existence et l'unicité de l'eléments a tester dans le dossier 'JALRALOR'
-            state = My.Component.PreTest.hasCorrectItemInFolder("mail-4", pioFolder, My.Resources, True)
+            state = My.Component.PreTest.hasCorrectItemInFolder("mail-4", pioFolder, Resources, True)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
@@ -326,8 +326,8 @@ Class AU7x5210
         ' the target is tomorrow at 00:00; a run on 14 March expects 15 March 00:00 for start and
         ' due.
         Dim ResultatTodayPlus1 As DateTime = Today.AddDays(1)
-        Dim pioFolder As Interop.Outlook.MAPIFolder
-        Dim pioCurrentMail As Interop.Outlook.MailItem = Nothing
+        Dim pioFolder As OfficeInterop.Outlook.MAPIFolder
+        Dim pioCurrentMail As OfficeInterop.Outlook.MailItem = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "Test")
 
@@ -337,19 +337,19 @@ Class AU7x5210
 
         Try
 
-            pioFolder = pioJalralorManager.getJalralorFolder(Interop.Outlook.OlDefaultFolders.olFolderInbox, My.Resources)
+            pioFolder = pioJalralorManager.getJalralorFolder(OfficeInterop.Outlook.OlDefaultFolders.olFolderInbox, Resources)
             ' The tag must match the one PreTest checks for existence and uniqueness. If the
             ' tagged item is not a MailItem, CType throws and the failure is reported as
             ' Test_Error.
-            pioCurrentMail = CType(pioJalralorManager.getObjectTaggedFromFolder("mail-4", pioFolder), Interop.Outlook.MailItem)
+            pioCurrentMail = CType(pioJalralorManager.getObjectTaggedFromFolder("mail-4", pioFolder), OfficeInterop.Outlook.MailItem)
 
             'Flag
-            If pioCurrentMail.FlagStatus <> Interop.Outlook.OlFlagStatus.olFlagMarked Then
+            If pioCurrentMail.FlagStatus <> OfficeInterop.Outlook.OlFlagStatus.olFlagMarked Then
 
                 ' Scoring is all or nothing: 0 on the first failed check, 100 only when every
                 ' check passes.
                 result.Score = 0
-                result.Message = My.Resources.GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
 
                 ' A failed answer is still a completed test, so it returns ReadyToInit rather than
                 ' an error state.
@@ -362,7 +362,7 @@ Class AU7x5210
                 Or pioCurrentMail.TaskDueDate <> ResultatTodayPlus1 Then
 
                 result.Score = 0
-                result.Message = My.Resources.GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
 
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToInit)
 
@@ -371,7 +371,7 @@ Class AU7x5210
 
             'Si tout est OK
             result.Score = 100
-            result.Message = My.Resources.HtmlWellDone
+            result.Message = Resources.HtmlWellDone
 
 
         Catch ex As WindowsApplicationException
@@ -404,8 +404,8 @@ Class AU7x5210
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
 
-        Dim pioFolder As Interop.Outlook.MAPIFolder = Nothing
-        Dim pioCurrentMail As Interop.Outlook.MailItem = Nothing
+        Dim pioFolder As OfficeInterop.Outlook.MAPIFolder = Nothing
+        Dim pioCurrentMail As OfficeInterop.Outlook.MailItem = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString, "TestComplete")
 
@@ -413,15 +413,15 @@ Class AU7x5210
 
             ' --------------------------------------
             ' Execute les tâches courantes
-            Dim state As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(My.Resources)
+            Dim state As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
                 Return state
             End If
 
             ' --------------------------------------
-            My.Component.TestComplete.RestoreParamUser(pioUserParameters, My.Resources)
+            My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)
 
-            My.Component.TestComplete.FinalTasks(My.Resources)
+            My.Component.TestComplete.FinalTasks(Resources)
 
         Catch ex As WindowsApplicationException
 

@@ -25,7 +25,7 @@ Friend Class AU7x5211
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
 
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
 
 #End Region
 

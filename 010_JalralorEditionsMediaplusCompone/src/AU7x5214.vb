@@ -140,8 +140,8 @@ Friend Class AU7x5214
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
-            Dim reason As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState()
-            Dim srcFiles As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
+            Dim reason As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+            Dim srcFiles As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
             Dim directories As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
             'etape 1 : créer l'arborescence de fichiers coté client selon le repertoire utilisateur

@@ -20,7 +20,7 @@ Friend Class AU7x5215
 
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
 
     Private hwndTopMost As IntPtr
     Private oJalralorFolder As MAPIFolder = Nothing

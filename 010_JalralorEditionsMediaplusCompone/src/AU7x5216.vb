@@ -8,7 +8,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Component
 ''' settings.
 ''' </summary>
 Friend Class AU7x5216
-    Inherits Client.Plugin.Interfaces.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' The same object is passed to SaveParamUser in PreInit and to RestoreParamUser in

@@ -1,5 +1,6 @@
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 
@@ -28,7 +29,7 @@ Friend Class AU7x5302
 
     Private pioJalralorManager As New JalralorFolderManager
 
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
 
     Private pioDialogBox As New DialogBox
 

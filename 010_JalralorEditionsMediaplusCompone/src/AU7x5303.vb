@@ -8,7 +8,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnit
 Imports Base = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Interfaces = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 
-Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 #End Region
 
 Friend Class AU7x5303
@@ -106,7 +106,7 @@ Friend Class AU7x5303
 
             ' Opens the calendar maximized so the learner starts from the view that holds the item
             ' to be edited.
-            pioCommon.displayExplorer(Outlook.OlDefaultFolders.olFolderCalendar, Outlook.OlWindowState.olMaximized, Resources)
+            pioCommon.displayExplorer(OutlookInterop.OlDefaultFolders.olFolderCalendar, OutlookInterop.OlWindowState.olMaximized, Resources)
 
 
             '8-Final tasks
@@ -134,7 +134,7 @@ Friend Class AU7x5303
     ''' </summary>
     ''' <remarks></remarks>
     Public Overrides Function Init() As Base.AssignedUnit.ReadyState
-        Dim pioDefaultFolder As Outlook.MAPIFolder = Nothing
+        Dim pioDefaultFolder As OutlookInterop.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
         Dim pioFileInfos As Base.Component.FileInfos
         Dim pioFoldersInfo As Base.Component.FolderInfos
@@ -145,9 +145,9 @@ Friend Class AU7x5303
 
             ' The contacts folder is created before it is fetched and filled; getJalralorFolder
             ' returns the folder that createJalralorItems then fills with the sample contacts.
-            pioJalralorManager.createJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Resources)
+            pioJalralorManager.createJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Resources)
 
-            pioDefaultFolder = pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderContacts, Resources)
+            pioDefaultFolder = pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Resources)
 
             pioJalralorManager.createJalralorItems(pioDefaultFolder, Resources, Paths)
 
@@ -185,8 +185,8 @@ Friend Class AU7x5303
     ''' <remarks></remarks>
     Public Overrides Function PreTest() As Base.AssignedUnit.ReadyState
         Dim bln As Base.AssignedUnit.ReadyState
-        Dim piomappifolder As Outlook.MAPIFolder = Nothing
-        Dim pioCalendarItem As Outlook.AppointmentItem = Nothing
+        Dim piomappifolder As OutlookInterop.MAPIFolder = Nothing
+        Dim pioCalendarItem As OutlookInterop.AppointmentItem = Nothing
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
@@ -201,7 +201,7 @@ Friend Class AU7x5303
 
             My.Component.ApplicationManager.Activate(False)
 
-            pioCalendarItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", Outlook.OlItemType.olAppointmentItem)
+            pioCalendarItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookInterop.OlItemType.olAppointmentItem)
 
 
             bln = My.Component.PreTest.isObjectOpened(pioCalendarItem, Resources)
@@ -249,7 +249,7 @@ Friend Class AU7x5303
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As Base.AssignedUnit.ReadyState
 
-        Dim pioAppointmentItem As Outlook.AppointmentItem = Nothing
+        Dim pioAppointmentItem As OutlookInterop.AppointmentItem = Nothing
         Dim piocolPaths As New List(Of String)
 
         Dim j As Integer
@@ -266,7 +266,7 @@ Friend Class AU7x5303
 
             ' PreTest has already required the tagged appointment to be open in an inspector, so
             ' Test uses the lookup result directly.
-            pioAppointmentItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", Outlook.OlItemType.olAppointmentItem)
+            pioAppointmentItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookInterop.OlItemType.olAppointmentItem)
 
             ' Resolve before reading any names: the loop below compares each recipient's Name with
             ' the contact's resolved name, so an attendee typed as free text has to resolve first
@@ -276,7 +276,7 @@ Friend Class AU7x5303
 
             ' An item that is not a meeting scores 0 with response B before any attendee is looked
             ' at, so response A is only ever given for a real meeting.
-            If Not pioAppointmentItem.MeetingStatus = Outlook.OlMeetingStatus.olMeeting Then
+            If Not pioAppointmentItem.MeetingStatus = OutlookInterop.OlMeetingStatus.olMeeting Then
                 result.Score = 0
                 result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
@@ -289,7 +289,7 @@ Friend Class AU7x5303
             ' mismatch ends the test.
             For j = 1 To pioAppointmentItem.Recipients.Count
                 If pioAppointmentItem.Recipients(j).Name = pioJalralorManager.getUserContactResolveName(pisContactName3, Resources) Then
-                    If Not pioAppointmentItem.Recipients(j).Type = Outlook.OlMeetingRecipientType.olOptional Then
+                    If Not pioAppointmentItem.Recipients(j).Type = OutlookInterop.OlMeetingRecipientType.olOptional Then
                         result.Score = 0
                         result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                         Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
@@ -326,7 +326,7 @@ Friend Class AU7x5303
     ''' <remarks></remarks>
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
         Dim bln As Base.AssignedUnit.ReadyState
-        Dim pioAppointmentItem As Outlook.AppointmentItem = Nothing
+        Dim pioAppointmentItem As OutlookInterop.AppointmentItem = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString, "TestComplete")
         Try
 
@@ -340,7 +340,7 @@ Friend Class AU7x5303
 
 
             'Delete the calendar item
-            pioAppointmentItem = pioJalralorManager.getObjectTaggedFromFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar))
+            pioAppointmentItem = pioJalralorManager.getObjectTaggedFromFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderCalendar))
 
             ' No tagged item in the calendar means there is nothing to delete, and cleanup goes on
             ' to the final tasks.
@@ -348,7 +348,7 @@ Friend Class AU7x5303
 
                 ' Close without saving before the delete, so pending edits in the open window are
                 ' not written back to the item being removed.
-                If pioCommon.isInspectorOpened(pioAppointmentItem.GetInspector) Then pioAppointmentItem.GetInspector.Close(Outlook.OlInspectorClose.olDiscard)
+                If pioCommon.isInspectorOpened(pioAppointmentItem.GetInspector) Then pioAppointmentItem.GetInspector.Close(OutlookInterop.OlInspectorClose.olDiscard)
 
                 pioJalralorManager.deleteJalralorItem(pioAppointmentItem, Resources)
 

@@ -10,6 +10,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.Component
 Imports System.Runtime.InteropServices
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 Imports System.Diagnostics
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 Friend Class AU7x5305
     Inherits AssignedUnitModel

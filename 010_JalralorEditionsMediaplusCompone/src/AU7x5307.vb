@@ -10,6 +10,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Common.Exceptions
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 ''' <summary>
 ''' One Outlook exercise run as phases: PreInit, Init, InitComplete, PreTest, Test and
@@ -25,7 +26,7 @@ Friend Class AU7x5307
     ' Gestion des dossiers JALRALOR
     Private pioJalralorManager As New JalralorFolderManager
     ' Gestion des méthodes communes
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
     ' Gestion de la boîte de dialogue
     Private pioDialogBox As New DialogBox
     ' Variables Outlook
@@ -130,10 +131,10 @@ Friend Class AU7x5307
             ' The popup entry is chosen by the index equal to enuStateReadingPane.Inactive, so
             ' that enum value must match the entry's position in the popup. If FindControl
             ' finds nothing, reading Controls throws and Init fails with AU7x5307_Init_Error.
-            If pioCommon.readingPane() <> Common.enuStateReadingPane.Inactive Then
+            If pioCommon.readingPane() <> Tools.Common.enuStateReadingPane.Inactive Then
                 oMenuBarControls = CType(My.Component.ApplicationManager.Application.ActiveExplorer().CommandBars.FindControl(, 31134), CommandBarPopup).Controls
                 ' The Count check keeps Item from being called on an empty collection.
-                If Not oMenuBarControls Is Nothing Then If oMenuBarControls.Count > 0 Then pioCommon.executeControl(oMenuBarControls.Item(Common.enuStateReadingPane.Inactive))
+                If Not oMenuBarControls Is Nothing Then If oMenuBarControls.Count > 0 Then pioCommon.executeControl(oMenuBarControls.Item(Tools.Common.enuStateReadingPane.Inactive))
             End If
             ' The message window opened here is the one closeCalendarMessageWindow discards in
             ' TestComplete.

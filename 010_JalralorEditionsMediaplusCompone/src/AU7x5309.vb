@@ -1,7 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
 Imports Microsoft.Office
-Imports Microsoft.Office.Interop
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports System.DateTime
 Imports System.IO
 Imports System.Globalization
@@ -21,7 +21,7 @@ Class AU7x5309
 #Region "Members"
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
     Private pioDialogBox As New DialogBox
     ''' <summary>
     ''' Which of category_name_1 to category_name_3 did not exist before Init; TestComplete

@@ -389,7 +389,7 @@ Friend Class AU7x5310
         Return False
     End Function
 
-    Public Overrides Sub SetResource(ByVal resourceAssembly As Reflection.Assembly)
+    Public Overrides Sub SetResource(ByVal resourceAssembly As System.Reflection.Assembly)
         ' Test and PreInit cast pioResources to this nested ResourceManager, so this must run
         ' before any phase.
         pioResources = New ResourceManager(Me.GetType.Name, resourceAssembly)
@@ -412,7 +412,7 @@ Friend Class AU7x5310
 #End Region
 
 #Region "Properties"
-        Public Sub New(ByVal typeName As String, ByVal resourceAssembly As Reflection.Assembly)
+        Public Sub New(ByVal typeName As String, ByVal resourceAssembly As System.Reflection.Assembly)
             MyBase.New(typeName, resourceAssembly)
         End Sub
 

@@ -12,7 +12,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnit
 ''' exception is wrapped, with the original kept as the inner exception.
 ''' </summary>
 Friend Class AU7x5404
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
     ' Déclaration des constantes
     Friend Enum enuExceptionNumber
         ''' <summary>
@@ -29,7 +29,7 @@ Friend Class AU7x5404
     ' Déclaration des variables de classes
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
     Private pioDialogBox As New DialogBox
 #Region "Propriétés"
     Public Overrides ReadOnly Property Guid() As System.Guid

@@ -4,6 +4,7 @@ Imports OutlookApi = Microsoft.Office.Interop.Outlook
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 

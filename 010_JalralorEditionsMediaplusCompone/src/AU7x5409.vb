@@ -46,7 +46,7 @@ Friend Class AU7x5409
 
             Dim m_ReadyState As AssignedUnit.ReadyState
 
-            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.IsValidApplication(Resources)
+            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.IsValidApplication(Resources)
 
             ' Each check returns on the first state that is not Ok, so later steps run only
             ' once the application is valid and no dialog box is open.
@@ -54,15 +54,15 @@ Friend Class AU7x5409
                 Return m_ReadyState
             End If
 
-            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.IsDialogBoxClosed(Resources)
+            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.IsDialogBoxClosed(Resources)
 
             If m_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_ReadyState
             End If
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
-            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
+            m_ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
             If m_ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_ReadyState
@@ -70,11 +70,11 @@ Friend Class AU7x5409
 
             ' Settings are saved before the contacts view is shown, so the restore in
             ' TestComplete returns the user to the state from before the exercise.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
 
             pioCommon.displayExplorer(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderContacts, Microsoft.Office.Interop.Outlook.OlWindowState.olMaximized, Resources)
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreInit.FinalTasks(Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreInit.FinalTasks(Resources)
 
         Catch m_Exception As WindowsApplicationException
             ' Errors that are already WindowsApplicationException are rethrown as they are, so
@@ -121,7 +121,7 @@ Friend Class AU7x5409
 
             pioCommon.displayFolder(m_jalralorFolder)
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.Init.FinalTasks(Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.Init.FinalTasks(Resources)
 
         Catch m_Exception As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
@@ -176,38 +176,38 @@ Friend Class AU7x5409
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Try
-            Dim m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreTest.CommonTasks(Resources)
+            Dim m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreTest.CommonTasks(Resources)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
-            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreTest.hasExplorer(Resources)
+            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreTest.hasExplorer(Resources)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
             m_jalralorFolder = pioJalralorManager.getJalralorFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderContacts, Resources)
-            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreTest.JalralorFolderExists(m_jalralorFolder, Resources)
+            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreTest.JalralorFolderExists(m_jalralorFolder, Resources)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
-            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreTest.isJalralorFolderActive(m_jalralorFolder, Resources)
+            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreTest.isJalralorFolderActive(m_jalralorFolder, Resources)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
-            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.PreTest.hasCorrectItemInFolder("contact-9", m_jalralorFolder, Resources, True)
+            m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.PreTest.hasCorrectItemInFolder("contact-9", m_jalralorFolder, Resources, True)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.ApplicationManager.Activate(False)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.ApplicationManager.Activate(False)
 
         Catch m_Exception As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -306,15 +306,15 @@ Friend Class AU7x5409
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
         Try
-            Dim m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.TestComplete.CommonTasks(Resources)
+            Dim m_readyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.TestComplete.CommonTasks(Resources)
 
             If m_readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return m_readyState
             End If
 
             ' Restores the settings saved in PreInit from the same pioUserParameters instance.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.My.Component.TestComplete.FinalTasks(Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)
+            Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.My.Component.TestComplete.FinalTasks(Resources)
 
         Catch m_Exception As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

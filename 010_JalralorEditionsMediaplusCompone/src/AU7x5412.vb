@@ -16,7 +16,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 ''' opens the inbox, scores the dialog box check as 0 or 100, then restores the settings.
 ''' </summary>
 Friend Class AU7x5412
-Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnitModel
+Inherits AssignedUnitModel
 
 #Region "Enummération des erreurs"
 #Region "Déclaration des erreurs"

@@ -81,7 +81,7 @@ Friend Class AU7x588003 : Inherits AssignedUnitModel
 
     Public Overrides Function PreInit() As ReadyState
 
-        Dim objCommon As New Common()
+        Dim objCommon As New Tools.Common()
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
 
         Try
@@ -127,7 +127,7 @@ Friend Class AU7x588003 : Inherits AssignedUnitModel
 
     Public Overrides Function Init() As ReadyState
 
-        Dim objCommon As New Common()
+        Dim objCommon As New Tools.Common()
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
         Try

@@ -1,6 +1,6 @@
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
-Imports AssignedUnitModel = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1
 
@@ -61,9 +61,9 @@ Friend Class AU7x588008
     ''' <summary>
     ''' Procédure permettant de valider unités
     ''' </summary>
-    Public Overrides Function PreInit() As AssignedUnitModel.ReadyState
+    Public Overrides Function PreInit() As ReadyState
 
-        Dim clComTools = New Common()
+        Dim clComTools = New Tools.Common()
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
 
@@ -107,7 +107,7 @@ Friend Class AU7x588008
     ''' <summary>
     ''' initialisation 
     ''' </summary>
-    Public Overrides Function Init() As AssignedUnitModel.ReadyState
+    Public Overrides Function Init() As ReadyState
 
         Dim clComTools = New Tools.Common()
 
@@ -147,7 +147,7 @@ Friend Class AU7x588008
 
     End Function
 
-    Public Overrides Function InitComplete() As AssignedUnitModel.ReadyState
+    Public Overrides Function InitComplete() As ReadyState
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), "InitComplete")
 
@@ -177,7 +177,7 @@ Friend Class AU7x588008
     ''' <summary>
     ''' pretest de l'assigned unit 
     ''' </summary>
-    Public Overrides Function PreTest() As AssignedUnitModel.ReadyState
+    Public Overrides Function PreTest() As ReadyState
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
@@ -207,7 +207,7 @@ Friend Class AU7x588008
     ''' <summary>
     ''' Permet de tester
     ''' </summary>
-    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnitModel.ReadyState
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As ReadyState
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
         Try
             result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
@@ -253,7 +253,7 @@ Friend Class AU7x588008
     ''' <summary>
     ''' Fonction permettant de finaliser le test
     ''' </summary>
-    Public Overrides Function TestComplete() As AssignedUnitModel.ReadyState
+    Public Overrides Function TestComplete() As ReadyState
 
         TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
 

@@ -169,9 +169,14 @@ Namespace Microsoft.Office.Interop.Outlook
     End Class
 
     Public Class UserProperty
+        Friend Owner As UserProperties
         Public Property Name As String
         Public Property Type As OlUserPropertyType
         Public Property Value As Object
+
+        Public Sub Delete()
+            If Owner IsNot Nothing Then Owner.List.Remove(Me)
+        End Sub
     End Class
 
     Public Class UserProperties
@@ -188,7 +193,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Function Add(ByVal Name As String, ByVal Type As OlUserPropertyType, Optional ByVal AddToFolderFields As Object = Nothing, Optional ByVal DisplayFormat As Object = Nothing) As UserProperty
             Dim p As UserProperty = Lookup(Name)
             If p Is Nothing Then
-                p = New UserProperty With {.Name = Name, .Type = Type, .Value = If(Type = OlUserPropertyType.olText, CObj(""), Nothing)}
+                p = New UserProperty With {.Owner = Me, .Name = Name, .Type = Type, .Value = If(Type = OlUserPropertyType.olText, CObj(""), Nothing)}
                 List.Add(p)
             End If
             Return p

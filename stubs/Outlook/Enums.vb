@@ -205,4 +205,13 @@ Namespace Microsoft.Office.Interop.Outlook
         olCategoryColorBlue = 8
     End Enum
 
+    Public Enum OlNavigationModuleType
+        olModuleMail = 0
+        olModuleCalendar = 1
+        olModuleContacts = 2
+        olModuleTasks = 3
+        olModuleJournal = 4
+        olModuleNotes = 5
+    End Enum
+
 End Namespace

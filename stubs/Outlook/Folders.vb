@@ -4,7 +4,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class MAPIFolder
         Friend ReadOnly Contents As New List(Of Object)
-        Friend ReadOnly Kind As OlDefaultFolders
+        Friend Kind As OlDefaultFolders
         Friend ParentFolder As MAPIFolder
         Private ReadOnly pioStore As Store
         Private ReadOnly pioFolders As Folders
@@ -23,6 +23,19 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property Name As String
         Public Property Description As String = ""
+        Public ReadOnly Property PropertyAccessor As New PropertyAccessor(Me)
+
+        ''' <summary>Sets the kind of items the folder holds from a container class (IPF.Note, IPF.Contact...).</summary>
+        Friend Sub SetContainerClass(ByVal containerClass As String)
+            Select Case containerClass.ToUpperInvariant()
+                Case "IPF.APPOINTMENT" : Kind = OlDefaultFolders.olFolderCalendar
+                Case "IPF.CONTACT" : Kind = OlDefaultFolders.olFolderContacts
+                Case "IPF.TASK" : Kind = OlDefaultFolders.olFolderTasks
+                Case "IPF.STICKYNOTE" : Kind = OlDefaultFolders.olFolderNotes
+                Case "IPF.JOURNAL" : Kind = OlDefaultFolders.olFolderJournal
+                Case Else : Kind = OlDefaultFolders.olFolderInbox
+            End Select
+        End Sub
         Public Property EntryID As String = "0000000038A1BB1005E5101AA1BB08002B2A56C2" & Guid.NewGuid().ToString("N").ToUpper()
         Public Property ShowAsOutlookAB As Boolean = True
         Public Property ShowItemCount As Integer

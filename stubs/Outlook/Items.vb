@@ -56,6 +56,13 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        ''' <summary>The item's properties by name; here its user properties.</summary>
+        Public ReadOnly Property ItemProperties As UserProperties
+            Get
+                Return pioUserProperties
+            End Get
+        End Property
+
         Public ReadOnly Property Attachments As Attachments
             Get
                 Return pioAttachments
@@ -106,7 +113,7 @@ Namespace Microsoft.Office.Interop.Outlook
             c.EntryID = Guid.NewGuid().ToString("N").ToUpper()
             c.pioUserProperties = New UserProperties(c)
             For Each p As UserProperty In pioUserProperties.List
-                c.pioUserProperties.List.Add(New UserProperty With {.Name = p.Name, .Type = p.Type, .Value = p.Value})
+                c.pioUserProperties.List.Add(New UserProperty With {.Owner = c.pioUserProperties, .Name = p.Name, .Type = p.Type, .Value = p.Value})
             Next
             c.pioAttachments = New Attachments(c)
             For Each a As Attachment In pioAttachments.List
@@ -195,24 +202,34 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class PropertyAccessor
         Friend ReadOnly Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly pioItem As OutlookItem
+        Private ReadOnly pioFolder As MAPIFolder
 
         Friend Sub New(ByVal item As OutlookItem)
             pioItem = item
         End Sub
 
+        Friend Sub New(ByVal folder As MAPIFolder)
+            pioFolder = folder
+        End Sub
+
         Public Function GetProperty(ByVal SchemaName As String) As Object
-            Select Case SchemaName.ToLowerInvariant()
-                Case "urn:schemas:httpmail:hasattachment"
-                    Return pioItem.Attachments.Count > 0
-                Case "urn:schemas:httpmail:subject"
-                    Return pioItem.Subject
-            End Select
+            Dim name As String = SchemaName.ToLowerInvariant()
+            If pioFolder IsNot Nothing AndAlso name = ContainerClass Then Return pioFolder.DefaultMessageClass.Replace("IPM", "IPF")
+            If pioItem IsNot Nothing AndAlso name = "urn:schemas:httpmail:hasattachment" Then Return pioItem.Attachments.Count > 0
+            If pioItem IsNot Nothing AndAlso name = "urn:schemas:httpmail:subject" Then Return pioItem.Subject
             Dim v As Object = Nothing
             If Values.TryGetValue(SchemaName, v) Then Return v
             Throw New System.Runtime.InteropServices.COMException("The property """ & SchemaName & """ is unknown or cannot be found.")
         End Function
 
+        ''' <summary>PR_CONTAINER_CLASS: the kind of items a folder holds (IPF.Note, IPF.StickyNote...).</summary>
+        Private Const ContainerClass As String = "http://schemas.microsoft.com/mapi/proptag/0x3613001e"
+
         Public Sub SetProperty(ByVal SchemaName As String, ByVal Value As Object)
+            If pioFolder IsNot Nothing AndAlso SchemaName.ToLowerInvariant() = ContainerClass Then
+                pioFolder.SetContainerClass(CStr(Value))
+                Return
+            End If
             Values(SchemaName) = Value
             Dim mail As MailItem = TryCast(pioItem, MailItem)
             If mail IsNot Nothing AndAlso SchemaName.ToLowerInvariant() = "urn:schemas:httpmail:fromname" Then mail.SenderName = CStr(Value)
@@ -252,6 +269,22 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property FlagRequest As String = ""
         Public Property BodyFormat As OlBodyFormat = OlBodyFormat.olFormatHTML
         Public Property DeferredDeliveryTime As Date = New Date(4501, 1, 1)
+        Public Property TaskStartDate As Date = New Date(4501, 1, 1)
+        Public Property TaskDueDate As Date = New Date(4501, 1, 1)
+        Public Property TaskSubject As String = ""
+        Public Property IsMarkedAsTask As Boolean
+
+        Public Sub MarkAsTask(ByVal MarkInterval As Integer)
+            IsMarkedAsTask = True
+            FlagStatus = OlFlagStatus.olFlagMarked
+        End Sub
+
+        Public Sub ClearTaskFlag()
+            IsMarkedAsTask = False
+            FlagStatus = OlFlagStatus.olNoFlag
+            TaskStartDate = New Date(4501, 1, 1)
+            TaskDueDate = New Date(4501, 1, 1)
+        End Sub
 
         ''' <summary>The HTML body; setting it also sets the plain body to its text.</summary>
         Public Property HTMLBody As String

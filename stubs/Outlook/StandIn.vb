@@ -13,6 +13,15 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend ReadOnly OpenInspectors As New Inspectors(Nothing)
         Friend RunningApplication As Application
         Friend RunningProcess As StandInProcess
+        Private pioModules As NavigationModules
+
+        ''' <summary>The navigation pane's modules, made on first use (the calendar module needs the store).</summary>
+        Friend ReadOnly Property Modules As NavigationModules
+            Get
+                If pioModules Is Nothing Then pioModules = New NavigationModules()
+                Return pioModules
+            End Get
+        End Property
 
         Friend Sub EnsureRunning(ByVal app As Application)
             If RunningApplication Is Nothing Then RunningApplication = app
@@ -242,6 +251,7 @@ Namespace Microsoft.Office.Interop.Outlook
                     Case "END" : If kv(1).Trim().ToUpperInvariant() = "VEVENT" Then current.Move(f) : current = Nothing
                 End Select
             Next
+            CType(OutlookSession.Modules.GetNavigationModule(OlNavigationModuleType.olModuleCalendar), CalendarModule).NavigationGroups.OtherCalendars().NavigationFolders.Add(f)
             Return f
         End Function
 
@@ -300,6 +310,8 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return pioCommandBars
             End Get
         End Property
+
+        Public ReadOnly Property NavigationPane As New NavigationPane
 
         Public Property CurrentFolder As MAPIFolder
             Get

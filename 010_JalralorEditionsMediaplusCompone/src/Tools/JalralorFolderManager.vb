@@ -139,6 +139,16 @@ Namespace Tools
         End Sub
 
         ''' <summary>
+        ''' Création du dossier de travail de l'exercice sur le poste ; vrai s'il existe ensuite.
+        ''' </summary>
+        Public Function createJalralorFolders(ByVal sDestinationFolder As String) As Boolean
+            TraceHelp.DebutTrace("JalralorFolderManager", "createJalralorFolders")
+            Directory.CreateDirectory(sDestinationFolder)
+            TraceHelp.FinTrace("JalralorFolderManager", "createJalralorFolders")
+            Return Directory.Exists(sDestinationFolder)
+        End Function
+
+        ''' <summary>
         ''' création du sous dossier JALRALOR delete
         ''' </summary>
         Public Sub createJalralorDeleteFolder(ByVal resources As Plugin.Base.V1.ResourceManager)

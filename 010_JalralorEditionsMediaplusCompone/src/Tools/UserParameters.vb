@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Interop.Outlook
 
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Common
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools.Common
 
 Namespace Tools
     ''' <summary>

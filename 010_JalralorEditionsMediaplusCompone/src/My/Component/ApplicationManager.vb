@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
-Imports InterOp = Microsoft.Office.Interop.Outlook
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports System.Runtime.InteropServices
 Imports System.Threading
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools
@@ -22,7 +22,7 @@ Namespace My.Component
         ''' <summary>
         ''' Déclaration de l'instance appmgr de la classe ApplicationManager 
         ''' </summary>
-        Private Shared pioApplication As InterOp.Application
+        Private Shared pioApplication As OutlookInterop.Application
         Private Shared pioHtmlContainerManager As HtmlContainerManager
         Private Shared pioProcess As Diag.Process
         Private Shared pilHwndWindow As IntPtr
@@ -35,7 +35,7 @@ Namespace My.Component
         ''' <summary>
         ''' Accesseur en lecture de l'objet Application 
         ''' </summary>
-        Friend Shared ReadOnly Property Application() As InterOp.Application
+        Friend Shared ReadOnly Property Application() As OutlookInterop.Application
             Get
                 Return pioApplication
             End Get
@@ -294,7 +294,7 @@ Namespace My.Component
                 End If
                 ' The process list is read again after creation to find the process behind the new
                 ' COM object.
-                pioApplication = New InterOp.ApplicationClass
+                pioApplication = New OutlookInterop.ApplicationClass
                 itotProcId2 = GetTotalProcessID(processName)
                 ' If the total taken after creation does not name a live process, the total from
                 ' before creation is used. GetProcessById throws when that ID is not found, and
@@ -362,7 +362,7 @@ Namespace My.Component
                     ' is activated by ID, and only then is the window brought forward.
                     pioApplication.ActiveExplorer().Display()
                     pioApplication.ActiveExplorer().Activate()
-                    pioApplication.ActiveExplorer.WindowState = InterOp.OlWindowState.olMaximized
+                    pioApplication.ActiveExplorer.WindowState = OutlookInterop.OlWindowState.olMaximized
                     AppActivate(pioProcess.Id)
                     pioDialogBox.setForeGroundHwnd(h)
                     If (bActiveInspector = True) Then
@@ -478,7 +478,7 @@ Namespace My.Component
 
         Private Shared Function isStillApplication() As Boolean
 
-            Dim appliExplorer As InterOp.Explorer = Nothing
+            Dim appliExplorer As OutlookInterop.Explorer = Nothing
             Try
 
                 ' Any exception from the COM call means the server no longer answers, which is
@@ -595,7 +595,7 @@ Namespace My.Component
 #End Region
 
         Friend Shared Sub ShowApplication()
-            Dim explorer As InterOp.Explorer = Nothing
+            Dim explorer As OutlookInterop.Explorer = Nothing
             TraceHelp.DebutTrace("ApplicationManager", "ShowApplication")
             Try
                 If pioApplication IsNot Nothing Then
@@ -603,7 +603,7 @@ Namespace My.Component
                     ' Activate works on the active explorer, so when none exists one is opened on
                     ' the default Inbox.
                     If pioApplication.Explorers.Count = 0 Then
-                        explorer = pioApplication.Explorers.Add(pioApplication.GetNamespace("MAPI").GetDefaultFolder(InterOp.OlDefaultFolders.olFolderInbox))
+                        explorer = pioApplication.Explorers.Add(pioApplication.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox))
                         explorer.Display()
                            
                     End If

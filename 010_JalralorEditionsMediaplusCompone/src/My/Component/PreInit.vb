@@ -1,7 +1,7 @@
 Imports Jalralor.Editions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools.TraceHelp
-Imports Outlook = Microsoft.Office.Interop.Outlook
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports MediaPF = Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports System.IO
 Imports System.Windows.Forms
@@ -167,7 +167,7 @@ Namespace My.Component
         Friend Shared Sub SaveParamUser(ByRef userParameters As AssignedUnits.Tools.UserParameters, ByVal resources As MediaPF.V1.ResourceManager)
 
             Dim myReg As Microsoft.Win32.RegistryKey = Nothing
-            Dim explorer As Outlook.Explorer = Nothing
+            Dim explorer As OutlookInterop.Explorer = Nothing
             Dim arrayDatesView As Array
 
             debutTrace("PreInit", "SaveParamUser")
@@ -176,9 +176,9 @@ Namespace My.Component
                 ' With no explorer window open there is no current folder or view to save, so one
                 ' is opened on the Inbox, shown and maximized first.
                 If ApplicationManager.Application.Explorers.Count = 0 Then
-                    explorer = ApplicationManager.Application.Explorers.Add(ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox), Outlook.OlFolderDisplayMode.olFolderDisplayNormal)
+                    explorer = ApplicationManager.Application.Explorers.Add(ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox), OutlookInterop.OlFolderDisplayMode.olFolderDisplayNormal)
                     explorer.Display()
-                    explorer.WindowState = Outlook.OlWindowState.olMaximized
+                    explorer.WindowState = OutlookInterop.OlWindowState.olMaximized
                 End If
 
                 'récupération du nombre d'explorers
@@ -195,8 +195,8 @@ Namespace My.Component
                         userParameters.currentViewName = ApplicationManager.Application.Explorers.Item(1).CurrentFolder.CurrentView.Name
                         ' Only calendar views carry displayed dates and a mode; for other views
                         ' both calendar fields are left as they were.
-                        If TypeOf ApplicationManager.Application.ActiveExplorer().CurrentFolder.CurrentView Is Outlook.CalendarView Then
-                            arrayDatesView = CType(ApplicationManager.Application.ActiveExplorer().CurrentFolder.CurrentView, Outlook.CalendarView).DisplayedDates
+                        If TypeOf ApplicationManager.Application.ActiveExplorer().CurrentFolder.CurrentView Is OutlookInterop.CalendarView Then
+                            arrayDatesView = CType(ApplicationManager.Application.ActiveExplorer().CurrentFolder.CurrentView, OutlookInterop.CalendarView).DisplayedDates
                             ' An empty DisplayedDates array leaves the saved date unset; otherwise
                             ' only the first displayed date is kept.
                             If arrayDatesView.Length > 0 Then

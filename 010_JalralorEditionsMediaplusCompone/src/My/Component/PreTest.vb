@@ -1,5 +1,5 @@
 Imports System.Windows.Forms
-Imports Microsoft.Office.Interop
+Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports Jalralor.Editions.Mediaplus
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms
@@ -175,7 +175,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function isJalralorFolderActive(ByVal oJalralorFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function isJalralorFolderActive(ByVal oJalralorFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
 
@@ -221,7 +221,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function JalralorFolderExists(ByVal oJalralorFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function JalralorFolderExists(ByVal oJalralorFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
 
@@ -270,7 +270,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function isJalralorFolderNumberItemsCorrect(ByVal oJalralorFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function isJalralorFolderNumberItemsCorrect(ByVal oJalralorFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
         Dim lNumberItems As Integer = 0
@@ -325,7 +325,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <returns>un état composé</returns>
     ''' <param name="sTagName">la propriété pour récupéré un objet taggé</param>
     ''' <remarks></remarks>
-    Friend Shared Function hasCorrectItemInFolder(ByVal sTagName As String, ByVal oJalralorFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal bIsEnifolder As Boolean) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasCorrectItemInFolder(ByVal sTagName As String, ByVal oJalralorFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal bIsEnifolder As Boolean) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
         Dim objSearch As Object = Nothing
@@ -346,11 +346,11 @@ Partial Friend NotInheritable Class PreTest
             If bIsEnifolder Then
                 ' TypeOf on Nothing is False. A missing item therefore stays a failure here even
                 ' when bIsEnifolder is True, and no field check can turn it back into success.
-                If TypeOf objSearch Is Outlook.MailItem Then
+                If TypeOf objSearch Is OutlookInterop.MailItem Then
                     bResult = isCorrectMail(objSearch, resources)
                 End If
 
-                If TypeOf objSearch Is Outlook.ContactItem Then
+                If TypeOf objSearch Is OutlookInterop.ContactItem Then
                     bResult = isCorrectContact(objSearch, resources)
                 End If
             End If
@@ -396,7 +396,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>true or false</returns>
     ''' <remarks></remarks>
-    Private Shared Function isCorrectMail(ByVal oMail As Outlook.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Boolean
+    Private Shared Function isCorrectMail(ByVal oMail As OutlookInterop.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Boolean
 
 
         'Voir pour tagguer tous les contrôles
@@ -497,10 +497,10 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasAllCorrectItemsInJalralorFolder(ByVal oJalralorFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasAllCorrectItemsInJalralorFolder(ByVal oJalralorFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
-        Dim oUserProperties As Outlook.UserProperties = Nothing
+        Dim oUserProperties As OutlookInterop.UserProperties = Nothing
         Dim bResult As Boolean = True
 
         TraceHelp.DebutTrace("PreTest", "hasAllCorrectItemsInJalralorFolder")
@@ -568,7 +568,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">contient les valeurs par défaut de l'AU</param>
     ''' <returns>un etat composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasCorrectExplorer(ByVal oExplorer As Outlook.Explorer, ByVal eStateType As Outlook.OlDefaultFolders, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasCorrectExplorer(ByVal oExplorer As OutlookInterop.Explorer, ByVal eStateType As OutlookInterop.OlDefaultFolders, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oMsg As New MessageBoxContent
 
         TraceHelp.DebutTrace("PreTest", "hasCorrectExplorer")
@@ -659,7 +659,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasStillTextInMail(ByVal oMail As Outlook.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasStillTextInMail(ByVal oMail As OutlookInterop.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
         TraceHelp.DebutTrace("PreTest", "hasStillTextInMail")
@@ -721,14 +721,14 @@ Partial Friend NotInheritable Class PreTest
 
         Dim oMsg As New MessageBoxContent
         Dim bResult As Boolean = False
-        Dim oFolderJalralor As Outlook.MAPIFolder = Nothing
+        Dim oFolderJalralor As OutlookInterop.MAPIFolder = Nothing
         Dim oItem As Object
 
         TraceHelp.DebutTrace("PreTest", "hasStillAttachments")
         Try
 
             ' Les tache sont déplacée immédiatement 
-            oFolderJalralor = pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderInbox, resources)
+            oFolderJalralor = pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderInbox, resources)
 
             ' Tous les mail de réceptions sont déplacés immédiatement voir pour tagger ces derniers comme non important
             If oFolderJalralor IsNot Nothing Then
@@ -736,8 +736,8 @@ Partial Friend NotInheritable Class PreTest
                 ' mails are ignored. If the folder is Nothing, bResult stays False and the unit is
                 ' restarted.
                 For Each oItem In oFolderJalralor.Items
-                    If TypeOf oItem Is Outlook.MailItem Then
-                        If DirectCast(oItem, Outlook.MailItem).Attachments.Count > 0 Then
+                    If TypeOf oItem Is OutlookInterop.MailItem Then
+                        If DirectCast(oItem, OutlookInterop.MailItem).Attachments.Count > 0 Then
                             bResult = True
                             Exit For
                         End If
@@ -785,7 +785,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un éta composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function isCurrentViewActive(ByVal sNameView As String, ByVal oFolder As Outlook.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function isCurrentViewActive(ByVal sNameView As String, ByVal oFolder As OutlookInterop.MAPIFolder, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
 
@@ -898,14 +898,14 @@ Partial Friend NotInheritable Class PreTest
 
         Dim oMsg As New MessageBoxContent
         Dim objSearch As Object = Nothing
-        Dim oFolderCalendar As Outlook.MAPIFolder = Nothing
+        Dim oFolderCalendar As OutlookInterop.MAPIFolder = Nothing
 
         TraceHelp.DebutTrace("PreTest", "hasStillAppointment")
         Try
 
             ' Only the calendar of the default store is searched, so a tagged appointment kept in
             ' any other calendar counts as missing.
-            oFolderCalendar = ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+            oFolderCalendar = ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderCalendar)
             objSearch = pioJalralorManager.getObjectTaggedFromFolder(sTagAppointment, oFolderCalendar)
 
             If objSearch Is Nothing Then
@@ -924,8 +924,8 @@ Partial Friend NotInheritable Class PreTest
             ' and dDate(1) the expected end, so the array needs at least two elements. An
             ' appointment moved by one minute fails. DirectCast throws if the tagged object is not
             ' an appointment, and that exception is wrapped.
-            If Not (Date.Compare(DirectCast(objSearch, Outlook.AppointmentItem).Start, dDate(0))) = 0 Or _
-               Not (Date.Compare(DirectCast(objSearch, Outlook.AppointmentItem).End, dDate(1))) = 0 Then
+            If Not (Date.Compare(DirectCast(objSearch, OutlookInterop.AppointmentItem).Start, dDate(0))) = 0 Or _
+               Not (Date.Compare(DirectCast(objSearch, OutlookInterop.AppointmentItem).End, dDate(1))) = 0 Then
                 With oMsg
                     .Message = resources.GetStringValue("General_Message_D")
                     .Title = resources.GetStringValue("MessageBox_Title_Warning")
@@ -967,7 +967,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un états composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasMultipleCalendarMailsOpened(ByVal oList As List(Of Outlook.Attachment), ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasMultipleCalendarMailsOpened(ByVal oList As List(Of OutlookInterop.Attachment), ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
 
@@ -1073,7 +1073,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>true or false</returns>
     ''' <remarks></remarks>
-    Friend Shared Function isCorrectContact(ByVal oContact As Outlook.ContactItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager, Optional ByVal bCheckCategory As Boolean = False) As Boolean
+    Friend Shared Function isCorrectContact(ByVal oContact As OutlookInterop.ContactItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager, Optional ByVal bCheckCategory As Boolean = False) As Boolean
 
         'Voir pour tagguer tous les contrôles
         Dim sPropertyName As String = ""
@@ -1163,7 +1163,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function isCheckBoxOk(ByVal oMail As Outlook.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function isCheckBoxOk(ByVal oMail As OutlookInterop.MailItem, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
         Dim sPropertyName As String = ""
@@ -1215,7 +1215,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasStillContactInAppointment(ByVal oAppointment As Outlook.AppointmentItem, ByVal sContactName As String, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasStillContactInAppointment(ByVal oAppointment As OutlookInterop.AppointmentItem, ByVal sContactName As String, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
         Dim bResult As Boolean = False
@@ -1318,7 +1318,7 @@ Partial Friend NotInheritable Class PreTest
     ''' <param name="resources">object contenant la classe de resources</param>
     ''' <returns>un état composé</returns>
     ''' <remarks></remarks>
-    Friend Shared Function hasRule(ByVal oRule As Outlook.Rule, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
+    Friend Shared Function hasRule(ByVal oRule As OutlookInterop.Rule, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oMsg As New MessageBoxContent
 
