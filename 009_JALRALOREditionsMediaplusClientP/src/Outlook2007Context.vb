@@ -168,7 +168,7 @@ Public Class Outlook2007Context
     Private Sub WaitForExitOutlook()
         Try
             app = New Microsoft.Office.Interop.Outlook.ApplicationClass()
-            AddHandler app.MAPILogonComplete, LogonComplete()
+            AddHandler app.MAPILogonComplete, AddressOf LogonComplete
             Do
                 Thread.Sleep(100)
                 ' Session and CurrentUser can be Nothing before logon, so both are checked before
