@@ -174,7 +174,7 @@ Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Ba
             FolderInfosLocal = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
 
             FolderInfosLocal.SourceFolder = Paths.SourceFilePath
-            FolderInfosLocal.DestinationFolder = Paths.WorkingFilePath(Resources)
+            FolderInfosLocal.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' The destination name is read again when opening the file and in PreTest to find
             ' the working copy, so all readings must give the same file name.
@@ -322,7 +322,7 @@ Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin
             ' checked for being active.
             My.Component.ApplicationManager.Activate()
 
-            eReadyState = My.Component.PreTest.GetDocument(Me.Resources, docCurrent, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.WorkingFilePath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            eReadyState = My.Component.PreTest.GetDocument(Me.Resources, docCurrent, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eReadyState
@@ -474,7 +474,7 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
             ' Only a Failed state leads to closing the files left in the working and template
             ' folders. Any other non-Ok state is returned as it is.
             If (eReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed) Then 'A tous hasards si on n'avait pas une erreur fatale.
-                eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                 If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString(), "TestComplete")
                     Return eReadyState
@@ -493,7 +493,7 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
         ' adds a temporary one.
         RestoreUser104()
 
-        My.Component.TestComplete.CloseWorkingFile(Me.Resources)
+        My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
         eReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
         If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -503,7 +503,7 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
 
         My.Component.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
-        eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.WorkingFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+        eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
         If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             FinTrace(Me.GetType.ToString(), "TestComplete")
             Return eReadyState

@@ -148,7 +148,7 @@ Partial Class AU3x5610
             '================================================================================================
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Working(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
@@ -239,7 +239,7 @@ Partial Class AU3x5610
             'Get the current active document
             'Test if it is active than return it
             '================================================================================================
-            oState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Working(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oState = My.Component.PreTest.GetDocument(Me.Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
@@ -452,7 +452,7 @@ Partial Class AU3x5610
                 ' restored, and the original warning is returned unless closing fails.
                 If oStateReady.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.WarningWithSuspendedResponse Then
                     'Close all opened file in Jalralor Folders
-                    oStateReadyBis = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Working(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    oStateReadyBis = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oStateReadyBis.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oStateReadyBis
@@ -484,7 +484,7 @@ Partial Class AU3x5610
             '================================================================================================
             'Close all opened file in Jalralor Folders
             '================================================================================================
-            oStateReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Working(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oStateReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' A non-Ok state here skips the base TestComplete; it is reached only when every
             ' closing step succeeds.
             If oStateReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

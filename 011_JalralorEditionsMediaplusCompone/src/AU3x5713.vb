@@ -5,6 +5,7 @@ Imports Jalralor.Editions.Common.Logging.Trace
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1
 
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.AssignedUnits.Tools
@@ -153,7 +154,7 @@ Friend Class AU3x5713
 
             oFolderInfos.SourceFolder = Paths.SourceFilePath
 
-            oFolderInfos.DestinationFolder = Paths.DestinationFilePath(resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(resources)
 
             ' Both files are copied, but only File_DestinationName_1 is opened. PreTest builds
             ' the same full path to find that document.
@@ -235,7 +236,7 @@ Friend Class AU3x5713
             ' Word is activated before the document lookup and the active-document check.
             My.Component.ApplicationManager.Activate()
 
-            oReadyState = My.Component.PreTest.GetDocument(Resources, workingDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(resources), resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetDocument(Resources, workingDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(resources), resources.GetStringValue("File_DestinationName_1"))))
 
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -295,7 +296,75 @@ Friend Class AU3x5713
 #End Region
 
 #Region " Test "
+    ''' <summary>
+    ''' Cherche la règle de publipostage Si...Alors...Sinon (champ IF) insérée par l'apprenant
+    ''' et classe sa condition avec testMessageState : Bravo donne 100.
+    ''' </summary>
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+        Dim workingDoc As Microsoft.Office.Interop.Word.Document = Nothing
+        Dim ruleField As Microsoft.Office.Interop.Word.Field = Nothing
 
+        TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
+        result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
+
+        Try
+            workingDoc = My.Component.ApplicationManager.Application.ActiveDocument
+
+            ' La règle est le premier champ IF du document.
+            For Each oField As Microsoft.Office.Interop.Word.Field In workingDoc.Fields
+                If oField.Type = Microsoft.Office.Interop.Word.WdFieldType.wdFieldIf Then
+                    ruleField = oField
+                    Exit For
+                End If
+            Next
+
+            If ruleField Is Nothing Then
+                result.Score = 0
+                result.Message = resources.GetStringValue("Html_Response_A")
+                TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
+                Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+            End If
+
+            ' La condition doit porter sur un champ de fusion.
+            If ruleField.Code.Text.ToUpper.IndexOf("MERGEFIELD") = -1 Then
+                result.Score = 0
+                result.Message = resources.GetStringValue("Html_Response_B")
+                TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
+                Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+            End If
+
+            Select Case testMessageState(ruleField.Code.Text)
+                Case enuMessageState.MessageE
+                    result.Score = 0
+                    result.Message = resources.GetStringValue("Html_Response_E")
+                Case enuMessageState.MessageF
+                    result.Score = 0
+                    result.Message = resources.GetStringValue("Html_Response_F")
+                Case enuMessageState.MessageG
+                    result.Score = 0
+                    result.Message = resources.GetStringValue("Html_Response_G")
+                Case Else
+                    result.Score = 100
+                    result.Message = resources.HtmlWellDone
+            End Select
+
+        Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType.ToString, "Test")
+            Throw
+        Catch ex As Exception
+            Dim nex As New Jalralor.Editions.Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString(), ex)
+            nex.ErrorNumber = enuExceptionNumber.AU3x5713_Test_Error
+            Trace.TraceError("Error : " & nex.ToString())
+            TraceHelp.FinTrace(Me.GetType.ToString, "Test")
+            Throw nex
+        Finally
+            workingDoc = Nothing
+            ruleField = Nothing
+        End Try
+
+        TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
+        Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+    End Function
 #End Region
 
 #Region "TestComplete"
@@ -321,7 +390,7 @@ Friend Class AU3x5713
                 If (oReadyState.ReadyState = ReadyState.EnuReadyState.RS_UnvailableTest) Then
                     ' Si le test n'est pas applicable, on s'assure de la fermeture des fichiers
                     Dim oCloseState As ReadyState
-                    oCloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(resources), Paths.FullTemplatePath(resources), resources)
+                    oCloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(resources), Paths.FullTemplatePath(resources), resources)
                     If (oCloseState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
@@ -352,7 +421,7 @@ Friend Class AU3x5713
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Ferme tous les fichiers ouverts dans le dossier de brochure et les templates 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(resources), Paths.FullTemplatePath(resources), resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(resources), Paths.FullTemplatePath(resources), resources)
             ' Final sweep over the destination and template folders. Its failure is returned
             ' even though the settings are already restored.
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then

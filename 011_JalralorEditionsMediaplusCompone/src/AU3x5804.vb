@@ -5,6 +5,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.AssignedUnits.Tools
 Imports System.Runtime.InteropServices.Marshal
@@ -12,7 +13,7 @@ Imports System.Math
 
 
 Friend Class AU3x5804
-    Inherits AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     Public Overrides ReadOnly Property Guid() As System.Guid
         Get
@@ -465,7 +466,7 @@ Friend Class AU3x5804
                 ' A Nothing state still empties the Jalralor folders before returning; any
                 ' other non-Ok state returns with no cleanup. If the cleanup itself fails, its
                 ' state is returned instead.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Nothing] Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Supprimer le fichier de travail de l'utilisateur et le modèle dans le dossier Jalralor
                     Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

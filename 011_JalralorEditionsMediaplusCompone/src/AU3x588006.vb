@@ -62,12 +62,12 @@ Friend Class AU3x588006
 #End Region
 #Region "Phases"
 
-    Public Overrides Function PreInit() As AssignedUnitModel.ReadyState
+    Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim colTools As New Tools.Common
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim sPath As String
-            Dim ret As AssignedUnitModel.ReadyState
+            Dim ret As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ' Init builds this same path. Both must stay identical so that the file checked
             ' here is the file loaded later.
             sPath = colTools.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName"))
@@ -76,7 +76,7 @@ Friend Class AU3x588006
 
             ' A non-Ok state is returned as is. The viewer is then never opened and the base
             ' PreInit is skipped.
-            If ret.ReadyState <> AssignedUnitModel.ReadyState.EnuReadyState.Ok Then
+            If ret.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return ret
             End If
@@ -99,7 +99,7 @@ Friend Class AU3x588006
         Return MyBase.PreInit()
     End Function
 
-    Public Overrides Function Init() As AssignedUnitModel.ReadyState
+    Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim colTools As New Tools.Common
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
@@ -130,7 +130,7 @@ Friend Class AU3x588006
     ''' <summary>
     ''' This phase does nothing beyond tracing. Its result comes from the base class.
     ''' </summary>
-    Public Overrides Function InitComplete() As AssignedUnitModel.ReadyState
+    Public Overrides Function InitComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
 
@@ -152,7 +152,7 @@ Friend Class AU3x588006
     ''' <summary>
     ''' This phase does nothing beyond tracing. Its result comes from the base class.
     ''' </summary>
-    Public Overrides Function PreTest() As AssignedUnitModel.ReadyState
+    Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
 
@@ -170,7 +170,7 @@ Friend Class AU3x588006
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         Return MyBase.PreTest()
     End Function
-    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnitModel.ReadyState
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         Try
@@ -199,10 +199,10 @@ Friend Class AU3x588006
         ' The ready state is Ok whenever no exception occurred. Pass or fail is carried only
         ' by result.Score, and the base Test is not called.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnitModel.ReadyState(AssignedUnitModel.ReadyState.EnuReadyState.Ok)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
-    Public Overrides Function TestComplete() As AssignedUnitModel.ReadyState
+    Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
 

@@ -8,7 +8,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.AssignedUnits.T
 ''' scores the learner all-or-nothing, and closes the container afterwards.
 ''' </summary>
 Friend Class AU3x588008
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' One error number for each lifecycle phase, so a logged ErrorNumber shows which phase of
@@ -24,9 +24,9 @@ Friend Class AU3x588008
     End Enum
 #Region " Properties "
 
-    Public Overrides ReadOnly Property Type() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel.enuAuType
+    Public Overrides ReadOnly Property Type() As AssignedUnitModel.enuAuType
         Get
-            Return Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel.enuAuType.Html
+            Return AssignedUnitModel.enuAuType.Html
         End Get
     End Property
 

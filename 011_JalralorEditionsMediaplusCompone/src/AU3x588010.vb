@@ -14,7 +14,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.My
 
 
 Friend Class AU3x588010
-    Inherits AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 #Region "Enumérations"
 
     ''' <summary>
@@ -103,7 +103,7 @@ Friend Class AU3x588010
             End If
             ' The container is created only after the page check passes. Init sets its content
             ' path and TestComplete closes it, so both depend on this call.
-            ApplicationManager.InitHtmlContainer(Me.Resources.Title)
+            My.Component.ApplicationManager.InitHtmlContainer(Me.Resources.Title)
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -136,7 +136,7 @@ Friend Class AU3x588010
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
             Try
-                ApplicationManager.HtmlContainer.SetContentPath(Common.CombineUrl(Me.Paths.BaseAnimatedAusUri, New String() {Me.Resources.GetStringValue("Var_AnimComp_Reference"), Me.Resources.GetStringValue("HtmlContainer_FileName")}))
+                My.Component.ApplicationManager.HtmlContainer.SetContentPath(Common.CombineUrl(Me.Paths.BaseAnimatedAusUri, New String() {Me.Resources.GetStringValue("Var_AnimComp_Reference"), Me.Resources.GetStringValue("HtmlContainer_FileName")}))
             Catch ex As WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "Init")
                 Throw
@@ -220,7 +220,7 @@ Friend Class AU3x588010
             ' The value of "Bravo" read from the "flash" element is converted to Boolean: True
             ' scores 100, False scores 0. A value that cannot convert raises an exception,
             ' which is reported as AU3x588010_Test_Error (2204614).
-            result.Score = IIf(CType(My.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", New Object() {"Bravo"}), Boolean), 100, 0)
+            result.Score = IIf(CType(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", New Object() {"Bravo"}), Boolean), 100, 0)
 
             ' Score is only ever 0 or 100, so testing for 0 is enough to choose between the
             ' failure and the success message.
@@ -258,7 +258,7 @@ Friend Class AU3x588010
 
             ' The container opened in PreInit is closed here, after scoring. Test reads the
             ' animation from it, so this must not happen earlier.
-            My.ApplicationManager.CloseHtmlContainer()
+            My.Component.ApplicationManager.CloseHtmlContainer()
 
 
         Catch ex As WindowsApplicationException

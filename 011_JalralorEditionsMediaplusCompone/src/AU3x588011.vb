@@ -17,7 +17,7 @@ Imports htmlcontainermanager = Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 ''' loads the page, Test reads the result, and TestComplete closes the viewer.
 ''' </summary>
 Friend Class AU3x588011
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 
     'Nom numero exception
@@ -52,11 +52,11 @@ Friend Class AU3x588011
     End Property
 
     'zone access à la zone de parametrage
-    Protected Property Paths() As component.component.Paths
+    Protected Property Paths() As component.Paths
         Get
             Return pioPaths
         End Get
-        Set(ByVal value As component.component.Paths)
+        Set(ByVal value As component.Paths)
             pioPaths = value
         End Set
     End Property
@@ -68,7 +68,7 @@ Friend Class AU3x588011
 
     Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         'initialisation de la classe commune
-        Dim objectcommon As New common
+        Dim objectcommon As New Tools.Common
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "PreInit")
 
@@ -117,7 +117,7 @@ Friend Class AU3x588011
 
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         'initialisation de la classe commune
-        Dim objectcommon As New common
+        Dim objectcommon As New Tools.Common
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
 

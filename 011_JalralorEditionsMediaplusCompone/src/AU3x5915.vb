@@ -1,6 +1,7 @@
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.AssignedUnits.Tools
 Imports [Interface] = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 
@@ -141,7 +142,7 @@ Inherits AssignedUnitModel
                 oFo.SourceFolder = Paths.SourceFilePath
                 ' Exercise source files are copied into the working path before the document
                 ' is created.
-                oFo.DestinationFolder = Paths.Path(Resources)
+                oFo.DestinationFolder = Paths.FullPersonalPath(Resources)
 
                 Client.Plugin.Base.Component.FileSystem.FileCopy(oFo)
 
@@ -351,7 +352,7 @@ Inherits AssignedUnitModel
 
                     ' This cleanup runs even on the fatal path. If the cleanup fails, its own
                     ' state replaces the fatal one.
-                    Dim oReturnState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oReturnState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReturnState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReturnState
@@ -388,7 +389,7 @@ Inherits AssignedUnitModel
             My.Component.ApplicationManager.Application.Options.SaveInterval = iTime
 
             ' The exercise folders are closed last, after every setting has been restored.
-            oReadystate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadystate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadystate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadystate

@@ -108,12 +108,12 @@ Friend NotInheritable Class Init
             If ApplicationManager.Application.Documents.Count > 0 Then
                 ' ActiveDocument also fails when no document is open, so every document setting
                 ' depends on this count.
-                userparameters.ShowSpelling = CType(ApplicationManager.Application.ActiveDocument, Word.Document).ShowSpellingErrors
-                userparameters.ShowGrammatical = CType(ApplicationManager.Application.ActiveDocument, Word.Document).ShowGrammaticalErrors
-                userparameters.DefaultEnvelopeSize = CType(ApplicationManager.Application.ActiveDocument, Word.Document).Envelope.DefaultSize
-                userparameters.NumberParagraph = CType(ApplicationManager.Application.ActiveDocument, Word.Document).Paragraphs.Count
+                userparameters.ShowSpelling = CType(ApplicationManager.Application.ActiveDocument, Microsoft.Office.Interop.Word.Document).ShowSpellingErrors
+                userparameters.ShowGrammatical = CType(ApplicationManager.Application.ActiveDocument, Microsoft.Office.Interop.Word.Document).ShowGrammaticalErrors
+                userparameters.DefaultEnvelopeSize = CType(ApplicationManager.Application.ActiveDocument, Microsoft.Office.Interop.Word.Document).Envelope.DefaultSize
+                userparameters.NumberParagraph = CType(ApplicationManager.Application.ActiveDocument, Microsoft.Office.Interop.Word.Document).Paragraphs.Count
                 ' The MailMerge enum is stored as its Integer value.
-                userparameters.MailMergeMainDocumentType = CType(CType(ApplicationManager.Application.ActiveDocument, Word.Document).MailMerge.MainDocumentType, Integer)
+                userparameters.MailMergeMainDocumentType = CType(CType(ApplicationManager.Application.ActiveDocument, Microsoft.Office.Interop.Word.Document).MailMerge.MainDocumentType, Integer)
             End If
 
         Catch ex As Common.Exceptions.WindowsApplicationException

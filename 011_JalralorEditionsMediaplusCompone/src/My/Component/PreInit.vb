@@ -80,7 +80,7 @@ Namespace My.Component
 
 			TraceHelp.DebutTrace("PreInit", "CommonTasks")
 			Dim enumAppsState As ApplicationManager.EnuApplicationSate
-			Dim Document As word.Document = Nothing
+			Dim Document As Microsoft.Office.Interop.Word.Document = Nothing
 			Dim messageParams As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent = Nothing
 			Try
 				DialogBox.getResources = resources
@@ -130,7 +130,7 @@ Namespace My.Component
 			TraceHelp.DebutTrace("PreInit", "SaveParamApplication")
 			Try
 				Dim userParameters As New UserParameters
-				userParameters.OldDocumentPath = ApplicationManager.Application.Options.DefaultFilePath(word.WdDefaultFilePath.wdDocumentsPath)
+				userParameters.OldDocumentPath = ApplicationManager.Application.Options.DefaultFilePath(Microsoft.Office.Interop.Word.WdDefaultFilePath.wdDocumentsPath)
 				userParameters.UserAddress = ApplicationManager.Application.UserAddress
 				userParameters.UserName = ApplicationManager.Application.UserName
 				userParameters.UserInitials = ApplicationManager.Application.UserInitials
@@ -230,10 +230,10 @@ Namespace My.Component
 			Dim regSubKey As Microsoft.Win32.RegistryKey = Nothing
 			TraceHelp.DebutTrace("PreInit", "isApplicationInstalled")
 			Try
-				' The checks run in this order: ProgID registered, then the Office 14.0 key, then
+				' The checks run in this order: Word's application class found, then the Office 14.0 key, then
 				' the user info key with UserName. The first one that fails returns
 				' ShowDialogAndImmediateExit with its message.
-				If Type.GetTypeFromProgID("Word.Application.14") Is Nothing Then
+				If Type.GetType("Microsoft.Office.Interop.Word.ApplicationClass, Microsoft.Office.Interop.Word", False) Is Nothing Then
 					params = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent()
 					With params
 						.Message = resources.GetStringValue("General_Message_G")
