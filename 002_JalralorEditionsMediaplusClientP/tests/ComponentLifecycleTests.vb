@@ -6,6 +6,8 @@ Imports UnitArgs = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Assig
 Imports TimerMode = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component.Timer.EnuTimerMode
 Imports Items = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Forms.Parameters.MainFormStates.EnuItemsState
 Imports ResultState = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result.EnuState
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+Imports MessageBoxContent = Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
 
 ''' <summary>
 ''' The test component driven as the Interop manager drives a component: PreStart with the
@@ -25,6 +27,7 @@ Public Class ComponentLifecycleTests
 
     Public Sub New()
         TestComponent.Manager.Log.Clear()
+        TestComponent.AssignedUnits.Unit.PreTestStates.Clear()
         AddHandler component.AskServer, Sub(serialized) asked.Add(Read(serialized))
         AddHandler component.Quit, Sub(serialized, mode)
                                        quitArgs = Read(serialized)
@@ -58,6 +61,25 @@ Public Class ComponentLifecycleTests
         Assert.Equal("Not done yet", asked(1).AuList(1).Result.Message)
         Assert.Equal(AuListCompleted, quitMode)
         Assert.Equal({100, 0}, quitArgs.AuList.Select(Function(au) au.Result.Score))
+    End Sub
+
+    <Fact>
+    Public Sub PreTestHoldsTheUnitOrStartsItAgainWithItsMessage()
+        Start(TimerMode.Manual)
+        TestComponent.AssignedUnits.Unit.PreTestStates.Enqueue(New ReadyState(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, New MessageBoxContent With {.Message = "Save the workbook"}))
+        TestComponent.AssignedUnits.Unit.PreTestStates.Enqueue(New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, New MessageBoxContent With {.Message = "The workbook was changed"}))
+
+        Click("cmdNext")
+        Assert.Equal({"Save the workbook"}, dialogs)
+        Assert.Equal("1.PreTest", TestComponent.Manager.Log.Last())
+
+        Click("cmdNext")
+        Assert.Equal({"Save the workbook", "The workbook was changed"}, dialogs)
+        Assert.Equal({"1.PreTest", "1.TestComplete", "1.PreInit", "1.Init", "1.InitComplete", "ShowApplication"}, TestComponent.Manager.Log.Skip(5))
+        Assert.Empty(asked)
+
+        Click("cmdNext")
+        Assert.Equal(100, Assert.Single(asked).AuList(0).Result.Score)
     End Sub
 
     <Fact>

@@ -63,8 +63,14 @@ Namespace TestComponent.AssignedUnits
             Return MyBase.InitComplete()
         End Function
 
+        ''' <summary>
+        ''' States PreTest returns, one a call, before it finds the unit ready.
+        ''' </summary>
+        Public Shared ReadOnly PreTestStates As New Queue(Of Base.AssignedUnit.ReadyState)
+
         Public Overrides Function PreTest() As Base.AssignedUnit.ReadyState
             Manager.Log.Add(Me.Id & ".PreTest")
+            If PreTestStates.Count > 0 Then Return PreTestStates.Dequeue()
             Return MyBase.PreTest()
         End Function
 
