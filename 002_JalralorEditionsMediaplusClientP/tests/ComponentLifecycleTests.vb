@@ -1,6 +1,7 @@
 Imports System.Reflection
 Imports System.Threading
 Imports Jalralor.Editions.Common.Runtime.Serialization
+Imports Jalralor.Editions.Common.Exceptions
 Imports ComponentArgs = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component.SharedArgs
 Imports UnitArgs = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.AssignedUnit.SharedArgs
 Imports TimerMode = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component.Timer.EnuTimerMode
@@ -24,6 +25,7 @@ Public Class ComponentLifecycleTests
     Private ReadOnly dialogs As New List(Of String)
     Private quitArgs As ComponentArgs
     Private quitMode As Integer = -1
+    Private thrown As String
 
     Public Sub New()
         TestComponent.Manager.Log.Clear()
@@ -33,6 +35,7 @@ Public Class ComponentLifecycleTests
                                        quitArgs = Read(serialized)
                                        quitMode = mode
                                    End Sub
+        AddHandler component.ExceptionThrown, Sub(serialized) thrown = serialized
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -78,6 +81,22 @@ Public Class ComponentLifecycleTests
         Assert.Equal({"1.PreTest", "1.TestComplete", "1.PreInit", "1.Init", "1.InitComplete", "ShowApplication"}, TestComponent.Manager.Log.Skip(5))
         Assert.Empty(asked)
 
+        Click("cmdNext")
+        Assert.Equal(100, Assert.Single(asked).AuList(0).Result.Score)
+    End Sub
+
+    <Fact>
+    Public Sub AFailingUnitIsReportedToTheCallerAndTheExercisesGoOn()
+        Start(TimerMode.Manual)
+        TestComponent.AssignedUnits.Unit.PreTestStates.Enqueue(Nothing)
+
+        Click("cmdNext")
+
+        Dim ex As WindowsApplicationException = Nothing
+        BinaryFormatter.Deserialize(ex, thrown)
+        Assert.Equal(2001610, ex.ErrorNumber)
+        Assert.Equal("The workbook cannot be read", ex.InnerException.Message)
+        Assert.Equal(-1, quitMode)
         Click("cmdNext")
         Assert.Equal(100, Assert.Single(asked).AuList(0).Result.Score)
     End Sub

@@ -64,13 +64,17 @@ Namespace TestComponent.AssignedUnits
         End Function
 
         ''' <summary>
-        ''' States PreTest returns, one a call, before it finds the unit ready.
+        ''' States PreTest returns, one a call, before it finds the unit ready (Nothing: it fails).
         ''' </summary>
         Public Shared ReadOnly PreTestStates As New Queue(Of Base.AssignedUnit.ReadyState)
 
         Public Overrides Function PreTest() As Base.AssignedUnit.ReadyState
             Manager.Log.Add(Me.Id & ".PreTest")
-            If PreTestStates.Count > 0 Then Return PreTestStates.Dequeue()
+            If PreTestStates.Count > 0 Then
+                Dim state = PreTestStates.Dequeue()
+                If state Is Nothing Then Throw New InvalidOperationException("The workbook cannot be read")
+                Return state
+            End If
             Return MyBase.PreTest()
         End Function
 
