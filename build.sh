@@ -8,15 +8,15 @@ export MONO_IOMAP=all
 dotnet build Mediaplus.sln -nologo -v:q -clp:ErrorsOnly
 [ "${1:-}" = build ] && exit 0
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-mapfile -t dlls < <(ls -1 */tests/bin/Debug/Tests.*.dll 2>/dev/null)
+# the test projects the solution holds, each by its AssemblyName
+mapfile -t dlls < <(grep -oE '"[^"]*tests\\[^"]*\.vbproj"' Mediaplus.sln | tr -d '"' | tr '\\' / | while read -r p; do
+  echo "$(dirname "$p")/bin/Debug/$(grep -oP '(?<=<AssemblyName>)[^<]+' "$p").dll"; done)
 if [ ${#dlls[@]} -eq 0 ]; then echo "0 passed, 0 failed"; exit 1; fi
 set +e
 xvfb-run -a mono "$runner" "${dlls[@]}" -noappdomain -parallel none 2>&1 | tee /tmp/xunit-$$.log
 set -e
-total=$(grep -oE "Total: [0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}')
-failed=$(grep -oE "Failed: [0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}')
-errors=$(grep -oE "Errors: [0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}')
-skipped=$(grep -oE "Skipped: [0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}')
+sum() { grep -oE "$1: +[0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}'; }
+total=$(sum Total); failed=$(sum Failed); errors=$(sum Errors); skipped=$(sum Skipped)
 rm -f /tmp/xunit-$$.log
 failed=$((failed + errors))
 echo "$((total - failed - skipped)) passed, $failed failed, $skipped skipped"
