@@ -49,12 +49,8 @@ Module Program
         Dim folder As String = Path.Combine(Path.GetTempPath(), "langue-example")
         Directory.CreateDirectory(folder)
         File.WriteAllText(Path.Combine(folder, "langue.ini"), "[Langue_1]" & vbCrLf & "System_Globalization_CultureInfo_Code=fr-FR" & vbCrLf & "Titre=Bonjour" & vbCrLf)
-        Try
-            Dim langue As New Ed.Langue(folder, "langue.ini", 1)
-            Console.WriteLine("005 langue: {0} {1}", langue.GlobalizationCultureInfoCode, langue.GetLNGValue("Titre"))
-        Catch iniEx As Exception When TypeOf iniEx Is DllNotFoundException OrElse TypeOf iniEx Is EntryPointNotFoundException
-            Console.WriteLine("005 langue: the kernel32 INI stand-in is not built ({0})", iniEx.GetType().Name)
-        End Try
+        Dim langue As New Ed.Langue(folder, "langue.ini", 1)
+        Console.WriteLine("005 langue: {0} {1}", langue.GlobalizationCultureInfoCode, langue.GetLNGValue("Titre"))
 
         ' 001: connection-string providers from a configuration file.
         Dim config As String = Path.Combine(folder, "providers.config")
