@@ -209,18 +209,18 @@ Friend Class AU3x599016
 											   New Object() {"NoCheck"}))
 			' Relies on Score being only 100 or 0.
 			If result.Score = 100 Then
-				sItemsChecked = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", _
+				sItemsChecked = Convert.ToString(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", _
 											   "GetVariable", _
-											   New Object() {"ItemsChecked"}).ToString
+											   New Object() {"ItemsChecked"}))
 				' The checked items go in without HTML encoding, unlike the not-checked list
 				' below.
 				result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), sItemsChecked)
 			Else
 				' A Nothing value here makes ToString throw, which is reported as the Test
 				' error.
-				sItemsNotChecked = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", _
+				sItemsNotChecked = Convert.ToString(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", _
 											   "GetVariable", _
-											   New Object() {"ItemsNotChecked"}).ToString
+											   New Object() {"ItemsNotChecked"}))
 				' NoCheck picks between two failure messages: A when set, B otherwise.
 				If bNoCheck Then
 					result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_Response_A_MES"), My.Component.Test.HtmlEncode(sItemsNotChecked))

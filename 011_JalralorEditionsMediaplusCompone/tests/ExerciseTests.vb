@@ -13,7 +13,7 @@ Public Class ExerciseTests
             learnerAction(run)
             run.Click("cmdNext")
             run.Click("cmdNext")
-            Assert.Empty(run.Exceptions)
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
             Assert.Equal({100, 0}, run.Results.Select(Function(r) r.Score))
             Assert.StartsWith("Bravo", run.Results(0).Message)
             Assert.Equal(firstFailure, run.Results(1).Message)

@@ -26,7 +26,11 @@ Friend NotInheritable Class WordRun
     Public Sub New()
         Directory.CreateDirectory(PersonalFolder)
         AddHandler Manager.AskServer, Sub(serialized) Asked.Add(Read(serialized))
-        AddHandler Manager.ExceptionThrown, Sub(serialized) Exceptions.Add(serialized)
+        AddHandler Manager.ExceptionThrown, Sub(serialized)
+                                                Dim ex As Exception = Nothing
+                                                BinaryFormatter.Deserialize(ex, serialized)
+                                                Exceptions.Add(ex.ToString())
+                                            End Sub
         AddHandler Manager.Quit, Sub(serialized, mode)
                                      QuitArgs = Read(serialized)
                                      QuitMode = mode
