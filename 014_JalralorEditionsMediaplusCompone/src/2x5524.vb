@@ -8,7 +8,7 @@ Imports cltComp = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint
 Imports cltTools = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools
 
 Friend Class AU2x5524
-Inherits Client.Plugin.Base.AssignedUnitModel
+Inherits AssignedUnitModel
 
 ''' <summary>
 ''' available exceptions number for resources (2x5524.....xyzz)

@@ -113,7 +113,7 @@ Friend Class AU2x5102
         'Launch FileCopy for "PueblaTestws" file
         Dim oFolderInfos As FolderInfos = Nothing
         Dim oFileInfos As FileInfos = Nothing
-        Dim powerpointPresentation As PowerPoint.Presentation = Nothing
+        Dim powerpointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             oFolderInfos = New FolderInfos
@@ -127,7 +127,7 @@ Friend Class AU2x5102
             FileSystem.FileCopy(oFolderInfos, False)
 
             'on recupere la liste des fichier ouvert a l initialisation (per default normalement aucun)
-            For Each pres As PowerPoint.Presentation In ApplicationManager.Application.Presentations
+            For Each pres As Microsoft.Office.Interop.PowerPoint.Presentation In ApplicationManager.Application.Presentations
                 oListPresentation.Add(pres.FullName)
             Next
 
@@ -137,7 +137,7 @@ Friend Class AU2x5102
             powerpointPresentation = ApplicationManager.Application.Presentations.Add(True)
 
             If Not powerpointPresentation Is Nothing Then
-                ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             'On enregistre les parametres d'execution des powerpoint pour restitution à la fin
@@ -173,16 +173,16 @@ Friend Class AU2x5102
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
 
-        Dim customLayoutEmpty As PowerPoint.CustomLayout
+        Dim customLayoutEmpty As Microsoft.Office.Interop.PowerPoint.CustomLayout
         Dim oResultState As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oSession As PowerPoint.Presentation = Nothing
+        Dim oSession As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             oSession = ApplicationManager.Application.ActivePresentation
 
             ' CustomLayouts is indexed by the numeric value of ppLayoutTitle (1), so this
             ' takes the first custom layout of the master in order, whatever that layout is.
-            customLayoutEmpty = ApplicationManager.Application.ActiveWindow.Presentation.SlideMaster.CustomLayouts(PowerPoint.PpSlideLayout.ppLayoutTitle)
+            customLayoutEmpty = ApplicationManager.Application.ActiveWindow.Presentation.SlideMaster.CustomLayouts(Microsoft.Office.Interop.PowerPoint.PpSlideLayout.ppLayoutTitle)
             ' Inserts at position 1. The slide exists before iStartTag is computed, so the
             ' starting tag and the expected slide count both include it.
             ApplicationManager.Application.ActiveWindow.Presentation.Slides.AddSlide(1, customLayoutEmpty)

@@ -97,7 +97,7 @@ Friend Class AU2x5104
     Public Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim filesInfosList As Client.Plugin.Base.Component.FileInfos
         Dim foldersInfosList As Client.Plugin.Base.Component.FolderInfos
-        Dim varPresentation As PowerPoint.Presentation = Nothing
+        Dim varPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         DebutTrace(Me.GetType().ToString(), "Init")
 
@@ -125,7 +125,7 @@ Friend Class AU2x5104
             My.Component.ApplicationManager.Application().Activate()
 
             'Ouverture de la maquette dans Powerpoint
-            varPresentation = CType(My.Component.ApplicationManager.Application().Presentations.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(foldersInfosList.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), ReadOnly:=MsoTriState.msoFalse, Untitled:=MsoTriState.msoFalse, WithWindow:=MsoTriState.msoTrue), PowerPoint.Presentation)
+            varPresentation = CType(My.Component.ApplicationManager.Application().Presentations.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(foldersInfosList.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), ReadOnly:=MsoTriState.msoFalse, Untitled:=MsoTriState.msoFalse, WithWindow:=MsoTriState.msoTrue), Microsoft.Office.Interop.PowerPoint.Presentation)
             ' Maximises only when Open returned a presentation. It assumes the active window is
             ' the one just opened.
             If Not varPresentation Is Nothing Then
@@ -160,7 +160,7 @@ Friend Class AU2x5104
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         DebutTrace(Me.GetType().ToString(), "InitComplete")
         Dim wnd As DocumentWindow = Nothing
-        Dim varPresentation As PowerPoint.Presentation
+        Dim varPresentation As Microsoft.Office.Interop.PowerPoint.Presentation
 
         Try
             Try
@@ -179,7 +179,7 @@ Friend Class AU2x5104
                 ' Slide 1 must contain at least one shape, otherwise this throws and becomes
                 ' AU2x5104_InitComplete_Error. The zoom is set while this shape is selected, and
                 ' the selection is cleared again before saving.
-                CType(My.Component.ApplicationManager.Application().ActivePresentation.Slides(1), PowerPoint.Slide).Shapes(1).Select(MsoTriState.msoTrue)
+                CType(My.Component.ApplicationManager.Application().ActivePresentation.Slides(1), Microsoft.Office.Interop.PowerPoint.Slide).Shapes(1).Select(MsoTriState.msoTrue)
 
                 wnd.View.Zoom = 100
 
@@ -217,7 +217,7 @@ Friend Class AU2x5104
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
         DebutTrace(Me.GetType().ToString(), "PreTest")
 
-        Dim varPresentation As PowerPoint.Presentation = Nothing
+        Dim varPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             Dim verifReadyState As Client.Plugin.Base.AssignedUnit.ReadyState

@@ -152,7 +152,7 @@ Friend Class AU2x5110
         'Déclaration des variables locales
         Dim fidFolderInfosDevoir As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
         Dim fidFileInfosDevoir As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
-        Dim ps As PowerPoint.Presentation = Nothing
+        Dim ps As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         'Init variables and Get tracemgr 
         TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
 
@@ -182,7 +182,7 @@ Friend Class AU2x5110
             If Not ps Is Nothing Then
                 ' Maximizes whichever window is active, which is expected to be the one just
                 ' opened for the working file.
-                ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             'Set application parameters
@@ -304,7 +304,7 @@ Friend Class AU2x5110
     ''' </summary>
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim rds As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim pp As PowerPoint.Presentation = Nothing
+        Dim pp As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         'Init and Get tracemgr 
         TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
@@ -385,7 +385,7 @@ Friend Class AU2x5110
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         'Init variables
-        Dim fidpresentation As PowerPoint.Presentation = Nothing
+        Dim fidpresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim fidBln As Boolean = False
         Dim fidTag As New Tag
         'Init and Get tracemgr 

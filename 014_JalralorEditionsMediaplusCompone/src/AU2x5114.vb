@@ -6,7 +6,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedU
 ''' from InitComplete to PreTest, and oReturn2 from PreTest until TestComplete clears it.
 ''' </summary>
 Friend Class AU2x5114
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region " Déclaration des variables "
     Private pioUserParameters As Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools.UserParameters

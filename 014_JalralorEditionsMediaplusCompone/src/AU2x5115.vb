@@ -177,7 +177,7 @@ Friend Class AU2x5115
 
             'Affiche la diapositive active en mode normal
 
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 2, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
 
 
             ' compte de nombre de paragraphe dans le shape

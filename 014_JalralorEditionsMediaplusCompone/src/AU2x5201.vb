@@ -48,7 +48,7 @@ Friend Class AU2x5201
     ''' <summary>
     ''' Objet CustomLayout
     ''' </summary>
-    Private oCustomlayout As PowerPoint.CustomLayout = Nothing
+    Private oCustomlayout As Microsoft.Office.Interop.PowerPoint.CustomLayout = Nothing
     ''' <summary>
     ''' Structure contenant l'index de la shape avec le tag "JALRALOR2_3"
     ''' </summary>
@@ -155,7 +155,7 @@ Friend Class AU2x5201
     Public Overrides Function Init() As AssignedUnit.ReadyState
         Dim oFileInfos As FileInfos
         Dim oFolderInfos As FolderInfos
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         ' Tracing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
@@ -188,7 +188,7 @@ Friend Class AU2x5201
 
             ' Fenêtre en plein écran sur le document 1
             If Not oPresentation Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             ' Sauvegarder les options paramétrables de la présentation
@@ -231,7 +231,7 @@ Friend Class AU2x5201
         Dim oTag As New Tag()
         Dim oCommon As New Common()
         Dim oReadyState As AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         ' Tracing
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         ' Slide 3 is the slide every later check reads. The shape counts taken here are the
@@ -244,7 +244,7 @@ Friend Class AU2x5201
             My.Component.InitComplete.CommonTasks(oPresentation)
 
             '' Etape 2) Activation du Design 1
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 3, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
 
             '' Etape 3) Tag des SHAPES
             My.Component.InitComplete.TagShapes(oPresentation, 3, False)
@@ -297,7 +297,7 @@ Friend Class AU2x5201
     ''' use values that earlier ones set: the tagged shape, the word position and the custom layout.
     ''' </summary>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oReadyState As AssignedUnit.ReadyState
         ' Tracing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -423,8 +423,8 @@ Friend Class AU2x5201
     ''' depends on a PreTest that got past TagShapeOk and IsWordOK.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
-        Dim oTextRange As PowerPoint.TextRange = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oTextRange As Microsoft.Office.Interop.PowerPoint.TextRange = Nothing
         Dim enuWordUnderline As MsoTriState
 
 
@@ -652,7 +652,7 @@ Friend Class AU2x5201
     ''' returns False when any of these, or underline, is mixed across it. True means none of the
     ''' four styles applies and the underline is uniform.
     ''' </summary>
-    Private Function JustWordUnderline(ByVal oWord As PowerPoint.TextRange) As Boolean
+    Private Function JustWordUnderline(ByVal oWord As Microsoft.Office.Interop.PowerPoint.TextRange) As Boolean
         ' Tracing
         TraceHelp.DebutTrace(Me.GetType.ToString, "JustWordUnderline")
         Try
@@ -700,7 +700,7 @@ Friend Class AU2x5201
     ''' body style is underlined or has a colour other than 0. Formatting done through the layout or
     ''' master is thus turned back for another try instead of being graded.
     ''' </summary>
-    Private Function CheckLayout(ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal oPresentation As PowerPoint.Presentation, ByVal oCustomLayout As PowerPoint.CustomLayout) As AssignedUnit.ReadyState
+    Private Function CheckLayout(ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal oCustomLayout As Microsoft.Office.Interop.PowerPoint.CustomLayout) As AssignedUnit.ReadyState
         Dim oDialogBox As New MessageBoxContent
         ' Tracing
         TraceHelp.DebutTrace(Me.GetType.ToString, "CheckLayout")
@@ -715,7 +715,7 @@ Friend Class AU2x5201
             End With
 
             ' Test le SLide Master
-            If oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oPresentation.SlideMaster.TextStyles(PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Or oPresentation.SlideMaster.TextStyles(PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Then
+            If oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Then
                 ' Tracing
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Worning, oDialogBox)

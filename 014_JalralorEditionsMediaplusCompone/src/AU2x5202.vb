@@ -42,7 +42,7 @@ Friend Class AU2x5202
 
     ''' <summary> Layout de la diapositve maitre à étudier</summary>
     ''' <remarks></remarks>
-    Dim oCustomlayout As PowerPoint.CustomLayout = Nothing
+    Dim oCustomlayout As Microsoft.Office.Interop.PowerPoint.CustomLayout = Nothing
 
     ''' <summary> Représente l'état de la shape dans la diapositive </summary>
     ''' <remarks></remarks>
@@ -174,7 +174,7 @@ Friend Class AU2x5202
         '**************************************************************
         Dim oFolderInfos As FolderInfos
         Dim oFileInfos As FileInfos
-        Dim oPowerPointPresentation As PowerPoint.Presentation = Nothing
+        Dim oPowerPointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             oFolderInfos = New FolderInfos
@@ -246,7 +246,7 @@ Friend Class AU2x5202
         Dim oresult As AssignedUnit.ReadyState
         ' Filled from ActivePresentation, so this phase assumes that the file opened and
         ' maximised by Init is still the active one.
-        Dim oPowerPointPresentation As PowerPoint.Presentation = Nothing
+        Dim oPowerPointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         ' oTags and oCommon are local helpers. Only the values they return (iShapeCount and
         ' iShapeLayout) outlive this phase, and PreTest passes both to IsSlideMasterOK.
         Dim oTags As New Tools.Tag
@@ -270,7 +270,7 @@ Friend Class AU2x5202
 
             'Active la troisième diapositive en mode normal
             '*****************************************************************************
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 3, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
 
             'Ajout des balises aux formes
             '*****************************************************************************
@@ -282,7 +282,7 @@ Friend Class AU2x5202
 
             'Récupère le layout la disposition de la diapositive
             '*****************************************************************************
-            Dim oLayout As PowerPoint.CustomLayout = oCommon.GetMasterCustomLayout(oPowerPointPresentation.Slides(3).CustomLayout.Name,
+            Dim oLayout As Microsoft.Office.Interop.PowerPoint.CustomLayout = oCommon.GetMasterCustomLayout(oPowerPointPresentation.Slides(3).CustomLayout.Name,
                                                                                      oPowerPointPresentation, 1)
 
 
@@ -348,7 +348,7 @@ Friend Class AU2x5202
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim oPowerPointPresentation As PowerPoint.Presentation = Nothing
+        Dim oPowerPointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         '************************* BEGIN TRACE **************************************
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -517,8 +517,8 @@ Friend Class AU2x5202
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim oPowerPointPresentation As PowerPoint.Presentation = Nothing
-        Dim oPara As PowerPoint.TextRange = Nothing
+        Dim oPowerPointPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPara As Microsoft.Office.Interop.PowerPoint.TextRange = Nothing
 
         '************************* BEGIN TRACE **************************************
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
@@ -748,7 +748,7 @@ Friend Class AU2x5202
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function CheckLayout(ByVal oResources As ResourceManager,
-                              ByVal oPresentation As PowerPoint.Presentation, ByVal oLayout As PowerPoint.CustomLayout) As AssignedUnit.ReadyState
+                              ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal oLayout As Microsoft.Office.Interop.PowerPoint.CustomLayout) As AssignedUnit.ReadyState
         'DEBUT DU BLOC DE TRACE
         Const _methodeName As String = "CheckLayout"
         TraceHelp.DebutTrace(Me.GetType.ToString, _methodeName)
@@ -772,7 +772,7 @@ Friend Class AU2x5202
             ' does not short-circuit, so the master text style is read even when the layout
             ' side already differs. An error on either side therefore throws.
             If oLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).Font.Name <> CType(Resources, ResourceManager).GetStringValue("Var_FontStartWord") _
-                Or oPresentation.SlideMaster.TextStyles(PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(2).Font.Name <>
+                Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(2).Font.Name <>
               CType(Resources, ResourceManager).GetStringValue("Var_FontStartWord") Then
 
                 'DEBUT DU BLOC DE TRACE

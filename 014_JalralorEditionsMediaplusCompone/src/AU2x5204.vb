@@ -3,7 +3,7 @@ Imports Microsoft.Office.Core
 Imports Jalralor.Editions.Mediaplus.Client
 
 Friend Class AU2x5204
-    Inherits Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Exception numerotation"
 

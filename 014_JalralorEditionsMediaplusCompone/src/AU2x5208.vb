@@ -169,7 +169,7 @@ Friend Class AU2x5208
 
         Dim ffiFolderInfos As BaseComponent.FolderInfos = Nothing
         Dim ffiFileInfos As BaseComponent.FileInfos = Nothing
-        Dim fioPresentation As PowerPoint.Presentation = Nothing
+        Dim fioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
 
@@ -192,7 +192,7 @@ Friend Class AU2x5208
             ' Open is called read-write, titled and with a window, so ActiveWindow is the new
             ' presentation's window. Maximizing is skipped if Open returned Nothing.
             If fioPresentation IsNot Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             ' Save Param Presentation
@@ -246,13 +246,13 @@ Friend Class AU2x5208
         Try
 
             'Selects the open presentation.
-            Dim fioPresentation As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+            Dim fioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
             ' Common tasks among all assigned units
             My.Component.InitComplete.CommonTasks(fioPresentation)
 
             ' Setup working file for the assigned unit
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 3, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
             ' If ruler is displayed, then close, else, leave it.
             If My.Component.ApplicationManager.Application.CommandBars.GetPressedMso("ViewRulerPowerPoint") Then
                 ' ExecuteMso toggles the ruler, so it runs only when the ruler is pressed.
@@ -301,7 +301,7 @@ Friend Class AU2x5208
     ''' </summary>
     Public Overrides Function PreTest() As ReadyState
 
-        Dim fioPresentation As PowerPoint.Presentation = Nothing
+        Dim fioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim eReady As ReadyState = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
@@ -379,7 +379,7 @@ Friend Class AU2x5208
     ''' </summary>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As ReadyState
 
-        Dim fioPresentation As PowerPoint.Presentation = Nothing
+        Dim fioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 

@@ -45,14 +45,14 @@ Friend Class AU2x5211
     ''' </summary>
     Private iShapeCount As Integer = 0
     Private iShapeLayout As Integer = 0
-    Private oCommon As New Common
+    Private oCommon As New Tools.Common
     Private oTag As New Tag
     ''' <summary>
     ''' Starts as Nothing and is passed to IsSlideMasterOK before CheckMask runs. CheckMask
     ''' reads its Shapes, so it must hold a layout by then. If it is still Nothing, the null
     ''' reference is caught there and surfaces as AU2x5211_CheckMask_Error.
     ''' </summary>
-    Private oCustomLayout As PowerPoint.CustomLayout = Nothing
+    Private oCustomLayout As Microsoft.Office.Interop.PowerPoint.CustomLayout = Nothing
 
     ''' <summary>
     ''' Each step wraps unexpected exceptions with its own number. A WindowsApplicationException
@@ -160,7 +160,7 @@ Friend Class AU2x5211
 
         Dim oFolderInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
         Dim oFileInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
-        Dim oPres As PowerPoint.Presentation = Nothing
+        Dim oPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
         Try
@@ -191,7 +191,7 @@ Friend Class AU2x5211
 
             ' Maximize the powerpoint main window
             If Not oPres Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             'save current user preferences
@@ -237,9 +237,9 @@ Friend Class AU2x5211
     '----------------------------------------------------------------------
     Public Overrides Function InitComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
-        Dim oPres As PowerPoint.Presentation = Nothing
+        Dim oPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oTextFrame2 As PowerPoint.TextFrame2 = Nothing
+        Dim oTextFrame2 As Microsoft.Office.Interop.PowerPoint.TextFrame2 = Nothing
         Dim iStartPosWord1 As Integer
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "InitComplete")
@@ -249,7 +249,7 @@ Friend Class AU2x5211
             My.Component.InitComplete.CommonTasks(oPres)
 
             'optionnal method this method set input focus on window
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 3, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 3, True)
 
             ' PreTest checks slides 3, 4 and 5 with TagShapeOk, so these three slides have to
             ' be tagged here, before the learner edits them.
@@ -324,7 +324,7 @@ Friend Class AU2x5211
     '   PreTest                          Step 4 - Check document has changed
     '----------------------------------------------------------------------
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPres As PowerPoint.Presentation = Nothing
+        Dim oPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 
@@ -478,10 +478,10 @@ Friend Class AU2x5211
     '   Test                                         
     '----------------------------------------------------------------------
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPres As PowerPoint.Presentation = Nothing
-        Dim oTextFrame21 As PowerPoint.TextFrame2 = Nothing
-        Dim oTextFrame22 As PowerPoint.TextFrame2 = Nothing
-        Dim oTextFrame23 As PowerPoint.TextFrame2 = Nothing
+        Dim oPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oTextFrame21 As Microsoft.Office.Interop.PowerPoint.TextFrame2 = Nothing
+        Dim oTextFrame22 As Microsoft.Office.Interop.PowerPoint.TextFrame2 = Nothing
+        Dim oTextFrame23 As Microsoft.Office.Interop.PowerPoint.TextFrame2 = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Test")
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
@@ -646,7 +646,7 @@ Friend Class AU2x5211
     ''' AU2x5211_CompareTextFormat_Error. The parameters iWordPos1 and iWordPos2 hide the fields
     ''' of the same name inside this function.
     ''' </summary>
-    Private Function CompareTextFormat(ByVal oTextFrame1 As PowerPoint.TextFrame2, ByVal oTextFrame2 As PowerPoint.TextFrame2, ByVal iParagraph1 As Integer, ByVal iParagraph2 As Integer, ByVal iWordPos1 As Integer, ByVal iWordPos2 As Integer) As Boolean
+    Private Function CompareTextFormat(ByVal oTextFrame1 As Microsoft.Office.Interop.PowerPoint.TextFrame2, ByVal oTextFrame2 As Microsoft.Office.Interop.PowerPoint.TextFrame2, ByVal iParagraph1 As Integer, ByVal iParagraph2 As Integer, ByVal iWordPos1 As Integer, ByVal iWordPos2 As Integer) As Boolean
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "CompareTextFormat")
 
@@ -689,7 +689,7 @@ Friend Class AU2x5211
     '----------------------------------------------------------------------
     '      check if the new font size was applied on the layout or the slide master
     '----------------------------------------------------------------------
-    Private Function CheckMask(ByVal oResources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oPresentation As PowerPoint.Presentation, ByVal oCustomLayout As PowerPoint.CustomLayout) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+    Private Function CheckMask(ByVal oResources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager, ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal oCustomLayout As Microsoft.Office.Interop.PowerPoint.CustomLayout) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
         ' Prepared before the check and attached to the OK state as well, so both results
         ' carry the same warning content.
@@ -707,7 +707,7 @@ Friend Class AU2x5211
 
             ' Check font size existence
             If oCustomLayout.Shapes.Item(2).TextFrame2.TextRange.Paragraphs(2).Font.Size = CSng(MyBase.Resources.GetStringValue("Var_NewSize")) Or _
-                    oPresentation.SlideMaster.TextStyles(PowerPoint.PpTextStyleType.ppBodyStyle).Levels(2).Font.Size = CSng(MyBase.Resources.GetStringValue("Var_NewSize")) Then
+                    oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).Levels(2).Font.Size = CSng(MyBase.Resources.GetStringValue("Var_NewSize")) Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "CheckMask", "ShowDialogAndStartAgain")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateInformAndBreak, oMessageBoxContent)

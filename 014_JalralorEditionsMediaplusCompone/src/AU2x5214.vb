@@ -12,7 +12,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedU
 ''' the working copy, Test scores the outline state of slides 1 to 5, and TestComplete restores the
 ''' learner's settings.
 ''' </summary>
-Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+Friend Class AU2x5214 : Inherits AssignedUnitModel
 
 #Region "Variables"
 
@@ -146,7 +146,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oFileInfos As Base.Component.FileInfos
         Dim oFolderInfosList As Base.Component.FolderInfos
-        Dim oPresentationWork As PowerPoint.Presentation = Nothing
+        Dim oPresentationWork As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
 
@@ -171,7 +171,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             ' copy in the destination folder is opened, never the source file.
             oPresentationWork = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfosList.DestinationFolder, CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             ' The window is maximized only when the open returned a presentation.
-            If Not (oPresentationWork Is Nothing) Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+            If Not (oPresentationWork Is Nothing) Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             '-------- INITIALISATION -------
             'Sauvegarde des paramètres utilisateur
@@ -210,14 +210,14 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
         Dim oReadyState As AssignedUnit.ReadyState
         Try
-            Dim oPresentation As PowerPoint.Presentation
+            Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation
 
             oPresentation = My.Component.ApplicationManager.Application.ActivePresentation
 
             'Tâches communes entre les unités composées de fichiers Word et multimédia
             My.Component.InitComplete.CommonTasks(oPresentation)
             ' Slide 2 is shown in normal view, which is the slide the exercise works on.
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 2, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
 
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("OutlineThumbnailsShowHide")
 
@@ -261,7 +261,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' <returns>Enumération indiquant si le pré-test a fonctionné ou non</returns>
     ''' <remarks></remarks>
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         'On ecrit dans le fichier trace, la notion de debut de la fonction
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
@@ -331,18 +331,18 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' <returns>Un objet résultat, rempli par le composant. Syntaxe ByRef obligatoire</returns>
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim iPresentation As PowerPoint.Presentation = Nothing
-        Dim iPane As PowerPoint.Pane = Nothing
-        Dim iSlide As PowerPoint.Slide
+        Dim iPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim iPane As Microsoft.Office.Interop.PowerPoint.Pane = Nothing
+        Dim iSlide As Microsoft.Office.Interop.PowerPoint.Slide
         Dim iTag As Tools.Tag
-        Dim iTextRange As PowerPoint.TextRange = Nothing
-        Dim iViewTypeON As PowerPoint.PpViewType
+        Dim iTextRange As Microsoft.Office.Interop.PowerPoint.TextRange = Nothing
+        Dim iViewTypeON As Microsoft.Office.Interop.PowerPoint.PpViewType
         Dim iParagraphCount As ParagraphCount = Nothing
         Dim i As Integer
         Dim iNumSlide As Integer
         Dim ActivePaneModified As Boolean = False
         Dim iTitle As String = ""
-        Dim iWindow As PowerPoint.DocumentWindow = Nothing
+        Dim iWindow As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Nothing
 
         iTag = New Tools.Tag
 
@@ -373,7 +373,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             'Choix de la vue " Plan " active (i.e. celle contenant le volet)
             'iPane est l'objet qui contient la vue active
             For i = 1 To iWindow.Panes.Count
-                If iWindow.Panes(i).ViewType = PowerPoint.PpViewType.ppViewOutline Then
+                If iWindow.Panes(i).ViewType = Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewOutline Then
                     iPane = iWindow.Panes(i)
                     Exit For
                 End If
@@ -416,7 +416,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
             'on vérifie si iPane est la vue active pour l'utilisateur.
             'C'est lui qui va définir en premier (si utilisation des raccourcis clavier) la vue active, pas nous.
-            If (iWindow.ActivePane.ViewType <> PowerPoint.PpViewType.ppViewOutline) Then
+            If (iWindow.ActivePane.ViewType <> Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewOutline) Then
                 iViewTypeON = My.Component.ApplicationManager.Application.ActiveWindow.ActivePane.ViewType
                 'ActivePaneModified permet de savoir que la vue "plan" n'etait pas la vue active sur l'ecran du stagiaire lors du test
                 'il sera alors de nouveau activée lors de la réinitialisation à la fin de la fonction.
@@ -596,7 +596,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' This is true only when every paragraph of shape 2 is one of the four expected texts and each
     ''' text appears exactly once.
     ''' </summary>
-    Private Function CheckParagraphs(ByVal oSlide As PowerPoint.Slide) As Boolean
+    Private Function CheckParagraphs(ByVal oSlide As Microsoft.Office.Interop.PowerPoint.Slide) As Boolean
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "CheckParagraphs")
         Dim Item As ParagraphCount
         Try
@@ -646,7 +646,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' This returns where each of the four expected texts sits in shape 2 of the slide, as 1-based
     ''' paragraph numbers.
     ''' </summary>
-    Private Function GetIndexParagraph(ByVal oSlide As PowerPoint.Slide) As ParagraphCount
+    Private Function GetIndexParagraph(ByVal oSlide As Microsoft.Office.Interop.PowerPoint.Slide) As ParagraphCount
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "GetIndexParagraph")
         Dim iIndexParagraph As New ParagraphCount
         Try
@@ -684,7 +684,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' This is true only when slides 1, 3, 4 and 5 are collapsed in the outline, each showing just
     ''' its title.
     ''' </summary>
-    Private Function HasCollapseTitleOther2(ByVal oPresentation As PowerPoint.Presentation, ByRef sTitle As String, ByRef oTextRange As PowerPoint.TextRange) As Boolean
+    Private Function HasCollapseTitleOther2(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByRef sTitle As String, ByRef oTextRange As Microsoft.Office.Interop.PowerPoint.TextRange) As Boolean
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "HasCollapseTitleOther2")
         Try
             'pour chaque diapositive du cours
@@ -727,7 +727,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' This is true when slide 2 is expanded in the outline, with its selection showing the title
     ''' followed by its four paragraphs.
     ''' </summary>
-    Private Function HasExpandTitle2(ByVal oSlide As PowerPoint.Slide, ByVal oTextRange As PowerPoint.TextRange, ByVal sTitle As String) As Boolean
+    Private Function HasExpandTitle2(ByVal oSlide As Microsoft.Office.Interop.PowerPoint.Slide, ByVal oTextRange As Microsoft.Office.Interop.PowerPoint.TextRange, ByVal sTitle As String) As Boolean
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "HasExpandTitle2")
         Try
             'le nombre de textrange contenu dans la zone de sélection doit être égal a 1 ou deux
@@ -768,7 +768,7 @@ Friend Class AU2x5214 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
     ''' This puts back the slide and active pane the learner had before Test changed them. It is
     ''' called on every graded path once the outline pane may have been activated.
     ''' </summary>
-    Private Sub ReInitView(ByVal iNumSlide As Integer, ByVal bChangeView As Boolean, ByVal iIndexPane As PowerPoint.PpViewType)
+    Private Sub ReInitView(ByVal iNumSlide As Integer, ByVal bChangeView As Boolean, ByVal iIndexPane As Microsoft.Office.Interop.PowerPoint.PpViewType)
         Dim i As Integer
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "ReInitView")
         Try

@@ -58,11 +58,11 @@ Class AU2x5309
     ''' AssignedUnitModel reaches the base property, not this one. pioPaths is declared outside this
     ''' class.
     ''' </summary>
-    Protected Shadows Property Paths() As My.Component.Paths
+    Protected Shadows Property Paths() As Component.Paths
         Get
             Return pioPaths
         End Get
-        Set(ByVal value As My.Component.Paths)
+        Set(ByVal value As Component.Paths)
             pioPaths = value
         End Set
     End Property

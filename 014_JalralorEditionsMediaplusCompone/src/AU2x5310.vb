@@ -8,7 +8,7 @@ Imports Microsoft.Office.Interop.PowerPoint
 Imports MpComPG = Jalralor.Editions.Common
 
 Friend Class AU2x5310
-    Inherits Abstract.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Déclarations"
 

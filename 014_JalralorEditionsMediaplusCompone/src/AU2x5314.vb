@@ -134,7 +134,7 @@ Friend Class AU2x5314
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
         Dim oFolderInfosList As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
         Dim oFilesInfosList As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
-        Dim oPres1 As PowerPoint.Presentation = Nothing
+        Dim oPres1 As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         Try
             oFolderInfosList = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
@@ -148,15 +148,15 @@ Friend Class AU2x5314
 
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfosList, False)
 
-            DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).Activate()
+            DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).Activate()
             ' The arguments are ReadOnly false, Untitled false and WithWindow true. The copy
             ' therefore opens editable under its own file name, which lets the FileSave in
             ' InitComplete write back to it. PowerPoint runs in its own process, so it is given a
             ' full path.
-            oPres1 = DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfosList.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPres1 = DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfosList.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             ' ActiveWindow is only touched when the open returned a presentation.
             If oPres1 IsNot Nothing Then
-                DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             ' Adds the presentation settings to the same object that PreInit filled.
@@ -202,20 +202,20 @@ Friend Class AU2x5314
         Try
 
             ' Metting up
-            Dim oPres1 As PowerPoint.Presentation = DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation
+            Dim oPres1 As Microsoft.Office.Interop.PowerPoint.Presentation = DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation
             My.Component.InitComplete.CommonTasks(oPres1)
             ' Slide 1 is shown in normal view before tagging, and the slide indexes below all
             ' assume slide 1.
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
             ' The tags must be in place before CheckPresentationShape can find the
             ' Var_TagRectangle shape by its tag.
-            My.Component.InitComplete.TagShapes(DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation, 1, False)
-            oReturn2 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagRectangle"), False)
+            My.Component.InitComplete.TagShapes(DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation, 1, False)
+            oReturn2 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagRectangle"), False)
             ' The tint is set on the shape found through its tag, not on a fixed index, so the
             ' shape order on the slide does not matter.
-            DirectCast(DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation, PowerPoint.Presentation).Slides(1).Shapes(oReturn2.ShapeIndex).Fill.ForeColor.TintAndShade = 0.01
+            DirectCast(DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation, Microsoft.Office.Interop.PowerPoint.Presentation).Slides(1).Shapes(oReturn2.ShapeIndex).Fill.ForeColor.TintAndShade = 0.01
             ' Saving puts the tint into the working file itself, not just into the open window.
-            DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).CommandBars.ExecuteMso("FileSave")
+            DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).CommandBars.ExecuteMso("FileSave")
 
             ' Setting down
             oReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
@@ -257,7 +257,7 @@ Friend Class AU2x5314
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPres As PowerPoint.Presentation = Nothing
+        Dim oPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oShapeType As Microsoft.Office.Core.MsoAutoShapeType = CType(0, Microsoft.Office.Core.MsoAutoShapeType)
 
         Try
@@ -298,7 +298,7 @@ Friend Class AU2x5314
 
             ' Both shapes are looked up again instead of reusing the index from InitComplete. A
             ' shape's index on the slide can change once the learner edits the slide.
-            oReturn1 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare"), True)
+            oReturn1 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare"), True)
             oReturn2 = oTag.CheckPresentationShape(oPres, 1, Resources.GetStringValue("Var_TagRectangle"), True)
 
             ' The same shape type is passed for both shapes.
@@ -366,21 +366,21 @@ Friend Class AU2x5314
     ''' </remarks>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
-        Dim oPres2 As PowerPoint.Presentation = Nothing
+        Dim oPres2 As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         ' Set before the Try, so the caller always gets a new Result object even when scoring
         ' throws.
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result()
-        oPres2 = DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation
+        oPres2 = DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation
        
         Try
             ' The Var_TagSquare shape is looked up again, since its index may have moved since
             ' PreTest.
-            oReturn1 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare"), True)
+            oReturn1 = oTag.CheckPresentationShape(DirectCast(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare"), True)
             ' TintAndShade is a Single. CDbl of the Single 0.01 gives about 0.0099999998, which
             ' never equals the literal 0.01, so the value is rounded to 2 places first. For
             ' example, 0.012 rounds to 0.01 and passes, while 0.02 fails.
-            If Math.Round(CDbl(DirectCast(oPres2, PowerPoint.Presentation).Slides(1).Shapes(oReturn1.ShapeIndex).Fill.ForeColor.TintAndShade), 2) <> 0.01 Then
+            If Math.Round(CDbl(DirectCast(oPres2, Microsoft.Office.Interop.PowerPoint.Presentation).Slides(1).Shapes(oReturn1.ShapeIndex).Fill.ForeColor.TintAndShade), 2) <> 0.01 Then
                 ' Scoring is all or nothing, 0 or 100. A wrong tint still returns Ready: it is a
                 ' result, not a failure of the step.
                 result.Score = 0

@@ -125,7 +125,7 @@ Friend Class AU2x5318
     Public Overrides Function Init() As AssignedUnit.ReadyState
         Dim oFileInfos As FileInfos
         Dim FolderInfos As FolderInfos
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
             FolderInfos = New FolderInfos
@@ -143,7 +143,7 @@ Friend Class AU2x5318
             ' or PreTest will look for a different file.
             oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(FolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             ' The window is maximized only when Open returned a presentation.
-            If oPresentation IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+            If oPresentation IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             ' Presentation settings are saved after the file is open, and TestComplete later
             ' restores them from the same pioUserParameters.
@@ -170,12 +170,12 @@ Friend Class AU2x5318
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
-            Dim oPresentation As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+            Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
             My.Component.InitComplete.CommonTasks(oPresentation)
 
             ' The view is switched to Normal on slide 1 before tagging, so the learner starts on
             ' the slide that is graded.
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
             My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
 
             'Save the file to be reviewed
@@ -203,7 +203,7 @@ Friend Class AU2x5318
 #Region "Test"
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim ListOftag As New List(Of Tag.ShapeState)
         Dim oReadyState As AssignedUnit.ReadyState
         Dim current As Tag.ShapeState
@@ -266,9 +266,9 @@ Friend Class AU2x5318
 
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim iCount As Integer = 0
-        Dim oPresentation As PowerPoint.Presentation = Nothing
-        Dim oGroup As PowerPoint.Shape = Nothing
-        Dim oShapeRange As PowerPoint.ShapeRange = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oGroup As Microsoft.Office.Interop.PowerPoint.Shape = Nothing
+        Dim oShapeRange As Microsoft.Office.Interop.PowerPoint.ShapeRange = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         ' result is replaced before the Try, so the caller's object is overwritten even when an
@@ -405,7 +405,7 @@ Friend Class AU2x5318
     ''' <summary>
     ''' Counts the counted groups on slide 1 and hands back the last one found through oGroup.
     ''' </summary>
-    Private Function CountGroup(ByVal oPresentation As PowerPoint.Presentation, Optional ByRef oGroup As PowerPoint.Shape = Nothing) As Integer
+    Private Function CountGroup(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, Optional ByRef oGroup As Microsoft.Office.Interop.PowerPoint.Shape = Nothing) As Integer
         Dim iCount As Integer = 0
         TraceHelp.DebutTrace(Me.GetType.ToString, "CountGroup")
         Try
@@ -438,7 +438,7 @@ Friend Class AU2x5318
     ''' <summary>
     ''' Returns True only when the group holds items tagged with all six square names.
     ''' </summary>
-    Private Function CubesinGroup(ByVal oGroup As PowerPoint.Shape) As Boolean
+    Private Function CubesinGroup(ByVal oGroup As Microsoft.Office.Interop.PowerPoint.Shape) As Boolean
         Dim ListOfTag As New MyListOfString
         Dim ListOfTagFound As New MyListOfString
         TraceHelp.DebutTrace(Me.GetType.ToString, "CubesinGroup")
@@ -497,12 +497,12 @@ Friend Class AU2x5318
     ''' returns ShowDialogAndStartAgain with a warning box.
     ''' </summary>
     Private Function IsFormDeleted318(ByVal oResources As V1.ResourceManager, _
-                                      ByVal oPresentation As PowerPoint.Presentation, _
+                                      ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, _
                                       ByVal iSlide As Integer, _
                                       ByVal oReturn As Tools.Tag.ShapeState, _
                                       Optional ByVal oTypeForm As MsoAutoShapeType = Nothing) As AssignedUnit.ReadyState
         Dim oErrorBoxdetail As New MessageBoxContent()
-        Dim oShape As PowerPoint.Shape = Nothing
+        Dim oShape As Microsoft.Office.Interop.PowerPoint.Shape = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "IsFormDeleted318")
 
         Try

@@ -24,7 +24,7 @@ Friend Class AU2x5319
     End Enum
     Private pioUserParameters As Tools.UserParameters
     Private iShapeCount As Integer = 0
-    Private oCustomlayout As PowerPoint.CustomLayout = Nothing
+    Private oCustomlayout As Microsoft.Office.Interop.PowerPoint.CustomLayout = Nothing
 
 
     Public Overrides ReadOnly Property Guid() As System.Guid
@@ -90,7 +90,7 @@ Friend Class AU2x5319
     Public Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oFileInfos As Client.Plugin.Base.Component.FileInfos
         Dim oFolderInfos As Client.Plugin.Base.Component.FolderInfos
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
@@ -112,7 +112,7 @@ Friend Class AU2x5319
             oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
             ' ActiveWindow is only maximized when Open returned a presentation.
             If Not oPresentation Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
             ' This must follow the Open call, since it records settings of the presentation that
             ' was just opened. TestComplete restores them before closing the working file.
@@ -138,7 +138,7 @@ Friend Class AU2x5319
     End Function
 
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oTag = New Tools.Tag
         Dim oCommon As New Tools.Common
@@ -148,7 +148,7 @@ Friend Class AU2x5319
             My.Component.InitComplete.CommonTasks(oPresentation)
 
             ' Slide 4 is the slide the exercise is graded on, and it is shown in Normal view.
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 4, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 4, True)
 
             ' The count returned here is kept in iShapeCount for this instance.
             iShapeCount = oTag.TagDesignSM(oPresentation, 0)
@@ -184,7 +184,7 @@ Friend Class AU2x5319
         Return MyBase.InitComplete()
     End Function
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             ' Each check stops at the first non-Ok state and returns that state unchanged to the
@@ -250,9 +250,9 @@ Friend Class AU2x5319
     ''' 100. The returned ReadyState is Ok whenever grading finished, whatever the score.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim iCount As Integer = 0
-        Dim oShape As PowerPoint.Shape = Nothing
+        Dim oShape As Microsoft.Office.Interop.PowerPoint.Shape = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         ' A fresh result is assigned before any check, so the caller never sees a previous result.
@@ -393,8 +393,8 @@ Friend Class AU2x5319
     ''' This returns how many pictures slide 4 holds and hands back one of them through oShape. With
     ''' a count of 0, oShape is left as the caller passed it.
     ''' </summary>
-    Private Function iCountPicture(ByVal oPresentation As PowerPoint.Presentation, ByRef oShape As PowerPoint.Shape) As Integer
-        Dim oShapeTemplate As PowerPoint.Shape = Nothing
+    Private Function iCountPicture(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByRef oShape As Microsoft.Office.Interop.PowerPoint.Shape) As Integer
+        Dim oShapeTemplate As Microsoft.Office.Interop.PowerPoint.Shape = Nothing
         iCountPicture = 0
         TraceHelp.DebutTrace(Me.GetType.ToString, "iCountPicture")
         Try
@@ -425,7 +425,7 @@ Friend Class AU2x5319
 
         TraceHelp.FinTrace(Me.GetType.ToString, "iCountPicture", iCountPicture.ToString)
     End Function
-    Private Function isJALRALORPicture(ByVal oShape As PowerPoint.Shape) As Boolean
+    Private Function isJALRALORPicture(ByVal oShape As Microsoft.Office.Interop.PowerPoint.Shape) As Boolean
         Dim oCommon As New Tools.Common
         TraceHelp.DebutTrace(Me.GetType.ToString, "isJALRALORPicture")
         Try

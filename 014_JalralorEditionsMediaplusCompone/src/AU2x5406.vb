@@ -14,7 +14,7 @@ Imports Microsoft.Office.Interop.PowerPoint
 ''' the learner saved a chart template. Afterwards it restores the learner's settings, closes the
 ''' files and removes the template.
 ''' </summary>
-Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+Class AU2x5406 : Inherits AssignedUnitModel
 
     ''' <summary>
     ''' One error number per lifecycle phase, set on the wrapping exception so a logged failure
@@ -119,7 +119,7 @@ Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.Assigne
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim colFolderInfos As FolderInfos
         Dim colFileInfos As FileInfos
-        Dim colPres As PowerPoint.Presentation = Nothing
+        Dim colPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
@@ -143,7 +143,7 @@ Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.Assigne
             ' The maximize goes through ActiveWindow, which assumes the window just opened is the
             ' active one.
             If (Not (colPres Is Nothing)) Then
-                CType(My.Component.ApplicationManager.Application, PowerPoint.Application).ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
             'sauvegarde des PO
@@ -178,20 +178,20 @@ Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.Assigne
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
 
         Try
-            Dim colPres As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+            Dim colPres As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
             'Tâches communes
             My.Component.InitComplete.CommonTasks(colPres)
 
             'Active le dernier slide 
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 4, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 4, True)
 
             'TaguO ok
             My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 4, False)
 
             ' Saves the presentation once the slide is activated and tagged, so the tags are part
             ' of the working file that PreTest then looks up by path.
-            CType(My.Component.ApplicationManager.Application, PowerPoint.Application).CommandBars.ExecuteMso("FileSave")
+            CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.PowerPoint.Application).CommandBars.ExecuteMso("FileSave")
 
             ' Removes any chart template left by an earlier run before the learner starts, so only
             ' a template saved during this exercise can make Test pass.
@@ -222,7 +222,7 @@ Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.Assigne
 
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         Dim colRS As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim colPres As PowerPoint.Presentation = Nothing
+        Dim colPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
@@ -298,7 +298,7 @@ Class AU2x5406 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.Assigne
     End Function
 
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim pioPres As PowerPoint.Presentation = Nothing
+        Dim pioPres As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim pioTag As New Tag
         Dim pioCommon As New Tools.Common
         Dim piolstGraphResult As List(Of Tools.Common.GraphResult)

@@ -129,7 +129,7 @@ Friend Class AU2x5407
     ''' </summary>
     ''' <returns>AU.ReadyState</returns> 
     Public Overrides Function Init() As AU.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oFolderInfos As Base.Component.FolderInfos
         Dim oFileinfos As Base.Component.FileInfos
 
@@ -159,7 +159,7 @@ Friend Class AU2x5407
             ' The null check guards only the maximise step. Saving the parameters and the
             ' final tasks still run.
             If Not oPresentation Is Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
 
@@ -198,7 +198,7 @@ Friend Class AU2x5407
     ''' </summary>
     ''' <returns>AU.ReadyState</returns> 
     Public Overrides Function InitComplete() As AU.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim otag As New Tag
         Dim oCommon As New Tools.Common
 
@@ -252,7 +252,7 @@ Friend Class AU2x5407
     ''' </summary>
     ''' <returns>AU.ReadyState</returns> 
     Public Overrides Function PreTest() As AU.ReadyState
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
@@ -328,8 +328,8 @@ Friend Class AU2x5407
     ''' <returns>AU.ReadyState</returns> 
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AU.ReadyState
         Dim iIndex As Integer
-        Dim oPresentation As PowerPoint.Presentation = Nothing
-        Dim oSlide As PowerPoint.Slide = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oSlide As Microsoft.Office.Interop.PowerPoint.Slide = Nothing
         Dim iCount As Integer = 0
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
@@ -479,7 +479,7 @@ Friend Class AU2x5407
     ''' <param name="iNbFile">Il faut passer le nombre de fichier a fermer</param>
     Private Sub CloseWorkingFile(ByVal resources As Base.V1.ResourceManager, ByVal iNbFile As Integer)
         Dim iIndex As Integer
-        Dim oPresentation As PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "CloseWorkingFile")
 

@@ -4,7 +4,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedU
 ''' Classe correspondant à l'unité 2.5 - 408
 ''' </summary>
 Friend Class AU2x5408
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnits.Office.V2010.Powerpoint.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Enumeration"
     ''' <summary>

@@ -520,7 +520,7 @@ Friend Class AU2x5503
     ''' </summary>
     ''' <param name="oTheme"></param>
     ''' <remarks></remarks>
-    Public Sub Theme(ByVal oTheme As OfficeTheme, ByRef bColorScheme As Boolean, ByRef bThemeFontScheme As Boolean)
+    Public Sub Theme(ByVal oTheme As Microsoft.Office.Core.OfficeTheme, ByRef bColorScheme As Boolean, ByRef bThemeFontScheme As Boolean)
 
         'Déclaration des variables
         Dim NumColor As Integer

@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On 
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin

@@ -22,7 +22,7 @@ Imports Jalralor.Editions.Common.Exceptions
 ''' in TestComplete, so those phases depend on PreInit having completed.
 ''' </summary>
 Class AU2x5509
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Enum"
     ''' <summary>

@@ -120,7 +120,7 @@ Friend Class AU2x5510
         Dim e_IFileInfos As FileInfos
         Dim o_IFolderInfos As FolderInfos
 
-        Dim presentation As PowerPoint.Presentation = Nothing
+        Dim presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
         Try
 
@@ -193,7 +193,7 @@ Friend Class AU2x5510
 
                 'Traitement spécifique à l'unite assignée
 
-                Dim Pres As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+                Dim Pres As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
                 My.Component.InitComplete.CommonTasks(Pres)
 
@@ -236,7 +236,7 @@ Friend Class AU2x5510
     End Function
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim presentation As PowerPoint.Presentation = Nothing
+        Dim presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             Dim LeReadyState As AssignedUnit.ReadyState
@@ -298,8 +298,8 @@ Friend Class AU2x5510
     End Function
 
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim presentation As PowerPoint.Presentation = Nothing
-        Dim fenetre As PowerPoint.DocumentWindow = Nothing
+        Dim presentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim fenetre As Microsoft.Office.Interop.PowerPoint.DocumentWindow = Nothing
 
         Dim trouvé1 As Boolean = False
         Dim trouvé2 As Boolean = False

@@ -1,6 +1,7 @@
 Option Explicit On
 Option Strict On
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.IO
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssetManagement
@@ -106,7 +107,7 @@ Friend Class AU2x5514
 		TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
 		Dim oFileSystem As Client.Plugin.Base.Component.FileInfos
 		Dim oFolders As Client.Plugin.Base.Component.FolderInfos
-		Dim oPpt As PowerPoint.Presentation = Nothing
+		Dim oPpt As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
 		Try
 			'  Details :
@@ -134,7 +135,7 @@ Friend Class AU2x5514
 			oPpt = My.Component.ApplicationManager.Application.Presentations.Open(Path.GetFullPath(Path.Combine(oFolders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
 			' The window is maximized only when a presentation came back from Open.
 			If oPpt IsNot Nothing Then
-				My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+				My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 			End If
 
 			'----------------------------------------------------------------------
@@ -173,7 +174,7 @@ Friend Class AU2x5514
 	Public Overrides Function InitComplete() As AssignedUnit.ReadyState
 
 		TraceHelp.DebutTrace(Me.GetType().ToString(), "InitComplete")
-		Dim oPpt As PowerPoint.Presentation = Nothing
+		Dim oPpt As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
 		Try
 			'Paramètres relatif à cette AU afin de répondre à la question de l'exercice
@@ -186,7 +187,7 @@ Friend Class AU2x5514
 
 			' The slide number passed here and to TagShapes must stay the same as the one
 			' PreTest and Test read.
-			My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 8, True)
+			My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 8, True)
 
 			My.Component.InitComplete.TagShapes(oPpt, 8, False)
 
@@ -223,7 +224,7 @@ Friend Class AU2x5514
 	Public Overrides Function PreTest() As AssignedUnit.ReadyState
 
 		TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
-		Dim oPpt As PowerPoint.Presentation = Nothing
+		Dim oPpt As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 		Dim oReadyState As ReadyState
 
 		Try
@@ -302,7 +303,7 @@ Friend Class AU2x5514
 	Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
 
 		TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
-		Dim oPPt As PowerPoint.Presentation = Nothing
+		Dim oPPt As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
 		result = New Client.Plugin.Interfaces.AssignedUnit.Result()
 		' This read is outside the Try, so a failure here reaches the caller without being

@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 #Region "Directives"
 
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit

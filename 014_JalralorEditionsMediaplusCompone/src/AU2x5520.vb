@@ -5,7 +5,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedU
 ''' Test and TestComplete. State that has to survive between phases is kept in pioUserParameters.
 ''' </summary>
 Friend Class AU2x5520
-    Inherits Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     Public Overrides ReadOnly Property Guid As System.Guid
         Get

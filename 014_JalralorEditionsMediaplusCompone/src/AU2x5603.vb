@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 

@@ -80,7 +80,7 @@ Inherits AssignedUnitModel
         Dim pioFolderInfos As FolderInfos = Nothing
         Dim pioFileInfos As FileInfos = Nothing
 
-        Dim pioPresentation As PowerPoint.Presentation = Nothing
+        Dim pioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
             pioFolderInfos = New FolderInfos
@@ -100,7 +100,7 @@ Inherits AssignedUnitModel
             pioPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(pioFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse)
 
             ' The window is maximized only when Open returned a presentation.
-            If pioPresentation IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = PowerPoint.PpWindowState.ppWindowMaximized
+            If pioPresentation IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             ' Presentation settings are saved only after the copy is open, and are restored in
             ' TestComplete before the working file is closed.
@@ -129,13 +129,13 @@ Inherits AssignedUnitModel
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".InitComplete")
         Trace.Indent()
         Try
-            Dim pioActivePresentation As PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
+            Dim pioActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
             My.Component.InitComplete.CommonTasks(pioActivePresentation)
 
             ' The normal view and the first slide are set before the save, so the saved copy holds
             ' that state.
-            My.Component.InitComplete.ActiveSlide(PowerPoint.PpViewType.ppViewNormal, 1, True)
+            My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
@@ -161,7 +161,7 @@ Inherits AssignedUnitModel
     End Function
 
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim pioPresentation As PowerPoint.Presentation = Nothing
+        Dim pioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
         Try

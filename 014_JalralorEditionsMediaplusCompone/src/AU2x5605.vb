@@ -15,7 +15,7 @@ Imports Microsoft.Office.Interop.PowerPoint
 ''' TestComplete. Each phase returns a ReadyState, and the caller acts on it.
 ''' </summary>
 Friend Class AU2x5605
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' Set by PreInit, then used by Init and TestComplete. PreInit must have run first, or

@@ -50,11 +50,11 @@ Friend Class AU2x588009
     ''' <summary>
     ''' Gestion et stockage des chemins ...
     ''' </summary>
-    Protected Overloads Property Paths() As Component
+    Protected Overloads Property Paths() As Component.Paths
         Get
             Return Me.pioPaths
         End Get
-        Set(ByVal Value As Component)
+        Set(ByVal Value As Component.Paths)
             Me.pioPaths = Value
         End Set
     End Property

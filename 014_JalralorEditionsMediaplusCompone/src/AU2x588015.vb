@@ -9,7 +9,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedU
 ''' loads it, Test scores it and TestComplete closes it.
 ''' </summary>
 Friend Class AU2x588015
-    Inherits Client.Plugin.Base.V1.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' Error numbers run consecutively from 2214838, so Init_Error is 2214839 and
@@ -26,7 +26,7 @@ Friend Class AU2x588015
 
 #Region " Properties "
 
-    Public Overrides ReadOnly Property Type() As Client.Plugin.Base.V1.AssignedUnitModel.enuAuType
+    Public Overrides ReadOnly Property Type() As AssignedUnitModel.enuAuType
         Get
             Return enuAuType.Html
         End Get

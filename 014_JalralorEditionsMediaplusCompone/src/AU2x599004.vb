@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.My.Component

@@ -49,7 +49,7 @@ Namespace My.Component
         ''' </summary>
         ''' <param name="oPresentation">Présentation PowerPoint courante</param>
         ''' <remarks>Aucune</remarks>
-        Friend Shared Function CommonTasks(ByRef oPresentation As PowerPoint.Presentation) As Integer
+        Friend Shared Function CommonTasks(ByRef oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation) As Integer
             ' The flag is set before tagging, so it stays True even if TagPresentationSlides
             ' throws.
             testSave = True
@@ -60,7 +60,7 @@ Namespace My.Component
         ''' marque les ID sur les objets (shape)
         ''' </summary>
        ''' <remarks>Aucune</remarks>
-        Friend Shared Sub TagShapes(ByVal oPresentation As PowerPoint.Presentation, ByVal iNumSlide As Integer, ByVal bGroup As Boolean)
+        Friend Shared Sub TagShapes(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal iNumSlide As Integer, ByVal bGroup As Boolean)
             oTag.TagShape(oPresentation, iNumSlide, bGroup)
         End Sub
         ''' <summary>
@@ -103,8 +103,8 @@ Namespace My.Component
         ''' <param name="iNumActiveSlide">index de la diapo à activer</param>
         ''' <param name="bZoom">Active ou non le ZoomToFit sur la diapo</param>
         ''' <remarks>Aucune</remarks>
-        Friend Shared Sub ActiveSlide(ByVal iView As PowerPoint.PpViewType, ByVal iNumActiveSlide As Integer, Optional ByVal bZoom As Boolean = False)
-            Dim oFen As PowerPoint.DocumentWindow
+        Friend Shared Sub ActiveSlide(ByVal iView As Microsoft.Office.Interop.PowerPoint.PpViewType, ByVal iNumActiveSlide As Integer, Optional ByVal bZoom As Boolean = False)
+            Dim oFen As Microsoft.Office.Interop.PowerPoint.DocumentWindow
 
             TraceHelp.DebutTrace("Initcomplete", "ActiveSlide")
             ' This acts on PowerPoint's active window, not on a presentation passed in.

@@ -1,0 +1,47 @@
+''' <summary>
+''' Base class for the PowerPoint units. Type decides whether showing and hiding act on the PowerPoint window
+''' (interactive units) or on the HTML container (animated units).
+''' </summary>
+Friend MustInherit Class AssignedUnitModel
+    Inherits Client.Plugin.Base.V1.AssignedUnit.Manager
+
+    ''' <summary>
+    ''' L'identifiant unique de la classe
+    ''' </summary>
+    Public MustOverride Overrides ReadOnly Property Guid() As System.Guid
+
+#Region " Gestion Affichage "
+    Public Overrides Sub ShowApplication()
+        If Type = enuAuType.Interactive Then
+            My.Component.ApplicationManager.ShowApplication()
+            Return
+        End If
+        'Affichage de la classe Html
+        My.Component.ApplicationManager.ShowHtmlContainer()
+    End Sub
+
+    Public Overrides Sub HideApplication()
+        If Type = enuAuType.Interactive Then
+            My.Component.ApplicationManager.HideApplication()
+            Return
+        End If
+        'Masquage de la classe Html
+        My.Component.ApplicationManager.HideHtmlContainer()
+    End Sub
+
+    Public Enum enuAuType
+        Interactive = 1
+        Html = 2
+    End Enum
+
+    ''' <summary>
+    ''' Interactive unless a unit overrides it.
+    ''' </summary>
+    Public Overridable ReadOnly Property Type() As enuAuType
+        Get
+            Return enuAuType.Interactive
+        End Get
+    End Property
+#End Region
+
+End Class
