@@ -6,7 +6,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.Tools
 Imports Microsoft.Office.Interop.Access
 Friend Class AU1x5105
-	Inherits AssignedUnit.AssignedUnitModel
+	Inherits AssignedUnitModel
 
 #Region "Enumerations"
 	''' <summary>

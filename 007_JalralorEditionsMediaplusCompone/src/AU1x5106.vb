@@ -112,7 +112,7 @@ Class AU1x5106
             Dim Etat As AssignedUnit.ReadyState
             ' If the application check fails, the method returns here before the settings are
             ' saved.
-            Etat = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.PreInit.IsValidApplication(Resources)
+            Etat = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.PreInit.IsValidApplication(Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return Etat

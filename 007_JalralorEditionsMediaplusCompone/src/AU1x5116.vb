@@ -46,7 +46,7 @@ Friend Class AU1x5116
         ' trace, so each return below is preceded by FinTrace.
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
         Try
-            With My.Component.PreInit
+            With New My.Component.PreInit
                 '------------------------------------------------------------------
                 ' 1. Effectuer les traitement préliminaires
                 '------------------------------------------------------------------
@@ -105,7 +105,7 @@ Friend Class AU1x5116
         Dim oFolderInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
         Try
-            With My.Component.Init
+            With New My.Component.Init
                 '------------------------------------------------------------------
                 ' 1. Traitements avant copie fichier
                 '------------------------------------------------------------------
@@ -187,7 +187,7 @@ Friend Class AU1x5116
         Dim oDatabase As Microsoft.Office.Interop.Access.Dao.Database = Nothing
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Try
-            With My.Component.PreTest
+            With New My.Component.PreTest
                 '------------------------------------------------------------------
                 ' 1. Effectuer les traitements préliminaires
                 '------------------------------------------------------------------
@@ -299,7 +299,7 @@ Friend Class AU1x5116
     Public Overrides Function TestComplete() As ReadyState
         TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
         Try
-            With My.Component.TestComplete
+            With New My.Component.TestComplete
                 '------------------------------------------------------------------
                 ' 1. Initialisation, controles preliminaires
                 '------------------------------------------------------------------

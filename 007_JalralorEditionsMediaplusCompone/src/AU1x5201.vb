@@ -13,7 +13,7 @@ Imports Jalralor.Editions.Common.Exceptions
 ''' the test with its own message.
 ''' </summary>
 Friend Class AU1x5201
-    Inherits Core.AssignedUnits.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Attributes"
     Private pioUserParameters As Tools.UserParameters

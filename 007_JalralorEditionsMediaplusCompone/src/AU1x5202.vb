@@ -1,4 +1,5 @@
 Imports VB = Microsoft.VisualBasic
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces

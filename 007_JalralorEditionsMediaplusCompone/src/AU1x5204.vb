@@ -6,6 +6,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports System.ComponentModel
 Imports System.Threading
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010
 

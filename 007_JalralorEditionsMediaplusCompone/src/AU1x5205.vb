@@ -1,8 +1,9 @@
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.Tools
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 
 Class AU1x5205

@@ -2,6 +2,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Microsoft.Office.Interop.Access
 
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.Tools

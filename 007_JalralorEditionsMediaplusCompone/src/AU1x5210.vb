@@ -11,7 +11,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits
 ''' same instance.
 ''' </summary>
 Friend Class AU1x5210
-    Inherits Component.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' Liste des exceptions

@@ -174,7 +174,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
         Try
             ' With True, SelectObject selects the form in the navigation pane. OpenForm then
             ' opens it in design view, where the label's Tag is written below.
-            Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources.GetStringValue("Var_Form"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources.GetStringValue("Var_Form"), True)
             My.Component.ApplicationManager.Application.DoCmd.OpenForm(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcFormView.acDesign)
 
             pioDB = My.Component.ApplicationManager.Application.CurrentDb

@@ -11,6 +11,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.Component
 
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Microsoft.Office.Interop.Access
 
 Friend Class AU1x5412

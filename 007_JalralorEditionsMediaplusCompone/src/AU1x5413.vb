@@ -2,6 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.Data
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
@@ -443,7 +444,7 @@ Friend Class AU1x5413
     Public Function countLine(ByVal oSection As AccessInterop.Section, ByRef oLine As AccessInterop.Line) As Integer
 
         Dim iCountLine As Integer = 0
-        Dim oCommon As New Common
+        Dim oCommon As New Tools.Common
 
 
         Try

@@ -234,15 +234,14 @@ Friend Class AU1x5417
 
             Dim i As Integer
 
-            With My.Component
 
                 ' The third argument selects the report in the database window, not in an open
                 ' view.
-                .ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources.GetStringValue("Var_Report"), True)
-                .ApplicationManager.Application.DoCmd.OpenReport(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcView.acViewDesign)
+                My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources.GetStringValue("Var_Report"), True)
+                My.Component.ApplicationManager.Application.DoCmd.OpenReport(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcView.acViewDesign)
                 ' This Database object is used only to read the table definition. It is
                 ' released in the Finally block.
-                myDB = .ApplicationManager.Application.CurrentDb
+                myDB = My.Component.ApplicationManager.Application.CurrentDb
 
                 'On remet à l'etat initial
                 For i = 0 To myDB.TableDefs(Resources.GetStringValue("Var_Table")).Fields.Count() - 1
@@ -251,7 +250,6 @@ Friend Class AU1x5417
                     tInitFieldTable.Add(myDB.TableDefs(Resources.GetStringValue("Var_Table")).Fields(i).Name)
                 Next
 
-            End With
 
         Catch exApp As WindowsApplicationException
             ' Fin trace

@@ -147,18 +147,18 @@ Friend Class AU1x5604
 
         TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
 
-        Dim fich As Component.FileInfos
-        Dim fis As Component.FolderInfos
+        Dim fich As Client.Plugin.Base.Component.FileInfos
+        Dim fis As Client.Plugin.Base.Component.FolderInfos
 
         Try
-            fis = New Component.FolderInfos
+            fis = New Client.Plugin.Base.Component.FolderInfos
             fis.SourceFolder = Me.Paths.SourceFilePath
             fis.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             ' The same destination name is used again to open the database, in PreTest and in
             ' TestComplete, so all of them must use the same resource key.
-            fich = New Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
+            fich = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             fis.FileInfosList.Add(fich)
-            Component.FileSystem.FileCopy(fis)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(fis)
 
             ' GetFullPath gives the same normalised path that PreTest builds for
             ' IsDatabaseOpened; the two must stay in step or that check fails.
@@ -196,7 +196,7 @@ Friend Class AU1x5604
         Try
             ' The query is selected in the navigation pane before it is opened, so the learner
             ' starts from that object.
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(access.AcObjectType.acQuery, Me.Resources.GetStringValue("var_queryClients_Name"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources.GetStringValue("var_queryClients_Name"), True)
 
 
             ' The table's field names are recorded before the learner can edit anything;
@@ -208,7 +208,7 @@ Friend Class AU1x5604
 
             ' Opening in design view with acEdit leaves the query ready for the learner to
             ' change.
-            My.Component.ApplicationManager.Application.DoCmd.OpenQuery(Me.Resources.GetStringValue("var_queryClients_Name"), access.AcView.acViewDesign, access.AcOpenDataMode.acEdit)
+            My.Component.ApplicationManager.Application.DoCmd.OpenQuery(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcView.acViewDesign, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
             Dim oDef As QueryDef = My.Component.ApplicationManager.Application.CurrentDb.QueryDefs.Item(Me.Resources.GetStringValue("var_queryClients_Name"))
             ' Read after the query is opened so the saved text matches the definition as shown
             ' at the start.
@@ -256,18 +256,18 @@ Friend Class AU1x5604
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
-            results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), access.AcObjectType.acTable, Me.Resources)
+            results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
-            results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_queryClients_Name"), access.AcObjectType.acQuery, Me.Resources)
+            results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
 
-            results = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_queryClients_Name"), access.AcObjectType.acQuery, Me.Resources)
+            results = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
@@ -275,7 +275,7 @@ Friend Class AU1x5604
 
             ' Test reads the view of whatever object is current, so this check is what ties
             ' that object to the clients query.
-            results = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_queryClients_Name"), access.AcObjectType.acQuery, Me.Resources)
+            results = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
@@ -286,12 +286,12 @@ Friend Class AU1x5604
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
-            results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), access.AcObjectType.acTable, Me.Resources)
+            results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
-            results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_queryClients_Name"), access.AcObjectType.acQuery, Me.Resources)
+            results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
@@ -350,7 +350,7 @@ Friend Class AU1x5604
 
             ' The view is read from the current object by name; PreTest has already checked
             ' that this object is the clients query.
-            If My.Component.ApplicationManager.Application.CurrentData.AllQueries.Item(My.Component.ApplicationManager.Application.CurrentObjectName).CurrentView <> access.AcCurrentView.acCurViewDatasheet Then
+            If My.Component.ApplicationManager.Application.CurrentData.AllQueries.Item(My.Component.ApplicationManager.Application.CurrentObjectName).CurrentView <> Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 ' The answer is not in datasheet view: Score is never set on this path, only

@@ -8,15 +8,15 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access
 
-Imports compPreInit = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.PreInit
-Imports compInit = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.Init
-Imports compInitComplete = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.InitComplete
-Imports compPreTest = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.PreTest
-Imports compTestComplete = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.My.Component.TestComplete
+Imports compPreInit = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.PreInit
+Imports compInit = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.Init
+Imports compInitComplete = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.InitComplete
+Imports compPreTest = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.PreTest
+Imports compTestComplete = Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.My.Component.TestComplete
 Imports jalralorCommonExceptions = Jalralor.Editions.Common.Exceptions
 
 Friend Class AU1x5607
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Members"
 

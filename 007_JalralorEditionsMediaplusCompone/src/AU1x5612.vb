@@ -92,11 +92,11 @@ Friend Class AU1x5612
 #Region "Init"
 	Public Overrides Function Init() As AssignedUnit.ReadyState
 		Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "Init")
-		Dim myParamFileInfos As Component.FileInfos
-		Dim myParamFolderInfostoCopy As Component.FolderInfos
+		Dim myParamFileInfos As Client.Plugin.Base.Component.FileInfos
+		Dim myParamFolderInfostoCopy As Client.Plugin.Base.Component.FolderInfos
 		Try
-			'<Créer un objet de type Component.FolderInfos pour l'initialisation des chemins sources et destination>
-			myParamFolderInfostoCopy = New Component.FolderInfos
+			'<Créer un objet de type Client.Plugin.Base.Component.FolderInfos pour l'initialisation des chemins sources et destination>
+			myParamFolderInfostoCopy = New Client.Plugin.Base.Component.FolderInfos
 
 			' The source is the shared folder and the destination is the learner's personal
 			' folder. File_SourceName_1 is copied under the name File_DestinationName_1, which
@@ -105,13 +105,13 @@ Friend Class AU1x5612
                myParamFolderInfostoCopy.DestinationFolder = Paths.FullPersonalPath(Resources)
 
                'get the database file
-               myParamFileInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+               myParamFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
-               'Ajout de la liste des fichiers sources à copier vers la destination dans l'objet de type Component.FileInfos
+               'Ajout de la liste des fichiers sources à copier vers la destination dans l'objet de type Client.Plugin.Base.Component.FileInfos
                myParamFolderInfostoCopy.FileInfosList.Add(myParamFileInfos)
 
 			'<Copie du fichier de travail vers la destination>
-			Component.FileSystem.FileCopy(myParamFolderInfostoCopy)
+			Client.Plugin.Base.Component.FileSystem.FileCopy(myParamFolderInfostoCopy)
 
                'open database
                My.Component.ApplicationManager.Application.OpenCurrentDatabase(IO.Path.GetFullPath(IO.Path.Combine(myParamFolderInfostoCopy.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), False, "")

@@ -6,8 +6,8 @@ Imports System.Windows.Forms
 Imports System.Threading
 
 Imports Jalralor.Editions.Common.Exceptions
-Imports Jalralor.Editions.Common.Types
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
@@ -537,7 +537,7 @@ Friend Class AU1x5619
             End If
 
             'Test de la colone 
-            If pio_TableDef.Item(0).ToLower <> Me.Resources.GetStringValue(ResourcesFiles.var_fieldDateCom_Name).ToLower Then
+            If pio_TableDef(0).ToLower <> Me.Resources.GetStringValue(ResourcesFiles.var_fieldDateCom_Name).ToLower Then
                 result.Message = Me.Resources.GetStringValue(HtmlResponses.Html_Response_C)
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", HtmlResponses.Html_Response_C)
 

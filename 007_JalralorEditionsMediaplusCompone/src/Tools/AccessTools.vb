@@ -724,7 +724,7 @@ Namespace Tools
                         Next
                     End If
                 Next
-            Catch exception As Common.Exceptions.WindowsApplicationException
+            Catch exception As WindowsApplicationException
                 ' Exceptions already of this type pass through unchanged; anything else is wrapped
                 ' below with this method's error number.
                 TraceHelp.FinTrace(Me.GetType.ToString, "isEqualArrayPropertiesTheme")
@@ -775,7 +775,7 @@ Namespace Tools
                         Return False
                     End If
                 Next
-            Catch exception As Common.Exceptions.WindowsApplicationException
+            Catch exception As WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "isMedianTheme")
                 Throw
             Catch ex As Exception
@@ -815,7 +815,7 @@ Namespace Tools
                 TraceHelp.FinTrace(Me.GetType.ToString, "PropertyTheme", "Tableau des propriétés")
 
                 Return arrayResult
-            Catch exception As Common.Exceptions.WindowsApplicationException
+            Catch exception As WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "PropertyTheme")
                 Throw
             Catch ex As Exception

@@ -2,6 +2,7 @@ Option Explicit On
 Option Infer On
 
 Imports Jalralor.Editions.Common.Exceptions
+Imports System.Windows.Forms
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.AssignedUnits.Tools.DialogBox
@@ -58,14 +59,14 @@ Namespace My.Component
         End Sub
 
         Friend Shared Sub FinalTasks(userparameters As UserParameters, resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit.ResourceManager)
-            Dim oCommon As Common = New Common()
+            Dim oCommon As Tools.Common = New Tools.Common()
             TraceHelp.DebutTrace("PreInit", "FinalTasks")
             Try
                 ' The value read is kept in userparameters before anything is written, so the
                 ' caller holds the setting as it was found.
                 userparameters.regTrustedBar_Value = oCommon.getRegTrustedBarValue(resources)
                 ' Nothing is written back when the value read is NotVisible.
-                If Not (userparameters.regTrustedBar_Value = Common.regState.NotVisible) Then oCommon.setRegTrustedBarValue(userparameters.regTrustedBar_Value, resources)
+                If Not (userparameters.regTrustedBar_Value = Tools.Common.regState.NotVisible) Then oCommon.setRegTrustedBarValue(userparameters.regTrustedBar_Value, resources)
 
             Catch ex As WindowsApplicationException
                 TraceHelp.FinTrace("PreInit", "FinalTasks")
@@ -129,7 +130,7 @@ Namespace My.Component
             Try
                 ' GetTypeFromProgID returns Nothing when the ProgID is not registered, meaning the
                 ' application is not installed on this machine.
-                If Type.GetTypeFromProgID(resources.GetStringValue("var_idApplication")) Is Nothing Then
+                If ApplicationManager.GetTypeFromProgID(resources.GetStringValue("var_idApplication")) Is Nothing Then
                     With _msg
                         .Message = resources.GetStringValue("General_Message_G")
                         .Title = resources.GetStringValue("MessageBox_Title_Warning")

@@ -559,7 +559,7 @@ Friend NotInheritable Class PreTest
         Dim messageBoxContentReturnedPrimaryKey As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim Other As New MyListOfString
         Dim testTableDef As Microsoft.Office.Interop.Access.Dao.TableDef
-        Dim oCommon As New Common
+        Dim oCommon As New Tools.Common
 
         TraceHelp.DebutTrace("PreTest", "IsValidPrimaryKey")
 
@@ -727,7 +727,7 @@ Friend NotInheritable Class PreTest
         ' two are matched is decided by Common.CompareList.
         Dim messageBoxContentReturnedControlFormOK As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim tSource As New List(Of String())
-        Dim c As New Common
+        Dim c As New Tools.Common
         Dim m As New MyForm
 
         TraceHelp.DebutTrace("PreTest", "ControlFormOK")
@@ -768,7 +768,7 @@ Friend NotInheritable Class PreTest
     Friend Shared Function ControlFormOK(ByVal sNameForm As String, ByVal sNameSubForm As String, ByVal sNameSourceSubForm As String, ByVal tInitControlSubForm As List(Of String()), ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim messageBoxContentReturnedControlFormOK As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim tSource As New List(Of String())
-        Dim c As New Common
+        Dim c As New Tools.Common
         Dim m As New MyForm
 
         TraceHelp.DebutTrace("PreTest", "ControlFormOK")
@@ -809,7 +809,7 @@ Friend NotInheritable Class PreTest
     Friend Shared Function isControlExist(ByVal sNameForm As String, ByVal sNameControl As String, ByVal eTypeControl As Microsoft.Office.Interop.Access.AcControlType, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim messageBoxContentReturnedIsControlExist As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim f As Microsoft.Office.Interop.Access.Form = Nothing
-        Dim oCommon As New Common
+        Dim oCommon As New Tools.Common
         Dim bExist As Boolean = False
 
         TraceHelp.DebutTrace("PreTest", "isControlExist")
@@ -1511,7 +1511,7 @@ Friend NotInheritable Class PreTest
     Friend Shared Function isControlExist(ByVal sNameReport As String, ByVal iSection As Microsoft.Office.Interop.Access.AcSection, ByVal sNameControl As String, ByVal eTypeControl As Microsoft.Office.Interop.Access.AcControlType, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim messageBoxContentReturnedIsControlExist As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim s As Microsoft.Office.Interop.Access.Section = Nothing
-        Dim oCommon As New Common
+        Dim oCommon As New Tools.Common
         Dim bExist As Boolean = False
 
         TraceHelp.DebutTrace("PreTest", "isControlExist")

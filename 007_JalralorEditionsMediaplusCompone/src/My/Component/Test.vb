@@ -81,7 +81,7 @@ Namespace My.Component
         ''' ShowToolTips is Nothing.
         ''' </summary>
         Friend Shared Sub RestoreParamUser(ByVal resources As AssignedUnit.ResourceManager, ByVal userParameters As UserParameters)
-            Dim common As New Common
+            Dim common As New Tools.Common
             Dim currentUser As Microsoft.Win32.RegistryKey = Nothing
 
             TraceHelp.DebutTrace("TestComplete", "RestoreParamUser")
@@ -119,7 +119,7 @@ Namespace My.Component
             TraceHelp.FinTrace("TestComplete", "RestoreParamUser")
         End Sub
 
-        Friend Shared Sub CloseWorkingFile(ByVal resources As ResourceManager, Optional ByVal sPathWorkingFile As String = "")
+        Friend Shared Function CloseWorkingFile(ByVal resources As ResourceManager, Optional ByVal sPathWorkingFile As String = "") As Boolean
             TraceHelp.DebutTrace("TestComplete", "CloseWorkingFile")
             Try
                 ' When CurrentDb is Nothing, the application is disposed without trying to close
@@ -194,7 +194,8 @@ Namespace My.Component
             Finally
             End Try
             TraceHelp.FinTrace("TestComplete", "CloseWorkingFile")
-        End Sub
+            Return True
+        End Function
 
         'Fermeture des nouveaux fichiers
         Friend Shared Sub CloseNewFiles()
@@ -280,10 +281,10 @@ Namespace My.Component
                         ' The hidden application is closed before returning, so the caller gets
                         ' Nothing rather than Ok.
                         My.Component.ApplicationManager.CloseApplication()
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.[Nothing])
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None)
                     Case Else
                         TraceHelp.FinTrace("TestComplete", "CommonTasks", "None")
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.[Nothing])
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None)
                 End Select
                 TraceHelp.FinTrace("TestComplete", "CommonTasks", "OK")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
