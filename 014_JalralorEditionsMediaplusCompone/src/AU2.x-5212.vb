@@ -112,22 +112,22 @@ Friend Class AU2x5212
 
 #Region " Implémentation de la fonction Init "
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim oFolderInfos As Component.FolderInfos
-        Dim oFileInfos As Component.FileInfos
+        Dim oFolderInfos As Base.Component.FolderInfos
+        Dim oFileInfos As Base.Component.FileInfos
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
             ' Cette méthode de test est appelée lors du chargement de l'assigned unit (False) 
-            oFolderInfos = New Component.FolderInfos
+            oFolderInfos = New Base.Component.FolderInfos
 
             oFolderInfos.SourceFolder = Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Paths(Resources)
             ' The same destination name is used by Open below and by PreTest.
-            oFileInfos = New Component.FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
+            oFileInfos = New Base.Component.FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
-            Component.FileSystem.FileCopy(oFolderInfos, False)
+            Base.Component.FileSystem.FileCopy(oFolderInfos, False)
             ApplicationManager.Application.Activate()
             ' Opens the copy read-write, under its own file name and with a window, through the
             ' ReadOnly, Untitled and WithWindow arguments. The window is maximized only when Open

@@ -118,7 +118,7 @@ Friend Class AU2x5102
         Try
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Get(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             oFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), _
                                        Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -285,7 +285,7 @@ Friend Class AU2x5102
                 ' blnFound only means the name matched somewhere. This also requires the full
                 ' path to be the working-folder copy, so a same-named file opened from another
                 ' folder fails with Html_Response_D, not Html_Response_B.
-                If ApplicationManager.Application.Presentations(i).FullName.ToLower = Path.GetFullPath(Path.Combine(Me.Paths.Get(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))).ToLower Then
+                If ApplicationManager.Application.Presentations(i).FullName.ToLower = Path.GetFullPath(Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))).ToLower Then
                     blnFoundInWorkingFolder = True
                     If ApplicationManager.Application.Presentations(i) Is ApplicationManager.Application.ActivePresentation Then
                         blnIsActivePresentation = True
@@ -367,7 +367,7 @@ Friend Class AU2x5102
                 ' this path.
                 If resultCommonTasks.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OkPages Then
                     'execute specific code here
-                    Dim resultCloseFiles As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Get(Me.Resources), _
+                    Dim resultCloseFiles As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), _
                                                                                                                                Me.Paths.FullTemplatePath(Me.Resources), _
                                                                                                                                Me.Resources)
                     If resultCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -398,7 +398,7 @@ Friend Class AU2x5102
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'on ferme le document template
-            resultCommonTasks = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Get(Me.Resources), _
+            resultCommonTasks = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), _
                                                                        Me.Paths.FullTemplatePath(Me.Resources), _
                                                                        Me.Resources)
 

@@ -119,7 +119,7 @@ Friend Class AU2x5105
         Try
             oFolderInfos = New FolderInfos()
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.DirectoryPath(Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
             ' The learner works on this copy in the destination folder, never on the source file.
@@ -216,7 +216,7 @@ Friend Class AU2x5105
 
             ' This path must match the one built in Init from File_DestinationName_1, or the
             ' learner's presentation is not found.
-            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DirectoryPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
@@ -351,7 +351,7 @@ Friend Class AU2x5105
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Error] Then
 
-                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DirectoryPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ReadyState
@@ -379,7 +379,7 @@ Friend Class AU2x5105
             ' Remettre les parametres de l'ppli à leur valeur initiale
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DirectoryPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState

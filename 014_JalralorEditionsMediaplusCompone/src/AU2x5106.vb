@@ -142,7 +142,7 @@ Friend Class AU2x5106
             ' Création, initialisation et ajout de la structure au folderInfo
             folderInfo = New FolderInfos
             folderInfo.SourceFolder = Paths.SourceFilePath
-            folderInfo.DestinationFolder = Paths.WorkingFilePath(Resources)
+            folderInfo.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' Création, initialisation et ajout de la structure au fileInfo
             fileInfo = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -258,7 +258,7 @@ Friend Class AU2x5106
 
             ApplicationManager.Activate(False)
 
-            state = My.Component.PreTest.GetPresentation(resources, oPres, Path.GetFullPath(Path.Combine(Paths.WorkingFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            state = My.Component.PreTest.GetPresentation(resources, oPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If (state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return state
@@ -388,7 +388,7 @@ Friend Class AU2x5106
 
                 If state.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NotOk Then
 
-                    Dim subState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim subState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (subState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return subState
@@ -421,7 +421,7 @@ Friend Class AU2x5106
 
             ' This final sweep covers both the working folder and the template path before
             ' FinalTasks runs.
-            state = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.WorkingFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            state = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If (state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return state

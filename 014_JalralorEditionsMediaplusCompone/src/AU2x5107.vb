@@ -132,8 +132,8 @@ Class AU2x5107
     ''' --------------------------------------------------------------------------------------------
     Public Overrides Function Init() As AssignedUnit.ReadyState
 
-        Dim FoldersInfos As Component.FolderInfos
-        Dim FileInfos As Component.FileInfos
+        Dim FoldersInfos As Base.Component.FolderInfos
+        Dim FileInfos As Base.Component.FileInfos
         Dim PowerPointDoc As MsPresentation.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
@@ -141,16 +141,16 @@ Class AU2x5107
         Try
 
             ' Création de la liste des Fichiers et dossiers à copier
-            FoldersInfos = New Component.FolderInfos
+            FoldersInfos = New Base.Component.FolderInfos
             FoldersInfos.SourceFolder = Me.Paths.SourceFilePath
             FoldersInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             ' Création de l'objet "Fichiers"
-            FileInfos = New Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
+            FileInfos = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             FoldersInfos.FileInfosList.Add(FileInfos)
 
             ' Copie des fichiers dans le dossier de destination
-            Component.FileSystem.FileCopy(FoldersInfos, False)
+            Base.Component.FileSystem.FileCopy(FoldersInfos, False)
 
             ' The application is brought to the foreground before the copied presentation
             ' opens.

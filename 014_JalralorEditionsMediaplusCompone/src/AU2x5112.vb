@@ -146,7 +146,7 @@ Friend Class AU2x5112
             '*************************************************************************************'
             foldersInfos = New FolderInfos()
             foldersInfos.SourceFolder = Paths.SourceFilePath
-            foldersInfos.DestinationFolder = Paths.DestinationTrainingPath(Resources)
+            foldersInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             ' The name under File_DestinationName_1 is the file copied here, the file opened
             ' below, and the path PreTest looks up with the same key. All three must keep
             ' using that one key.
@@ -310,7 +310,7 @@ Friend Class AU2x5112
             '**********************************************************************************************'
             '                   VERIFICATION DE LA PRESENTATION                                          '
             '**********************************************************************************************'
-            tmp = My.Component.PreTest.GetPresentation(Resources, pioPres, Path.GetFullPath(Path.Combine(Paths.DestinationTrainingPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            tmp = My.Component.PreTest.GetPresentation(Resources, pioPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If tmp.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tmp
@@ -514,7 +514,7 @@ Friend Class AU2x5112
                     '*************************************************************************************'
                     '                       FERMETURE DES FICHIERS OUVERTS DANS LES DOSSIERS EN COURS     '
                     '*************************************************************************************'
-                    Dim tmpMsgState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationTrainingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim tmpMsgState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If tmpMsgState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return tmpMsgState
@@ -541,7 +541,7 @@ Friend Class AU2x5112
             '*************************************************************************************'
             '                       FERMETURE DES FICHIERS OUVERTS DANS LES DOSSIERS EN COURS     '
             '*************************************************************************************'
-            tmpReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationTrainingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            tmpReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' This runs after the application settings are restored, and closes anything still
             ' open in the training and template folders before the final tasks.
             If tmpReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then

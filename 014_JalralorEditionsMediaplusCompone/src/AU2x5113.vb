@@ -112,7 +112,7 @@ Class AU2x5113
             ' folder under File_DestinationName_1. Init, PreTest and Test all work on that
             ' copy.
             objFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            objFolderInfos.DestinationFolder = Me.Paths.MemberPath(Me.Resources)
+            objFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             Dim objFileInfos As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
@@ -214,7 +214,7 @@ Class AU2x5113
 
             My.Component.ApplicationManager.Activate(False)
 
-            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.MemberPath(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             objReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, objPresentation)
@@ -354,7 +354,7 @@ Class AU2x5113
             objReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.InitImpossible Then
-                    objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.MemberPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
@@ -375,7 +375,7 @@ Class AU2x5113
 
             ' The last closing pass covers files still open from the member and template
             ' folders.
-            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.MemberPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
 
             objReadyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)

@@ -109,20 +109,20 @@ Friend Class AU2x5115
 
     ''' <summary> Initialiser. </summary>
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim oFileInfos As Component.FileInfos
-        Dim oFoldersInfos As Component.FolderInfos
+        Dim oFileInfos As Base.Component.FileInfos
+        Dim oFoldersInfos As Base.Component.FolderInfos
         Dim ppt As Presentation = Nothing
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString(), "Init")
         Try
             'Copie les fichiers pédagogiques depuis le CD-ROM
-            oFoldersInfos = New Component.FolderInfos
+            oFoldersInfos = New Base.Component.FolderInfos
             oFoldersInfos.SourceFolder = Me.Paths.SourceFilePath
             oFoldersInfos.DestinationFolder = Paths(Me.Resources)
             'Fichier Nr 1
-            oFileInfos = New Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oFileInfos)
             'Crée un copie du fichier
-            Component.FileSystem.FileCopy(oFoldersInfos, False)
+            Base.Component.FileSystem.FileCopy(oFoldersInfos, False)
             'Activation de l'apllication
             My.Component.ApplicationManager.Application.Activate()
             'Ouvre le fichier de travail

@@ -154,7 +154,7 @@ Friend Class AU2x5119
                 oFolderInfos.SourceFolder = Paths.SourceFilePath 'dossier source
                 ' PreTest rebuilds the same working path with File_DestinationName_1 to find
                 ' the copy, so both places must use the same folder and resource key.
-                oFolderInfos.DestinationFolder = Paths.FullWorkingPath(Resources) 'dossier destination
+                oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources) 'dossier destination
                 'initialisation de collection de fichiers sources et destination
                 oFileInfos = New PluginComponent.FileInfos(.GetStringValue("File_SourceName_1"), .GetStringValue("File_DestinationName_1"))
                 oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -292,7 +292,7 @@ Friend Class AU2x5119
             'Active l'application
             My.Component.ApplicationManager.Activate(False)
             'Ouvre la présentation 
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullWorkingPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             'Si erreur ou pre test pas près (ciblage IE ou nom de machine pas bon) 
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace de Fin
@@ -450,7 +450,7 @@ Friend Class AU2x5119
                 '(application fermée par Exemple)
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.ReadyToBeInvalidated Then
                     'fermeture de tout fichier resté ouvert dans les dossiers JALRALOR
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                         'Trace de Fin
@@ -484,7 +484,7 @@ Friend Class AU2x5119
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'fermeture de tout fichier resté ouvert dans les dossiers JALRALOR
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullWorkingPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Trace de Fin
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -120,7 +120,7 @@ Friend Class AU2x5120
             'Répertoire source
             oFolder.SourceFolder = Paths.SourceFilePath
             'Répertoire de destination
-            oFolder.DestinationFolder = Paths.FilePath(MyBase.Resources)
+            oFolder.DestinationFolder = Paths.FullPersonalPath(MyBase.Resources)
 
             My.Component.ApplicationManager.Application.Activate()
 
@@ -337,7 +337,7 @@ Friend Class AU2x5120
                 ' presentation settings nor the application settings are restored.
                 If oState.ReadyState = WindowsReadyState.EnuReadyState.NotReady Then
 
-                    Dim state As WindowsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FilePath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+                    Dim state As WindowsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
                     If state.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return state
@@ -366,7 +366,7 @@ Friend Class AU2x5120
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'fermeture des fichiers ouvert depuis le dossier user
-            oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FilePath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+            oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
             If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState

@@ -229,7 +229,7 @@ Friend Class AU2x5201
     ''' </summary>
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         Dim oTag As New Tag()
-        Dim oCommon As New Common()
+        Dim oCommon As New Tools.Common()
         Dim oReadyState As AssignedUnit.ReadyState
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         ' Tracing

@@ -127,7 +127,7 @@ Class AU2x5203
             'COPY WORKING FILE
             fodFoldersInfos = New FolderInfos
             fodFoldersInfos.SourceFolder = Paths.SourceFilePath
-            fodFoldersInfos.DestinationFolder = Paths.Item(Resources)
+            fodFoldersInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             fifFilesInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             fodFoldersInfos.FileInfosList.Add(fifFilesInfos)
             ' The learner works on a copy in the destination folder, and that copy is the file
@@ -176,7 +176,7 @@ Class AU2x5203
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
 
         Dim Tag As New Tag
-        Dim oCommon As New Common
+        Dim oCommon As New Tools.Common
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim Check As AssignedUnit.ReadyState
 
@@ -256,7 +256,7 @@ Class AU2x5203
             My.Component.ApplicationManager.Activate(False)
 
             'GET PRESENTATION'S OPENED HANDLE
-            Check = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            Check = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Check
@@ -407,7 +407,7 @@ Class AU2x5203
                 ' When the common tasks answer No, files in both folders are still closed
                 ' before that answer is returned. Any other non-Ok answer is returned at once.
                 If Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
-                    Dim CheckJalralorFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim CheckJalralorFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not CheckJalralorFiles.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CheckJalralorFiles
@@ -434,7 +434,7 @@ Class AU2x5203
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'CHECK AND CLOSE FOR EXPECTED FILE IN BOTH FOLDERS
-            Check = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+            Check = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If Not Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Check
@@ -473,7 +473,7 @@ Class AU2x5203
         Dim nav As XPath.XPathNavigator = Nothing
         Dim ndi As XPath.XPathNodeIterator = Nothing
         Dim ndiSp As XPath.XPathNodeIterator = Nothing
-        Dim sFileName As String = Paths.Item(Resources) & "\" + "PowerPoint.xml" 'Fichier XML à créer
+        Dim sFileName As String = Paths.FullPersonalPath(Resources) & "\" + "PowerPoint.xml" 'Fichier XML à créer
         Dim dirtyAttributeExist As Boolean = False 'Indique si le texte est modifié
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "IsTextRewrite")

@@ -120,7 +120,7 @@ Friend Class AU2x5209
             'Definir les fichiers d'origine et leur destination
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             'Instanciation de l'objet FileInfos qui va contenir le (ou les) fichiers à copier 
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             'On l'ajoute a la collection FileInfosList
@@ -254,7 +254,7 @@ Friend Class AU2x5209
             My.Component.ApplicationManager.Activate(False)
 
             'récupérer l'objet Presentation ----->> Verifier si la presentation n'est pas active 
-            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If (ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.finTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyState
@@ -456,7 +456,7 @@ Friend Class AU2x5209
                 ' steps below.
                 If (ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Abort) Then
                     'close all files in jalralor folders
-                    Dim CloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim CloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (CloseState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Tools.TraceHelp.finTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseState
@@ -482,7 +482,7 @@ Friend Class AU2x5209
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'close all files in jalralor folders
-            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+            ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If (ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.finTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyState

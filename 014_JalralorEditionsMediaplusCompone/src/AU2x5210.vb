@@ -124,7 +124,7 @@ Friend Class AU2x5210
             'Copy Files
             oFilesOptions = New Base.Component.FolderInfos
             oFilesOptions.SourceFolder = Paths.SourceFilePath
-            oFilesOptions.DestinationFolder = Paths.Filepath(Resources)
+            oFilesOptions.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             oFileOptions = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFilesOptions.FileInfosList.Add(oFileOptions)
@@ -242,7 +242,7 @@ Friend Class AU2x5210
             My.Component.ApplicationManager.Activate(False)
 
             ' Get presentation manager
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.Filepath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -463,7 +463,7 @@ Friend Class AU2x5210
                 ' On KO, the files in the working folders are closed before returning. A
                 ' failure to close is returned instead of the KO.
                 If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.KO Then
-                    Dim oReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Filepath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState2
@@ -487,7 +487,7 @@ Friend Class AU2x5210
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Filepath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

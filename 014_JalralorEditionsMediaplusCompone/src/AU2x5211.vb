@@ -168,7 +168,7 @@ Friend Class AU2x5211
 
             'Create source and destination from base class (Component.Method)
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Item(MyBase.Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(MyBase.Resources)
 
             'Create a source and destination file
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(MyBase.Resources.GetStringValue("File_SourceName_1"), _
@@ -342,7 +342,7 @@ Friend Class AU2x5211
             My.Component.ApplicationManager.Activate(False)
 
             ' Check presentation is open
-            oReadyState = My.Component.PreTest.GetPresentation(MyBase.Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.Item(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(MyBase.Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
@@ -579,7 +579,7 @@ Friend Class AU2x5211
                 ' Files in the Jalralor folders are closed only when CommonTasks reports an
                 ' error. Any other non-OK state is returned as it came.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateError Then
-                    Dim ReadyStateCloseFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+                    Dim ReadyStateCloseFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
                     If ReadyStateCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return ReadyStateCloseFiles
@@ -598,7 +598,7 @@ Friend Class AU2x5211
                 Return oReadyState
             End If
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState

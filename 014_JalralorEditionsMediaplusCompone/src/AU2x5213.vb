@@ -185,7 +185,7 @@ Friend Class AU2x5213
             'Create and fill folder class
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
 
             'Creates and fills file item
@@ -356,7 +356,7 @@ Friend Class AU2x5213
             'Get valid presentation and Activate
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, _
                                                System.IO.Path.GetFullPath(System.IO.Path.Combine _
-                                            (Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+                                            (Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -594,11 +594,11 @@ Friend Class AU2x5213
 
                     'To delete the temporary file used by an other application: we kill the file of .log
                     If Not My.Component.TestComplete.CloseAllFilesInJalralorFolders _
-                    (Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources).ReadyState _
+                    (Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources).ReadyState _
                         = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return My.Component.TestComplete.CloseAllFilesInJalralorFolders _
-                        (Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                        (Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     End If
 
                 End If
@@ -629,7 +629,7 @@ Friend Class AU2x5213
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'To delete the temporary file used by an other application: we kill the file of .log
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

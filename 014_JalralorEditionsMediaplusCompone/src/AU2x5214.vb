@@ -155,7 +155,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             ' Déclaration de l'objet contenant les informations des dossiers
             oFolderInfosList = New Base.Component.FolderInfos
             oFolderInfosList.SourceFolder = Paths.SourceFilePath
-            oFolderInfosList.DestinationFolder = Paths.DestinationFilePath(Me.Resources)
+            oFolderInfosList.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
 
             'Déclaration de l'objet contenant les informations des fichiers à copier
             oFileInfos = New Base.Component.FileInfos(CType(Resources, Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -281,7 +281,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             My.Component.ApplicationManager.Activate(False)
 
             'Récupération de la présentation PowerPoint
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(Me.Resources), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -533,7 +533,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             If (oReadyState.ReadyState <> 1) Then
                 If (oReadyState.ReadyState = 0) Then
                     Dim o2ReadyState As AssignedUnit.ReadyState
-                    o2ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    o2ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (o2ReadyState.ReadyState <> 1) Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return (o2ReadyState)
@@ -561,7 +561,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' Permet de s'assurer que la page active dans l'application ne soit pas Jalralor
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Resources)
             If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return (oReadyState)

@@ -112,7 +112,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase de pré - initialisation de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_PreInit_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Throw oException
         End Try
@@ -129,7 +129,7 @@ Friend Class AU2x5304
         Try
             oFolderInfos = New Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.DestinationFolderPath(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             oFileInfosList = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfosList)
 
@@ -161,7 +161,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase d'initialisation de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_Init_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw oException
         Finally
@@ -214,7 +214,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase d'initialisation de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_InitComplete_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw oException
         Finally
@@ -245,7 +245,7 @@ Friend Class AU2x5304
             ' copy.
             oReturn = My.Component.PreTest.GetPresentation(Resources, oPr, _
                     System.IO.Path.GetFullPath(System.IO.Path.Combine( _
-                        Paths.DestinationFolderPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+                        Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReturn.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
@@ -285,7 +285,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase de pré-test de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_PreTest_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw oException
         Finally
@@ -368,7 +368,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase du test de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_Test_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw oException
         Finally
@@ -391,7 +391,7 @@ Friend Class AU2x5304
                 ' In this state the work files are closed, but the original not-Ok state is still
                 ' returned, even when closing succeeds. Only a failure to close replaces it.
                 If oReturn.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NotOkWithTestContinue Then
-                    oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReturn.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReturn
@@ -414,7 +414,7 @@ Friend Class AU2x5304
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             'Fermetures des fichiers ouverts lors des tests
-            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReturn.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReturn
@@ -434,7 +434,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la phase du testcomplete de la classe : " _
                 & Me.GetType.ToString(), ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_TestComplete_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw oException
         End Try
@@ -509,7 +509,7 @@ Friend Class AU2x5304
                 "Une erreur est survenue durant la vérification de la fonction NewShapeOK du point : " _
                 & Me.GetType.ToString, ex)
             oException.ErrorNumber = enuExceptionNumber.AU2x5304_NewShapeOK_Error
-            Diagnostics.Trace.TraceError("Error : " + oException.ToString())
+            System.Diagnostics.Trace.TraceError("Error : " + oException.ToString())
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "NewShapeOK")
             Throw oException
         Finally

@@ -107,7 +107,7 @@ Friend Class AU2x5307
         Try
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -208,7 +208,7 @@ Friend Class AU2x5307
             My.Component.applicationManager.Activate(False)
             ' Each PreTest check returns the first state that is not READY_GO_ON. The later
             ' checks use oPres, so GetPresentation must succeed first.
-            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPres, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
@@ -361,7 +361,7 @@ Friend Class AU2x5307
                 ' Files in the working folders are closed only when CommonTasks reports
                 ' NOT_READY. Any other non-go-on state returns without closing them.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NOT_READY Then
-                    oRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    oRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not oRet.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                         Return oRet
@@ -384,7 +384,7 @@ Friend Class AU2x5307
             ' Application settings are restored only after the working file and other files
             ' have been closed.
             My.Component.testComplete.RestoreParamApplication(pioUserParameters)
-            oReadyState = My.Component.testComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.testComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState

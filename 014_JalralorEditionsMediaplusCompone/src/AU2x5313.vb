@@ -79,30 +79,30 @@ Class AU2x5313
         DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             'Initialisation
-            Dim oResultInit As AssignedUnit.ReadyState = Component.PreInit.initAU(Me.Resources)
+            Dim oResultInit As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
             ' Each check returns the first non-ready state it meets, and later checks are skipped.
             ' pioUserParameters is only captured once all of them pass.
             If oResultInit.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 'Installation du logiciel Office
-                Dim ostate As AssignedUnit.ReadyState = Component.PreInit.isApplicationInstalled(Resources)
+                Dim ostate As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
                 If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                     FinTrace(Me.GetType.ToString, "PreInit")
                     Return ostate
                 End If
                 'Vérification d'une boite de dialogue active
-                ostate = Component.PreInit.IsDialogBoxClosed(Resources)
+                ostate = My.Component.PreInit.IsDialogBoxClosed(Resources)
                 If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                     FinTrace(Me.GetType.ToString, "PreInit")
                     Return ostate
                 End If
                 'Execution des tâches communes et AU specifiques 
-                Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources, Me.Paths)
+                My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources, Me.Paths)
                 'Sauvegarde des param de l'application
-                pioUserParameters = Component.PreInit.SaveParamApplication(Resources)
+                pioUserParameters = My.Component.PreInit.SaveParamApplication(Resources)
             Else
                 Return oResultInit
             End If
-        Catch ex As Exceptions.WindowsApplicationException 'On catche l'exception précèdement levée 
+        Catch ex As WindowsApplicationException 'On catche l'exception précèdement levée 
             'Trace déjà effectuée donc on la renvoie
             FinTrace(Me.GetType.ToString, "PreInit")
             ' Already traced where it was raised, so it is rethrown unchanged.
@@ -125,19 +125,19 @@ Class AU2x5313
     ''' </summary>
     Public Overrides Function Init() As Plugin.Base.AssignedUnit.ReadyState
         DebutTrace(Me.GetType.ToString, "Init")
-        Dim oFolderInfos As Component.FolderInfos
-        Dim oFileInfos As Component.FileInfos
+        Dim oFolderInfos As Base.Component.FolderInfos
+        Dim oFileInfos As Base.Component.FileInfos
         Dim oPresentationOpen As Presentation = Nothing
 
         Try
             'Copie du fichier en local  
-            oFolderInfos = New Component.FolderInfos()
+            oFolderInfos = New Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             'Fichier 1'
-            oFileInfos = New Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
-            Component.FileSystem.FileCopy(oFolderInfos, False)
+            Base.Component.FileSystem.FileCopy(oFolderInfos, False)
 
             'Ouverture des fichiers
             ApplicationManager.Application.Activate()
@@ -151,11 +151,11 @@ Class AU2x5313
                 ApplicationManager.Application.ActiveWindow.WindowState = PpWindowState.ppWindowMaximized
             End If
             'Sauvegarde des parametres spécifiques à la présentation
-            Component.Init.SaveParamPresentation(pioUserParameters)
+            My.Component.Init.SaveParamPresentation(pioUserParameters)
             'Finalisation de la phase d'initialisation
-            Component.Init.FinalTasks(Resources, Paths, pioUserParameters)
+            My.Component.Init.FinalTasks(Resources, Paths, pioUserParameters)
             
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "Init")
             Throw
         Catch ex As Exception
@@ -188,11 +188,11 @@ Class AU2x5313
             'Affichage de la Normal view
             'appel de la fonction passant les paramètres pré-réglés
             'Fermer tous les volets si ouverts et positionner le volet office si Aucun
-            Component.InitComplete.CommonTasks(oPresentation)
+            My.Component.InitComplete.CommonTasks(oPresentation)
             'Positionner la diapo courante
-            Component.InitComplete.ActiveSlide(PpViewType.ppViewNormal, 1, True)
+            My.Component.InitComplete.ActiveSlide(PpViewType.ppViewNormal, 1, True)
             'Selectionner les shapes titre des diapos pour la PWP
-            Component.InitComplete.TagShapes(oPresentation, 1, False)
+            My.Component.InitComplete.TagShapes(oPresentation, 1, False)
             'Taguer le bloc d'objets de la Slide Master pour la PWP
             iShapeCount = oTagDesign.TagDesignSM(oPresentation, 0)
             'Taguer le Layout de la diapo 1'
@@ -201,12 +201,12 @@ Class AU2x5313
             ' learner edits.
             ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
             'Finalisation de la phase d'initialisation
-            Dim oState As AssignedUnit.ReadyState = Component.InitComplete.FinalTasks(Resources, Paths)
+            Dim oState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oState
             End If
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch ex As Exception
@@ -236,7 +236,7 @@ Class AU2x5313
         DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             'Execution des vérifications communes
-            Dim oReadystate As AssignedUnit.ReadyState = Component.PreTest.CommonTasks(Resources)
+            Dim oReadystate As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             'les conditions ne sont pas réunies pour exécuter le test
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
@@ -245,37 +245,37 @@ Class AU2x5313
             'Activer l'Application
             ApplicationManager.Activate(False)
             'Vérification ou récupération présentation Powerpoint
-            oReadystate = Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadystate = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification si la presentation est active
-            oReadystate = Component.PreTest.IsPresentationActive(Resources, oPresentation)
+            oReadystate = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification si au moins un shape est taggé 
-            oReadystate = Component.PreTest.TagOk(Resources, oPresentation)
+            oReadystate = My.Component.PreTest.TagOk(Resources, oPresentation)
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             ' Verification qu'il existe 4 diapos
-            oReadystate = Component.PreTest.SlidesOk(Resources, oPresentation, 4)
+            oReadystate = My.Component.PreTest.SlidesOk(Resources, oPresentation, 4)
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification que ll'objet premier titre est bien taggé sur la diapo 1
-            oReadystate = Component.PreTest.TagShapeOk(Resources, oPresentation, 1, Resources.GetStringValue("Var_TagTitle"), oShapeStateTitle, True)
+            oReadystate = My.Component.PreTest.TagShapeOk(Resources, oPresentation, 1, Resources.GetStringValue("Var_TagTitle"), oShapeStateTitle, True)
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'premier objet produit par un master et sans ombre portee
-            oReadystate = Component.PreTest.IsSlideMasterOK(Resources, oPresentation, iShapeCount, 1, oCustomlayout, 0, 1)
+            oReadystate = My.Component.PreTest.IsSlideMasterOK(Resources, oPresentation, iShapeCount, 1, oCustomlayout, 0, 1)
             If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
@@ -286,7 +286,7 @@ Class AU2x5313
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "PreTest")
             Throw
         Catch ex As Exception
@@ -348,7 +348,7 @@ Class AU2x5313
             result.Score = 100
             result.Message = Me.Resources.HtmlWellDone
 
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "Test")
             Throw
         Catch ex As Exception
@@ -376,13 +376,13 @@ Class AU2x5313
             'Début du testComplete
             'Met l'application en premier plan
             Dim oReadyState As AssignedUnit.ReadyState
-            oReadyState = Component.TestComplete.CommonTasks(Resources)
+            oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 ' Only ReadyWithError closes the files in the working folders. Other non-ready
                 ' states return at once and leave them open.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithError Then
                     'close tous les fichiers 
-                    Dim oReadystate2 As AssignedUnit.ReadyState = Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oReadystate2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not oReadystate2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         ' A failure while closing is returned in place of the original state.
@@ -393,30 +393,30 @@ Class AU2x5313
                 Return oReadyState
             End If
             'Fermeture du fichier
-            Component.TestComplete.RestoreParamPresentation(pioUserParameters)
-            Component.TestComplete.CloseWorkingFile(Resources, 1)
+            My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ' Fermer les fichiers qui ne sont pas dans le dossier de travail
-            oReadyState = Component.TestComplete.CloseOtherFiles(Resources)
+            oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             'Restauration des parametres communs          
-            Component.TestComplete.RestoreParamApplication(pioUserParameters)
+            My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' Fermer les fichiers qui sont dans le dossier JALRALOR/Fichiers MAXI/Formation/Dossier formation/Dossier action/etudiant
-            oReadyState = Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             'Finalisation de la phase d'initialisation
-            oReadyState = Component.TestComplete.FinalTasks(Resources, Paths)
+            oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch ex As Exception
@@ -466,7 +466,7 @@ Class AU2x5313
             FinTrace(Me.GetType.ToString, "ShapeSameStyle", "True")
             Return True
 
-        Catch ex As Exceptions.WindowsApplicationException
+        Catch ex As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "ShapeSameStyle")
             Throw
 
@@ -511,7 +511,7 @@ Class AU2x5313
             End If
             FinTrace(Me.GetType.ToString, "CheckMask", "OK")
             Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError, oMessageBox)
-        Catch exc As Exceptions.WindowsApplicationException
+        Catch exc As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "CheckMask")
             Throw
         Catch ex As Exception

@@ -76,30 +76,30 @@ Friend Class AU2x5314
 
             ' The checks run in a fixed order. The first state that is not Ready is handed back as
             ' is, and the later checks do not run.
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.PreInit.initAU(Resources)
+            oReadyState = My.Component.PreInit.initAU(Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 Return oReadyState
             End If
 
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.PreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
-
-                Return oReadyState
-            End If
-
-            oReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.PreInit.IsDialogBoxClosed(Resources)
+            oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 
                 Return oReadyState
             End If
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources, Me.Paths)
+            oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
+
+                Return oReadyState
+            End If
+
+            My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources, Me.Paths)
 
             ' Captured here, before Init opens and changes anything, so that TestComplete can put
             ' the application back as it was.
-            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.PreInit.SaveParamApplication(Resources)
+            pioUserParameters = My.Component.PreInit.SaveParamApplication(Resources)
 
         Catch oException As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
@@ -161,8 +161,8 @@ Friend Class AU2x5314
 
             ' Adds the presentation settings to the same object that PreInit filled.
             ' RestoreParamPresentation in TestComplete puts them back.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.Init.SaveParamPresentation(pioUserParameters)
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.My.Component.Init.FinalTasks(Resources, Me.Paths, pioUserParameters)
+            My.Component.Init.SaveParamPresentation(pioUserParameters)
+            My.Component.Init.FinalTasks(Resources, Me.Paths, pioUserParameters)
 
         Catch oException As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "Init")

@@ -163,7 +163,7 @@ Friend Class AU2x5316
             oFolder = New BaseComponent.FolderInfos()
             '
             oFolder.SourceFolder = Me.Paths.SourceFilePath
-            oFolder.DestinationFolder = Me.Paths.Item(Resources)
+            oFolder.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
             ' The destination name must stay the same key as the one used to open the file
             ' below and in PreTest. Otherwise the copied file and the graded file differ.
             oFile = New BaseComponent.FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
@@ -326,7 +326,7 @@ Friend Class AU2x5316
             My.Component.ApplicationManager.Activate(False)
             '
             'Récupère le document utilisateur
-            res = My.Component.PreTest.GetPresentation(CType(Resources, V1.ResourceManager), oPres, Path.GetFullPath(Path.Combine(Me.Paths.Item(CType(Resources, V1.ResourceManager)), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            res = My.Component.PreTest.GetPresentation(Resources, oPres, Path.GetFullPath(Path.Combine(Me.Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If res.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return res
@@ -528,7 +528,7 @@ Friend Class AU2x5316
                 If res.ReadyState = ReadyState.EnuReadyState.Reset Then
                     ' Cas où l'utilisateur n'a pas sauvegardé ou enregistré
                     ' ===> On ferme tous les fichiers et on recommence, 
-                    Dim resClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(CType(Resources, V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Resources, V1.ResourceManager)), CType(Resources, V1.ResourceManager))
+                    Dim resClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
                     If resClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return resClose
@@ -558,7 +558,7 @@ Friend Class AU2x5316
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             '
             ' Ferme l'exercice utilisateur, qui est un doublon et donc pas enregistré par le moniteur
-            res = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(CType(Resources, V1.ResourceManager)), Me.Paths.FullTemplatePath(CType(Resources, V1.ResourceManager)), CType(Resources, V1.ResourceManager))
+            res = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
             If res.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return res

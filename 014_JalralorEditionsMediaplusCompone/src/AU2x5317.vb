@@ -137,7 +137,7 @@ Friend Class AU2x5317
             '-------------------------------------------------------------------------------------
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.GetFilePath(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
@@ -272,7 +272,7 @@ Friend Class AU2x5317
             My.Component.ApplicationManager.Activate(False)
 
             'Récupère l'objet Powerpoint contenant le document.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths.GetFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -452,7 +452,7 @@ Friend Class AU2x5317
                 ' non-OK states are returned as they are. If the closing step fails, its state
                 ' replaces the original KO.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
-                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
@@ -480,7 +480,7 @@ Friend Class AU2x5317
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             '' Ferme tous les fichiers présents dans le répertoire STAGIAIRE\<NumPage>
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.GetFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

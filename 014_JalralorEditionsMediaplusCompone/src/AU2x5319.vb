@@ -95,7 +95,7 @@ Friend Class AU2x5319
         Try
             oFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.get(Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
 
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -197,7 +197,7 @@ Friend Class AU2x5319
 
             My.Component.ApplicationManager.Activate(False)
 
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.get(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -338,7 +338,7 @@ Friend Class AU2x5319
             ' is returned. Any other non-Ok state is returned without closing them.
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Default Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Get(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
@@ -363,7 +363,7 @@ Friend Class AU2x5319
 
             ' Any file still open from the exercise or template folders is closed before the final
             ' tasks run.
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Get(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -152,7 +152,7 @@ Friend Class AU2x5402
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             ' PreTest and TestComplete call DestinationPath(Me.Resources) again. It must give
             ' this same folder each time, or they look for the file somewhere else.
-            oFolderInfos.DestinationFolder = Me.Paths.DestinationPath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             ' Copie du fichier de travail
             oFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
@@ -300,7 +300,7 @@ Friend Class AU2x5402
             '---------------------------------------------
             ' PreTest.Action3 : Etape 4 - 	Ouverture de la présentation
             ' ----------------------------------------------
-            loResultat = My.Component.PreTest.GetPresentation(Me.Resources, oDestinationPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.DestinationPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            loResultat = My.Component.PreTest.GetPresentation(Me.Resources, oDestinationPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If loResultat.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loResultat
@@ -508,7 +508,7 @@ Friend Class AU2x5402
                     ' TestComplete.Action2 : Etape 3 - Fermeture de tout fichier ouvert par JALRALOR
                     '           Module TestComplete.CloseAllFilesInJalralorFolders
                     ' ---------------------------
-                    Dim loCloseJalralorFiles As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim loCloseJalralorFiles As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' A failed close is returned in place of the Nok state from CommonTasks.
                     If loCloseJalralorFiles.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -551,7 +551,7 @@ Friend Class AU2x5402
             ' TestComplete.Action7 : Etape 12 - Fermeture de tout fichier connexe ouvert par JALRALOR
             '   Module TestComplete.CloseAllFilesInJalralorFolders
             '--------------------------------------------------------
-            Dim loCloseJalralorConnexesFiles As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            Dim loCloseJalralorConnexesFiles As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             ' This is the same close call as in the Nok branch, now run on the normal path
             ' after the working file and the user's files are closed.
             If loCloseJalralorConnexesFiles.ReadyState <> ReadyState.EnuReadyState.Ok Then

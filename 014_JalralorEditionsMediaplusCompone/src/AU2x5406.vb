@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.Runtime.InteropServices.Marshal
 Imports System.Security.Permissions
 Imports Jalralor.Editions.Common.Exceptions

@@ -183,30 +183,28 @@ Friend Class AU2x5409
         Try
             Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState
 
-            With My.Component
                 Dim ActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = My.Component.ApplicationManager.Application.ActivePresentation
 
                 'Tache commune à tous les AU
-                .InitComplete.CommonTasks(ActivePresentation)
+                My.Component.InitComplete.CommonTasks(ActivePresentation)
 
                 'Afficher le slide principal en vue normale
-                .InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
+                My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 2, True)
 
 
-                .InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 2, False)
+                My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 2, False)
 
                 'Sauvegarde
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
 
                 'Tache commune à tous les AU
-                readyState = .InitComplete.FinalTasks(Me.Resources, Me.Paths)
+                readyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
                 If (readyState.ReadyState <> 1) Then
                     TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
                     Return readyState
                 End If
 
-            End With
 
         Catch errEx As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")

@@ -423,7 +423,7 @@ Friend Class AU2x5410
                 'My.Component.TestComplete.CommonTasks(resources) peut retourner un ReadyState à "Ok" ou à "Reinit"
                 If kReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Reinit Then
                     'Tentative de fermeture de tous les fichiers si l'AU a détecté l'annulation de l'utilisateur
-                    Dim kCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(paths.Item(resources), paths.FullTemplatePath(resources), resources)
+                    Dim kCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(paths.FullPersonalPath(resources), paths.FullTemplatePath(resources), resources)
                     If kCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return kCloseState
@@ -450,7 +450,7 @@ Friend Class AU2x5410
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Close all files in Jalralor folders
-            kReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(paths.Item(resources), paths.FullTemplatePath(resources), resources)
+            kReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(paths.FullPersonalPath(resources), paths.FullTemplatePath(resources), resources)
             If kReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return kReadyState

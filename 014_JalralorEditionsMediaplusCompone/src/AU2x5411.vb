@@ -132,7 +132,7 @@ Friend Class AU2x5411
         Try
             objFolderInfos = New FolderInfos
             objFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            objFolderInfos.DestinationFolder = Me.Paths.DestinationFilePath(CType(Resources, ResourceManager))
+            objFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(CType(Resources, ResourceManager))
             objFileInfos = New FileInfos(CType(Resources, ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
             FileSystem.FileCopy(objFolderInfos, False)
@@ -235,7 +235,7 @@ Friend Class AU2x5411
             End If
             ' The application is brought forward before the learner's file is fetched and checked.
             My.Component.ApplicationManager.Activate(False)
-            udtReadyState = My.Component.PreTest.GetPresentation(CType(Resources, ResourceManager), myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            udtReadyState = My.Component.PreTest.GetPresentation(CType(Resources, ResourceManager), myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
             If udtReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return udtReadyState
@@ -432,7 +432,7 @@ Friend Class AU2x5411
                 ' closed before returning. A failure while closing takes priority over the
                 ' original state.
                 If udtReadyState.ReadyState = ReadyState.EnuReadyState.Error Then
-                    Dim udtCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(CType(Resources, ResourceManager)), Paths.FullTemplatePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager))
+                    Dim udtCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(CType(Resources, ResourceManager)), Paths.FullTemplatePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager))
                     If udtCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return udtCloseState
@@ -457,7 +457,7 @@ Friend Class AU2x5411
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' Any file still open in the destination or template folders is closed before the
             ' final tasks run.
-            udtReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(CType(Resources, ResourceManager)), Paths.FullTemplatePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager))
+            udtReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(CType(Resources, ResourceManager)), Paths.FullTemplatePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager))
             If udtReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return udtReadyState

@@ -167,7 +167,7 @@ Friend Class AU2x5412
             'Création des simili "FolderInfos" et "FileInfos" (4ème Apostrophe en déclaration, c'est un type !)
             loFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             loFolderInfos.SourceFolder = Paths.SourceFilePath
-            loFolderInfos.DestinationFolder = Paths.DestinationFilePath(Resources)
+            loFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             ' The key File_DestinationName_1 also builds the path opened below and the path
             ' PreTest looks up. All uses must keep the same key, or PreTest will not find the
             ' copied file.
@@ -300,7 +300,7 @@ Friend Class AU2x5412
             My.Component.ApplicationManager.Activate(False)
 
             'Récupère la présentation.
-            loReadyState = My.Component.PreTest.GetPresentation(Resources, loPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            loReadyState = My.Component.PreTest.GetPresentation(Resources, loPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If (loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
@@ -482,7 +482,7 @@ Friend Class AU2x5412
                     ' destination and template folders. If that also fails, its state is
                     ' returned in place of the original one. Any other non-Ok state is
                     ' returned with the files and user settings left as they are.
-                    loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return loReadyState
@@ -509,7 +509,7 @@ Friend Class AU2x5412
             'Rétablir les paramètres utilisateur de l'application.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If (loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return loReadyState

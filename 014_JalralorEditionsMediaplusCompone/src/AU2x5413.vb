@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
@@ -84,14 +85,14 @@ Friend Class AU2x5413
 
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.GetTempPath(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             oFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 
             oFolderInfos.FileInfosList.Add(oFileInfos)
             ' The copy in the temp folder is the working file; PreTest finds it again by the
             ' same destination name.
-            FileCopy(oFolderInfos, False)
+            Base.Component.FileSystem.FileCopy(oFolderInfos, False)
             My.Component.ApplicationManager.Application.Activate()
 
             oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
@@ -194,7 +195,7 @@ Friend Class AU2x5413
 
             ' The presentation is located by the same temp path and destination name used when
             ' the file was copied in Init.
-            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.GetTempPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -378,7 +379,7 @@ Friend Class AU2x5413
                 ' On NOK the temp and template files are closed before returning; if that
                 ' closing fails, its state is returned instead of the NOK.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.NOK Then
-                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.GetTempPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyState2.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return oReadyState2
@@ -403,7 +404,7 @@ Friend Class AU2x5413
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.GetTempPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
@@ -444,7 +445,7 @@ Friend Class AU2x5413
         Dim xr As XmlReader = Nothing
         ' The presentation is written as a flat XML copy under a fixed name in the temp
         ' folder; SaveCopyAs leaves the open presentation on its own file.
-        Dim sPptXmlPath As String = Paths.GetTempPath(Me.Resources) & "\PowerPoint.xml"
+        Dim sPptXmlPath As String = Paths.FullPersonalPath(Me.Resources) & "\PowerPoint.xml"
         Dim sSmartArtPath As String = ""
         Dim sSmartArtUniqueId As String = ""
         Dim sSmartArtCategory As String = ""

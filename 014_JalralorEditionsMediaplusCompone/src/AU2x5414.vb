@@ -224,7 +224,7 @@ Class AU2x5414
             My.Component.ApplicationManager.Activate(False)
 
             ' Récupération de la présentation
-            ret = My.Component.PreTest.GetPresentation(Resources, myPresentation, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ret = My.Component.PreTest.GetPresentation(Resources, myPresentation, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
 
@@ -367,7 +367,7 @@ Class AU2x5414
                 ' and the sweep's own state if it fails. Any other state that is not Ok
                 ' returns at once, without restoring the user's settings.
                 If ret.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
-                    ret2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+                    ret2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     If ret2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return ret2
@@ -394,7 +394,7 @@ Class AU2x5414
 
             ' The final sweep of the working and template folders runs after the settings have
             ' been restored.
-            ret = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
+            ret = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
             If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
 
@@ -434,7 +434,7 @@ Class AU2x5414
         ' package part as a pkg:part element that XPath can reach. SaveCopyAs leaves the open
         ' presentation on its own file name. The file sits in the same working folder as the
         ' practice file.
-        Dim strXmlFile As String = Paths.Item(Resources) & "\PowerPoint.xml"
+        Dim strXmlFile As String = Paths.FullPersonalPath(Resources) & "\PowerPoint.xml"
         Dim strUri As String = ""
         Dim uniqueId As String = ""
         Dim type As String = ""

@@ -107,7 +107,7 @@ Friend Class AU2x5501
             'COPIE DES FICHIERS DU CD VERS LE DISQUE
             moFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             moFolderInfos.SourceFolder = Paths.SourceFilePath
-            moFolderInfos.DestinationFolder = Paths.Path(Resources)
+            moFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             moFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             moFolderInfos.FileInfosList.Add(moFileInfos)
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(moFolderInfos, False)
@@ -210,10 +210,10 @@ Friend Class AU2x5501
             End If
 
             ' Active l'application
-            My.Component.ApplicationManager.Activate(Me.Application.Visible)
+            My.Component.ApplicationManager.Activate(My.Component.ApplicationManager.Application.Visible)
 
             ' Récupération de la presentation
-            loRet = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(Path.Combine(Paths.Path(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            loRet = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, System.IO.Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             ' Each check returns the first non-OK state unchanged, so their order decides
             ' which message the learner sees. The file must also be open and active before
@@ -367,7 +367,7 @@ Friend Class AU2x5501
                 ' that close fails, its state is returned instead of loRet.
                 If loRet.ReadyState = ReadyState.EnuReadyState.ERR_KO Then
                     Dim loRetError As ReadyState
-                    loRetError = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    loRetError = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If loRetError.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                         Return loRetError
@@ -394,7 +394,7 @@ Friend Class AU2x5501
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             'Tache commune
-            loRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Path(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            loRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If loRet.ReadyState <> ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                 Return loRet

@@ -129,7 +129,7 @@ Friend Class AU2x5504
             ' PreTest rebuilds the path from Paths(Resources) and File_DestinationName_1. The
             ' destination folder and file name used here must match it, or PreTest will not
             ' find the presentation.
-            oFolderInfos.DestinationFolder = Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             'Ajout du fichier ppt
             oFilesInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -420,7 +420,7 @@ Friend Class AU2x5504
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
-                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
@@ -453,7 +453,7 @@ Friend Class AU2x5504
 
             ' Runs after the application settings are restored. It sweeps any file still open
             ' in the working and template folders before FinalTasks.
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

@@ -103,7 +103,7 @@ Friend Class AU2x5506
             ' Creation de l'objet FileInfos
             oFolderInfos = New FolderInfos()
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.CandidateFilePath(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos, False)
@@ -194,7 +194,7 @@ Friend Class AU2x5506
             End If
             ApplicationManager.Activate(False)
 
-            rReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.CandidateFilePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            rReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rReadyState
@@ -420,7 +420,7 @@ Friend Class AU2x5506
                 ' After a critical error, every file in the candidate and template folders is
                 ' closed. The CommonTasks status is still returned unless that closing fails.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ErrorCritique Then
-                    Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.CandidateFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
@@ -448,7 +448,7 @@ Friend Class AU2x5506
             Call My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' On ferme tous les fichiers restants dans les répertoires jalralor
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.CandidateFilePath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

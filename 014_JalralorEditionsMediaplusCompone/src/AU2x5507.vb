@@ -134,7 +134,7 @@ Friend Class AU2x5507
             repertoires = New FolderInfos
 
             repertoires.SourceFolder = Me.Paths.SourceFilePath
-            repertoires.DestinationFolder = Me.Paths.get_FullTemplatePath(Resources)
+            repertoires.DestinationFolder = Me.Paths.FullTemplatePath(Resources)
 
             ' Fichiers à copier pour tous les cas marqués comme task/produit
             fic = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1")) ' Fichier présentation
@@ -286,7 +286,7 @@ Friend Class AU2x5507
             My.Component.ApplicationManager.Activate()
 
             'Ouverture du fichier de travail :
-            Result = My.Component.PreTest.GetPresentation(Resources, objPresentation, Path.GetFullPath(Path.Combine(Paths.get_FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            Result = My.Component.PreTest.GetPresentation(Resources, objPresentation, Path.GetFullPath(Path.Combine(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -459,7 +459,7 @@ Friend Class AU2x5507
 
                     ' When this close succeeds, Result becomes Ready and the return below
                     ' hands back Ready, skipping the restores and the base call further down.
-                    Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.get_SourceAssignedUnitTempPath(Resources), Paths.get_FullTemplatePath(Resources), Resources)
+                    Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceAssignedUnitTempPath(Resources), Paths.FullTemplatePath(Resources), Resources)
 
                     If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
@@ -489,7 +489,7 @@ Friend Class AU2x5507
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' A close failure returns its result before FinalTasks and the base call.
-            Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.get_SourceAssignedUnitTempPath(Resources), Paths.get_FullTemplatePath(Resources), Resources)
+            Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceAssignedUnitTempPath(Resources), Paths.FullTemplatePath(Resources), Resources)
 
             If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

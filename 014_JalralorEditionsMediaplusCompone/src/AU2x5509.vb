@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 #Region " Imports "
 
 
@@ -139,7 +140,7 @@ Class AU2x5509
             ' in PreTest, so all of these refer to the same file.
             pioFilesToCopy = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             pioFoldersToCopy.FileInfosList.Add(pioFilesToCopy)
-            FileCopy(pioFoldersToCopy, False)
+            Base.Component.FileSystem.FileCopy(pioFoldersToCopy, False)
 
             '--- Power Point
             My.Component.ApplicationManager.Application.Activate()

@@ -341,7 +341,7 @@ Friend Class AU2x5513
             End If
 
             'Vérifier que dans le masque le designné il n'y pas eu ajout d'objet
-            oReadyState = My.Component.PreTest.NewShapeInMask(Resources, 2, TheBox, 8, Nothing, 0, Nothing, 0, iShapeCount)
+            oReadyState = My.Component.PreTest.NewShapeInMask(Resources, 2, TheBox, 8, iShapeCount)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState

@@ -110,7 +110,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.DestinationFilePath(Me.Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
 
             ' The first file is the presentation opened below. The destination name of the second
             ' is what Test expects as the button's sound file name.
@@ -251,7 +251,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
             My.Component.ApplicationManager.Activate(False)
 
             'Récupération de la Présentation
-            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(System.IO.Path.Combine(Paths.DestinationFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -430,7 +430,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
                 ' non-Ready states return at once. If that close is itself not Ready, its state is
                 ' returned instead of the original one.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Failed Then
-                    Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
@@ -452,7 +452,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState

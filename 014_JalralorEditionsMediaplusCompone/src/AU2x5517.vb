@@ -124,7 +124,7 @@ Friend Class AU2x5517
             objFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
 
-            FileCopy(objFolderInfos, False)
+            Base.Component.FileSystem.FileCopy(objFolderInfos, False)
 
             My.Component.ApplicationManager.Application.Activate()
 
@@ -517,11 +517,11 @@ Friend Class AU2x5517
                 If oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).DisplayName.ToLower.Trim = oPresentation.Slides.Item(1).Shapes.Item(iNumSubtitle).TextFrame2.TextRange.Text.ToLower.Trim Then
                     Select Case oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).EffectType
 
-                        Case PPT.MsoAnimEffect.msoAnimEffectFly
+                        Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectFly
                             iIndexBrusque = lnCptAnimation
                             bBrusque = True
 
-                        Case PPT.MsoAnimEffect.msoAnimEffectWave
+                        Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectWave
                             iIndexWave = lnCptAnimation
                             bWave = True
 
@@ -582,10 +582,10 @@ Friend Class AU2x5517
                         ' Subtitle effects other than Fly and Wave are ignored here;
                         ' CheckAnimObject has already rejected them.
                         Select Case oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).EffectType
-                            Case PPT.MsoAnimEffect.msoAnimEffectFly
+                            Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectFly
                                 iDelayBrusque = oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).Timing.TriggerDelayTime
 
-                            Case PPT.MsoAnimEffect.msoAnimEffectWave
+                            Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectWave
                                 iDelayWave = oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).Timing.TriggerDelayTime
                         End Select
                 End Select

@@ -114,7 +114,7 @@ Friend Class AU2x5602
                 ' Création des tableaux de dossiers et de fichiers pour le com FileSystem
                 dossiers = New FolderInfos
                 dossiers.SourceFolder = Paths.SourceFilePath
-                dossiers.DestinationFolder = Paths.Item(Resources)
+                dossiers.DestinationFolder = Paths.FullPersonalPath(Resources)
 
                 ' Seven source and destination pairs are read from resources File_SourceName_1
                 ' to File_SourceName_7, so all fourteen keys must exist.
@@ -340,7 +340,7 @@ Friend Class AU2x5602
                 ' fails.
                 If res.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ProblemDetected Then
                     ' Gestion des fichiers ouverts
-                    Dim resClose As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim resClose As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                 If resClose.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                     Return resClose
@@ -367,7 +367,7 @@ Friend Class AU2x5602
         My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
         ' Gestion des fichiers ouverts
-        res = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.FullTemplatePath(Resources), Resources)
+        res = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
         If res.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
            Return res

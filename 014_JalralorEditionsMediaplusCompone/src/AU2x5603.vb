@@ -143,7 +143,7 @@ Friend Class AU2x5603
             L_ficRessource = New FolderInfos
 
             L_ficRessource.SourceFolder = Paths.SourceFilePath
-            L_ficRessource.DestinationFolder = Paths.DynamicDestinationPath(Resources)
+            L_ficRessource.DestinationFolder = Paths.FullPersonalPath(Resources)
             L_FileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
             L_ficRessource.FileInfosList.Add(L_FileInfos)
@@ -365,7 +365,7 @@ Friend Class AU2x5603
             ' user settings unrestored.
             If L_rdyReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 If L_rdyReturn.ReadyState = ReadyState.EnuReadyState.Skipped Then
-                    L_rdyCloseReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DynamicDestinationPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    L_rdyCloseReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its state is returned instead of Skipped.
                     If L_rdyCloseReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -391,7 +391,7 @@ Friend Class AU2x5603
             ' return above skips this restore.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            L_rdyReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DynamicDestinationPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            L_rdyReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If L_rdyReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return L_rdyReturn

@@ -85,7 +85,7 @@ Inherits AssignedUnitModel
         Try
             pioFolderInfos = New FolderInfos
             pioFolderInfos.SourceFolder = Paths.SourceFilePath
-            pioFolderInfos.DestinationFolder = Paths.DestinationProgramFolderPath(Resources)
+            pioFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             pioFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
@@ -244,7 +244,7 @@ Inherits AssignedUnitModel
                 ' CanContinueAndTestComplete still needs the working folders emptied before
                 ' returning. A failure while closing them is returned instead of LoadState.
                 If LoadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CanContinueAndTestComplete Then
-                    CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationProgramFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If CloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseState
@@ -270,7 +270,7 @@ Inherits AssignedUnitModel
             ' are closed.
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
-            LoadState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationProgramFolderPath(Resources), Paths.FullTemplatePath(Resources), Resources)
+            LoadState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
             If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LoadState

@@ -111,7 +111,7 @@ Friend Class AU2x5605
             pioFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             ' This is the same Paths.item(Resources) folder that Test reads from and that
             ' TestComplete closes and deletes.
-            pioFolderInfos.DestinationFolder = Me.Paths.item(Me.Resources)
+            pioFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             'Set FileInfos
             pioFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             'add FileInfos to FolderInfos

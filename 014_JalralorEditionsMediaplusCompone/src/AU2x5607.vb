@@ -467,7 +467,7 @@ Friend Class AU2x5607
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
 
             ' Etape 2 : Ferme la présentation "utilisateur"
-            Call My.Component.TestComplete.CloseWorkingFile(Resources, enuFileCloseType.NotToSave)
+            Call My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             'Etape 3 : Ferme toutes les fichiers ouverts (Letemplate, Simulation...)
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)

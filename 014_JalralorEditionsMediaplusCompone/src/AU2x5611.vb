@@ -161,7 +161,7 @@ Friend Class AU2x5611
             obFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             ' PreTest rebuilds this same folder and File_DestinationName_1 to locate the
             ' presentation, so the two must stay in step.
-            obFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
+            obFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             obFileInfos = New __Component_.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             obFolderInfos.FileInfosList.Add(obFileInfos)
@@ -344,7 +344,7 @@ Friend Class AU2x5611
             ' Activation du doc rendu actif
             '-----------------------------------------------------------------------------------------------
 
-            general = My.Component.PreTest.GetPresentation(Me.Resources, actPres, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            general = My.Component.PreTest.GetPresentation(Me.Resources, actPres, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If Not general.ReadyState = __AssignedUnit_.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return general
@@ -503,7 +503,7 @@ Friend Class AU2x5611
 
                 If general.ReadyState = __AssignedUnit_.ReadyState.EnuReadyState.Cancel Then
                     ' fermeture de tous fichiers dans les dossiers CLIENT et FORMATION
-                    Dim generalSub As __AssignedUnit_.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
+                    Dim generalSub As __AssignedUnit_.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' If the closing fails, its own state is returned instead of the Cancel
                     ' state.
                     If Not generalSub.ReadyState = __AssignedUnit_.ReadyState.EnuReadyState.Ok Then

@@ -1,6 +1,7 @@
 Option Explicit On
 Option Strict On
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Common.Exceptions.WindowsApplicationException
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit

@@ -115,7 +115,7 @@ Friend Class AU2x599001
         Try
             pioFolderInfos = New FolderInfos
             pioFolderInfos.SourceFolder = IO.Path.Combine(Paths.SourceFilePath, "Anims")
-            pioFolderInfos.DestinationFolder = IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("Var_MES_Reference"))
+            pioFolderInfos.DestinationFolder = IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("Var_MES_Reference"))
 
             pioFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"),
                                          Resources.GetStringValue("File_DestinationName_1"))
@@ -266,7 +266,7 @@ Friend Class AU2x599001
         Try
             ' If deletion fails, a warning dialog is requested and the method returns early.
             ' The viewer stays open and MyBase.TestComplete is not called.
-            If Not pioCommon.DeleteComplete(Paths.Item(Resources)) Then
+            If Not pioCommon.DeleteComplete(Paths.FullPersonalPath(Resources)) Then
                 With pioMessageBoxContent
                     .Message = Resources.GetStringValue("General_Message_AO")
                     .Title = Resources.GetStringValue("MessageBox_Title_Warning")

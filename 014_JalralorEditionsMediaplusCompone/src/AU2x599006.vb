@@ -1,3 +1,4 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.IO
 Imports Jalralor.Editions.Common
@@ -137,7 +138,7 @@ Friend Class AU2x599006
                ' The destination is a subfolder of Paths.Item(Resources). TestComplete deletes
                ' Paths.Item(Resources) itself, so the deletion covers these copied and extracted
                ' files.
-               foldersInfos.DestinationFolder = System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("Var_MES_Reference"))
+               foldersInfos.DestinationFolder = System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("Var_MES_Reference"))
 
                ' Only one file pair is listed, so the copy handles exactly one source file.
                fileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
@@ -316,7 +317,7 @@ Friend Class AU2x599006
 
                ' DeleteComplete returning False means the unit's folder is still present. The
                ' learner is warned instead of an exception being raised.
-               If Not pioCommon.DeleteComplete(Paths.Item(Resources)) Then
+               If Not pioCommon.DeleteComplete(Paths.FullPersonalPath(Resources)) Then
                    With boiteTest
                        '--------------------------------------------------------------------------------
                        '-Le fichier courant n'a pas pu être supprimé pour le moment, c'est certainement déjà le cas. 

@@ -124,7 +124,7 @@ Friend Class AU2x599008
             fold.SourceFolder = Combine(Me.Paths.SourceFilePath, "Anims")
             ' TestComplete deletes Paths.Item(Resources), the parent of this folder, so
             ' everything copied or extracted here is removed with it.
-            fold.DestinationFolder = Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("Var_MES_Reference"))
+            fold.DestinationFolder = Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("Var_MES_Reference"))
 
             file = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             fold.FileInfosList.Add(file)
@@ -275,7 +275,7 @@ Friend Class AU2x599008
 
         Try
             'Supression des fichier sources
-            pioFileExist = local.DeleteComplete(Me.Paths.Item(Me.Resources))
+            pioFileExist = local.DeleteComplete(Me.Paths.FullPersonalPath(Me.Resources))
 
             ' When the deletion reports False, a warning dialog state is returned, so
             ' CloseHtmlContainer and the base TestComplete are not reached.

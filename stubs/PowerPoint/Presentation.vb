@@ -7,6 +7,13 @@ Imports Microsoft.Office.Core
 Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class Presentation
+        Inherits _Presentation
+        Friend Sub New(ByVal app As _Application)
+            MyBase.New(app)
+        End Sub
+    End Class
+
+    Public Class _Presentation
         Friend ReadOnly App As _Application
         Friend ReadOnly OwnWindows As New List(Of DocumentWindow)
         Friend ReadOnlyFlag As Boolean
@@ -44,10 +51,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property PrintOptions As New PrintOptions
         Public Property Saved As MsoTriState = MsoTriState.msoTrue
         Public Property Final As Boolean
+        Public Property SnapToGrid As MsoTriState = MsoTriState.msoTrue
         Public Property Password As String = ""
         Public Property WritePassword As String = ""
         Public Property TemplateName As String = ""
-        Public ReadOnly Property Signatures As New Signatures
+        Public ReadOnly Property Signatures As New SignatureSet
         Public ReadOnly Property BuiltInDocumentProperties As New DocumentProperties
 
         Public ReadOnly Property SlideMaster As Master
@@ -210,6 +218,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property ShowWithAnimation As MsoTriState = MsoTriState.msoTrue
         Public Property SlideShowName As String = ""
         Public Property ShowPresenterView As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property PointerColor As New ColorFormat
         Public ReadOnly Property NamedSlideShows As New NamedSlideShows
 
         ''' <summary>Starts the slide show: a slide-show window over the presentation, listed by Application.SlideShowWindows.</summary>
@@ -405,11 +414,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 other.Add(_names(i), _values(i))
             Next
         End Sub
-    End Class
-
-    Public Class Signatures
-        Inherits PpCollection(Of Object)
-        Public Property ShowSignaturesPane As Boolean
     End Class
 
     Public Class DocumentProperties

@@ -261,6 +261,13 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property AnimationSettings As New AnimationSettings
         Public ReadOnly Property OLEFormat As New OLEFormat
         Public ReadOnly Property MediaFormat As New MediaFormat
+        Public ReadOnly Property Adjustments As New Adjustments
+        ' The group this shape was taken out of by Ungroup, for Regroup.
+        Friend FormerGroup As Shape
+
+        Public Function Ungroup() As ShapeRange
+            Return New ShapeRange(New List(Of Shape) From {Me}).Ungroup()
+        End Function
         Private _actions As ActionSettings
 
         Public ReadOnly Property ActionSettings As ActionSettings
@@ -551,6 +558,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 g.Owner.List.Remove(g)
                 For Each s As Shape In g.Group
                     s.ParentShape = Nothing
+                    s.FormerGroup = g
                     g.Owner.List.Insert(Math.Max(0, at), s)
                     at += 1
                     l.Add(s)
@@ -563,6 +571,27 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 s.Delete()
             Next
         End Sub
+        ''' <summary>Groups again the shapes of the group they were ungrouped from, under its name.</summary>
+        Public Function Regroup() As Shape
+            Dim former As Shape = First().FormerGroup
+            Dim members As New List(Of Shape)(List)
+            If former IsNot Nothing Then
+                For Each s As Shape In former.Group
+                    If Not members.Contains(s) AndAlso s.Owner.List.Contains(s) Then members.Add(s)
+                Next
+            End If
+            Dim g As Shape = New ShapeRange(members).Group()
+            If former IsNot Nothing Then
+                g.Name = former.Name
+                former.Tags.CopyTo(g.Tags)
+            End If
+            Return g
+        End Function
+        Public ReadOnly Property Tags As Tags
+            Get
+                Return First().Tags
+            End Get
+        End Property
         Public Sub [Select](Optional ByVal Replace As MsoTriState = MsoTriState.msoTrue)
             For Each s As Shape In List
                 s.Select(Replace)
@@ -725,6 +754,38 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property CropTop As Single
         Public Property CropBottom As Single
         Public Property TransparentBackground As MsoTriState = MsoTriState.msoFalse
+        Public Property TransparencyColor As Integer
+        Public ReadOnly Property Crop As New Crop
+    End Class
+
+    Public Class Crop
+        Public Property PictureWidth As Single
+        Public Property PictureHeight As Single
+        Public Property PictureOffsetX As Single
+        Public Property PictureOffsetY As Single
+        Public Property ShapeWidth As Single
+        Public Property ShapeHeight As Single
+        Public Property ShapeLeft As Single
+        Public Property ShapeTop As Single
+    End Class
+
+    Public Class Adjustments
+        Private ReadOnly _values As New Dictionary(Of Integer, Single)
+        Public ReadOnly Property Count As Integer
+            Get
+                Return 8
+            End Get
+        End Property
+        Default Public Property Item(ByVal Index As Integer) As Single
+            Get
+                Dim v As Single
+                If _values.TryGetValue(Index, v) Then Return v
+                Return 0.25
+            End Get
+            Set(ByVal value As Single)
+                _values(Index) = value
+            End Set
+        End Property
     End Class
 
     Public Class OLEFormat
@@ -1087,6 +1148,17 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property AnimateBackground As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property SoundEffect As New SoundEffect
         Public ReadOnly Property DimColor As New ColorFormat
+        Public Property AnimateTextInReverse As MsoTriState = MsoTriState.msoFalse
+        Public ReadOnly Property PlaySettings As New PlaySettings
+    End Class
+
+    Public Class PlaySettings
+        Public Property PlayOnEntry As MsoTriState = MsoTriState.msoFalse
+        Public Property StopAfterSlides As Integer
+        Public Property PauseAnimation As MsoTriState = MsoTriState.msoFalse
+        Public Property HideWhileNotPlaying As MsoTriState = MsoTriState.msoFalse
+        Public Property LoopUntilStopped As MsoTriState = MsoTriState.msoFalse
+        Public Property RewindMovie As MsoTriState = MsoTriState.msoFalse
     End Class
 
     Public Class SlideShowTransition
@@ -1147,6 +1219,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property [Exit] As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Timing As New Timing
         Public ReadOnly Property EffectInformation As New EffectInformation
+        ''' <summary>The name the animation pane shows: the shape's text, or its name when it has none.</summary>
+        Public ReadOnly Property DisplayName As String
+            Get
+                If Shape Is Nothing Then Return ""
+                If Shape.HasFrame AndAlso Shape.Store.Chars.Count > 0 Then Return Shape.Store.Text.Split(ChrW(13))(0)
+                Return Shape.Name
+            End Get
+        End Property
         Public ReadOnly Property Index As Integer
             Get
                 Return _seq.List.IndexOf(Me) + 1

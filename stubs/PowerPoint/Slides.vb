@@ -374,11 +374,23 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class Slide
+        Inherits _Slide
+        Friend Sub New(ByVal pres As Presentation, ByVal layout As CustomLayout, Optional ByVal isNotes As Boolean = False)
+            MyBase.New(pres, layout, isNotes)
+        End Sub
+    End Class
+
+    Public Class _Slide
         Inherits SlideBase
         Friend LayoutValue As PpSlideLayout = PpSlideLayout.ppLayoutCustom
         Private _layout As CustomLayout
-        Friend Sub New(ByVal pres As Presentation, ByVal layout As CustomLayout)
+        Friend Sub New(ByVal pres As Presentation, ByVal layout As CustomLayout, ByVal isNotes As Boolean)
             MyBase.New(pres)
+            If isNotes Then
+                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 90, 54, 540, 405)
+                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 72, 484, 576, 324)
+                Return
+            End If
             _layout = layout
             SlideID = pres.Slides.NewId()
             Name = "Diapositive" & SlideID
@@ -388,13 +400,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Next
             End If
             NotesPage = New SlideRange()
-            NotesPage.List.Add(New Slide(pres))
-        End Sub
-        ' A notes page.
-        Private Sub New(ByVal pres As Presentation)
-            MyBase.New(pres)
-            Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 90, 54, 540, 405)
-            Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 72, 484, 576, 324)
+            NotesPage.List.Add(New Slide(pres, Nothing, True))
         End Sub
 
         Public ReadOnly Property SlideID As Integer
@@ -406,7 +412,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property SlideIndex As Integer
             Get
-                Return Pres.Slides.List.IndexOf(Me) + 1
+                Return Pres.Slides.List.IndexOf(DirectCast(Me, Slide)) + 1
             End Get
         End Property
         Public ReadOnly Property SlideNumber As Integer
@@ -418,6 +424,12 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Get
                 Return Pres.SectionProperties.SectionOf(SlideIndex)
             End Get
+        End Property
+
+        Friend WriteOnly Property CustomLayoutSet As CustomLayout
+            Set(ByVal value As CustomLayout)
+                _layout = value
+            End Set
         End Property
 
         Public Property CustomLayout As CustomLayout
@@ -461,7 +473,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Property
 
         Public Sub Delete()
-            Pres.Slides.Remove(Me)
+            Pres.Slides.Remove(DirectCast(Me, Slide))
         End Sub
 
         Public Function Duplicate() As SlideRange
@@ -474,8 +486,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Function
 
         Public Sub MoveTo(ByVal toPos As Integer)
-            Pres.Slides.List.Remove(Me)
-            Pres.Slides.List.Insert(toPos - 1, Me)
+            Pres.Slides.List.Remove(DirectCast(Me, Slide))
+            Pres.Slides.List.Insert(toPos - 1, DirectCast(Me, Slide))
             Pres.Changed()
         End Sub
 
@@ -489,7 +501,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 layout = target.SlideMaster.CustomLayouts(Math.Max(1, Math.Min(idx, target.SlideMaster.CustomLayouts.Count)))
             End If
             Dim s As New Slide(target, Nothing)
-            s._layout = layout
+            s.CustomLayoutSet = layout
             s.Name = Name
             s.LayoutValue = LayoutValue
             For Each sh As Shape In Shapes.List
@@ -654,6 +666,12 @@ Namespace Microsoft.Office.Interop.PowerPoint
             _window = window
         End Sub
         Public Property Zoom As Integer = 100
+        Public Property ZoomToFit As MsoTriState = MsoTriState.msoTrue
+        Public ReadOnly Property PrintOptions As PrintOptions
+            Get
+                Return _window.Presentation.PrintOptions
+            End Get
+        End Property
         Public Property DisplaySlideMiniature As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Type As PpViewType
             Get

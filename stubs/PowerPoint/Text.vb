@@ -14,6 +14,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Shadow As Boolean
         Public Color As Integer = 0
         Public Kerning As Single
+        Public Emboss As Boolean
+        Public UnderlineStyle As MsoTextUnderlineType = MsoTextUnderlineType.msoNoUnderline
+        Public ShadowStyle As MsoShadowStyle = MsoShadowStyle.msoShadowStyleMixed
+        Public ShadowOffsetX As Single
+        Public ShadowOffsetY As Single
         Public Function Clone() As FontData
             Return DirectCast(MemberwiseClone(), FontData)
         End Function
@@ -49,6 +54,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Fonts As New List(Of FontData)
         Public ReadOnly Paras As New List(Of ParaData) From {New ParaData}
         Public DefaultFont As New FontData
+        Public ReadOnly TextThreeD As New ThreeDFormat
 
         Public ReadOnly Property Text As String
             Get
@@ -256,6 +262,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Friend ReadOnly Store As TextStore
         Friend ReadOnly Start0 As Integer
         Friend ReadOnly Len As Integer
+        ' How many paragraphs, words or lines the range was made of (1 for a plain range).
+        Friend PartCount As Integer = 1
 
         Friend Sub New(ByVal store As TextStore, ByVal start As Integer, ByVal length As Integer)
             Me.Store = store
@@ -286,7 +294,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
         Public ReadOnly Property Count As Integer
             Get
-                Return 1
+                Return PartCount
             End Get
         End Property
 
@@ -348,12 +356,13 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
         Private Function Pick(ByVal parts_ As List(Of Integer()), ByVal Start As Integer, ByVal Length As Integer) As TextRange
             If Start < 0 Then
-                If parts_.Count = 0 Then Return New TextRange(Store, Start0, Len)
-                Return New TextRange(Store, parts_(0)(0), parts_(parts_.Count - 1)(0) + parts_(parts_.Count - 1)(1) - parts_(0)(0))
+                If parts_.Count = 0 Then Return New TextRange(Store, Start0, Len) With {.PartCount = 0}
+                Return New TextRange(Store, parts_(0)(0), parts_(parts_.Count - 1)(0) + parts_(parts_.Count - 1)(1) - parts_(0)(0)) With {.PartCount = parts_.Count}
             End If
-            If Start > parts_.Count OrElse Start < 1 Then Return New TextRange(Store, Start0 + Len, 0)
+            If Start > parts_.Count OrElse Start < 1 Then Return New TextRange(Store, Start0 + Len, 0) With {.PartCount = 0}
+            If Length < 0 Then Length = 1
             Dim lastIdx As Integer = Math.Min(parts_.Count, Start + Length - 1)
-            Return New TextRange(Store, parts_(Start - 1)(0), parts_(lastIdx - 1)(0) + parts_(lastIdx - 1)(1) - parts_(Start - 1)(0))
+            Return New TextRange(Store, parts_(Start - 1)(0), parts_(lastIdx - 1)(0) + parts_(lastIdx - 1)(1) - parts_(Start - 1)(0)) With {.PartCount = lastIdx - Start + 1}
         End Function
 
         Public Function Paragraphs(Optional ByVal Start As Integer = -1, Optional ByVal Length As Integer = 1) As TextRange
@@ -515,6 +524,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
             End Get
             Set(ByVal value As MsoTriState)
                 Apply(Sub(f) f.Shadow = value <> MsoTriState.msoFalse)
+            End Set
+        End Property
+        Public Property Emboss As MsoTriState
+            Get
+                Return Tri(Function(f) f.Emboss)
+            End Get
+            Set(ByVal value As MsoTriState)
+                Apply(Sub(f) f.Emboss = value <> MsoTriState.msoFalse)
             End Set
         End Property
         Public ReadOnly Property Color As ColorFormat
@@ -704,6 +721,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Return If(Store.Chars.Count > 0, MsoTriState.msoTrue, MsoTriState.msoFalse)
             End Get
         End Property
+        Public ReadOnly Property ThreeD As ThreeDFormat
+            Get
+                Return Store.TextThreeD
+            End Get
+        End Property
     End Class
 
     Friend Class PptTextRange2
@@ -755,11 +777,39 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Property
         Public Overrides ReadOnly Property Font As Font2
             Get
-                Dim f As Font = _range.Font
-                Return New Font2(Function() f.Name, Sub(v) f.Name = v, Function() f.Size, Sub(v) f.Size = v,
-                                 Function() f.Bold, Sub(v) f.Bold = v, Function() f.Italic, Sub(v) f.Italic = v)
+                Dim r As TextRange = _range
+                Dim f As Font = r.Font
+                Dim first As Func(Of FontData) = Function() r.Store.FontAt(r.Start0)
+                Dim apply As Action(Of Action(Of FontData)) = Sub(a)
+                                                                 If r.Store.Chars.Count = 0 Then a(r.Store.DefaultFont)
+                                                                 For i As Integer = r.Start0 To r.Start0 + r.Len - 1
+                                                                     a(r.Store.Fonts(i))
+                                                                 Next
+                                                             End Sub
+                Return New Font2(New StandInValue(Of String)(Function() f.Name, Sub(v) f.Name = v),
+                                 New StandInValue(Of Single)(Function() f.Size, Sub(v) f.Size = v),
+                                 New StandInValue(Of MsoTriState)(Function() f.Bold, Sub(v) f.Bold = v),
+                                 New StandInValue(Of MsoTriState)(Function() f.Italic, Sub(v) f.Italic = v),
+                                 New StandInValue(Of Single)(Function() first().Kerning, Sub(v) apply(Sub(d) d.Kerning = v)),
+                                 New StandInValue(Of MsoTextUnderlineType)(Function() first().UnderlineStyle, Sub(v) apply(Sub(d)
+                                                                                                                             d.UnderlineStyle = v
+                                                                                                                             d.Underline = v <> MsoTextUnderlineType.msoNoUnderline
+                                                                                                                         End Sub)),
+                                 New ShadowFormat2(New StandInValue(Of MsoTriState)(Function() f.Shadow, Sub(v) f.Shadow = v),
+                                                   New StandInValue(Of MsoShadowStyle)(Function() first().ShadowStyle, Sub(v) apply(Sub(d) d.ShadowStyle = v)),
+                                                   New StandInValue(Of Single)(Function() first().ShadowOffsetX, Sub(v) apply(Sub(d) d.ShadowOffsetX = v)),
+                                                   New StandInValue(Of Single)(Function() first().ShadowOffsetY, Sub(v) apply(Sub(d) d.ShadowOffsetY = v))),
+                                 New FillFormat2(New StandInValue(Of Integer)(Function() first().Color, Sub(v) apply(Sub(d) d.Color = v))))
             End Get
         End Property
+        Public Overrides ReadOnly Property Count As Integer
+            Get
+                Return _range.Count
+            End Get
+        End Property
+        Public Overrides Function Lines(Optional ByVal Start As Integer = -1, Optional ByVal Length As Integer = -1) As TextRange2
+            Return New PptTextRange2(_range.Lines(Start, If(Length < 0, 1, Length)))
+        End Function
     End Class
 
 End Namespace

@@ -59,6 +59,7 @@ Namespace Tools
             Public ShapeIndex As Integer
             Public ShapeFreeFormCount As Integer
             Public ShapeHorizontalScrollCount As Integer
+            Public AutoShapeType As Microsoft.Office.Core.MsoAutoShapeType
         End Structure
         ''' <summary>
         ''' Result of a master or layout check. ValidSlide counts items whose tag still matches
@@ -596,7 +597,7 @@ Namespace Tools
             End Try
         End Function
         '  CheckPresentationShape CONTROLE LA PRESENCE D'UNE SHAPE
-        Public Function CheckPresentationShape(ByVal oPresentation As Presentation, ByVal iNumSlide As Integer, ByVal sFrameName As String, ByVal bGroup As Boolean) As ShapeState
+        Public Function CheckPresentationShape(ByVal oPresentation As Presentation, ByVal iNumSlide As Integer, ByVal sFrameName As String, Optional ByVal bGroup As Boolean = False) As ShapeState
             ' Looks for the shape tagged sFrameName on slide iNumSlide. At each position the
             ' top-level shape is tested first; with bGroup, a group is then searched before moving
             ' on to the next position.
@@ -643,6 +644,7 @@ Namespace Tools
                     oShapeState.ShapeFound = True
                     ' For a match inside a group, this is the top-level index of the group.
                     oShapeState.ShapeIndex = i
+                    oShapeState.AutoShapeType = oPresentation.Slides(iNumSlide).Shapes(i).AutoShapeType
                 End If
                 TraceHelp.FinTrace(Me.GetType().ToString(), "CheckPresentationShape", "oReturn")
                 CheckPresentationShape = oShapeState

@@ -60,7 +60,7 @@ Namespace My.Component
             Try
                 ' Stores the resources in shared state for later calls. This is the only work
                 ' here, so the method returns Ok unless this assignment throws.
-                AuResources = resources
+                My.Component.Resources.AuResources = resources
                 Trace.TraceInformation("Retour : Ok")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Catch ex As WindowsApplicationException
@@ -87,7 +87,7 @@ Namespace My.Component
         Friend Shared Sub CommonTasks(ByVal processName As String, ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit.ResourceManager, ByVal paths As Paths)
             Dim meFromContentProvider As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
             Dim myApplicationState As ApplicationManager.EnuApplicationSate
-            Dim myCommon As New Common
+            Dim myCommon As New Tools.Common
             TraceHelp.DebutTrace("PreInit", "CommonTasks")
 
             Try

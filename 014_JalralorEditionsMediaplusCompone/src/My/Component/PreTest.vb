@@ -531,7 +531,7 @@ Namespace My.Component
                 ElseIf Not oReturn.LessShape Then
                     ' The text is read only when the tagged shape was found. ShapeIndex is used as
                     ' an index into the slide's top-level Shapes.
-                    oTextFrame = oPresentation.Slides(iSlide).Shapes(oReturn.ShapeIndex()).TextFrame
+                    oTextFrame = oPresentation.Slides(iSlide).Shapes(oReturn.ShapeIndex).TextFrame
                     ' With bTextVide True, a shape whose text is empty or only white space fails.
                     ' With the default False the text is not checked at all.
                     If (bTextVide = True AndAlso oTextFrame.TextRange.Text.ToString.Trim() = "") Then
@@ -747,7 +747,7 @@ Namespace My.Component
                     ' oTypeForm = 0 is the default and turns the shape type test off. Any other
                     ' value must equal the AutoShapeType of the shape at ShapeIndex. AndAlso keeps
                     ' the slide from being read when no type was requested.
-                    If oTypeForm <> CType(0, MsoAutoShapeType) AndAlso oPresentation.Slides(iSlide).Shapes(oReturn.ShapeIndex()).AutoShapeType <> oTypeForm Then
+                    If oTypeForm <> CType(0, MsoAutoShapeType) AndAlso oPresentation.Slides(iSlide).Shapes(oReturn.ShapeIndex).AutoShapeType <> oTypeForm Then
                         TraceHelp.FinTrace("PreTest", "IsFormDeleted", "ShowDialogAndStartAgain")
                         Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageContent)
                     Else
@@ -800,7 +800,7 @@ Namespace My.Component
                         oGraphResult = oCommon.GetSmartArtCount(oPresentation, -1)
                 End Select
                 'Vérifi si le Graph de travail est toujours présent
-                If oGraphResult.Count <> initialNumberObject Or Not oTag.CheckPresentationShape(oPresentation, iNumSlide, sFrameName, bGroup).ShapeFound() Then
+                If oGraphResult.Count <> initialNumberObject Or Not oTag.CheckPresentationShape(oPresentation, iNumSlide, sFrameName, bGroup).ShapeFound Then
                     'Le Graph de travail est absent ou son tag n'est plus valide ou le nombre de graph est différent
                     With oMessageContent
                         ' Reached when the object count differs from initialNumberObject, or when

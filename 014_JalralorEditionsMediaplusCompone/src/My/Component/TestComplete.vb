@@ -177,7 +177,7 @@ Friend NotInheritable Class TestComplete
     ''' <summary>
     ''' Ferme tous les fichiers ouverts par l'AU
     ''' </summary>
-    Friend Shared Sub CloseWorkingFile(ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByVal iNbFile As Integer)
+    Friend Shared Sub CloseWorkingFile(ByVal resources As Client.Plugin.Base.V1.ResourceManager, Optional ByVal iNbFile As Integer = 1)
         Dim prsFile As Presentation = Nothing
         Dim sName As String = ""
         Dim boolSignature As Boolean
@@ -399,7 +399,7 @@ Friend NotInheritable Class TestComplete
     ''' </summary>
     Friend Shared Function CloseAllFilesInJalralorFolders(ByVal sPathWorkingfile As String, ByVal sPathTemplateFile As String, ByVal resources As Client.Plugin.Base.V1.ResourceManager) As ReadyState
         Dim msg As New Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim tc As New Common
+        Dim tc As New Tools.Common
 
         TraceHelp.DebutTrace("TestComplete", "CloseAllFilesInJalralorFolders")
         Try

@@ -89,6 +89,23 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.
                 Return IO.Path.GetFullPath(IO.Path.Combine(Me.TemplatePath, oresource.GetStringValue("Themes_Folder")))
             End Get
         End Property
+        ''' <summary>
+        ''' Dossier temporaire du composant (sous le dossier temporaire de l'utilisateur, au nom du
+        ''' dossier d'exercice), vidé en pré-initialisation
+        ''' </summary>
+        Public ReadOnly Property TempPath(ByVal oresource As Client.Plugin.Base.V1.AssignedUnit.ResourceManager) As String
+            Get
+                Return IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetTempPath(), oresource.GetStringValue("JalralorExercise_Folder")))
+            End Get
+        End Property
+        ''' <summary>
+        ''' Dossier temporaire des fichiers source d'une unité assignée (dans TempPath)
+        ''' </summary>
+        Public ReadOnly Property SourceAssignedUnitTempPath(ByVal oresource As Client.Plugin.Base.V1.AssignedUnit.ResourceManager) As String
+            Get
+                Return IO.Path.GetFullPath(IO.Path.Combine(Me.TempPath(oresource), "Sources"))
+            End Get
+        End Property
 #End Region
 
 #Region "Méthodes"
