@@ -6,6 +6,10 @@ set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build Mediaplus.sln -nologo -v:q -clp:ErrorsOnly
+# Stand-ins (stubs/): the native user32/kernel32/oleacc for Mono (gcc), laid next to the assemblies
+# calling them; the registry keys an installed Office leaves behind, in Mono's registry.
+bash stubs/native/make.sh
+if [ -f stubs/setup/bin/Debug/OfficeStandInSetup.exe ]; then mono stubs/setup/bin/Debug/OfficeStandInSetup.exe >/dev/null; fi
 [ "${1:-}" = build ] && exit 0
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 # the test projects the solution holds, each by its AssemblyName
