@@ -5,6 +5,7 @@ Imports Microsoft.Vbe.Interop
 Imports Jalralor.Editions.Common.Win32
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
@@ -275,7 +276,7 @@ Friend Class AU7x4307
         Try
             ' Restoring and cleanup run only when the Outlook 12 ProgID is registered.
             ' Otherwise nothing is restored and the base TestComplete result is returned.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim rBuffer As ReadyState
 
                 rBuffer = My.Component.TestComplete.CommonTasks(Resources)

@@ -143,11 +143,11 @@ Friend Class AU7x4101
         Try
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
             ' The source and destination file names come from the resource keys
             ' File_SourceName_1 and File_DestinationName_1. The source is taken from
             ' Paths.SourceFilePath and the copy goes to the unit's folder given by
-            ' Paths.Item(Resources).
+            ' Paths.FullPersonalPath(Resources).
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
@@ -278,7 +278,7 @@ Friend Class AU7x4101
             ' GetTypeFromProgID returns Nothing when the Outlook.Application.12 ProgID is not
             ' registered. The whole clean-up, including the settings restore, is then skipped
             ' and only the base result is returned.
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
                 If Not TestComplete.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return TestComplete
@@ -466,7 +466,7 @@ Friend Class AU7x4102
         Try
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
 
             ' Shows the root of the default store, so the exercise starts outside Sent Items
             ' and the learner has to open it.
@@ -660,7 +660,7 @@ Friend Class AU7x4102
 
             ' As in AU7x4101, nothing is restored when this ProgID is not registered, and only
             ' the base result is returned.
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
                 ' Returning here also skips RestoreParamUser, so the settings saved in PreInit

@@ -151,7 +151,7 @@ Friend Class AU7x4103
             objFolderInfosOut = New Base.Component.FolderInfos
             objFolderInfosOut.SourceFolder = Paths.SourceFilePath
 
-            objFolderInfosOut.DestinationFolder = Paths.Item(Resources)
+            objFolderInfosOut.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' The Inbox is looked up through the MAPI namespace and displayed before the Init
             ' final tasks run.
@@ -342,7 +342,7 @@ Friend Class AU7x4103
 
         Try
             'S'il existe au moins une application Outlook
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 'recherche de la présence d'une assigned unit de fin de cours
                 Dim stReturn As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)

@@ -332,7 +332,7 @@ Friend Class AU7x4104
         Try
             ' When this ProgID is not registered, the whole block is skipped: user settings
             ' are not restored and the draft is neither closed nor deleted.
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 Dim RestOfReadyState As AssignedUnit.ReadyState
 
                 '-----------------------

@@ -169,7 +169,7 @@ Class AU7x4105
         Dim objMailItem As OutlookInterop.MAPIFolder = Nothing
         Dim oFso As Client.Plugin.Base.Component.FileInfos
         Dim oFoldersInfo As Client.Plugin.Base.Component.FolderInfos
-        Dim oStatistics As Client.Plugin.Base.Statistic.Manager
+        Dim oStatistics As Object
 
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".Init")
         Trace.Indent()
@@ -431,7 +431,7 @@ Class AU7x4105
             '* [DEB] Code at TestComplete stage
             '*************************************
             '0. Vérifier si réellement Outlook est ouvert ********************************************
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 '1. Vérifier les éléments communs du TestComplete *****************************************
                 '   Voir fonction Common

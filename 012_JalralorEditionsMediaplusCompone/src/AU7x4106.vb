@@ -9,6 +9,7 @@ Imports Interfaces = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.Component
 
@@ -157,7 +158,7 @@ Friend Class AU7x4106
 
 			oFolderInfos = New FolderInfos()
 			oFolderInfos.SourceFolder = Paths.SourceFilePath
-			oFolderInfos.DestinationFolder = Paths.EndUserFilePath(Resources)
+			oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 			pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder)
 
 			My.Component.Init.FinalTasks(Resources)
@@ -377,7 +378,7 @@ Friend Class AU7x4106
 		Try
 			' Settings are restored only when the "Outlook.Application.12" ProgID is
 			' registered. Otherwise only MyBase.TestComplete runs.
-			If Not (Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing) Then
+			If Not (Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing) Then
 
 				Dim oReadyState As ReadyState
 				oReadyState = My.Component.TestComplete.CommonTasks(Resources)

@@ -147,7 +147,7 @@ Friend Class AU7x4107
                ' envoie des éléments attendus pour le re-rangement par la Sub
                oFolderInfos = New Base.Component.FolderInfos
                oFolderInfos.SourceFolder = Paths.SourceFilePath
-               oFolderInfos.DestinationFolder = Paths.GetDestinationPath(Resources)
+               oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
                ' Répertoire actif dans l'explorateur est le répertoire parent
                pioCommon.displayFolder(CType(My.Component.ApplicationManager.Application.ActiveExplorer(), Microsoft.Office.Interop.Outlook._Explorer).CurrentFolder)
@@ -372,10 +372,8 @@ Friend Class AU7x4107
                If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
 
                ' 3eme étape
-               With My.Component.ApplicationManager
-                   ' Focus sur la fenêtre d'Outlook
-                   .Activate()
-               End With
+               ' Focus sur la fenêtre d'Outlook
+               My.Component.ApplicationManager.Activate()
 
                ' récupérer le mail si elle est ouverte
                oMailItem = CType(pioCommon.getObjectTaggedFromInspector("JALRALOR", Microsoft.Office.Interop.Outlook.OlItemType.olMailItem), Microsoft.Office.Interop.Outlook.MailItem)
@@ -543,7 +541,7 @@ Friend Class AU7x4107
            Try
 
                ' Ceci permet de s'assurer que l'application est présente sur le poste
-               If Not (System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing) Then
+               If Not (Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing) Then
 				Dim oReadyState As Base.AssignedUnit.ReadyState
 
                    ' 1ere étape

@@ -15,7 +15,7 @@ Friend Class AU7x4108
     ''' </summary>
     Private pioUserParameters As UserParameters = New UserParameters
     Private pioJalralorManager As JalralorFolderManager = New JalralorFolderManager
-    Private pioCommon As Common = New Common
+    Private pioCommon As Tools.Common = New Tools.Common
     Private hwndTopMost As IntPtr ' Pour mettre en surimpression la fenetre word
     Private pioDialogBox As DialogBox = New DialogBox
 
@@ -348,7 +348,7 @@ Friend Class AU7x4108
             ' Everything below runs only when the ProgID "Outlook.Application.12" is
             ' registered; otherwise no settings are restored and no file is closed, yet
             ' MyBase.TestComplete is still returned.
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
                 If TestComplete.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function

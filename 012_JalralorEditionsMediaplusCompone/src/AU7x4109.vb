@@ -107,7 +107,7 @@ Friend Class AU7x4109
         Try
             oFoldersInfos = New Client.Plugin.Base.Component.FolderInfos
             oFoldersInfos.SourceFolder = Paths.SourceFilePath
-            oFoldersInfos.DestinationFolder = Paths.DestinationFilePath(Me.Resources)
+            oFoldersInfos.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
             oFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oFileInfos)
             ' The copy runs before the folder is created, so a failed copy leaves no folder or
@@ -316,7 +316,7 @@ Friend Class AU7x4109
             ' The restore and final tasks run only when this ProgID is registered. Otherwise
             ' the phase goes straight to the base call with the saved settings left as they
             ' are.
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                 oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then

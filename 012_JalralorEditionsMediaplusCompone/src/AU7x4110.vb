@@ -150,7 +150,7 @@ Friend Class AU7x4110
             pioFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             pioFolderInfos.SourceFolder = Paths.SourceFilePath
             ' The destination depends on Resources, so Resources must be set before Init runs.
-            pioFolderInfos.DestinationFolder = Paths.DestinationPath(Me.Resources)
+            pioFolderInfos.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
 
             ' Only one file pair is copied, taken from the File_SourceName_1 and
             ' File_DestinationName_1 resources.
@@ -415,7 +415,7 @@ Friend Class AU7x4110
             ' Cleanup runs only when the ProgID "Outlook.Application.12" is registered.
             ' Type.GetTypeFromProgID returns Nothing otherwise, and the method goes straight
             ' to MyBase.TestComplete.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim red As ReadyState
 
                 red = My.Component.TestComplete.CommonTasks(Me.Resources)

@@ -51,7 +51,7 @@ Friend Class AU7x4111
     ''' Init creates the folder through this instance and PreTest looks it up again through it.
     ''' </summary>
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
     Private dDateInit As Date
 
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
@@ -305,7 +305,7 @@ Friend Class AU7x4111
 
             ' Cleanup runs only when this version-specific ProgID is registered. Otherwise nothing
             ' is restored and the base result is returned.
-            oType = Type.GetTypeFromProgID("Outlook.Application.12")
+            oType = Tools.ProgIdType.Get("Outlook.Application.12")
             If oType IsNot Nothing Then
 
 

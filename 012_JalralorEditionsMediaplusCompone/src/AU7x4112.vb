@@ -138,7 +138,7 @@ Friend Class AU7x4112
         Try
             loFolderInfos = New Client.Plugin.Base.Component.FolderInfos
             loFolderInfos.SourceFolder = Paths.SourceFilePath
-            loFolderInfos.DestinationFolder = Paths.DestinationParentFolder(Resources)
+            loFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             loFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             loFolderInfos.FileInfosList.Add(loFileInfos)
@@ -361,7 +361,7 @@ Friend Class AU7x4112
         Try
             ' GetTypeFromProgID returns Nothing when this ProgID is not registered. In that
             ' case all the cleanup below is skipped, and only the base TestComplete runs.
-            Dim loType As Type = Type.GetTypeFromProgID("Outlook.Application.12")
+            Dim loType As Type = Tools.ProgIdType.Get("Outlook.Application.12")
 
             If Not loType Is Nothing Then
 

@@ -423,7 +423,7 @@ Friend Class AU7x4113
             Dim hwnd As IntPtr
 
             ' Ferme toutes les fenêtres restantes
-            If Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing = False Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing = False Then
                 ' The names are separated by ";". Each name is looked up and closed on its
                 ' own.
                 Dim DialogBoxes() As String = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_dialogboxnames").Split(";"c)

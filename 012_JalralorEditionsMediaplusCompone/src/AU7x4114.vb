@@ -4,6 +4,7 @@ Option Explicit On
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
@@ -358,7 +359,7 @@ Friend Class AU7x4114
 
 		Try
 			'TestComplete uniquement si Office 2007 ou suppï¿½ï¿½rieur
-			If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+			If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 				'Vï¿½ï¿½rifications communes ï¿½a tous les composants Outlook 2007
 				Dim rsResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 				If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then

@@ -12,7 +12,7 @@ Imports MSOffice = Microsoft.Office.Core
 
 
 Friend Class AU7x4115
-    Inherits AssignedUnit.Manager
+    Inherits V1.AssignedUnit.Manager
 
     'Déclaration Object
     Private pioUserParameters As New Tools.UserParameters
@@ -376,7 +376,7 @@ Friend Class AU7x4115
         ' returned.
         Try
             'Vérifier si outlook est bien installé
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim ireadyState As AssignedUnit.ReadyState
                 ireadyState = mp.TestComplete.CommonTasks(Resources)
                 If ireadyState.ReadyState <> EnuReadyState.Ok Then

@@ -61,7 +61,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
     Private pioUserParameters As UserParameters
 
     Private pioJalralorManager As JalralorFolderManager
-    Private pioCommon As Common
+    Private pioCommon As Tools.Common
 
 #End Region
 
@@ -74,7 +74,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
         'Déclarations des variables
         pioUserParameters = New UserParameters()
         pioJalralorManager = New JalralorFolderManager()
-        pioCommon = New Common()
+        pioCommon = New Tools.Common()
 
     End Sub
 
@@ -355,7 +355,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             ' Runs only when the Outlook 2007 ProgID is registered on this machine. Otherwise
             ' restoring settings and deleting the signature are both skipped, but the base
             ' TestComplete still runs.
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 Dim r As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then

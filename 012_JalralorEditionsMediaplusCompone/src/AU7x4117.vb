@@ -376,7 +376,7 @@ Friend Class AU7x4117
 
             'Verifique que Outlook est une dependance de l'exercice
             'Verifie que la version 2007 d'outlook est installée
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 'Traitements Communs
                 state = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If state.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return state

@@ -330,7 +330,7 @@ Friend Class AU7x4118
 
             ' Cleanup runs only when this versioned Outlook ProgID is registered. Otherwise the
             ' search stays, the user settings are not restored, and only MyBase.TestComplete runs.
-            If Not (System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing) Then
+            If Not (Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing) Then
 
                 Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If (objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then

@@ -261,7 +261,7 @@ Friend Class AU7x4120
         Trace.Indent()
         Try
             'Si le script est exécuté depuis l'automatisation le test ne doit pas être effectué cars les fonctions de suppression de contact ne sont pas programmées dans Outlook via automatisation.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function

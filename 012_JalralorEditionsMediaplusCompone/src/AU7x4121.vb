@@ -7,6 +7,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
@@ -442,7 +443,7 @@ Friend Class AU7x4121
         ' TestComplete runs.
         Try
             'ETAPE 0 -  VERIFIE QUE L'OUTLOOK 2007 EST CELLUI UTILISE
-            If (System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing) Then
+            If (Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing) Then
 
                 'ETAPE 1 - EXECUTE UN CERTAIN NOMBRE DE FONCTIONS COMMUNES 
                 Dim nResult As ReadyState

@@ -8,6 +8,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.My
@@ -428,7 +429,7 @@ Class AU7x4122
             '-----------------------------------------------------------------------------
             ' Prise en compte de la version de Microsoft Office Outlook
             '-----------------------------------------------------------------------------
-            If Not System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 '-----------------------------------------------------------------------------
                 ' Petites vérifications Eniformatique

@@ -318,7 +318,7 @@ Friend Class AU7x4123
 
         Try
             'If the application is launch on Outlook 2007
-            If Not (Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing) Then
+            If Not (Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing) Then
                 Dim eResultState As Client.Plugin.Base.AssignedUnit.ReadyState
 
                 eResultState = My.Component.TestComplete.CommonTasks(Me.Resources)

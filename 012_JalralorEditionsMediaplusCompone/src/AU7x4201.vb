@@ -251,7 +251,7 @@ Friend Class AU7x4201
             ' When Outlook 12 is not registered, the Try is left at once and the user settings
             ' are not restored. The Finally block still runs, and MyBase.TestComplete is still
             ' returned.
-            If Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then Exit Try
+            If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then Exit Try
 
             'Vérification d'erreur dans Outlook, retour en cas d'erreur
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)

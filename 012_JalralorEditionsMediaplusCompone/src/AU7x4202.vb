@@ -110,7 +110,7 @@ Friend Class AU7x4202
         Try
             ' Définition des dossiers utilisés
             oFolderInfos.SourceFolder = Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Paths.Item(Resources)
+            oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' Affiche le dossier du calendrier
             pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder)
@@ -246,7 +246,7 @@ Friend Class AU7x4202
             ' All cleanup, including restoring the user's settings, runs only when the ProgID
             ' "Outlook.Application.12" is registered. Otherwise the step falls straight
             ' through to the base TestComplete.
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 Dim oInitCompleteReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
                 ' Lancement des tâches communes 

@@ -253,7 +253,7 @@ Friend Class AU7x4203
                ' Cleanup runs only when the "Outlook.Application.12" ProgID is registered;
                ' otherwise settings are not restored, the appointment is not deleted, and the
                ' base result is still returned.
-               If Not System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+               If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                    'Taches Communes à toutes les applications
                    Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                    'Taches Communes à toutes les applications

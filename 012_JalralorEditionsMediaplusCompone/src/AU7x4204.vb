@@ -303,7 +303,7 @@ Friend Class AU7x4204
         Trace.Indent()
         Try
             'Test si Outlook Office 2007 est existant
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 'Code execute uniquement lorsque Office 2007 est détecté sur le poste 
                 Dim result As AssignedUnit.ReadyState
                 result = My.Component.TestComplete.CommonTasks(Resources)

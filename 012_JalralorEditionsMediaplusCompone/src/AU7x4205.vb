@@ -1,5 +1,6 @@
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.AssignedUnits.Tools.JalralorFolderManager
@@ -149,7 +150,7 @@ Friend Class AU7x4205
         Try
             lioFilesInfos = New FolderInfos
             lioFilesInfos.SourceFolder = Me.Paths.SourceFilePath
-            lioFilesInfos.DestinationFolder = Me.Paths.Item(MyBase.Resources)
+            lioFilesInfos.DestinationFolder = Me.Paths.FullPersonalPath(MyBase.Resources)
 
             pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder)
 
@@ -370,7 +371,7 @@ Friend Class AU7x4205
         Try
 
             ' Execution uniquement sour Outlook 2007.
-            If Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then Return MyBase.TestComplete
+            If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then Return MyBase.TestComplete
 
             Dim lioState As ReadyState
             lioState = My.Component.TestComplete.CommonTasks(Resources)

@@ -2,6 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Common.Tools
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Microsoft.Office.Interop
@@ -367,7 +368,7 @@ Class AU7x4206
         Try
 
             'On upgrade seulement si Outlook 2007 est present sur le poste
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 'Etape 1 : verifie si l'utilisateur n'a pas quitte l'explorer
                 Dim oState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' An early return here happens before RestoreParamUser, so the saved settings

@@ -303,7 +303,7 @@ Friend Class AU7x4207
         Try
             ' Cleanup only runs when the ProgID "Outlook.Application.12" is registered. Otherwise
             ' user settings are not restored and the base result is returned.
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 Dim pioReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
 

@@ -124,7 +124,7 @@ Friend Class AU7x4208
     ''' Init
     ''' </summary>
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim result As New Plugin.Base.AssignedUnit.ReadyState
+        Dim result As Plugin.Base.AssignedUnit.ReadyState
         Dim oOlOutlook As MAPIFolder = Nothing
         Dim oFolderInfos As New Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
         Trace.WriteLine("DEBUT function " & Me.GetType().ToString() & ".Init")
@@ -132,7 +132,7 @@ Friend Class AU7x4208
         Try
             'Check the source folder and the destination folder
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
+            oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             'Display the explorer
             pioCommon.displayFolder(CType(My.Component.ApplicationManager.Application.ActiveExplorer, Explorer).CurrentFolder)
@@ -309,7 +309,7 @@ Friend Class AU7x4208
         Try
 
             ' Cible Outlook 2007
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 'call the class commontasks.
                 result = My.Component.TestComplete.CommonTasks(Me.Resources)

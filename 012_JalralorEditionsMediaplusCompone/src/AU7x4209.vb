@@ -428,7 +428,7 @@ Friend Class AU7x4209
 
             ' Cleanup runs only when the Outlook 2007 ProgID is registered. Otherwise settings are
             ' not restored and the task stays, but the base TestComplete still runs.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 objReady = My.Component.TestComplete.CommonTasks(Resources)
                 If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                     Return objReady

@@ -110,7 +110,7 @@ Friend Class AU7x4210
         Try
 
             'On vérifie que Outlook est installé
-            PreInit = Office.V2007.Outlook.My.Component.PreInit.IsValidApplication(Me.Resources)
+            PreInit = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             ' The early exits return the not-ready state from the failing check. The Finally block
             ' still runs, and the base PreInit is not called.
@@ -123,7 +123,7 @@ Friend Class AU7x4210
             'Détection si une boite de dialogue ouverte !
             'Le testeur n'est pas arreté donc n'est pas visible dans la liste du testeur
             'Pour continuer à tester,il faut à l'utilisateur fermer la boite de dialogue
-            PreInit = Office.V2007.Outlook.My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
+            PreInit = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
             ' An open dialog box stops set-up here until the user closes it.
             If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
@@ -135,10 +135,10 @@ Friend Class AU7x4210
             'On affecte les réponses aux variables internes aux intrinsèques
 
             'Gestion des boites de dialogue
-            Office.V2007.Outlook.My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
+            My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             'Vérification des tâches communes
-            PreInit = Office.V2007.Outlook.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
+            PreInit = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
             ' Only when the common tasks also report Ready are the user settings saved and the
             ' tasks folder shown.
@@ -147,13 +147,13 @@ Friend Class AU7x4210
             End If
 
             'Sauvegarde des paramètres utilisateurs à modifier par rapport à l'énoncé ('RestoreParamUser' dans TestComplete)
-            Office.V2007.Outlook.My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
+            My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
 
             'Affichage du dossier Tâches
             pioCommon.displayExplorer(MSOutlook.OlDefaultFolders.olFolderTasks, MSOutlook.OlWindowState.olMaximized)
 
             'Traitements post condition du pre-initialise
-            Office.V2007.Outlook.My.Component.PreInit.FinalTasks(Me.Resources)
+            My.Component.PreInit.FinalTasks(Me.Resources)
 
         Catch ex As Common.Exceptions.WindowsApplicationException
             ' An exception that is already wrapped is rethrown unchanged, so its error number is
@@ -201,11 +201,11 @@ Friend Class AU7x4210
             oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
 
             'Affiche le dossier courant
-            pioCommon.displayFolder(Office.V2007.Outlook.My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder)
+            pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder)
 
             'Traitement post condition de l'initialise
             'Message CBT global si aucun message Error ou Fatal
-            Office.V2007.Outlook.My.Component.Init.FinalTasks(Me.Resources)
+            My.Component.Init.FinalTasks(Me.Resources)
 
         Catch whae As Common.Exceptions.WindowsApplicationException
             Throw
@@ -247,7 +247,7 @@ Friend Class AU7x4210
             'Les valeurs des ces objets doivent être comparées à celles des objets modifiés lors du TestComplete
             'La liste de différences est générée par la fonction Test
 
-            oTask = Office.V2007.Outlook.My.Component.ApplicationManager.Application.CreateItem(MSOutlook.OlItemType.olTaskItem)
+            oTask = My.Component.ApplicationManager.Application.CreateItem(MSOutlook.OlItemType.olTaskItem)
             ' The task is saved once empty and again after its fields are set. The second Save is
             ' what stores the subject, dates, importance and tag.
             oTask.Save()
@@ -267,7 +267,7 @@ Friend Class AU7x4210
 
             'il faut recupérer la liste des clés (NoteItem) qui sont ouvertes et qui ne sont pas 
             'affecté à la proprieté UserProperty["JALRALOR"]
-            For Each oOEItemBase In Office.V2007.Outlook.My.Component.ApplicationManager.Application.Inspectors
+            For Each oOEItemBase In My.Component.ApplicationManager.Application.Inspectors
                 ' Notes already open at set-up are tagged with JALRALOR so that getListOfNewNote
                 ' leaves them out. The tag is added to ItemProperties and is not saved here.
                 If TypeOf oOEItemBase.CurrentItem Is MSOutlook.NoteItem Then
@@ -310,19 +310,19 @@ Friend Class AU7x4210
         Try
 
             'Traitements post condition du pretest
-            PreTest = Office.V2007.Outlook.My.Component.PreTest.CommonTasks(Me.Resources)
+            PreTest = My.Component.PreTest.CommonTasks(Me.Resources)
             ' The explorer check runs only after the common tasks report Ready.
             If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 Exit Function
             End If
 
-            PreTest = Office.V2007.Outlook.My.Component.PreTest.hasExplorer(Me.Resources)
+            PreTest = My.Component.PreTest.hasExplorer(Me.Resources)
             If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 Exit Function
             End If
 
             'Fenetre de Office 
-            Office.V2007.Outlook.My.Component.ApplicationManager.Activate()
+            My.Component.ApplicationManager.Activate()
 
         Catch whae As Common.Exceptions.WindowsApplicationException
             Throw
@@ -361,7 +361,7 @@ Friend Class AU7x4210
         Try
 
             'On vérifie que l'utilisateur a afficher l'explorer Notes dans la fenêtres Explorer de la tâche
-            If Office.V2007.Outlook.My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.FolderPath.ToLower <> Office.V2007.Outlook.My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes).FolderPath.ToLower Then
+            If My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.FolderPath.ToLower <> My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes).FolderPath.ToLower Then
 
 
                 ' Folder paths are compared in lower case, so a difference in case alone does not
@@ -440,22 +440,22 @@ Friend Class AU7x4210
             'Traitements post condition du testcomplete
             'Restoration des paramètres mutualisés de GS pour les autres travaux didactiques
 
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 ' Everything in this block runs only when the Outlook.Application.12 ProgID
                 ' resolves. Otherwise nothing is restored or deleted, and only the base
                 ' TestComplete runs.
-                ereadyState = Office.V2007.Outlook.My.Component.TestComplete.CommonTasks(Me.Resources)
+                ereadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
                 If ereadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                     Return ereadyState
                 End If
 
                 'Rétablissement des paramètres utilisateur
-                Office.V2007.Outlook.My.Component.TestComplete.RestoreParamUser(pioUserParameters)
+                My.Component.TestComplete.RestoreParamUser(pioUserParameters)
 
                 ' If the learner deleted the tagged task, nothing is found and this step is
                 ' skipped.
-                oTask = pioJalralorManager.getObjectTaggedFromFolder("JALRALOR", Office.V2007.Outlook.My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderTasks))
+                oTask = pioJalralorManager.getObjectTaggedFromFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderTasks))
                 If Not oTask Is Nothing Then
                     If Not oTask.GetInspector Is Nothing Then
                         ' The edit window is closed without saving before the task is deleted.
@@ -464,7 +464,7 @@ Friend Class AU7x4210
                     pioJalralorManager.deleteJalralorItem(oTask, Me.Resources)
                 End If
 
-                oFolder = Office.V2007.Outlook.My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes)
+                oFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes)
 
                 ' The count is taken once and the loop walks it from the last item down to 1.
                 ' Deleting an item therefore does not shift the 1-based indexes still to be
@@ -495,7 +495,7 @@ Friend Class AU7x4210
 
 
                 'fermeture des fenetres editions des noteItem
-                For Each oOeItem In Office.V2007.Outlook.My.Component.ApplicationManager.Application.Inspectors
+                For Each oOeItem In My.Component.ApplicationManager.Application.Inspectors
                     ' This second pass closes edit windows of new notes that the folder pass did
                     ' not reach, discarding their content.
                     If TypeOf oOeItem.CurrentItem Is MSOutlook.NoteItem Then
@@ -507,7 +507,7 @@ Friend Class AU7x4210
                     End If
                 Next
 
-                Office.V2007.Outlook.My.Component.TestComplete.FinalTasks(Me.Resources)
+                My.Component.TestComplete.FinalTasks(Me.Resources)
 
             End If
 
@@ -550,7 +550,7 @@ Friend Class AU7x4210
         Trace.Indent()
 
         Try
-            For Each oInspector In Office.V2007.Outlook.My.Component.ApplicationManager.Application.Inspectors
+            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
                 If TypeOf oInspector.CurrentItem Is MSOutlook.NoteItem Then
                     If pioCommon.isInspectorOpened(oInspector) Then
                         oNoteItem = CType(oInspector.CurrentItem, MSOutlook.NoteItem)
@@ -565,7 +565,7 @@ Friend Class AU7x4210
                 End If
             Next oInspector
 
-            oFolder = Office.V2007.Outlook.My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes)
+            oFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MSOutlook.OlDefaultFolders.olFolderNotes)
 
             ' Every folder item is treated as a NoteItem here. Any other item type raises an error
             ' that is wrapped with the getListOfNewNote error number.

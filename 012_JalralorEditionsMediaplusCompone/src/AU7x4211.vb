@@ -260,7 +260,7 @@ Friend Class AU7x4211
             ' Cleanup runs only when the Outlook.Application.12 ProgID resolves. Otherwise
             ' settings are not restored, no notes are deleted, and the base TestComplete still
             ' runs.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 poReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 If poReadyState.ReadyState <> EnuReadyState.Ready Then
                     Return poReadyState

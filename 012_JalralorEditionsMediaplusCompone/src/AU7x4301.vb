@@ -2,6 +2,7 @@ Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
@@ -273,7 +274,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             ' Restore and cleanup run only when this ProgID is registered. Otherwise the saved
             ' user settings are not restored and no folder is deleted, but MyBase.TestComplete
             ' still runs.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 Dim oRS As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then

@@ -4,6 +4,7 @@ Option Infer Off
 
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit
@@ -254,7 +255,7 @@ Friend Class AU7x4302
         Try
             ' Settings are restored and folders cleaned up only when this ProgID resolves.
             ' Otherwise nothing is done and the base result is returned.
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim oReady As ReadyState
                 oReady = My.Component.TestComplete.CommonTasks(Resources)
                 If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady

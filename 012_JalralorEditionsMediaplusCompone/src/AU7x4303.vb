@@ -295,7 +295,7 @@ Friend Class AU7x4303
         Trace.Indent()
         Try
             ' Vérifie la présence d'Outlook 2007
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 ' On effectue les taches communes aux tests. 
                 Dim loState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' A non-Ready state returns before any setting is restored or any item is

@@ -433,7 +433,7 @@ Friend Class AU7x4304
 
             ' When this ProgID is not registered, the whole block is skipped, so user settings
             ' are not restored and added categories are not removed.
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
             Else
 

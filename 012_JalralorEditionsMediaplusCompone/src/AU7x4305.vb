@@ -568,7 +568,7 @@ Friend Class AU7x4305
         Try
 
             ' Si office 2007 pas installé n'exécute pas le code
-            If Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 Dim objReadyState As ReadyState
 

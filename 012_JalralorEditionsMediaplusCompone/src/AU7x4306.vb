@@ -365,7 +365,7 @@ Friend Class AU7x4306
         Try
             ' Restore and deletion run only when this ProgID is registered. Otherwise the
             ' method goes straight to the base TestComplete and nothing is removed.
-            If Not Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 Dim oReadyStateArisToints As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 

@@ -9,12 +9,12 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.Component
 Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
 Friend Class AU7x4308
-    Inherits Manager
+    Inherits Base.V1.AssignedUnit.Manager
 
 #Region " Attributes "
     Private pioUserParameters As New UserParameters
     Private pioJalralorManager As New JalralorFolderManager
-    Private pioCommon As New Common
+    Private pioCommon As New Tools.Common
     Private pioDialogBox As New DialogBox
 
     'Le sharing item de la demande courante. Cet objet est utilisé par la fonction equalItem
@@ -137,7 +137,7 @@ Friend Class AU7x4308
 
             foInit = New FolderInfos
             foInit.SourceFolder = Paths.SourceFilePath
-            foInit.DestinationFolder = Paths.Item(Resources)
+            foInit.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             ' This needs an active explorer. Its current folder is the calendar from PreInit
             ' unless the learner moved away from it.
@@ -297,7 +297,7 @@ Friend Class AU7x4308
 
             '----------------------------------------------------------------------------
             'Si application outlook 2007 existe
-            If System.Type.GetTypeFromProgID("Outlook.Application.12") IsNot Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 '----------------------------------------------------------------------------
                 'Common tasks

@@ -157,7 +157,7 @@ Friend Class AU7x4119
 
             folderInfos = New Client.Plugin.Base.Component.FolderInfos()
             folderInfos.SourceFolder = Me.Paths.SourceFilePath
-            folderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
+            folderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             ' ActiveExplorer must exist at this point, or reading CurrentFolder fails and is
             ' reported as AU7x4119_Init_Error.
@@ -332,7 +332,7 @@ Friend Class AU7x4119
         Try
 
             ' RQM Validation que l'application est présents sur la machine
-            If Not System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 ' RQM Validation du statut de l'application
                 Dim oReadystate As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)

@@ -666,7 +666,7 @@ Namespace Tools
                     ' This is a two-step lookup. The "_property_fileattachment" value is itself a
                     ' resource key, and its value is the file name combined with the path from the
                     ' paths object.
-                    oMail.Attachments.Add(Path.Combine(paths.Item(resources), resources.GetStringValue(resources.GetStringValue(sNameResource & "_property_fileattachment"))))
+                    oMail.Attachments.Add(Path.Combine(paths.FullPersonalPath(resources), resources.GetStringValue(resources.GetStringValue(sNameResource & "_property_fileattachment"))))
                 End If
 
                 ' Mails are left in their default read state unless "_property_unread" is "true",

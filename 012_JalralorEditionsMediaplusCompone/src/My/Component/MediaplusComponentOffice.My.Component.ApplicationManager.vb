@@ -68,7 +68,7 @@ Friend NotInheritable Class ApplicationManager
 
         Try
             'recherche d'installation d'office
-            If Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing Then
+            If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 Trace.TraceInformation("Retour : IsNotInstalled")
                 Return EnuApplicationSate.IsNotInstalled
             End If

@@ -359,7 +359,7 @@ Namespace My.Component
                 ' GetTypeFromProgID returns Nothing when the ProgID is not registered. That case
                 ' is treated as the application not being installed, with the same message
                 ' CommonTasks uses.
-                If (System.Type.GetTypeFromProgID("Outlook.Application.12") Is Nothing) Then
+                If (Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing) Then
                     With messageContent
                         .Message = resources.GetStringValue("General_Message_E")
                         .Title = resources.GetStringValue("MessageBox_Title_Warning")

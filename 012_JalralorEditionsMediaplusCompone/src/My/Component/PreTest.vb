@@ -379,13 +379,13 @@ Partial Friend NotInheritable Class PreTest
             ' contact must also match its configured fields. Any other item type that exists
             ' passes, and a Nothing item stays incorrect because TypeOf Nothing is False.
             If (bIsEnifolder) Then
-                If (TypeOf oMailItem Is Outlook.MailItem) Then
+                If (TypeOf oMailItem Is Microsoft.Office.Interop.Outlook.MailItem) Then
                     bCorrectItem = isCorrectMail(CType(oMailItem, Microsoft.Office.Interop.Outlook.MailItem), resources)
                 End If
-                If (TypeOf oMailItem Is Outlook.ContactItem) Then
+                If (TypeOf oMailItem Is Microsoft.Office.Interop.Outlook.ContactItem) Then
                     ' Folder checks never compare contact categories; hasStillCategory covers
                     ' those separately.
-                    bCorrectItem = isCorrectContact(CType(oMailItem, Outlook.ContactItem), resources, False)
+                    bCorrectItem = isCorrectContact(CType(oMailItem, Microsoft.Office.Interop.Outlook.ContactItem), resources, False)
                 End If
             End If
 
@@ -534,7 +534,7 @@ Partial Friend NotInheritable Class PreTest
                                                             ByVal resources As Client.Plugin.Base.V1.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim oContent As New Client.Plugin.Base.V1.Forms.MessageBoxContent
-        Dim oProperties As Outlook.UserProperties = Nothing
+        Dim oProperties As Microsoft.Office.Interop.Outlook.UserProperties = Nothing
         Dim bCorrectItem As Boolean = True
 
         System.Diagnostics.Trace.WriteLine("DEBUT function Pre-test.hasAllCorrectItemsInJalralorFolder")
@@ -774,7 +774,7 @@ Partial Friend NotInheritable Class PreTest
 
         Dim oContent As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         Dim bContainsAttachments As Boolean = False
-        Dim oMAPIFolder As Outlook.MAPIFolder = Nothing
+        Dim oMAPIFolder As Microsoft.Office.Interop.Outlook.MAPIFolder = Nothing
 
         System.Diagnostics.Trace.WriteLine("DEBUT function Pre-test.hasStillAttachments")
         System.Diagnostics.Trace.Indent()
@@ -782,17 +782,17 @@ Partial Friend NotInheritable Class PreTest
         Try
 
             ' On teste si la pièce existe toujours 
-            oMAPIFolder = pioJalralorManager.getJalralorFolder(Outlook.OlDefaultFolders.olFolderInbox, resources)
+            oMAPIFolder = pioJalralorManager.getJalralorFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderInbox, resources)
             ' If the inbox-type folder cannot be found, the loop is skipped and the check fails as
             ' if no attachment existed.
             If (Not (oMAPIFolder Is Nothing)) Then
                 ' Only MailItem entries are inspected; meetings, reports and other item types are
                 ' ignored.
                 For Each oItem As Object In oMAPIFolder.Items
-                    If (TypeOf oItem Is Outlook.MailItem) Then
+                    If (TypeOf oItem Is Microsoft.Office.Interop.Outlook.MailItem) Then
                         ' A single mail with at least one attachment anywhere in the folder
                         ' passes. Which mail it is, and which file it carries, is not checked.
-                        If (CType(oItem, Outlook.MailItem).Attachments.Count > 0) Then
+                        If (CType(oItem, Microsoft.Office.Interop.Outlook.MailItem).Attachments.Count > 0) Then
                             bContainsAttachments = True
                             Exit For
                         End If

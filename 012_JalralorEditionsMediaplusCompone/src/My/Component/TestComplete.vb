@@ -63,7 +63,7 @@ Namespace My.Component
         ''' This variable used to access to functions common for all the development
         ''' </summary>
         ''' <remarks></remarks>
-        Private Shared pioCommon As AssignedUnits.Tools.Common = New Common()
+        Private Shared pioCommon As AssignedUnits.Tools.Common = New AssignedUnits.Tools.Common()
 
 
         ''' <summary>
