@@ -9,8 +9,12 @@ set -euo pipefail
 here="$(cd "$(dirname "$0")" && pwd)"
 root="$(cd "$here/../.." && pwd)"
 mkdir -p "$here/bin"
+# Files are replaced by a rename, never rewritten in place: a running program keeps the copy it loaded.
+install_new() { if ! cmp -s "$1" "$2"; then cp "$1" "$2.$$" && mv -f "$2.$$" "$2"; fi; }
 for lib in user32 kernel32 oleacc; do
-  gcc -shared -fPIC -O2 -Wall -o "$here/bin/lib$lib.so" "$here/$lib.c"
+  if [ "$here/$lib.c" -nt "$here/bin/lib$lib.so" ]; then
+    gcc -shared -fPIC -O2 -Wall -o "$here/bin/lib$lib.so.$$" "$here/$lib.c" && mv -f "$here/bin/lib$lib.so.$$" "$here/bin/lib$lib.so"
+  fi
 done
 map='<dllmap dll="i:kernel32.dll" target="libkernel32.so" os="!windows"/>'
 find "$root" -path "$root/stubs/native" -prune -o -path '*/bin/*' \( -name '*.dll' -o -name '*.exe' \) -print |
@@ -20,7 +24,7 @@ while read -r asm; do
   case "$(basename "$asm")" in mscorlib.dll|System.*|Microsoft.*|xunit*|Mono.*|office.dll) continue ;; esac
   dir="$(dirname "$asm")"
   for lib in user32 kernel32 oleacc; do
-    if grep -q "^$lib" <<<"$calls"; then cp -u "$here/bin/lib$lib.so" "$dir/"; fi
+    if grep -q "^$lib" <<<"$calls"; then install_new "$here/bin/lib$lib.so" "$dir/lib$lib.so"; fi
   done
   if grep -qx 'kernel32.dll' <<<"$calls"; then
     config="$asm.config"
