@@ -1048,16 +1048,67 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class SmartArt
+        Friend LayoutId As String = "urn:microsoft.com/office/officeart/2005/8/layout/default"
+        Friend ColorId As String = "urn:microsoft.com/office/officeart/2005/8/colors/accent1_2"
+        Friend QuickStyleId As String = "urn:microsoft.com/office/officeart/2005/8/quickstyle/simple1"
         Public ReadOnly Property AllNodes As New SmartArtNodes
         Public ReadOnly Property Nodes As SmartArtNodes
             Get
                 Return AllNodes
             End Get
         End Property
+        ''' <summary>The layout: set with its id (a string) or a SmartArtLayout; read as a SmartArtLayout.</summary>
         Public Property Layout As Object
-        Public Property QuickStyle As Object
+            Get
+                Return New SmartArtLayout(LayoutId)
+            End Get
+            Set(ByVal value As Object)
+                LayoutId = IdOf(value)
+            End Set
+        End Property
         Public Property Color As Object
+            Get
+                Return New SmartArtLayout(ColorId)
+            End Get
+            Set(ByVal value As Object)
+                ColorId = IdOf(value)
+            End Set
+        End Property
+        Public Property QuickStyle As Object
+            Get
+                Return New SmartArtLayout(QuickStyleId)
+            End Get
+            Set(ByVal value As Object)
+                QuickStyleId = IdOf(value)
+            End Set
+        End Property
         Public Property Reverse As MsoTriState = MsoTriState.msoFalse
+        Private Shared Function IdOf(ByVal value As Object) As String
+            If TypeOf value Is SmartArtLayout Then Return DirectCast(value, SmartArtLayout).Id
+            Return CStr(value)
+        End Function
+        ''' <summary>The category a layout, colour or style id falls in, from the word its id ends with.</summary>
+        Friend Shared Function CategoryOf(ByVal id As String) As String
+            Dim last As String = id.Substring(id.LastIndexOf("/"c) + 1).ToLowerInvariant()
+            For Each cat As String In {"hierarchy", "process", "cycle", "matrix", "pyramid", "relationship", "list", "accent", "colorful", "3d", "simple"}
+                If last.StartsWith(cat) OrElse last.Contains(cat) Then Return If(cat = "3d", "3D", cat)
+            Next
+            If last.StartsWith("orgchart") Then Return "hierarchy"
+            If last = "default" Then Return "list"
+            Return "other"
+        End Function
+    End Class
+
+    Public Class SmartArtLayout
+        Public Sub New(ByVal id As String)
+            Me.Id = id
+        End Sub
+        Public ReadOnly Property Id As String
+        Public ReadOnly Property Category As String
+            Get
+                Return SmartArt.CategoryOf(Id)
+            End Get
+        End Property
     End Class
 
     Public Class SmartArtNodes
