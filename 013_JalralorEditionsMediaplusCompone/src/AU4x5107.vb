@@ -1,3 +1,5 @@
+Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
@@ -92,12 +94,12 @@ Friend Class AU4x5107
 
             ' Réalisation des tâches communes sur toutes les UAs
             My.Component.PreInit.CommonTasks( _
-                Resource:=Me.Resources.ApplicationProcessName)
+                processName:=Me.Resources.ApplicationProcessName)
 
             ' Sauvegarde des paramètres de l'utilisateur
             pioUserParameters = My.Component.PreInit.SaveParamUser( _
-                Resource:=Me.Resources, _
-                SourceFilePath:=Paths.SourceFilePath)
+                resources:=Me.Resources, _
+                sPathFileMacro:=Paths.SourceFilePath)
 
 
         Catch ioEx As WindowsApplicationException
@@ -153,14 +155,14 @@ Friend Class AU4x5107
 
             ' Ajout du fichier
             ioFiles = New FileInfos( _
-                sourceFileName:=Me.Resources.GetStringValue("File_SourceName_1"), _
-                destinationFileName:=Me.Resources.GetStringValue("File_DestinationName_1"))
+                sourceName:=Me.Resources.GetStringValue("File_SourceName_1"), _
+                destinationName:=Me.Resources.GetStringValue("File_DestinationName_1"))
 
             ' Ajout du fichier à la liste des information sur les fichiers à copier
             ioFolders.FileInfosList.Add(ioFiles)
 
             ' Appel de la fonction de copie de fichiers
-            Component.FileSystem.FileCopy(ioFolders)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(ioFolders)
 
             ' Ouvre le fichier
             oWkbk = My.Component.ApplicationManager.Application.Workbooks.Open(Filename:=System.IO.Path.GetFullPath(System.IO.Path.Combine(ioFolders.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))

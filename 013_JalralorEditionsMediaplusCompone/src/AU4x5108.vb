@@ -104,27 +104,27 @@ Class AU4x5108
     ''' <remarks>
     ''' </remarks>
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         'Déclaration  Paramètres:
-        Dim oFileInfos As Component.FileInfos = Nothing
-        Dim oFoldersInfos As Component.FolderInfos = Nothing
+        Dim oFileInfos As Client.Plugin.Base.Component.FileInfos = Nothing
+        Dim oFoldersInfos As Client.Plugin.Base.Component.FolderInfos = Nothing
         ' écriture dans les fichiers de trace du début d'exécution du code de la méthode
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
         Try
             'Initialise paramètres communs
-            oFoldersInfos = New Component.FolderInfos()
+            oFoldersInfos = New Client.Plugin.Base.Component.FolderInfos()
             oFoldersInfos.SourceFolder = Paths.SourceFilePath()
             oFoldersInfos.DestinationFolder = Paths(Resources)
-            oFileInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oFileInfos)
 
             'Copy fichiers
-            Component.FileSystem.FileCopy(oFoldersInfos)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(oFoldersInfos)
             ' This opens the copy in the destination folder, not the source file.
             oWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFoldersInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             oWorkBook.Activate()
             If oWorkBook IsNot Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
             'Execute action de nettoyage
             My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
@@ -156,8 +156,8 @@ Class AU4x5108
     ''' </remarks>
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         'Déclaration variables internes
-        Dim oWorkBook As Excel.Workbook = Nothing
-        Dim oWorkSheet As Excel.Worksheet = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oWorkSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
         Dim oActivateCellInfos(,) As Object
         Dim oCommentCelInfos(,) As Object
         ' écriture dans les fichiers de trace du début d'exécution du code de la méthode
@@ -177,7 +177,7 @@ Class AU4x5108
             'sauvegarde date de dernière modification
             DateTimeDepart = FileDateTime(My.Component.ApplicationManager.Application.ActiveWorkbook.FullName)
             ' insertion caractère dans cellule A3
-            oWorkSheet = CType(oWorkBook.Sheets(1), Excel.Worksheet)
+            oWorkSheet = CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet)
             ' A3 is set to a space after the baseline time was taken. The workbook then holds
             ' unsaved changes, so Test scores 0 until the learner saves it again.
             oWorkSheet.Range("A3").Select()
@@ -213,7 +213,7 @@ Class AU4x5108
     ''' </remarks>
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim result As AssignedUnit.ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         ' écriture dans les fichiers de trace du début d'exécution du code de la méthode
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Try
@@ -302,7 +302,7 @@ Class AU4x5108
     ''' <remarks>
     ''' </remarks>
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As AssignedUnit.ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim dateTimeTest As DateTime
         ' The result is created before anything can fail, so the ByRef argument is never left
         ' Nothing when an exception escapes.
@@ -443,8 +443,8 @@ Class AU4x5108
     ''' d'affichage de boite de dialogue</returns>
     ''' <remarks>
     ''' </remarks>
-    Function GetWorkBook108(ByVal resources As Base.V1.ResourceManager, ByRef oWorkBook As Excel.Workbook, ByVal sWorkBookName As String) As AssignedUnit.ReadyState
-        Dim messageBox As New Base.V1.Forms.MessageBoxContent
+    Function GetWorkBook108(ByVal resources As Client.Plugin.Base.V1.ResourceManager, ByRef oWorkBook As Microsoft.Office.Interop.Excel.Workbook, ByVal sWorkBookName As String) As AssignedUnit.ReadyState
+        Dim messageBox As New Client.Plugin.Base.V1.Forms.MessageBoxContent
         TraceHelp.DebutTrace(Me.GetType().ToString(), "GetWorkBook108")
         Try
             With My.Component.ApplicationManager.Application

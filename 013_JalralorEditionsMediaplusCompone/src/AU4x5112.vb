@@ -142,8 +142,8 @@ Friend Class AU4x5112
     '**********************************************
     Public Overrides Function Init() As ReadyState
 
-        Dim fileInfos As Component.FileInfos
-        Dim folderInfos As Component.FolderInfos
+        Dim fileInfos As Client.Plugin.Base.Component.FileInfos
+        Dim folderInfos As Client.Plugin.Base.Component.FolderInfos
         Dim wb As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
 
@@ -152,7 +152,7 @@ Friend Class AU4x5112
         Try
 
 
-            folderInfos = New Component.FolderInfos
+            folderInfos = New Client.Plugin.Base.Component.FolderInfos
             folderInfos.SourceFolder = Paths.SourceFilePath
             ' The destination folder must be the same one that PreTest and TestComplete reach
             ' through Paths(Resources).
@@ -160,10 +160,10 @@ Friend Class AU4x5112
 
             ' File_DestinationName_1 is also the key used to open the copy below and to find
             ' it again in PreTest.
-            fileInfos = New Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+            fileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             folderInfos.FileInfosList.Add(fileInfos)
 
-            Component.FileSystem.FileCopy(folderInfos)
+            Client.Plugin.Base.Component.FileSystem.FileCopy(folderInfos)
 
             ' Si le fichier se trouve déjà dans l'onglet récent d'Excel,
             ' au moment de son ouverture, il recevra le focus de façon systématique ce qui peut 

@@ -2,7 +2,7 @@
 
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.My.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
@@ -80,7 +80,7 @@ Friend Class AU4x5116
 
             ' A non-Ok state ends PreInit here, and neither the common tasks nor the settings
             ' capture run.
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.IsValidApplication(Me.Resources)
+            vioReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -95,11 +95,11 @@ Friend Class AU4x5116
             ' I) Récupèration des paramètres utilisateur
             '
             '«««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
+            My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
 
             ' Settings are captured only after IsValidApplication returns Ok, so an early
             ' return leaves nothing to restore.
-            Me.pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
+            Me.pioUserParameters = My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
 
         Catch voWindowsApplicationException As WindowsApplicationException
             Throw
@@ -137,7 +137,7 @@ Friend Class AU4x5116
 
             vioFolderInfos = New Client.Plugin.Base.Component.FolderInfos()
             vioFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            vioFolderInfos.DestinationFolder = Me.Paths.DestinationFilePath(Me.Resources)
+            vioFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
             ' The destination name key is reused to open the copy and, in PreTest, to find it
             ' again. Renaming one use without the others breaks the lookup.
             vioFileInfos = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
@@ -146,13 +146,13 @@ Friend Class AU4x5116
 
             ' The copy in the destination folder is opened, never the source, so the user's
             ' edits stay out of the source folder.
-            vioWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application().Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(vioFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
+            vioWorkBook = My.Component.ApplicationManager.Application().Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(vioFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' ActiveWindow belongs to the active workbook, so the workbook is activated before
             ' its window is maximized.
             vioWorkBook.Activate()
-            If Not vioWorkBook Is Nothing Then Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+            If Not vioWorkBook Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
+            My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, MyBase.Resources.JalralorExerciseFolder)))
 
         Catch voException As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -194,23 +194,23 @@ Friend Class AU4x5116
             '
             '««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««
 
-            vioWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application().ActiveWorkbook
+            vioWorkBook = My.Component.ApplicationManager.Application().ActiveWorkbook
 
             ' I) Remplissage des cellules contenant des commentaires (commentaires déjà ajoutés)
             Dim vooObjectCellsContainingComment(,) As Object = New Object(,) {{1, "D11"}, {2, "D11"}}
             ' Each row is a sheet index and a cell address, here D11 on sheets 1 and 2.
             ' PreTest checks comments at exactly these two places, so both lists must change
             ' together.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.InitComplete.CreateComment(Me.Resources, vioWorkBook, vooObjectCellsContainingComment)
+            My.Component.InitComplete.CreateComment(Me.Resources, vioWorkBook, vooObjectCellsContainingComment)
 
             ' II) Sélection d'une ou plusieurs cellules
             Dim vooObjectCellSelected(,) As Object = New Object(,) {{2, "A1"}, {1, "B12"}}
             ' Each row is a sheet index and a cell address: A1 on sheet 2 and B12 on sheet 1.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.InitComplete.ActiveCell(Me.Resources, vioWorkBook, vooObjectCellSelected)
+            My.Component.InitComplete.ActiveCell(Me.Resources, vioWorkBook, vooObjectCellSelected)
 
             ' Saving writes the comments and selections into the copied file before the user
             ' starts.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application().ActiveWorkbook.Save()
+            My.Component.ApplicationManager.Application().ActiveWorkbook.Save()
 
         Catch voException As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -267,7 +267,7 @@ Friend Class AU4x5116
 
             ' I) Vérifications des fichiers ouverts
             ' Ajout d'un nouveau fichier excel à partir d'un modèle Förmal
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.CommonTasks(Me.Resources)
+            vioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Every check returns its own non-Ok state at once, and the later checks are
             ' skipped. The order matters because the later steps need the workbook found
             ' earlier.
@@ -278,17 +278,17 @@ Friend Class AU4x5116
 
 
             ' II) Initialisation Wordbook
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Activate()
+            My.Component.ApplicationManager.Activate()
 
             ' III) Vérification du mode (Edition/Revision)
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
+            vioReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
             ' IV) Mode édition, onglet révision masqué
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.GetWorkBook(Me.Resources, vioWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.DestinationFilePath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            vioReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, vioWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
@@ -296,35 +296,35 @@ Friend Class AU4x5116
 
             ' The file name passed here must use the same resource key that Init used to name
             ' the copy.
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
+            vioReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
 
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsWorkBookActive(Me.Resources, vioWorkBook)
+            vioReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, vioWorkBook)
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
             ' V) Vérification du nombre de feuilles
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsSheetNumberOK(Me.Resources, vioWorkBook)
+            vioReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, vioWorkBook)
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
             ' VI) Vérification des noms des feuilles de calcul
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsSheetsNameOK(Me.Resources, vioWorkBook)
+            vioReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, vioWorkBook)
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
             ' VII) Sélection dans Excel de la feuille de travail
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsSheetActive(Me.Resources, vioWorkBook.Sheets.Item(1))
+            vioReadyState = My.Component.PreTest.IsSheetActive(Me.Resources, vioWorkBook.Sheets.Item(1))
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
@@ -332,20 +332,20 @@ Friend Class AU4x5116
 
             ' VIII) Vérification de la présence d’un commentaire dans la cellule D11 des 2 première feuille de calcul.
             '       Aucun commentaire avec la feuille excel.
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, vioWorkBook, 1, "D11")
+            vioReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, vioWorkBook, 1, "D11")
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, vioWorkBook, 2, "D11")
+            vioReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, vioWorkBook, 2, "D11")
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
             End If
 
             ' IX) Vérification du thème
-            vioReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.isMedianTheme(Me.Resources, vioWorkBook.Theme)
+            vioReadyState = My.Component.PreTest.isMedianTheme(Me.Resources, vioWorkBook.Theme)
             If vioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return vioReadyState
@@ -382,7 +382,7 @@ Friend Class AU4x5116
 
         ' This grades whatever workbook is active at the moment. The active-workbook check in
         ' PreTest is what ties it to the copied file.
-        vooWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application().ActiveWorkbook
+        vooWorkBook = My.Component.ApplicationManager.Application().ActiveWorkbook
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
@@ -464,14 +464,14 @@ Friend Class AU4x5116
             ' III) Remise en état des dossiers initiaux
             '«««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««««
 
-            voReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CommonTasks(Me.Resources)
+            voReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             ' When CommonTasks answers No, all files in the exercise and template folders are
             ' closed before returning. If that close fails, its state is returned instead of
             ' No.
             If voReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If voReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
-                    Dim voCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    Dim voCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If voCloseReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return voCloseReadyState
@@ -482,7 +482,7 @@ Friend Class AU4x5116
             End If
 
             ' Vérification du filemode (Edition/Revision)
-            voReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
+            voReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             If voReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return voReadyState
@@ -491,8 +491,8 @@ Friend Class AU4x5116
 
             ' The result of closing the working file is not checked. Only CloseOtherFiles can
             ' stop the sequence here.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
-            voReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
+            voReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             If voReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return voReadyState
@@ -500,8 +500,8 @@ Friend Class AU4x5116
 
             ' This restores the settings captured in PreInit. It runs before the final folder
             ' close, and it receives Nothing if PreInit never reached SaveParamUser.
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
-            voReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
+            voReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If voReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return voReadyState

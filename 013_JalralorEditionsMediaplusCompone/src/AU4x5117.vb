@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports ExcelInterop = Microsoft.Office.Interop.Excel
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools

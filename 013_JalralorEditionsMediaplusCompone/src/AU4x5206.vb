@@ -1,5 +1,5 @@
 Friend Class AU4x5206
-    Inherits Client.Plugin.Base.V1.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' There is one code per phase. A code is set only when another exception type is wrapped. A
@@ -114,20 +114,20 @@ Friend Class AU4x5206
 
             'Init files to work with
             oWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, resources.GetStringValue("File_DestinationName_1"))), _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing, _
-                                                                             Type.Missing)
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing, _
+                                                                             System.Type.Missing)
 
 
             ' Activating first makes ActiveWindow refer to this workbook's window when it is

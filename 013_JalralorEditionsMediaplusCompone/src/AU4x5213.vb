@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Microsoft.Office.Interop.Excel
 
 Imports Jalralor.Editions.Common.Exceptions

@@ -3,7 +3,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
-Imports Interop = Microsoft.Office.Interop
+Imports Microsoft.Office.Interop
 
 ''' <summary>
 ''' This unit runs the phases in order: PreInit saves the user's settings, Init copies and opens the
@@ -121,7 +121,7 @@ Friend Class AU4x5312
     Public Overrides Function Init() As AssignedUnit.ReadyState
         Dim FileInfos As Base.Component.FileInfos
         Dim FolderInfos As Base.Component.FolderInfos
-        Dim oWb As Interop.Excel.Workbook = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         'Debut des traces
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
@@ -153,7 +153,7 @@ Friend Class AU4x5312
             oWb.Activate()
 
             ' Agrandit la fenêtre
-            If oWb IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Interop.Excel.XlWindowState.xlMaximized
+            If oWb IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
 
             '----------------- Fin Code Spécifique Desktop -----------------
 
@@ -198,10 +198,10 @@ Friend Class AU4x5312
     ''' Réalise l'initialisation avancée de la classe (après duplication des fichiers)
     ''' </summary>
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
-        Dim oWb As Interop.Excel.Workbook = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim Ranges As Object(,)
         Dim oComments As Object(,)
-        Dim oSheet As Interop.Excel.Worksheet = Nothing
+        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
 
         'Debut des traces
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
@@ -280,7 +280,7 @@ Friend Class AU4x5312
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
         'Initialisation
         Dim ReadyState As AssignedUnit.ReadyState
-        Dim oWb As Interop.Excel.Workbook = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         'Debut des traces
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -401,8 +401,8 @@ Friend Class AU4x5312
     ''' </summary>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
         'Initialisation
-        Dim oWb As Interop.Excel.Workbook = Nothing
-        Dim oSheet As Interop.Excel.Worksheet = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
         ' Holds the number of manual vertical breaks only. Automatic breaks are never included.
         Dim iCount As Integer = 0
 
@@ -422,7 +422,7 @@ Friend Class AU4x5312
             oSheet = oWb.Sheets(1)
 
             ' Vérifie si l'aperçu des sauts de page est activé
-            If Not (My.Component.ApplicationManager.Application.ActiveWindow.View = Interop.Excel.XlWindowView.xlPageBreakPreview) Then
+            If Not (My.Component.ApplicationManager.Application.ActiveWindow.View = Microsoft.Office.Interop.Excel.XlWindowView.xlPageBreakPreview) Then
                 ' A wrong answer is still a completed test. The state stays Ok and the score with
                 ' its message carries the result.
                 result.Score = 0
@@ -467,7 +467,7 @@ Friend Class AU4x5312
             End If
 
             ' Vérifie si l'utilisateur a bien déplacé le saut de page
-            If CType(oSheet.Columns.Item(13), Interop.Excel.Range).PageBreak <> Interop.Excel.XlPageBreak.xlPageBreakManual Then
+            If CType(oSheet.Columns.Item(13), Microsoft.Office.Interop.Excel.Range).PageBreak <> Microsoft.Office.Interop.Excel.XlPageBreak.xlPageBreakManual Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 'Fin des traces
@@ -526,7 +526,7 @@ Friend Class AU4x5312
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 ' An Issue from the common tasks still closes the confirmation, report and result
                 ' files. If that close fails, its state is returned instead of the original one.
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Issue Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.NOK Then
                     'Ferme tous les fichiers inutiles (Confirmation, rapport et fichier de résultat)
                     Dim ReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' This state replaces the Issue state and goes back to the caller.
@@ -609,9 +609,9 @@ Friend Class AU4x5312
     ''' Compte les sauts de page verticaux manuels
     ''' </summary>
     ''' <returns>Retourne le nombre </returns>
-    Private Function CountVBreaksManual(ByVal oSheet As Interop.Excel.Worksheet) As Integer
+    Private Function CountVBreaksManual(ByVal oSheet As Microsoft.Office.Interop.Excel.Worksheet) As Integer
         ' Reassigned on each pass of the loop and cleared in Finally.
-        Dim oPageBreak As Interop.Excel.VPageBreak = Nothing
+        Dim oPageBreak As Microsoft.Office.Interop.Excel.VPageBreak = Nothing
         Dim iCount As Integer = 0
 
         'Debut des traces
@@ -624,7 +624,7 @@ Friend Class AU4x5312
                 oPageBreak = oSheet.VPageBreaks.Item(i)
 
                 ' Vérifie si le saut de page est manuel
-                If oPageBreak.Type = Interop.Excel.XlPageBreak.xlPageBreakManual Then
+                If oPageBreak.Type = Microsoft.Office.Interop.Excel.XlPageBreak.xlPageBreakManual Then
                     ' Only manual breaks raise the count. With one manual break among several
                     ' automatic ones the result is 1.
                     iCount = iCount + 1

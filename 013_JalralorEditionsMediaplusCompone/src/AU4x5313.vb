@@ -410,7 +410,7 @@ Friend Class AU4x5313 : Inherits AssignedUnitModel
                 If (lobjResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotOk) Then
                     'Fermeture des fichiers de travail
                     Dim lobjResultClose As AssignedUnit.ReadyState
-                    lobjResultClose = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    lobjResultClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If (lobjResultClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Call FinTrace(Me.GetType().ToString, "TestComplete")
                         ' If closing fails, that failure is returned instead of the NotOk from
@@ -446,7 +446,7 @@ Friend Class AU4x5313 : Inherits AssignedUnitModel
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             'Fermeture des fichiers de travail
-            lobjResult = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+            lobjResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             If (lobjResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Call FinTrace(Me.GetType().ToString, "TestComplete")
                 Return lobjResult

@@ -169,10 +169,10 @@ Friend Class AU4x5408
             Dim oCells As Object(,)
 
             'From pretest
-            sInitH8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("H8", Type.Missing).Value.ToString
-            sInitI8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("I8", Type.Missing).Value.ToString
-            sInitJ8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("J8", Type.Missing).Value.ToString
-            sInitK8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("K8", Type.Missing).Value.ToString
+            sInitH8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("H8", System.Type.Missing).Value.ToString
+            sInitI8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("I8", System.Type.Missing).Value.ToString
+            sInitJ8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("J8", System.Type.Missing).Value.ToString
+            sInitK8 = CType(oWb.Worksheets(1), Microsoft.Office.Interop.Excel.Worksheet).Range("K8", System.Type.Missing).Value.ToString
 
             ' One row holding the sheet index 1 and a cell address. It is the same sheet and cell
             ' that IsCommentOK checks in PreTest.

@@ -4,7 +4,7 @@ Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
 
 Friend Class AU4x5410
-    Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region " Private enumerations "
 

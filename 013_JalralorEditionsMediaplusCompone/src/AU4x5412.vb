@@ -1,6 +1,6 @@
 Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base
-Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component
+Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.My.Component
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces
 Imports ExcelInterop = Microsoft.Office.Interop.Excel
 
@@ -132,7 +132,7 @@ Friend Class AU4x5412
             ' The source file is copied into the destination folder, and that copy is opened
             ' below. Edits made by the learner therefore never reach the source file.
             oFolderInfo.SourceFolder = Paths.SourceFilePath
-            oFolderInfo.DestinationFolder = Paths.DestinationFolder(Resources)
+            oFolderInfo.DestinationFolder = Paths.Item(Resources)
 
             oFileInfo = New Global.Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), _
                                   Resources.GetStringValue("File_DestinationName_1"))
@@ -283,7 +283,7 @@ Friend Class AU4x5412
 
             ' oWorkBook goes in as Nothing, and every check after this one is given it.
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, _
-                                                    IO.Path.GetFullPath(IO.Path.Combine(Paths.DestinationFolder(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+                                                    IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -464,7 +464,7 @@ Friend Class AU4x5412
                     Dim oReadyState2 As AssignedUnit.ReadyState
                     ' If the cleanup itself is not READY, its state is returned in place of
                     ' the state from CommonTasks.
-                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.TemplateFolder(Resources), Resources)
+                    oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return oReadyState2
@@ -498,7 +498,7 @@ Friend Class AU4x5412
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             'Supprimme les fichiers crées par les testeurs
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.DestinationFolder(Resources), Paths.TemplateFolder(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState

@@ -1,5 +1,6 @@
 #Region " Imports "
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Office = Microsoft.Office.Core
 Imports Excel = Microsoft.Office.Interop.Excel
 Imports System.Runtime.InteropServices.Marshal
@@ -113,7 +114,7 @@ Class AU4x5413
         TraceHelp.DebutTrace(Me.[GetType]().ToString(), "Init")
         Dim oFiles As FileInfos
         Dim oFolders As FolderInfos
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Try
             'création d'une instance de la classe FolderInfos qui va contenir les informations sur le fichier source à copier et le dossier de destination
             oFolders = New FolderInfos()
@@ -136,7 +137,7 @@ Class AU4x5413
             oWorkBook.Activate()
 
             If oWorkBook IsNot Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             'Exécution des tâches finales de l'initialisation de l'UO
@@ -167,7 +168,7 @@ Class AU4x5413
     Public Overrides Function InitComplete() As ReadyState
         TraceHelp.DebutTrace(Me.[GetType]().ToString(), "InitComplete")
         'Déclaration de la variable Workbook
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         Try
             'Affectation du classeur actif à la variable Workbook
@@ -216,7 +217,7 @@ Class AU4x5413
         TraceHelp.DebutTrace(Me.[GetType]().ToString(), "PreTest")
         'Déclaration de la variable Workbook
         Dim oReadyState As ReadyState
-        Dim oWorkBook As Excel.Workbook = Nothing
+        Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         Try
             'Vérification des prérequis avant le test
@@ -314,15 +315,15 @@ Class AU4x5413
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As ReadyState
 
         'déclarations des variables 
-        Dim oWorkbook As Excel.Workbook = Nothing
+        Dim oWorkbook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         ' result is replaced before anything else, so the caller never keeps a previous
         ' Result, even when an exception propagates.
-        result = New Result
+        result = New AssignedUnit.Result
         ' Test grades the active workbook, not a workbook found by path. It relies on PreTest
         ' having confirmed through IsWorkBookActive that the working copy is active.
         oWorkbook = My.Component.ApplicationManager.Application.ActiveWorkbook
-        Dim oSheet As Excel.Worksheet = Nothing
-        Dim oRange As Excel.Range = Nothing
+        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
+        Dim oRange As Microsoft.Office.Interop.Excel.Range = Nothing
 
 
         TraceHelp.DebutTrace(Me.[GetType]().ToString(), "Test")
@@ -355,7 +356,7 @@ Class AU4x5413
             End If
 
             ' Mauvais type de micro graphique
-            If oRange.SparklineGroups(1).Type <> Excel.XlSparkType.xlSparkLine Then
+            If oRange.SparklineGroups(1).Type <> Microsoft.Office.Interop.Excel.XlSparkType.xlSparkLine Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Html_Response_C")
@@ -492,11 +493,11 @@ Class AU4x5413
     ''' Var_CellValues. If the resource has fewer than 16 entries, an index error is raised and
     ''' wrapped as isValuesCorrect_Error. Entries beyond the sixteenth are ignored.
     ''' </summary>
-    Private Function isValuesCorrect(ByVal oResources As V1.ResourceManager, ByRef oWorkBook As Excel.Workbook) As ReadyState
+    Private Function isValuesCorrect(ByVal oResources As V1.ResourceManager, ByRef oWorkBook As Microsoft.Office.Interop.Excel.Workbook) As ReadyState
         TraceHelp.DebutTrace(Me.[GetType]().ToString(), "isValuesCorrect")
         Dim vcellValuesArray As String()
         Dim oErrorMessage As MessageBoxContent = Nothing
-        Dim oCell As Excel.Range = Nothing
+        Dim oCell As Microsoft.Office.Interop.Excel.Range = Nothing
         Dim index As Integer = 0
         Try
             vcellValuesArray = oResources.GetStringValue("Var_CellValues").Split(";"c)
@@ -513,7 +514,7 @@ Class AU4x5413
 
             For i As Integer = 4 To 7
                 For j As Integer = 8 To 11
-                    oCell = CType(oWorkBook.Sheets(1), Excel.Worksheet).Cells(i, j)
+                    oCell = CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet).Cells(i, j)
                     ' An empty cell is checked before ToString is called. Without this check
                     ' it would raise an exception and end as an error instead of the warning.
                     ' An empty cell and a changed cell both get the same General_Message_D

@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core
 Imports System.IO
@@ -97,14 +98,14 @@ Friend Class AU4x5419
     Public Overrides Function Init() As ReadyState
         Dim ioFileInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
         Dim ioFolderInfos As FolderInfos
-        Dim ioWorkBook As Excel.Workbook = Nothing
+        Dim ioWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Try
 
             ' Copie du fichier dans le dossier de l'élève
             ioFolderInfos = New FolderInfos()
             ioFolderInfos.SourceFolder = Me.Paths.SourceFilePath
-            ioFolderInfos.DestinationFolder = Me.Paths.ProductionFilePath(Me.Resources)
+            ioFolderInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
 
             ' File_DestinationName_1 is also used to open the copy below and to locate it in
             ' PreTest, so these must all name the same file.
@@ -116,7 +117,7 @@ Friend Class AU4x5419
             ioWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(ioFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
             ioWorkBook.Activate()
             If ioWorkBook IsNot Nothing Then
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             'Réalise les tâches communes
@@ -143,7 +144,7 @@ Friend Class AU4x5419
     End Function
 
     Public Overrides Function InitComplete() As ReadyState
-        Dim ioWorkBook As Excel.Workbook = Nothing
+        Dim ioWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             ' This relies on the workbook opened in Init still being the active one.
@@ -182,7 +183,7 @@ Friend Class AU4x5419
     ''' </summary>
     Public Overrides Function PreTest() As ReadyState
         Dim ioReadyState As ReadyState
-        Dim ioWorkBook As Excel.Workbook = Nothing
+        Dim ioWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
 
@@ -203,7 +204,7 @@ Friend Class AU4x5419
 
             ' The path is built the same way as in Init, so it must point at the copy that
             ' Init opened.
-            ioReadyState = My.Component.PreTest.GetWorkBook(Resources, ioWorkBook, Path.GetFullPath(Path.Combine(Me.Paths.ProductionFilePath(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            ioReadyState = My.Component.PreTest.GetWorkBook(Resources, ioWorkBook, Path.GetFullPath(Path.Combine(Me.Paths.Item(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
@@ -274,9 +275,9 @@ Friend Class AU4x5419
     ''' </summary>
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As ReadyState
         Dim ia As Integer
-        Dim ioWorkBook As Excel.Workbook = Nothing
-        Dim ioWorkSheet As Excel.Worksheet = Nothing
-        Dim ioTextBox As Excel.Shape = Nothing
+        Dim ioWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim ioWorkSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
+        Dim ioTextBox As Microsoft.Office.Interop.Excel.Shape = Nothing
         ' Assigned before anything else, so the caller holds a new Result even if an exception
         ' is thrown afterwards.
         result = New Result()
@@ -348,7 +349,7 @@ Friend Class AU4x5419
                 ' Only a KO state also closes every file in the exercise folders before
                 ' returning; other non-Ok states are returned as they are.
                 If iocReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
-                    Dim ioReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.ProductionFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    Dim ioReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' If this cleanup fails, its state is returned instead of the KO state.
                     If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -381,7 +382,7 @@ Friend Class AU4x5419
             ' before the folder cleanup.
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
-            iocReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.ProductionFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            iocReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return iocReadyState

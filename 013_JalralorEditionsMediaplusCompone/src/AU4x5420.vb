@@ -1,7 +1,7 @@
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
 
 Friend Class AU4x5420
-    Inherits Client.Plugin.Base.AssignedUnitModel
+    Inherits AssignedUnitModel
 
     ''' <summary>
     ''' Set only by SaveParamUser in PreInit and read only by RestoreParamUser in TestComplete.

@@ -1,3 +1,4 @@
+Imports AssignedUnit = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports System.IO
 Imports Microsoft.Office.Interop
 Imports Microsoft.Office.Core

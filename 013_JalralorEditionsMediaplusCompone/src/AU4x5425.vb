@@ -94,19 +94,19 @@ Friend Class AU4x5425
         Try
             Dim oFolders As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolders.SourceFolder = Me.Paths.SourceFilePath
-            oFolders.DestinationFolder = Me.Paths.DestinationFilePath(Me.Resources)
+            oFolders.DestinationFolder = Me.Paths.Item(Me.Resources)
 
             Dim ofile As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 
             oFolders.FileInfosList.Add(ofile)
-            ' The exercise file is copied before the workbook is opened. The opened workbook is
-            ' taken from SourceFilePath, the same folder this copy reads from.
+            ' The exercise file is copied before the workbook is opened. The opened workbook is the
+            ' copy, in the folder this copy writes to.
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFolders)
 
-            objExcelWorkbook = My.Component.Init.OpenExcelWorkBook(Me.Resources, Me.Paths.SourceFilePath)
+            objExcelWorkbook = My.Component.Init.OpenExcelWorkBook(Me.Resources, Me.Paths.Item(Me.Resources))
 
             FinTrace(Me.GetType.ToString(), "Init")
-            My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, Me.Paths.DestinationFilePath(Me.Resources))
+            My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, Me.Paths.Item(Me.Resources))
 
         Catch exBase As WindowsApplicationException
 
@@ -198,7 +198,7 @@ Friend Class AU4x5425
 
             ' objExcelWkb is passed to every check after this one, so this call must stay ahead of
             ' them.
-            objReturnCheck = My.Component.PreTest.GetWorkBook(Me.Resources, objExcelWkb, Me.Paths.DestinationFilePath(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1")))
+            objReturnCheck = My.Component.PreTest.GetWorkBook(Me.Resources, objExcelWkb, IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
             If objReturnCheck.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return objReturnCheck
@@ -362,7 +362,7 @@ Friend Class AU4x5425
                 ' Only a KO state closes every file in the folders before returning. Any other
                 ' non-Ok state returns with the files left open.
                 If objReturnCheck.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
-                    Dim CloseReturnCheck As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    Dim CloseReturnCheck As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If CloseReturnCheck.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return CloseReturnCheck
@@ -392,7 +392,7 @@ Friend Class AU4x5425
             ' saving them, pioUserParameters is still Nothing here.
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
-            objReturnCheck = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.DestinationFilePath(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            objReturnCheck = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If objReturnCheck.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return objReturnCheck

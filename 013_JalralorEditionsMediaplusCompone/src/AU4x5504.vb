@@ -7,7 +7,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.
 ''' TestComplete.
 ''' </summary>
 Friend Class AU4x5504
-    Inherits Client.Plugin.Base.V1.AssignedUnitModel
+    Inherits AssignedUnitModel
 #Region "Réglages"
 
 #Region "Propriétés"
@@ -435,7 +435,7 @@ Friend Class AU4x5504
         Dim totoemp As String = ""
         Try
             For j As Integer = 3 To 22
-                temp = CType(CType(oSheet.Rows(j, Type.Missing), OFF.Excel.Range).OutlineLevel, String)
+                temp = CType(CType(oSheet.Rows(j, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
 
                 If Not (temp = "1") Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "hasNoOutline", "False")
@@ -444,7 +444,7 @@ Friend Class AU4x5504
                 ' Column index is j - 2, so the loop covers columns 1 to 20 (A to T) at the same
                 ' time as rows 3 to 22. For example, j = 3 checks column 1 and j = 22 checks
                 ' column 20.
-                totoemp = CType(CType(oSheet.Columns(j - 2, Type.Missing), OFF.Excel.Range).OutlineLevel, String)
+                totoemp = CType(CType(oSheet.Columns(j - 2, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
                 If Not (totoemp = "1") Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "hasNoOutline", "False")
                     Return False
@@ -485,7 +485,7 @@ Friend Class AU4x5504
             ' Changing the ranges or the level table here changes the expected answer.
             If osheet.Outline.SummaryRow = OFF.Excel.XlSummaryRow.xlSummaryBelow Then
                 For j As Integer = 3 To 22
-                    outlinelevel = CType(CType(osheet.Rows(j, Type.Missing), OFF.Excel.Range).OutlineLevel, String)
+                    outlinelevel = CType(CType(osheet.Rows(j, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
                     ' Levels come back from OutlineLevel converted to a String, so they are
                     ' compared with "1", "2" and "3" and not with numbers.
                     If (j = 3 Or j = 22) Then

@@ -1,5 +1,6 @@
 #Region "Imports"
 
+Imports AssignedUnit = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit
 Imports Jalralor.Editions.Mediaplus.Client.Plugin
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component
@@ -13,7 +14,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.
 #Region ""
 
 Friend Class AU4x5617
-    Inherits AssignedUnit.AssignedUnitModel
+    Inherits AssignedUnitModel
 
 #Region "Members"
 
@@ -105,7 +106,7 @@ Friend Class AU4x5617
         Try
             oFoldersInfos = New FolderInfos()
             oFoldersInfos.SourceFolder = Me.Paths.SourceFilePath
-            oFoldersInfos.DestinationFolder = Me.Paths.Path(Me.Resources)
+            oFoldersInfos.DestinationFolder = Me.Paths.Item(Me.Resources)
             oFilesInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oFilesInfos)
             ' The exercise file is copied to the destination folder first. The workbook opened
@@ -219,7 +220,7 @@ Friend Class AU4x5617
 
             ' The path built here must match the one opened in Init, since the copy under
             ' File_DestinationName_1 is the workbook being checked.
-            ioReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Path(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            ioReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
@@ -471,7 +472,7 @@ Friend Class AU4x5617
                 ' the error is returned. If that closing fails, its own state is returned in
                 ' place of the file error.
                 If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.FileError Then
-                    Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If ioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseReadyState
@@ -501,7 +502,7 @@ Friend Class AU4x5617
             ' source path.
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, Me.pioUserParameters)
 
-            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Path(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+            ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState

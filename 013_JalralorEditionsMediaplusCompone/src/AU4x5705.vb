@@ -1,6 +1,7 @@
 Option Explicit On 
 Option Strict On
 
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.IO
 Imports Microsoft.Win32
 Imports Microsoft.Office.Interop
@@ -123,7 +124,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
     Public Overrides Function Init() As ReadyState
 
-        Dim oWb As Excel.Workbook = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim oFileInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos
         Dim oFolderInfos As Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
 
@@ -146,7 +147,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
             If Not oWb Is Nothing Then
                 ' The workbook window is maximised so that the commented cells are visible
                 ' when the exercise opens.
-                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Excel.XlWindowState.xlMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, Path.GetFullPath(Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
@@ -184,9 +185,9 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
     Public Overrides Function InitComplete() As ReadyState
 
-        Dim oWb As Excel.Workbook = Nothing
-        Dim oSheet As Excel.Worksheet = Nothing
-        Dim oRng As Excel.Range = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
+        Dim oRng As Microsoft.Office.Interop.Excel.Range = Nothing
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "InitComplete")
         Try
@@ -235,7 +236,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
     Public Overrides Function PreTest() As ReadyState
 
-        Dim oWb As Excel.Workbook = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim oResult As ReadyState
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "PreTest")
@@ -290,7 +291,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
             End If
 
             ' Sheet 3 is the one Test grades.
-            oResult = My.Component.PreTest.IsSheetActive(Me.Resources, CType(oWb.Sheets(3), Excel.Worksheet))
+            oResult = My.Component.PreTest.IsSheetActive(Me.Resources, CType(oWb.Sheets(3), Microsoft.Office.Interop.Excel.Worksheet))
             If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oResult
@@ -345,12 +346,12 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
     Public Overrides Function Test(ByRef result As Result) As ReadyState
 
-        Dim oWb As Excel.Workbook = Nothing
-        Dim oWs As Excel.Worksheet = Nothing
+        Dim oWb As Microsoft.Office.Interop.Excel.Workbook = Nothing
+        Dim oWs As Microsoft.Office.Interop.Excel.Worksheet = Nothing
 
-        Dim oRange As Excel.Range = Nothing
+        Dim oRange As Microsoft.Office.Interop.Excel.Range = Nothing
         Dim oUnitTest As New Tools.Common
-        Dim oRangeRef As Excel.Range = Nothing
+        Dim oRangeRef As Microsoft.Office.Interop.Excel.Range = Nothing
 
         'Création de l'objet result
         result = New Result
@@ -360,7 +361,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
         oWb = My.Component.ApplicationManager.Application.ActiveWorkbook
         ' Sheet 3 is the answer sheet. PreTest requires it to be the active sheet, and E7 and
         ' E9 are read from it.
-        oWs = CType(oWb.Sheets(3), Excel.Worksheet)
+        oWs = CType(oWb.Sheets(3), Microsoft.Office.Interop.Excel.Worksheet)
         oWs.Activate()
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "Test")
@@ -570,8 +571,8 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
 #Region "Function verif condition 1"
 
-    Private Function isTextConditionOK(ByVal oRangeRef As Excel.Range, _
-                          ByVal oRange As Excel.Range, _
+    Private Function isTextConditionOK(ByVal oRangeRef As Microsoft.Office.Interop.Excel.Range, _
+                          ByVal oRange As Microsoft.Office.Interop.Excel.Range, _
                           ByRef result As Result) As Boolean
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "isTextConditionOK")

@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.IO
 Imports Jalralor.Editions.Common
 Imports Jalralor.Editions.Common.Exceptions

@@ -75,7 +75,7 @@ Friend Class AU4x5711
             Dim olReadyState As ReadyState
             ' The application check comes first. An early non-ready return skips the process
             ' cleanup, the saving of user settings and the base PreInit.
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.IsValidApplication(Me.Resources)
+            olReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return olReadyState
@@ -83,10 +83,10 @@ Friend Class AU4x5711
 
             'Vérifie que le processus word n'est pas lancé
             ' et on enleve les readonly
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
+            My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName)
 
             ' sauvegarder les parametres utilisateur
-            pioUserParameters = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
+            pioUserParameters = My.Component.PreInit.SaveParamUser(Me.Resources, Me.Paths.SourceFilePath)
 
         Catch exp As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -149,19 +149,19 @@ Friend Class AU4x5711
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFolder)
 
             'ouverture des Fichiers
-            oExcelWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.Workbooks.Open( _
+            oExcelWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open( _
                 FileName:=IO.Path.GetFullPath(IO.Path.Combine(oFolder.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
             oExcelWorkBook.Activate()
             'on met la feuille en plein ecran
             If Not oExcelWorkBook Is Nothing Then
                 ' ActiveWindow is this workbook's window only because the workbook was
                 ' activated just above.
-                Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+                My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
             End If
 
             'Restaure les paramêtres utilisateur
             'Place le fichier dans le dossier de l'élève
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
+            My.Component.Init.FinalTasks(Me.Resources, Me.Paths.SourceFilePath, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.PersonalFolder, Me.Resources.JalralorExerciseFolder)))
 
         Catch exp As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -207,7 +207,7 @@ Friend Class AU4x5711
             Dim oDataFocus As Object(,)
 
             ' This relies on Init having left the exercise workbook active.
-            oExcelWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+            oExcelWorkBook = My.Component.ApplicationManager.Application.ActiveWorkbook
 
             'on ajoute le commentaire
             oDataSheet1 = New Object(0, 1) {}
@@ -219,17 +219,17 @@ Friend Class AU4x5711
             ' change together.
             oDataSheet1(0, 1) = "L20"
 
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.InitComplete.CreateComment(Me.Resources, oExcelWorkBook, oDataSheet1)
+            My.Component.InitComplete.CreateComment(Me.Resources, oExcelWorkBook, oDataSheet1)
 
             'rend actif la cellule le champ suivant 
             oDataFocus = New Object(0, 1) {}
             oDataFocus(0, 0) = 1
             ' This is the cell selected for the learner when the exercise opens.
             oDataFocus(0, 1) = "H4"
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.InitComplete.ActiveCell(Me.Resources, oExcelWorkBook, oDataFocus)
+            My.Component.InitComplete.ActiveCell(Me.Resources, oExcelWorkBook, oDataFocus)
 
             'enregistre le document
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
+            My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
 
         Catch exp As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -274,7 +274,7 @@ Friend Class AU4x5711
             Dim oCellsRanges As Object(,)
 
             'Vérifications communes à tous les points
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.CommonTasks(Me.Resources)
+            olReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Checks run in a fixed order, and the first non-ready state is returned as is, so
             ' later checks never run on a workbook that failed an earlier one.
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
@@ -283,31 +283,31 @@ Friend Class AU4x5711
             End If
 
             'On met l'application au 1er plan
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Activate()
+            My.Component.ApplicationManager.Activate()
 
             'Vérifie que l'élève est bien passsé en mode Edition
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsInEditMode(Resources)
+            olReadyState = My.Component.PreTest.IsInEditMode(Resources)
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Contrôle la présence du classeur
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.GetWorkBook(Me.Resources, oExcelWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            olReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oExcelWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Vérifie que le classeur est pas caché
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
+            olReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Verifie si le classeur actif est bien le classeur à manipuler
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsWorkBookActive(Me.Resources, oExcelWorkBook)
+            olReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oExcelWorkBook)
 
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -315,14 +315,14 @@ Friend Class AU4x5711
             End If
 
             'Verifie si le feuille est bien la feuille à manipuler
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsSheetNumberOK(Me.Resources, oExcelWorkBook)
+            olReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oExcelWorkBook)
 
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsSheetsNameOK(Me.Resources, oExcelWorkBook)
+            olReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oExcelWorkBook)
 
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -339,14 +339,14 @@ Friend Class AU4x5711
             oCellsRanges(1, 0) = 1
             oCellsRanges(1, 1) = "C9"
 
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsValidCell(Me.Resources, oExcelWorkBook, oCellsRanges)
+            olReadyState = My.Component.PreTest.IsValidCell(Me.Resources, oExcelWorkBook, oCellsRanges)
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Controle la présence du commentaire sur la cellule
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsCommentOK(Me.Resources, oExcelWorkBook, 1, "L20")
+            olReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oExcelWorkBook, 1, "L20")
             ' This pairs with the comment created on L20 of sheet 1 in InitComplete.
             If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -405,7 +405,7 @@ Friend Class AU4x5711
         'initialisation de l'objet resultat 
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
         'Référence le workbook et le worksheet à contrôler
-        oExcelWorkBook = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.ApplicationManager.Application.ActiveWorkbook
+        oExcelWorkBook = My.Component.ApplicationManager.Application.ActiveWorkbook
         ' The workbook and sheet are fetched before the Try and before the start trace. A
         ' failure here, such as there being no active workbook, reaches the caller unwrapped
         ' and without an AU4x5711_Test_Error number. Sheets is indexed from 1.
@@ -590,7 +590,7 @@ Friend Class AU4x5711
             'Version avec l'assistant
             Dim olReadyState As ReadyState
             'on regarde si l'élève a passer le point avec l'assistant
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CommonTasks(Resources)
+            olReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 ' Only a blocking state causes every file in the exercise and template folders
                 ' to be closed first. If that closing is itself not Ready, its state is
@@ -598,7 +598,7 @@ Friend Class AU4x5711
                 ' without closing anything.
                 If olReadyState.ReadyState = ReadyState.EnuReadyState.NotReadyToLeaveThisPoint Then 'si c'est une erreur bloquante
                     Dim olRealyState As Client.Plugin.Base.AssignedUnit.ReadyState
-                    olRealyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
+                    olRealyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
 
                     If olRealyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -610,7 +610,7 @@ Friend Class AU4x5711
             End If
 
             'on verifie que l'élève est bien passé en mode Edition avant de le forcer à quitter ce mode
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.PreTest.IsInEditMode(Me.Resources)
+            olReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             ' A non-ready state here returns before any workbook is closed or any user setting
             ' is restored.
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
@@ -619,10 +619,10 @@ Friend Class AU4x5711
             End If
 
             'fermeture du fichier
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseWorkingFile(Resources, 1)
+            My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             'Fermeture des autres classeurs
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseOtherFiles(Me.Resources)
+            olReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
             'si aucun fichier ouvert une erreur ce produit
             If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
@@ -631,12 +631,12 @@ Friend Class AU4x5711
             End If
 
             'Restore les paramêtres utilisateur
-            Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
+            My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.Paths.SourceFilePath, pioUserParameters)
 
             ' This runs after RestoreParamUser has handed back the pioUserParameters saved in
             ' PreInit. If PreInit returned before saving them, that field was still Nothing
             ' when it was passed.
-            olReadyState = Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
+            olReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
 
             If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

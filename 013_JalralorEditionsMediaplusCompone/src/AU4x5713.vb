@@ -1,3 +1,4 @@
+Imports ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 Imports System.Collections.Generic
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools
 Imports Jalralor.Editions.Common.Exceptions

@@ -65,8 +65,10 @@ Namespace Microsoft.Office.Interop.Excel
             Return AxisList.First(Function(a) a.Type = CType(Type, XlAxisType))
         End Function
 
+        Public ReadOnly Property PageSetup As New PageSetup
+
         Public Function ChartGroups(Optional ByVal Index As Object = Nothing) As Object
-            If Index Is Nothing Then Return GroupList
+            If Index Is Nothing Then Return New ChartGroups(GroupList)
             Return GroupList(CInt(Index) - 1)
         End Function
 
@@ -95,6 +97,25 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Bold As Object = False
         Public Property Italic As Object = False
         Public Property Color As Object = 0.0
+    End Class
+
+    Public Class ChartGroups
+        Implements IEnumerable
+        Private ReadOnly _items As List(Of ChartGroup)
+        Friend Sub New(ByVal items As List(Of ChartGroup))
+            _items = items
+        End Sub
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _items.Count
+            End Get
+        End Property
+        Public Function Item(ByVal Index As Object) As ChartGroup
+            Return _items(CInt(Index) - 1)
+        End Function
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return _items.GetEnumerator()
+        End Function
     End Class
 
     Public Class ChartGroup

@@ -650,6 +650,24 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
+        ''' <summary>The page break before this row or column: manual when one was added there.</summary>
+        Public Property PageBreak As Object
+            Get
+                Dim breaks As IEnumerable(Of VPageBreak) = If(Kind = RangeKind.Rows OrElse Areas(0)(1) = 1 AndAlso Areas(0)(3) = Worksheet.MaxColumns, Sheet.HPageBreaks.Items, Sheet.VPageBreaks.Items)
+                Dim vertical As Boolean = Not (Kind = RangeKind.Rows OrElse Areas(0)(1) = 1 AndAlso Areas(0)(3) = Worksheet.MaxColumns)
+                For Each b As VPageBreak In breaks
+                    If If(vertical, b.Location.Column = Column, b.Location.Row = Row) Then Return CInt(b.Type)
+                Next
+                Return CInt(XlPageBreak.xlPageBreakNone)
+            End Get
+            Set(ByVal value As Object)
+                Dim vertical As Boolean = Not (Kind = RangeKind.Rows OrElse Areas(0)(1) = 1 AndAlso Areas(0)(3) = Worksheet.MaxColumns)
+                Dim breaks As PageBreaks = If(vertical, Sheet.VPageBreaks, Sheet.HPageBreaks)
+                breaks.Items.RemoveAll(Function(b) If(vertical, b.Location.Column = Column, b.Location.Row = Row))
+                If CInt(value) = XlPageBreak.xlPageBreakManual Then breaks.Add(Me)
+            End Set
+        End Property
+
         Public Function Group() As Object
             For r As Integer = Areas(0)(0) To Areas(0)(2)
                 Worksheet.SetProp(Sheet.RowProps, r, "OutlineLevel", CInt(Worksheet.GetProp(Sheet.RowProps, r, "OutlineLevel", 1)) + 1)

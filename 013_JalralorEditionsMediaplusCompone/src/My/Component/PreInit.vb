@@ -169,7 +169,7 @@ Namespace My.Component
             TraceHelp.DebutTrace(NameOf(PreInit), "IsValidApplication")
             Try
                 ' Verification que l'application existe bien 
-                If Type.GetTypeFromProgID("Excel.Application.14") Is Nothing Then
+                If ProgIdType.Get("Excel.Application.14") Is Nothing Then
                     ' GetTypeFromProgID returns Nothing instead of throwing when the
                     ' version-specific ProgID is not registered. This branch is therefore the case
                     ' where no 2010 automation server is registered.

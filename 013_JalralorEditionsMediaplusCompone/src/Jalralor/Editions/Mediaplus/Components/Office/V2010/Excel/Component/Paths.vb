@@ -28,7 +28,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.Compo
             End Set
         End Property
 
-        Public ReadOnly Property WorkingFolder(ByVal oresource As ResourceManager) As String
+        Default Public ReadOnly Property Item(ByVal oresource As ResourceManager) As String
             Get
                 ' If the resource value is a rooted path, Path.Combine returns it alone and
                 ' PersonalFolder is ignored.
