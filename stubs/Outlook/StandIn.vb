@@ -13,6 +13,8 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend ReadOnly OpenInspectors As New Inspectors(Nothing)
         Friend RunningApplication As Application
         Friend RunningProcess As StandInProcess
+        ''' <summary>Where the reading pane shows: 1 right, 2 bottom, 3 off (the order of the View menu's Reading Pane items).</summary>
+        Friend ReadingPane As Integer = 1
         Private pioModules As NavigationModules
 
         ''' <summary>The navigation pane's modules, made on first use (the calendar module needs the store).</summary>
@@ -130,6 +132,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Inherits _Application
     End Class
 
+    <System.Runtime.InteropServices.ProgId("Outlook.Application")>
     Public Class ApplicationClass
         Inherits Application
     End Class
@@ -278,9 +281,38 @@ Namespace Microsoft.Office.Interop.Outlook
         Private ReadOnly pioCommandBars As New CommandBars()
         Friend ActivatedAt As Long
 
+        Private ReadOnly pioReadingPane As CommandBarPopup
+
         Friend Sub New(ByVal folder As MAPIFolder)
             pioFolder = folder
             AddHandler pioCommandBars.MsoExecuted, AddressOf OnMso
+            ' The menu bar's View > Reading Pane popup (Right, Bottom, Off), the checked item showing where the pane is.
+            pioReadingPane = CType(pioCommandBars.Add("Menu Bar").Controls.Add(Type:=10, Id:=ReadingPaneId), CommandBarPopup)
+            pioReadingPane.Caption = "Reading Pane"
+            For Each caption As String In {"Right", "Bottom", "Off"}
+                pioReadingPane.Controls.Add(Type:=1).Caption = caption
+            Next
+            ShowReadingPane()
+            AddHandler pioCommandBars.ControlExecuted, AddressOf OnControl
+        End Sub
+
+        Private Const ReadingPaneId As Integer = 31134
+        Private Const StateChecked As Integer = &H100010, StateUnchecked As Integer = &H100000
+
+        Private Sub OnControl(ByVal control As CommandBarControl)
+            For i As Integer = 1 To pioReadingPane.Controls.Count
+                If pioReadingPane.Controls(i) Is control Then OutlookSession.ReadingPane = i
+            Next
+            ShowReadingPane()
+            For Each e As Explorer In OutlookSession.OpenExplorers.List
+                e.ShowReadingPane()
+            Next
+        End Sub
+
+        Friend Sub ShowReadingPane()
+            For i As Integer = 1 To pioReadingPane.Controls.Count
+                pioReadingPane.Controls(i).accState = If(i = OutlookSession.ReadingPane, StateChecked, StateUnchecked)
+            Next
         End Sub
 
         ''' <summary>A "New..." ribbon command opens a new item of that kind in an inspector.</summary>

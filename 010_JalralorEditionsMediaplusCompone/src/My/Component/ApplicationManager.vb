@@ -101,7 +101,7 @@ Namespace My.Component
             TraceHelp.DebutTrace("ApplicationManager", "IsApplicationAlive")
             Try
                 'Le processus outlook n'est pas istallé
-                If Type.GetTypeFromProgID("Outlook.Application.14") Is Nothing Then
+                If Tools.ProgIdType.Get("Outlook.Application.14") Is Nothing Then
                     Trace.TraceInformation("Retour : IsNotInstalled")
                     Return EnuApplicationSate.IsNotInstalled
                 End If
@@ -244,7 +244,7 @@ Namespace My.Component
             TraceHelp.DebutTrace("ApplicationManager", "ReleaseObject")
 
             Try
-                If (o IsNot Nothing) Then
+                If (o IsNot Nothing) AndAlso Marshal.IsComObject(pioApplication) Then
                     Marshal.FinalReleaseComObject(pioApplication)
                 End If
 

@@ -329,7 +329,7 @@ Namespace My.Component
             Try
                 ' Only this one version-specific ProgID is tested, so Outlook registered under any
                 ' other version number is treated as not installed.
-                If Type.GetTypeFromProgID("Outlook.Application.14") Is Nothing Then
+                If Tools.ProgIdType.Get("Outlook.Application.14") Is Nothing Then
                     'MessageBox 
                     With mboxContent
                         .Message = resources.GetStringValue("General_Message_E")
