@@ -21,6 +21,9 @@ Namespace Microsoft.Office.Interop.Excel
             _process = StandInProcess.Start("EXCEL")
             _workbooks = New Workbooks(Me)
             Me.AddIns = New AddIns(Me)
+            ' The worksheet menu bar, with the built-in control the exercises run by its Id
+            ' (1964); running it changes nothing the stand-in keeps.
+            CommandBars.Add("Worksheet Menu Bar").Controls.Add(Id:=1964)
         End Sub
 
         ''' <summary>The running EXCEL process (Nothing once Quit).</summary>

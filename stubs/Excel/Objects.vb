@@ -56,19 +56,19 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function SeriesCollection(Optional ByVal Index As Object = Nothing) As Object
             Dim all As New SeriesCollection(SeriesList)
-            If Index Is Nothing Then Return all
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
             Return all.Item(Index)
         End Function
 
         Public Function Axes(Optional ByVal Type As Object = Nothing, Optional ByVal AxisGroup As XlAxisGroup = XlAxisGroup.xlPrimary) As Object
-            If Type Is Nothing Then Return AxisList
+            If Type Is Nothing OrElse TypeOf Type Is System.Reflection.Missing Then Return AxisList
             Return AxisList.First(Function(a) a.Type = CType(Type, XlAxisType))
         End Function
 
         Public ReadOnly Property PageSetup As New PageSetup
 
         Public Function ChartGroups(Optional ByVal Index As Object = Nothing) As Object
-            If Index Is Nothing Then Return New ChartGroups(GroupList)
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return New ChartGroups(GroupList)
             Return GroupList(CInt(Index) - 1)
         End Function
 
@@ -160,10 +160,15 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property Format As New ChartFormat
         Public ReadOnly Property Border As New ChartBorder
         Public ReadOnly Property Interior As New ChartBorder
-        ''' <summary>The series' values (an array; one point each).</summary>
+        ''' <summary>The series' values (a 1-based array, as Excel gives it; one point each).</summary>
         Public Property Values As Object
             Get
-                Return _values
+                Dim items As Object() = CType(_values, IEnumerable).Cast(Of Object)().ToArray()
+                Dim result As Array = Array.CreateInstance(GetType(Object), {items.Length}, {1})
+                For i As Integer = 0 To items.Length - 1
+                    result.SetValue(items(i), i + 1)
+                Next
+                Return result
             End Get
             Set(ByVal value As Object)
                 _values = value
@@ -177,7 +182,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
         Public Function Points(Optional ByVal Index As Object = Nothing) As Object
-            If Index Is Nothing Then Return New Points(_points)
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return New Points(_points)
             Return _points(CInt(Index) - 1)
         End Function
         Public Function DataLabels(Optional ByVal Index As Object = Nothing) As Object

@@ -1004,7 +1004,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
         Public Function Text(Optional ByVal NewText As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Overwrite As Object = Nothing) As String
-            If NewText IsNot Nothing Then TextValue = CStr(NewText)
+            If NewText IsNot Nothing AndAlso Not TypeOf NewText Is System.Reflection.Missing Then TextValue = CStr(NewText)
             Return TextValue
         End Function
         Public Sub Delete()

@@ -17,6 +17,7 @@
 Imports System.Globalization
 Imports System.Reflection
 Imports System.Xml.Linq
+Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.Excel
 
@@ -36,7 +37,8 @@ Namespace Microsoft.Office.Interop.Excel
                 Next
                 Return
             End If
-            SetAttributes(book, doc.Root, "")
+            SetAttributes(book, doc.Root, "themeColors", "themeMajorFonts", "themeMinorFonts")
+            LoadTheme(book.Theme, doc.Root)
             For Each xs As XElement In doc.Root.Elements("sheet")
                 Dim sheet As Worksheet = book.Sheets.AddSheet(CStr(xs.Attribute("name")))
                 SetAttributes(sheet, xs, "name")
@@ -48,6 +50,23 @@ Namespace Microsoft.Office.Interop.Excel
             If book.Sheets.Count = 0 Then book.Sheets.AddSheet("Feuil1")
             Dim active As XAttribute = doc.Root.Attribute("activeSheet")
             If active IsNot Nothing Then book.SetActiveSheet(book.Sheets.ItemOf(CStr(active)))
+        End Sub
+
+        ''' <summary>The workbook's theme: twelve colours and the major/minor fonts, ";"-separated.</summary>
+        Private Shared Sub LoadTheme(ByVal theme As OfficeTheme, ByVal x As XElement)
+            If x.Attribute("themeColors") IsNot Nothing Then
+                Dim colors As String() = CStr(x.Attribute("themeColors")).Split(";"c)
+                For i As Integer = 0 To Math.Min(11, colors.Length - 1)
+                    theme.ThemeColorScheme.Colors(CType(i + 1, MsoThemeColorSchemeIndex)).RGB = CInt(colors(i))
+                Next
+            End If
+            For Each pair As KeyValuePair(Of String, ThemeFonts) In {New KeyValuePair(Of String, ThemeFonts)("themeMajorFonts", theme.ThemeFontScheme.MajorFont), New KeyValuePair(Of String, ThemeFonts)("themeMinorFonts", theme.ThemeFontScheme.MinorFont)}
+                If x.Attribute(pair.Key) Is Nothing Then Continue For
+                Dim names As String() = CStr(x.Attribute(pair.Key)).Split(";"c)
+                For i As Integer = 0 To Math.Min(2, names.Length - 1)
+                    pair.Value.Item(CType(i + 1, MsoFontLanguageIndex)).Name = names(i)
+                Next
+            Next
         End Sub
 
         Private Shared Sub LoadSheet(ByVal sheet As Worksheet, ByVal xs As XElement)
@@ -131,6 +150,9 @@ Namespace Microsoft.Office.Interop.Excel
 
         Friend Shared Sub Save(ByVal book As Workbook, ByVal path As String)
             Dim root As New XElement("workbook", New XAttribute("activeSheet", CType(book.ActiveSheet, Worksheet).Name))
+            root.Add(New XAttribute("themeColors", String.Join(";", Enumerable.Range(1, 12).Select(Function(i) book.Theme.ThemeColorScheme.Colors(CType(i, MsoThemeColorSchemeIndex)).RGB))))
+            root.Add(New XAttribute("themeMajorFonts", String.Join(";", Enumerable.Range(1, 3).Select(Function(i) book.Theme.ThemeFontScheme.MajorFont.Item(CType(i, MsoFontLanguageIndex)).Name))))
+            root.Add(New XAttribute("themeMinorFonts", String.Join(";", Enumerable.Range(1, 3).Select(Function(i) book.Theme.ThemeFontScheme.MinorFont.Item(CType(i, MsoFontLanguageIndex)).Name))))
             For Each sheet As Worksheet In book.Sheets
                 Dim xs As New XElement("sheet", New XAttribute("name", sheet.Name))
                 xs.Add(New XAttribute("Visible", Text(sheet.Visible)))

@@ -17,9 +17,10 @@ Namespace Microsoft.Office.Interop.Excel
             _application = application
         End Sub
 
+        ''' <summary>The open workbooks; add-ins (.xlam) are open but not listed, as in Excel.</summary>
         Public ReadOnly Property Count As Integer
             Get
-                Return _items.Count
+                Return Visible.Count()
             End Get
         End Property
 
@@ -30,12 +31,12 @@ Namespace Microsoft.Office.Interop.Excel
                     If found Is Nothing Then Throw New System.Runtime.InteropServices.COMException("Subscript out of range")
                     Return found
                 End If
-                Return _items(CInt(Index) - 1)
+                Return Visible.ToList()(CInt(Index) - 1)
             End Get
         End Property
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _items.ToList().GetEnumerator()
+            Return Visible.ToList().GetEnumerator()
         End Function
 
         Friend Function Find(ByVal name As String) As Workbook
@@ -70,6 +71,14 @@ Namespace Microsoft.Office.Interop.Excel
             If already IsNot Nothing Then
                 already.Activate()
                 Return already
+            End If
+            Dim builtIn As AddIn = _application.AddIns.Cast(Of AddIn)().FirstOrDefault(Function(a) String.Equals(IO.Path.GetFullPath(a.FullName), full, StringComparison.OrdinalIgnoreCase))
+            If builtIn IsNot Nothing AndAlso Not IO.File.Exists(full) Then
+                ' An add-in the stand-in ships (Solver): opened without a file of its own.
+                Dim addin As New Workbook(_application, full)
+                addin.Sheets.AddSheet("Feuil1")
+                _items.Add(addin)
+                Return addin
             End If
             If Not IO.File.Exists(full) Then
                 Throw New System.Runtime.InteropServices.COMException("'" & full & "' could not be found. Check the spelling of the file name, and verify that the file location is correct.")

@@ -176,19 +176,19 @@ Namespace Microsoft.Office.Interop.Excel
 
         Public Function ChartObjects(Optional ByVal Index As Object = Nothing) As Object
             Dim all As New ChartObjects(Me)
-            If Index Is Nothing Then Return all
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
             Return all.Item(Index)
         End Function
 
         Public Function Scenarios(Optional ByVal Index As Object = Nothing) As Object
             Dim all As New Scenarios(Me)
-            If Index Is Nothing Then Return all
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
             Return all.Item(Index)
         End Function
 
         Public Function PivotTables(Optional ByVal Index As Object = Nothing) As Object
             Dim all As New PivotTables(PivotTableList)
-            If Index Is Nothing Then Return all
+            If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
             Return all.Item(Index)
         End Function
 
@@ -386,7 +386,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Values(Optional ByVal Index As Object = Nothing) As Object
             Get
                 Dim all As Object() = CType(_values, IEnumerable).Cast(Of Object)().ToArray()
-                If Index Is Nothing Then Return all
+                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
                 Return all(CInt(Index) - 1)
             End Get
             Set(ByVal value As Object)
