@@ -2,7 +2,7 @@
 ' A small formula evaluator for the stand-in's cells and Worksheet.Evaluate: numbers, text, TRUE/FALSE,
 ' cell and range references (other sheets too), defined names, + - * / ^ & % and comparisons, and
 ' the common functions (SUM, AVERAGE, MIN, MAX, COUNT, COUNTA, IF, AND, OR, NOT, ROUND, ABS,
-' ISERROR, ISNUMBER, CONCATENATE, SUMIF, COUNTIF). French function names are read too.
+' ISERROR, ISNUMBER, CONCATENATE, SUMIF, COUNTIF, DATE, TODAY, NOW). French function names are read too.
 Imports System.Text.RegularExpressions
 
 Namespace Microsoft.Office.Interop.Excel
@@ -229,6 +229,12 @@ Namespace Microsoft.Office.Interop.Excel
                     Return Not ToBool(Scalar(args(0)))
                 Case "CONCATENATE", "CONCATENER"
                     Return String.Concat(args.Select(Function(a) ToText(Scalar(a))))
+                Case "TODAY", "AUJOURDHUI"
+                    Return Date.Today
+                Case "NOW", "MAINTENANT"
+                    Return Date.Now
+                Case "DATE"
+                    Return New Date(CInt(ToNumber(Scalar(args(0)))), 1, 1).AddMonths(CInt(ToNumber(Scalar(args(1)))) - 1).AddDays(ToNumber(Scalar(args(2))) - 1)
             End Select
             Dim all As List(Of Object) = Values(args)
             Dim errorValue As Object = all.FirstOrDefault(Function(v) TypeOf v Is ErrorValue)

@@ -163,7 +163,7 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The series' values (a 1-based array, as Excel gives it; one point each).</summary>
         Public Property Values As Object
             Get
-                Dim items As Object() = CType(_values, IEnumerable).Cast(Of Object)().ToArray()
+                Dim items As Object() = RawValues
                 Dim result As Array = Array.CreateInstance(GetType(Object), {items.Length}, {1})
                 For i As Integer = 0 To items.Length - 1
                     result.SetValue(items(i), i + 1)
@@ -172,7 +172,10 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 _values = value
-                Dim n As Integer = CType(value, IEnumerable).Cast(Of Object)().Count()
+                Dim n As Integer = 0
+                For Each item As Object In CType(value, IEnumerable)
+                    n += 1
+                Next
                 Do While _points.Count < n
                     _points.Add(New Point)
                 Loop
@@ -181,6 +184,17 @@ Namespace Microsoft.Office.Interop.Excel
                 Loop
             End Set
         End Property
+        ''' <summary>The values as a plain list (a 1-based array cannot go through LINQ's Cast on Mono).</summary>
+        Friend ReadOnly Property RawValues As Object()
+            Get
+                Dim items As New List(Of Object)
+                For Each item As Object In CType(_values, IEnumerable)
+                    items.Add(item)
+                Next
+                Return items.ToArray()
+            End Get
+        End Property
+
         Public Function Points(Optional ByVal Index As Object = Nothing) As Object
             If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return New Points(_points)
             Return _points(CInt(Index) - 1)

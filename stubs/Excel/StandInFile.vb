@@ -197,11 +197,11 @@ Namespace Microsoft.Office.Interop.Excel
                 For Each chart As ChartObject In sheet.ChartObjectList
                     xs.Add(New XElement("chart", New XAttribute("Name", chart.Name), New XAttribute("Chart.ChartType", CInt(chart.Chart.ChartType)),
                                         chart.Chart.SeriesList.Select(Function(s) New XElement("series", New XAttribute("Name", s.Name), New XAttribute("HasDataLabels", s.HasDataLabels),
-                                            New XAttribute("Values", String.Join(";", CType(s.Values, IEnumerable).Cast(Of Object)().Select(Function(v) Text(v))))))))
+                                            New XAttribute("Values", String.Join(";", s.RawValues.Select(Function(v) Text(v))))))))
                 Next
                 For Each scenario As Scenario In sheet.ScenarioList
                     xs.Add(New XElement("scenario", New XAttribute("Name", scenario.Name), New XAttribute("ChangingCells", scenario.ChangingCells.Address()), New XAttribute("Comment", scenario.Comment),
-                                        New XAttribute("Values", String.Join(";", CType(scenario.Values, IEnumerable).Cast(Of Object)().Select(Function(v) Text(v))))))
+                                        New XAttribute("Values", String.Join(";", Items(scenario.Values).Select(Function(v) Text(v))))))
                 Next
                 For Each table As ListObject In sheet.ListObjects.Items
                     xs.Add(New XElement("table", New XAttribute("Name", table.Name), New XAttribute("Address", table.Address), New XAttribute("ShowTotals", table.ShowTotals), New XAttribute("TableStyle", Text(table.TableStyle))))
@@ -219,6 +219,15 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             root.Save(path)
         End Sub
+
+        ''' <summary>The items of an array or list (any lower bound) as a plain array.</summary>
+        Friend Shared Function Items(ByVal value As Object) As Object()
+            Dim result As New List(Of Object)
+            For Each item As Object In CType(value, IEnumerable)
+                result.Add(item)
+            Next
+            Return result.ToArray()
+        End Function
 
         Private Shared Sub AddIf(ByVal x As XElement, ByVal name As String, ByVal value As Object, ByVal defaultValue As Object)
             If Not Equals(value, defaultValue) Then x.Add(New XAttribute(name, Text(value)))

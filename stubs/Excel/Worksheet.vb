@@ -385,7 +385,7 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The scenario's values: Values(i) is the i-th changing cell's value (1-based).</summary>
         Public Property Values(Optional ByVal Index As Object = Nothing) As Object
             Get
-                Dim all As Object() = CType(_values, IEnumerable).Cast(Of Object)().ToArray()
+                Dim all As Object() = StandInFile.Items(_values)
                 If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
                 Return all(CInt(Index) - 1)
             End Get
@@ -395,7 +395,7 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
         ''' <summary>Puts the scenario's values in its changing cells.</summary>
         Public Function Show() As Object
-            Dim all As Object() = CType(_values, IEnumerable).Cast(Of Object)().ToArray()
+            Dim all As Object() = StandInFile.Items(_values)
             Dim i As Integer = 0
             For Each cell As Range In ChangingCells.CellList()
                 If i < all.Length Then cell.Value = all(i)

@@ -1,0 +1,86 @@
+Imports Microsoft.Office.Interop.Excel
+
+''' <summary>
+''' One exercise of each group run twice in a row: the first time the learner's action is made on
+''' the Excel stand-in and the unit gives 100 with its well-done message; the second time nothing is
+''' done and it gives 0 with its first failing message.
+''' </summary>
+Public Class ExerciseTests
+
+    Private Shared Sub DoneThenNotDone(unit As String, learnerAction As Action(Of ExcelRun), firstFailure As String)
+        Using run As New ExcelRun
+            run.Start(unit, unit)
+            learnerAction(run)
+            run.Click("cmdNext")
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Empty(run.Dialogs)
+            Assert.Equal({100, 0}, run.Results.Select(Function(r) r.Score))
+            Assert.StartsWith("Bravo", run.Results(0).Message)
+            Assert.Equal(firstFailure, run.Results(1).Message)
+            Assert.Equal(3, run.QuitMode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WorkbookBasicsColumnWidenedAU4x5107()
+        DoneThenNotDone("AU4x5107", Sub(run) run.Sheet(1).Range("A9").ColumnWidth = 24,
+                        "La colonne A n'est pas assez large pour afficher la cellule A9.")
+    End Sub
+
+    <Fact>
+    Public Sub SheetsTabRenamedAndColouredAU4x5214()
+        DoneThenNotDone("AU4x5214",
+                        Sub(run)
+                            run.Sheet(1).Name = "Janvier"
+                            run.Sheet(1).Tab.ColorIndex = 3
+                        End Sub,
+                        "La première feuille ne s'appelle pas « Janvier ».")
+    End Sub
+
+    <Fact>
+    Public Sub PageSetupPrintAreaAU4x5313()
+        DoneThenNotDone("AU4x5313", Sub(run) run.Sheet(1).PageSetup.PrintArea = "$A$1:$G$18",
+                        "Aucune zone d'impression n'est définie.")
+    End Sub
+
+    <Fact>
+    Public Sub ChartBarsOverlapAndGapAU4x5410()
+        DoneThenNotDone("AU4x5410",
+                        Sub(run)
+                            Dim group As ChartGroup = CType(CType(run.Sheet(1).ChartObjects(1), ChartObject).Chart.ChartGroups(1), ChartGroup)
+                            group.Overlap = -20
+                            group.GapWidth = 220
+                        End Sub,
+                        "Les séries du graphique ne se chevauchent pas.")
+    End Sub
+
+    <Fact>
+    Public Sub ListsCustomListCreatedAU4x5502()
+        DoneThenNotDone("AU4x5502", Sub(run) run.Excel.AddCustomList(New String() {"Nord", "Sud", "Est", "Ouest", "Centre"}),
+                        "La liste personnalisée n'a pas été créée.")
+    End Sub
+
+    <Fact>
+    Public Sub TablesTotalRowAU4x5604()
+        DoneThenNotDone("AU4x5604",
+                        Sub(run)
+                            run.Sheet(1).ListObjects(1).ShowTotals = True
+                            run.Sheet(1).Range("D91").Formula = "=SUBTOTAL(109,[Montant])"
+                        End Sub,
+                        "La ligne des totaux du tableau n'affiche pas la somme des montants.")
+    End Sub
+
+    <Fact>
+    Public Sub FunctionsDateFormulaAU4x5703()
+        DoneThenNotDone("AU4x5703", Sub(run) run.Sheet(1).Range("B2").Formula = "=DATE(2012,3,15)",
+                        "La cellule B2 ne contient pas de fonction.")
+    End Sub
+
+    <Fact>
+    Public Sub WorkbookMarkedAsFinalAU4x5815()
+        DoneThenNotDone("AU4x5815", Sub(run) run.Workbook.Final = True,
+                        "Le classeur n'est pas marqué comme final.")
+    End Sub
+
+End Class
