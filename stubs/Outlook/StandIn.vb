@@ -147,7 +147,9 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim s As New Store("Personal Folders")
             pioStores.List.Add(s)
             pioFolders.List.Add(s.GetRootFolder())
-            CurrentUser = New Recipient With {.Name = Environment.UserName, .Address = Environment.UserName, .Resolved = True}
+            CurrentUser = New Recipient With {.Name = Environment.UserName, .Address = Environment.UserName & "@localhost", .Resolved = True}
+            ' The profile's mail account (not Exchange: the store is a personal folders file).
+            pioAccounts.List.Add(New Account With {.DisplayName = CurrentUser.Address, .SmtpAddress = CurrentUser.Address, .UserName = Environment.UserName})
         End Sub
 
         Public ReadOnly Property Type As String = "MAPI"
@@ -360,7 +362,10 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return If(pioFolder Is Nothing, Nothing, pioFolder.CurrentView)
             End Get
             Set(ByVal value As Object)
-                Dim v As View = If(TypeOf value Is View, CType(value, View), pioFolder.Views.Item(CStr(value)))
+                ' A view is applied to the shown folder under its name: a view of another folder is copied here first.
+                Dim name As String = If(TypeOf value Is View, CType(value, View).Name, CStr(value))
+                Dim v As View = pioFolder.Views.Item(name)
+                If v Is Nothing AndAlso TypeOf value Is View Then v = CType(value, View).CopyTo(pioFolder, name)
                 If v Is Nothing Then Throw New System.Runtime.InteropServices.COMException("The view cannot be found.")
                 v.Apply()
             End Set

@@ -38,8 +38,31 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
 
         Public Function Copy(ByVal Name As String, Optional ByVal SaveOption As OlViewSaveOption = OlViewSaveOption.olViewSaveOptionThisFolderEveryone) As View
-            Dim v As View = Folder.Views.Add(Name, ViewType, SaveOption)
+            Dim v As View = CopyTo(Folder, Name)
+            v.SaveOption = SaveOption
+            Return v
+        End Function
+
+        ''' <summary>A new view of the folder with this view's settings (columns, grouping, sorting, mode).</summary>
+        Friend Function CopyTo(ByVal target As MAPIFolder, ByVal name As String) As View
+            Dim v As View = target.Views.Add(name, ViewType, SaveOption)
             v.XML = XML
+            v.Filter = Filter
+            Dim source As TableView = TryCast(Me, TableView), table As TableView = TryCast(v, TableView)
+            If source IsNot Nothing AndAlso table IsNot Nothing Then
+                For Each f As ViewField In source.ViewFields.List
+                    table.ViewFields.Add(f.ViewXMLSchemaName).ColumnFormat.Label = f.ColumnFormat.Label
+                Next
+                For Each f As OrderField In source.GroupByFields.List
+                    table.GroupByFields.Add(f.ViewXMLSchemaName, f.IsDescending)
+                Next
+                For Each f As OrderField In source.SortFields.List
+                    table.SortFields.Add(f.ViewXMLSchemaName, f.IsDescending)
+                Next
+                table.AutomaticGrouping = source.AutomaticGrouping
+                table.ShowItemsInGroups = source.ShowItemsInGroups
+            End If
+            If TypeOf Me Is CalendarView AndAlso TypeOf v Is CalendarView Then CType(v, CalendarView).CalendarViewMode = CType(Me, CalendarView).CalendarViewMode
             Return v
         End Function
     End Class
@@ -216,7 +239,8 @@ Namespace Microsoft.Office.Interop.Outlook
                 Case OlDefaultFolders.olFolderContacts
                     Add("Business Card", OlViewType.olBusinessCardView).Standard = True
                     Add("Card", OlViewType.olCardView).Standard = True
-                    Add("List", OlViewType.olTableView).Standard = True
+                    StandardList("List")
+                    StandardList("By Category").GroupByFields.Add("urn:schemas-microsoft-com:office:office#Keywords")
                 Case OlDefaultFolders.olFolderNotes
                     Add("Icon", OlViewType.olTableView).Standard = True
                     Add("Notes List", OlViewType.olTableView).Standard = True
@@ -228,8 +252,18 @@ Namespace Microsoft.Office.Interop.Outlook
                     Next
                     t.ViewFields.Item(5).ColumnFormat.Label = "Categories"
                     Add("Single", OlViewType.olTableView).Standard = True
+                    StandardList("By Category").GroupByFields.Add("urn:schemas-microsoft-com:office:office#Keywords")
             End Select
         End Sub
+
+        ''' <summary>A standard list view: name and categories columns.</summary>
+        Private Function StandardList(ByVal name As String) As TableView
+            Dim t As TableView = CType(Add(name, OlViewType.olTableView), TableView)
+            t.Standard = True
+            t.ViewFields.Add("urn:schemas:contacts:cn").ColumnFormat.Label = "Name"
+            t.ViewFields.Add("urn:schemas-microsoft-com:office:office#Keywords").ColumnFormat.Label = "Categories"
+            Return t
+        End Function
     End Class
 
 End Namespace

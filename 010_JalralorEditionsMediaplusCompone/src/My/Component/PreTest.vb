@@ -1099,7 +1099,7 @@ Partial Friend NotInheritable Class PreTest
                 Return False
             End If
 
-            If oContact.Email1Address <> resources.GetStringValue(sPropertyName & "_property_firstname").Substring(0, 1).ToLower + resources.GetStringValue(sPropertyName & "_property_lastname").ToLower + "@entreprise.example" Then
+            If oContact.Email1Address <> resources.GetStringValue(sPropertyName & "_property_firstname").Substring(0, 1).ToLower + resources.GetStringValue(sPropertyName & "_property_lastname").ToLower + "@company.example" Then
                 Return False
             End If
 
