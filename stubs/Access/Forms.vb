@@ -659,14 +659,29 @@ Namespace Microsoft.Office.Interop.Access
                 Node.SetValue("LinkMasterFields", value)
             End Set
         End Property
+        ''' <summary>The value shown: for a datasheet column, the field's value in the current record.</summary>
         Public Property Value As Object
             Get
+                Dim row As Node = CurrentRow()
+                If row IsNot Nothing Then Return Dao.Recordset.Typed(row.GetValue(Node.Name, DBNull.Value), CType(Node.Int("Type", Dao.DataTypeEnum.dbText), Dao.DataTypeEnum))
                 Return Node.GetValue("Value")
             End Get
             Set(value As Object)
-                Node.SetValue("Value", value)
+                Dim row As Node = CurrentRow()
+                If row IsNot Nothing Then
+                    row.SetValue(Node.Name, value)
+                Else
+                    Node.SetValue("Value", value)
+                End If
             End Set
         End Property
+
+        Private Function CurrentRow() As Node
+            If Node.Kind <> "Field" OrElse Node.Parent Is Nothing OrElse Form Is Nothing Then Return Nothing
+            Dim rows As List(Of Node) = Node.Parent.Items("Row")
+            Dim index As Integer = Form.CurrentRecord - 1
+            Return If(index >= 0 AndAlso index < rows.Count, rows(index), Nothing)
+        End Function
     End Class
 
     Public Class _TextBox

@@ -142,7 +142,27 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Friend Function ValueOf(ByVal field As String) As Object
             If EOF OrElse BOF Then Throw New Global.System.Runtime.InteropServices.COMException("No current record.", &H800A0BCD)
             Dim value As Object = ValueIn(_rows(_position), field)
-            Return If(value Is Nothing, DBNull.Value, value)
+            If value Is Nothing Then Return DBNull.Value
+            Dim definition As Node = _fields.Find(Function(f) String.Equals(f.Name, field, StringComparison.OrdinalIgnoreCase))
+            Return If(definition Is Nothing, value, Typed(value, CType(definition.Int("Type", DataTypeEnum.dbText), DataTypeEnum)))
+        End Function
+
+        ''' <summary>A value read from the file (text) as the field's type holds it.</summary>
+        Friend Shared Function Typed(ByVal value As Object, ByVal type As DataTypeEnum) As Object
+            If Not TypeOf value Is String Then Return value
+            Dim text As String = CStr(value)
+            Dim invariant As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+            Select Case type
+                Case DataTypeEnum.dbDate : Return Date.Parse(text, invariant)
+                Case DataTypeEnum.dbBoolean : Return Boolean.Parse(text)
+                Case DataTypeEnum.dbByte : Return Byte.Parse(text, invariant)
+                Case DataTypeEnum.dbInteger : Return Short.Parse(text, invariant)
+                Case DataTypeEnum.dbLong : Return Integer.Parse(text, invariant)
+                Case DataTypeEnum.dbCurrency, DataTypeEnum.dbDecimal : Return Decimal.Parse(text, invariant)
+                Case DataTypeEnum.dbSingle : Return Single.Parse(text, invariant)
+                Case DataTypeEnum.dbDouble : Return Double.Parse(text, invariant)
+            End Select
+            Return text
         End Function
 
         Friend Sub SetValueOf(ByVal field As String, ByVal value As Object)
