@@ -239,7 +239,7 @@ Friend NotInheritable Class ApplicationManager
         Trace.Indent()
 
         Try
-            If Not o Is Nothing Then
+            If Not o Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(pioApplication) Then
                 Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
             End If
 
