@@ -336,11 +336,11 @@ Friend Class AU2x5106
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            ' A value shorter than three characters makes Substring throw
+            ' A value shorter than eight characters makes Substring throw
             ' ArgumentOutOfRangeException. The empty Catch treats that as passing this check, and
             ' grading goes on to score 100.
             Try
-                If oPres.Slides.Item(4).Tags.Item("Identite").Substring(0, 3) = "JALRALOR" Then
+                If oPres.Slides.Item(4).Tags.Item("Identite").Substring(0, 8) = "JALRALOR" Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")

@@ -448,10 +448,10 @@ Friend Class AU2x5318
             Next iTemp
             For iTemp As Integer = 1 To oGroup.GroupItems.Count
                 Try
-                    ' A missing tag comes back as an empty string, and Substring(0, 3) on a string
-                    ' shorter than three characters throws ArgumentOutOfRangeException. The catch
+                    ' A missing tag comes back as an empty string, and Substring(0, 8) on a string
+                    ' shorter than eight characters throws ArgumentOutOfRangeException. The catch
                     ' below turns that into "skip this item".
-                    If oGroup.GroupItems(iTemp).Tags("Identite").Substring(0, 3) = "JALRALOR" Then
+                    If oGroup.GroupItems(iTemp).Tags("Identite").Substring(0, 8) = "JALRALOR" Then
                         ListOfTagFound.Add(oGroup.GroupItems(iTemp).Tags("Identite"))
                     End If
                 Catch ex As ArgumentOutOfRangeException

@@ -138,6 +138,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Inherits _Application
     End Class
 
+    <ProgId("PowerPoint.Application")>
     Public Class ApplicationClass
         Inherits Application
     End Class

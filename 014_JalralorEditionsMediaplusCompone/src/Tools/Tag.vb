@@ -314,7 +314,7 @@ Namespace Tools
             Try
                 For i As Integer = 1 To oPresentation.Slides.Count
                     Try
-                        If CStr(oPresentation.Slides(i).Tags("Identite").Substring(0, 3)) = "JALRALOR" Then
+                        If CStr(oPresentation.Slides(i).Tags("Identite").Substring(0, 8)) = "JALRALOR" Then
                             iCount = iCount + 1
                         End If
                     Catch exTechnic As ArgumentOutOfRangeException
@@ -370,7 +370,7 @@ Namespace Tools
                     iTagSlidesCount = iStartSlidesCount
                     For i As Integer = 1 To iSlidesCount
                         Try
-                            If CStr(oPresentation.Slides(i).Tags("Identite").Substring(0, 3)) = "JALRALOR" Then
+                            If CStr(oPresentation.Slides(i).Tags("Identite").Substring(0, 8)) = "JALRALOR" Then
                                 iTagSlidesCount = iTagSlidesCount - 1
                             End If
                         Catch exTechnic As ArgumentOutOfRangeException
@@ -840,7 +840,7 @@ Namespace Tools
             Try
                 For i As Integer = 1 To oMaster.SlideMaster.CustomLayouts.Count
                     Try
-                        If CStr(oMaster.SlideMaster.CustomLayouts(i).Shapes(1).Tags("Identite").Substring(0, 3)) = "JALRALOR" Then
+                        If CStr(oMaster.SlideMaster.CustomLayouts(i).Shapes(1).Tags("Identite").Substring(0, 8)) = "JALRALOR" Then
                             iCount = iCount + 1
                         End If
                     Catch exTechnic As ArgumentOutOfRangeException

@@ -252,7 +252,7 @@ Namespace My.Component
 
             Try
                 'On verifie que le nom de l'application est présent dans la base de registre CLASS_ROOT
-                If Type.GetTypeFromProgID("PowerPoint.Application.14") Is Nothing Then
+                If ProgIdType.Get("PowerPoint.Application.14") Is Nothing Then
                     answers = New MessageBoxContent
                     With answers
                         .Message = resources.GetStringValue("General_Message_H")
