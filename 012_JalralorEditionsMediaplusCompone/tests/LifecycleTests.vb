@@ -1,0 +1,69 @@
+''' <summary>
+''' Every unit of the component through its phases, and the PreTest branches that send a unit back to
+''' its start, as the WinApp runs them through Interop.Manager on the Outlook stand-in.
+''' </summary>
+Public Class LifecycleTests
+
+    Private Const NoPrinter As String = "Aucune imprimante"
+    Private Const ItemsAltered As String = "Les éléments de l'exercice ont été modifiés"
+
+    ''' <summary>
+    ''' PreInit, Init and InitComplete open the unit; Next runs PreTest, Test and TestComplete: a score
+    ''' and a message come back, or PreTest sends the unit back to its start with its message. The
+    ''' print units stop at PreInit with their message on a machine with no printer.
+    ''' </summary>
+    <Fact>
+    Public Sub EveryUnitRunsItsPhases()
+        Dim units As String() = OutlookRun.AllUnits()
+        Assert.Equal(43, units.Length)
+        For Each unit As String In units
+            Using run As New OutlookRun
+                run.Start(unit)
+                Assert.True(run.Errors.Count = 0, unit & ": " & String.Join(vbLf, run.Errors))
+                If run.QuitMode <> -1 Then
+                    Assert.Contains(run.Dialogs, Function(d) d.StartsWith(NoPrinter))
+                    Continue For
+                End If
+                Assert.Equal(unit, run.CurrentUnit)
+                run.Click("cmdNext")
+                Assert.True(run.Errors.Count = 0, unit & ": " & String.Join(vbLf, run.Errors))
+                If run.Asked.Count = 0 Then
+                    Assert.True(run.Dialogs.Count > 0, unit & " gave no result and no message")
+                    Assert.Equal(unit, run.CurrentUnit)
+                Else
+                    Assert.True(run.LastResult.Score = 0 OrElse run.LastResult.Score = 100, unit)
+                End If
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>Outlook closed by the learner: PreTest starts the unit again, which opens Outlook again.</summary>
+    <Fact>
+    Public Sub OutlookClosedStartsTheUnitAgain()
+        Using run As New OutlookRun
+            run.Start("AU7x4102")
+            run.Outlook.Quit()
+            run.Click("cmdNext")
+            Assert.Empty(run.Asked)
+            Assert.Contains(run.Dialogs, Function(d) d.StartsWith("Outlook a été fermé"))
+            Assert.Equal("AU7x4102", run.CurrentUnit)
+            Assert.NotEmpty(Process.GetProcessesByName("OUTLOOK"))
+        End Using
+    End Sub
+
+    ''' <summary>A mail of the exercise folder deleted: PreTest starts the unit again with its message.</summary>
+    <Fact>
+    Public Sub AlteredExerciseFolderStartsTheUnitAgain()
+        Using run As New OutlookRun
+            run.Start("AU7x4112")
+            Dim inbox As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox)
+            Dim exercise As MAPIFolder = inbox.Folders("JALRALOR Exercice")
+            CType(exercise.Items(1), MailItem).Delete()
+            run.Click("cmdNext")
+            Assert.Empty(run.Asked)
+            Assert.Contains(run.Dialogs, Function(d) d.StartsWith(ItemsAltered))
+            Assert.Equal(5, inbox.Folders("JALRALOR Exercice").Items.Count)
+        End Using
+    End Sub
+
+End Class
