@@ -117,7 +117,7 @@ Namespace Microsoft.Office.Interop.Access
         Private Shared Function FromXml(ByVal element As XmlElement) As Node
             Dim node As New Node(element.Name)
             For Each attribute As XmlAttribute In element.Attributes
-                node.SetValue(attribute.Name, attribute.Value)
+                node.SetValue(XmlConvert.DecodeName(attribute.Name), attribute.Value)
             Next
             For Each child As XmlNode In element.ChildNodes
                 If TypeOf child Is XmlElement Then node.Add(FromXml(CType(child, XmlElement)))
@@ -139,7 +139,7 @@ Namespace Microsoft.Office.Interop.Access
             For Each key As String In Order
                 Dim value As Object = Values(key)
                 If value Is Nothing OrElse TypeOf value Is DBNull Then Continue For
-                element.SetAttribute(key, If(TypeOf value Is Date, CDate(value).ToString("s"), If(TypeOf value Is Boolean, If(CBool(value), "True", "False"), Convert.ToString(value, Globalization.CultureInfo.InvariantCulture))))
+                element.SetAttribute(XmlConvert.EncodeLocalName(key), If(TypeOf value Is Date, CDate(value).ToString("s"), If(TypeOf value Is Boolean, If(CBool(value), "True", "False"), Convert.ToString(value, Globalization.CultureInfo.InvariantCulture))))
             Next
             For Each child As Node In Children
                 element.AppendChild(child.ToXml(document))
