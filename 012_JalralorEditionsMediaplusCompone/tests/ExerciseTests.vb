@@ -90,4 +90,67 @@ Public Class ExerciseTests
         End Using
     End Sub
 
+    ' Categories: the third category given to the two contacts that have none.
+    <Fact>
+    Public Sub ThirdCategoryOnTheNewContactsPassesAU7x4304()
+        Using run As New OutlookRun
+            run.Start("AU7x4304")
+            For Each contact As ContactItem In ExerciseContacts(run)
+                If contact.LastName = "FAURE" OrElse contact.LastName = "BLANC" Then
+                    contact.Categories = "Partenaires"
+                    contact.Save()
+                End If
+            Next
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ContactsLeftWithoutCategoryFailAU7x4304()
+        Using run As New OutlookRun
+            run.Start("AU7x4304")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+    End Sub
+
+    ' Calendar: the exercise's appointment made recurring every day (Outlook stores the pattern's text).
+    <Fact>
+    Public Sub DailyAppointmentPassesAU7x4203()
+        Using run As New OutlookRun
+            run.Start("AU7x4203")
+            Dim appointment As AppointmentItem = ExerciseAppointment(run)
+            appointment.RecurrenceState = OlRecurrenceState.olApptMaster
+            appointment.PropertyAccessor.SetProperty(RecurrencePatternText, "Tous les jours de 14:00 à 16:00")
+            appointment.Save()
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SingleAppointmentFailsAU7x4203()
+        Using run As New OutlookRun
+            run.Start("AU7x4203")
+            Assert.NotNull(ExerciseAppointment(run))
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+    End Sub
+
+    Private Const RecurrencePatternText As String = "http://schemas.microsoft.com/mapi/id/{00062002-0000-0000-C000-000000000046}/8232001E"
+
+    Private Shared Function ExerciseContacts(run As OutlookRun) As IEnumerable(Of ContactItem)
+        Dim contacts As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderContacts)
+        Return contacts.Folders("JALRALOR Exercice").Items.Cast(Of ContactItem)().ToList()
+    End Function
+
+    Private Shared Function ExerciseAppointment(run As OutlookRun) As AppointmentItem
+        Dim calendar As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderCalendar)
+        Return calendar.Items.OfType(Of AppointmentItem)().Single(Function(a) a.UserProperties("JALRALOR") IsNot Nothing)
+    End Function
+
 End Class

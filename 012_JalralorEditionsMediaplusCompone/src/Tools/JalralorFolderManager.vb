@@ -725,7 +725,7 @@ Namespace Tools
         End Sub
 
         Private Function getUserContactEmail(ByVal sNameResource As String, ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager) As String
-            Return resources.GetStringValue(sNameResource & "_property_firstname").Substring(0, 1).ToLower & resources.GetStringValue(sNameResource & "_property_lastname").ToLower & "@mail.example"
+            Return resources.GetStringValue(sNameResource & "_property_firstname").Substring(0, 1).ToLower & resources.GetStringValue(sNameResource & "_property_lastname").ToLower & "@company.example"
         End Function
 
         Public Function getUserContactResolveName(ByVal sNameResource As String, ByVal resources As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager) As String
