@@ -26,8 +26,9 @@ Public Class LifecycleTests
             Assert.All(run.Results, Sub(r) Assert.Equal(0, r.Score))
             Assert.Equal("La manipulation demandée n'a pas été réalisée.", run.Results(6).Message)
             ' Word is closed with the component.
+            Dim word As Process = run.WordProcess
             run.Manager.Dispose()
-            Assert.Empty(Process.GetProcessesByName("WINWORD"))
+            Assert.True(word.HasExited)
         End Using
     End Sub
 
@@ -56,11 +57,35 @@ Public Class LifecycleTests
             run.Click("cmdNext")
             Assert.Equal({"Word a été fermé. L'exercice va recommencer."}, run.Dialogs)
             Assert.NotSame(first, run.Word)
-            Assert.Single(Process.GetProcessesByName("WINWORD"))
+            Assert.False(run.WordProcess.HasExited)
+            Assert.Contains(Process.GetProcessesByName("WINWORD"), Function(p) p.Id = run.WordProcess.Id)
             run.Word.Options.SaveInterval = 5
             run.Click("cmdNext")
             Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
             Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnotherActiveDocumentMakesTheLearnerWaitThenCloseIt()
+        Using run As New WordRun
+            run.Start("AU3x5104")
+            Dim working As Document = run.Document
+            Dim other As Document = run.Word.Documents.Add()
+            run.Click("cmdNext")
+            Assert.Equal({"Le document de travail n'est plus le document actif. Affichez-le à nouveau avant de valider."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            working.Activate()
+            working.ActiveWindow.View.ShowAll = True
+            run.Click("cmdNext")
+            ' Scored, then held until the learner closes the other document.
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+            Assert.Equal("Des documents sont encore ouverts dans Word. Fermez-les puis cliquez à nouveau.", run.Dialogs.Last())
+            Assert.Equal(-1, run.QuitMode)
+            other.Close()
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(3, run.QuitMode)
         End Using
     End Sub
 

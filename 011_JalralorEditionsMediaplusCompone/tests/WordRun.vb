@@ -53,8 +53,35 @@ Friend NotInheritable Class WordRun
         Dim serialized As String = ""
         BinaryFormatter.Serialize(args, serialized)
         AddHandler System.Windows.Forms.Application.Idle, AddressOf AnswerMessageBoxes
+        LayOutPackage()
         Manager.Start(Path.Combine("Office2010", "Word"), serialized)
     End Sub
+
+    ''' <summary>
+    ''' The Interop manager reads packages beside its own assembly. When the runner has loaded that
+    ''' assembly from another test folder (several test assemblies in one process), the Word package
+    ''' built beside this one is laid out there too, as an installation would.
+    ''' </summary>
+    Private Shared Sub LayOutPackage()
+        Dim programFolder As String = Path.GetDirectoryName(GetType(InteropManager).Assembly.Location)
+        Dim built As String = Path.Combine(Path.GetDirectoryName(GetType(WordRun).Assembly.Location), "Office2010", "Word")
+        Dim target As String = Path.Combine(programFolder, "Office2010", "Word")
+        If String.Equals(Path.GetFullPath(built), Path.GetFullPath(target), StringComparison.OrdinalIgnoreCase) Then Return
+        For Each source As String In Directory.GetFiles(built, "*", SearchOption.AllDirectories)
+            Dim copy As String = Path.Combine(target, source.Substring(built.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(copy))
+            If Not File.Exists(copy) OrElse File.GetLastWriteTimeUtc(copy) < File.GetLastWriteTimeUtc(source) Then File.Copy(source, copy, True)
+        Next
+    End Sub
+
+    ''' <summary>The WINWORD process of the running Word (its ApplicationManager's).</summary>
+    Public ReadOnly Property WordProcess As Process
+        Get
+            Dim component As Assembly = Me.Component.GetType().Assembly
+            Dim manager As Type = component.GetType(component.GetName().Name & ".My.Component.ApplicationManager")
+            Return CType(manager.GetProperty("getProcess", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), Process)
+        End Get
+    End Property
 
     ''' <summary>The running Word the component drives (its ApplicationManager's).</summary>
     Public ReadOnly Property Word As Microsoft.Office.Interop.Word.Application
@@ -106,13 +133,33 @@ Friend NotInheritable Class WordRun
 
     ''' <summary>Notes and closes with OK every message box that opens (they are modal on the form's thread).</summary>
     Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
-        For Each box As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-            If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso box.Tag IsNot "answered" Then
-                box.Tag = "answered"
+        Dim boxes As List(Of Form) = System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+        ' The component's own message box, reused for each message, even when the open forms miss it.
+        Dim component As Object = Me.Component
+        If component IsNot Nothing Then
+            Dim messageBox As Object = component.GetType().GetProperty("FormsManager").GetValue(component).MessageBox
+            boxes.Add(CType(messageBox.GetType().GetProperty("Form", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(messageBox), Form))
+        End If
+        For Each box As Form In boxes.Distinct()
+            If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso Not answered.Contains(box) Then
+                answered.Add(box)
                 Dialogs.Add(box.Controls("txtMessage").Text)
-                box.BeginInvoke(New MethodInvoker(Sub() box.DialogResult = DialogResult.OK))
+                ' The box is reused and keeps its last result: it closes on a change of result.
+                box.DialogResult = DialogResult.None
+                box.DialogResult = DialogResult.OK
+                AddHandler box.VisibleChanged, AddressOf Reopened
             End If
         Next
+    End Sub
+
+    Private ReadOnly answered As New HashSet(Of Form)
+
+    ''' <summary>A box closed is answered anew the next time it opens.</summary>
+    Private Sub Reopened(sender As Object, e As EventArgs)
+        Dim box As Form = CType(sender, Form)
+        If box.Visible Then Return
+        RemoveHandler box.VisibleChanged, AddressOf Reopened
+        answered.Remove(box)
     End Sub
 
     Private Shared Function Read(serialized As String) As ComponentArgs
