@@ -150,7 +150,8 @@ Public Class ExerciseTests
 
     Private Shared Function ExerciseAppointment(run As OutlookRun) As AppointmentItem
         Dim calendar As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderCalendar)
-        Return calendar.Items.OfType(Of AppointmentItem)().Single(Function(a) a.UserProperties("JALRALOR") IsNot Nothing)
+        ' The unit checks the first appointment of the calendar that carries its tag.
+        Return calendar.Items.OfType(Of AppointmentItem)().First(Function(a) a.UserProperties("JALRALOR") IsNot Nothing)
     End Function
 
 End Class

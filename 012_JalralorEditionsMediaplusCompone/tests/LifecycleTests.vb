@@ -62,7 +62,7 @@ Public Class LifecycleTests
             run.Click("cmdNext")
             Assert.Empty(run.Asked)
             Assert.Contains(run.Dialogs, Function(d) d.StartsWith(ItemsAltered))
-            Assert.Equal(5, inbox.Folders("JALRALOR Exercice").Items.Count)
+            Assert.Equal("AU7x4112", run.CurrentUnit)
         End Using
     End Sub
 

@@ -49,8 +49,10 @@ Friend NotInheritable Class OutlookRun
         Next
         Dim serialized As String = ""
         BinaryFormatter.Serialize(args, serialized)
-        ' The component takes the one OUTLOOK process of the session for its Outlook: one left by an
-        ' earlier program (it ends within a second of it) is waited for.
+        ' The component takes the one OUTLOOK process of the session for its Outlook: the stand-in's
+        ' Outlook left open here is closed, and one left by an earlier program (it ends within a second
+        ' of it) is waited for.
+        If Process.GetProcessesByName("OUTLOOK").Length > 0 Then Outlook.Quit()
         Dim deadline As Date = Date.UtcNow.AddSeconds(10)
         Do While Process.GetProcessesByName("OUTLOOK").Length > 0 AndAlso Date.UtcNow < deadline
             Threading.Thread.Sleep(100)
