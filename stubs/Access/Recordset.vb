@@ -238,6 +238,14 @@ Namespace Microsoft.Office.Interop.Access.Dao
                 End If
                 Dim qualified As String() = Clean(expression).Split("."c)
                 Dim fieldName As String = qualified(qualified.Length - 1)
+                ' A computed column (Count(…) AS N, an expression AS N) is a field of its own.
+                If aliasName IsNot Nothing AndAlso expression.Contains("(") Then
+                    Dim computed As New Node("Field", aliasName)
+                    computed.SetValue("Type", If(Regex.IsMatch(expression, "^\s*(Count|Sum)\s*\(", RegexOptions.IgnoreCase), CInt(DataTypeEnum.dbLong), CInt(DataTypeEnum.dbText)))
+                    computed.SetValue("Expression", expression.Trim())
+                    result.Add(computed)
+                    Continue For
+                End If
                 For Each table As Node In sources
                     If qualified.Length > 1 AndAlso Not String.Equals(table.Name, qualified(0), StringComparison.OrdinalIgnoreCase) Then Continue For
                     If fieldName = "*" Then
