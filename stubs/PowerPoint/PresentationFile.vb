@@ -260,7 +260,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
             End Select
             el.Add(New XAttribute(Si + "type", CInt(s.TypeValue)), New XAttribute(Si + "tags", TagsText(s.Tags)), New XAttribute(Si + "frame", s.HasFrame),
                    New XAttribute(Si + "file", s.SourceFile), New XAttribute(Si + "media", CInt(s.MediaTypeValue)), New XAttribute(Si + "visible", CInt(s.Visible)))
-            el.Add(FillXml(s.Fill))
+            If s.Fill.Visible <> MsoTriState.msoFalse OrElse s.Fill.Type <> MsoFillType.msoFillSolid Then el.Add(FillXml(s.Fill))
             If s.HasFrame Then el.Add(TextXml(s.Store, P + "txBody"))
             Return el
         End Function
@@ -307,11 +307,18 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Dim spans As List(Of Integer()) = store.ParagraphSpans()
             For pi As Integer = 0 To spans.Count - 1
                 Dim pd As ParaData = store.Paras(Math.Min(pi, store.Paras.Count - 1))
-                Dim pPr As New XElement(A + "pPr", New XAttribute("lvl", pd.IndentLevel - 1), New XAttribute("algn", CInt(pd.Alignment)),
-                                        New XAttribute("marL", ToEmu(pd.LeftIndent)), New XAttribute("indent", ToEmu(pd.FirstLineIndent)),
-                                        New XAttribute(Si + "bullet", CInt(pd.BulletType) & ";" & pd.BulletVisible & ";" & pd.BulletCharacter & ";" & pd.BulletStyle & ";" & pd.BulletFontName),
-                                        New XAttribute(Si + "spacing", pd.SpaceBefore.ToString(Inv) & ";" & pd.SpaceAfter.ToString(Inv) & ";" & pd.SpaceWithin.ToString(Inv)),
-                                        New XAttribute(Si + "tabs", String.Join(";", pd.Tabs.Select(Function(t) t.ToString(Inv)))))
+                Dim pPr As New XElement(A + "pPr", New XAttribute("lvl", pd.IndentLevel - 1))
+                Dim dp As New ParaData
+                If pd.Alignment <> dp.Alignment Then pPr.Add(New XAttribute("algn", CInt(pd.Alignment)))
+                If pd.LeftIndent <> 0 Then pPr.Add(New XAttribute("marL", ToEmu(pd.LeftIndent)))
+                If pd.FirstLineIndent <> 0 Then pPr.Add(New XAttribute("indent", ToEmu(pd.FirstLineIndent)))
+                If pd.BulletType <> dp.BulletType OrElse pd.BulletVisible OrElse pd.BulletCharacter <> dp.BulletCharacter OrElse pd.BulletStyle <> dp.BulletStyle OrElse pd.BulletFontName <> dp.BulletFontName Then
+                    pPr.Add(New XAttribute(Si + "bullet", CInt(pd.BulletType) & ";" & pd.BulletVisible & ";" & pd.BulletCharacter & ";" & pd.BulletStyle & ";" & pd.BulletFontName))
+                End If
+                If pd.SpaceBefore <> 0 OrElse pd.SpaceAfter <> 0 OrElse pd.SpaceWithin <> 1 Then
+                    pPr.Add(New XAttribute(Si + "spacing", pd.SpaceBefore.ToString(Inv) & ";" & pd.SpaceAfter.ToString(Inv) & ";" & pd.SpaceWithin.ToString(Inv)))
+                End If
+                If pd.Tabs.Count > 0 Then pPr.Add(New XAttribute(Si + "tabs", String.Join(";", pd.Tabs.Select(Function(t) t.ToString(Inv)))))
                 Dim para As New XElement(A + "p", pPr)
                 Dim start As Integer = spans(pi)(0)
                 Dim [end] As Integer = spans(pi)(0) + spans(pi)(1)
@@ -323,11 +330,15 @@ Namespace Microsoft.Office.Interop.PowerPoint
                     While j < [end] AndAlso SameFont(store.Fonts(j), f)
                         j += 1
                     End While
-                    Dim rPr As New XElement(A + "rPr", New XAttribute("lang", "fr-FR"), New XAttribute("sz", CInt(f.Size * 100)), New XAttribute("b", If(f.Bold, "1", "0")),
-                                            New XAttribute("i", If(f.Italic, "1", "0")), New XAttribute("u", If(f.Underline, "sng", "none")), New XAttribute("dirty", "0"),
-                                            New XAttribute(Si + "font", f.Name & ";" & f.Color & ";" & f.Shadow & ";" & f.Kerning.ToString(Inv) & ";" & f.Emboss & ";" & CInt(f.ShadowStyle) & ";" & f.ShadowOffsetX.ToString(Inv) & ";" & f.ShadowOffsetY.ToString(Inv)),
-                                            New XElement(A + "solidFill", New XElement(A + "srgbClr", New XAttribute("val", Hex(f.Color)))),
-                                            New XElement(A + "latin", New XAttribute("typeface", f.Name)))
+                    Dim rPr As New XElement(A + "rPr", New XAttribute("lang", "fr-FR"), New XAttribute("sz", CInt(f.Size * 100)), New XAttribute("dirty", "0"))
+                    If f.Bold Then rPr.Add(New XAttribute("b", "1"))
+                    If f.Italic Then rPr.Add(New XAttribute("i", "1"))
+                    If f.Underline Then rPr.Add(New XAttribute("u", "sng"))
+                    If Not SameFont(f, New FontData With {.Size = f.Size, .Bold = f.Bold, .Italic = f.Italic, .Underline = f.Underline}) Then
+                        rPr.Add(New XAttribute(Si + "font", f.Name & ";" & f.Color & ";" & f.Shadow & ";" & f.Kerning.ToString(Inv) & ";" & f.Emboss & ";" & CInt(f.ShadowStyle) & ";" & f.ShadowOffsetX.ToString(Inv) & ";" & f.ShadowOffsetY.ToString(Inv)),
+                                New XElement(A + "solidFill", New XElement(A + "srgbClr", New XAttribute("val", Hex(f.Color)))),
+                                New XElement(A + "latin", New XAttribute("typeface", f.Name)))
+                    End If
                     para.Add(New XElement(A + "r", rPr, New XElement(A + "t", New String(store.Chars.GetRange(i, j - i).ToArray()))))
                     i = j
                 End While
