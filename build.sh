@@ -17,11 +17,19 @@ mapfile -t dlls < <(grep -oE '"[^"]*tests\\[^"]*\.vbproj"' Mediaplus.sln | tr -d
   echo "$(dirname "$p")/bin/Debug/$(grep -oP '(?<=<AssemblyName>)[^<]+' "$p").dll"; done)
 if [ ${#dlls[@]} -eq 0 ]; then echo "0 passed, 0 failed"; exit 1; fi
 set +e
-xvfb-run -a mono "$runner" "${dlls[@]}" -noappdomain -parallel none 2>&1 | tee /tmp/xunit-$$.log
+# one process per test assembly: the parts find their folders from where their assembly was loaded
+crashed=0
+for dll in "${dlls[@]}"; do
+  xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none > /tmp/xunit-one-$$.log 2>&1
+  rc=$?
+  cat /tmp/xunit-one-$$.log; cat /tmp/xunit-one-$$.log >> /tmp/xunit-$$.log
+  # a run that ended without its summary (a crash) counts as one failure
+  if [ $rc -ne 0 ] && ! grep -qE "Total: +[0-9]+" /tmp/xunit-one-$$.log; then crashed=$((crashed + 1)); echo "!! $dll: the runner ended with $rc"; fi
+done
 set -e
 sum() { grep -oE "$1: +[0-9]+" /tmp/xunit-$$.log | awk '{s+=$2} END {print s+0}'; }
 total=$(sum Total); failed=$(sum Failed); errors=$(sum Errors); skipped=$(sum Skipped)
-rm -f /tmp/xunit-$$.log
-failed=$((failed + errors))
+rm -f /tmp/xunit-$$.log /tmp/xunit-one-$$.log
+failed=$((failed + errors + crashed))
 echo "$((total - failed - skipped)) passed, $failed failed, $skipped skipped"
 [ "$failed" -eq 0 ] && [ "$total" -gt 0 ]
