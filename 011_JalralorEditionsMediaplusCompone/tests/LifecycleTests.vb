@@ -89,4 +89,16 @@ Public Class LifecycleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ChangingTheHeaderTextStartsTheUnitAgainOnAFreshCopy()
+        Using run As New WordRun
+            run.Start("AU3x5804")
+            run.Document.Sections(1).Headers(WdHeaderFooterIndex.wdHeaderFooterPrimary).Range.Text = "Mon rapport"
+            run.Click("cmdNext")
+            Assert.Equal({"Le document de travail a été modifié au-delà de ce qui était demandé. L'exercice va recommencer."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            Assert.Equal("Rapport annuel" & vbCr, run.Document.Sections(1).Headers(WdHeaderFooterIndex.wdHeaderFooterPrimary).Range.Text)
+        End Using
+    End Sub
+
 End Class
