@@ -53,25 +53,7 @@ Friend NotInheritable Class WordRun
         Dim serialized As String = ""
         BinaryFormatter.Serialize(args, serialized)
         AddHandler System.Windows.Forms.Application.Idle, AddressOf AnswerMessageBoxes
-        LayOutPackage()
         Manager.Start(Path.Combine("Office2010", "Word"), serialized)
-    End Sub
-
-    ''' <summary>
-    ''' The Interop manager reads packages beside its own assembly. When the runner has loaded that
-    ''' assembly from another test folder (several test assemblies in one process), the Word package
-    ''' built beside this one is laid out there too, as an installation would.
-    ''' </summary>
-    Private Shared Sub LayOutPackage()
-        Dim programFolder As String = Path.GetDirectoryName(GetType(InteropManager).Assembly.Location)
-        Dim built As String = Path.Combine(Path.GetDirectoryName(GetType(WordRun).Assembly.Location), "Office2010", "Word")
-        Dim target As String = Path.Combine(programFolder, "Office2010", "Word")
-        If String.Equals(Path.GetFullPath(built), Path.GetFullPath(target), StringComparison.OrdinalIgnoreCase) Then Return
-        For Each source As String In Directory.GetFiles(built, "*", SearchOption.AllDirectories)
-            Dim copy As String = Path.Combine(target, source.Substring(built.Length + 1))
-            Directory.CreateDirectory(Path.GetDirectoryName(copy))
-            If Not File.Exists(copy) OrElse File.GetLastWriteTimeUtc(copy) < File.GetLastWriteTimeUtc(source) Then File.Copy(source, copy, True)
-        Next
     End Sub
 
     ''' <summary>The WINWORD process of the running Word (its ApplicationManager's).</summary>
