@@ -141,6 +141,7 @@ Partial Friend Class AU7x5408
             ' Copies the source files into the personal folder, where Test saves calendar.ics and
             ' TestComplete empties the folder.
             Client.Plugin.Base.Component.FileSystem.FileCopy(ofolderDestinationInfos)
+            createJalralorAppointments()
 
             'display the current Sub folder
             pioCommon.displayFolder(My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder)
