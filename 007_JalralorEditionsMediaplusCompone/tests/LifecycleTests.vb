@@ -20,19 +20,76 @@ Public Class LifecycleTests
         "AU1x5621", "AU1x5622",
         "AU1x588001", "AU1x588002"}
 
+    ' Their PreTest waits for the learner first: AU1x5112 for the PivotChart view of the table, AU1x5620 to
+    ' AU1x5622 for the pivot-table layout they check (see the README).
+    Private Shared ReadOnly WaitingUnits As String() = {"AU1x5112", "AU1x5620", "AU1x5621", "AU1x5622"}
+
     <Fact>
     Public Sub EveryUnitRunsItsSixPhasesAndTheListEndsWithQuit()
+        Dim units As String() = AllUnits.Except(WaitingUnits).ToArray()
         Using run As New AccessRun
-            run.Start(AllUnits)
-            For i As Integer = 1 To AllUnits.Length
+            run.Start(units)
+            Do While run.QuitMode = -1 AndAlso run.Exceptions.Count = 0
                 run.Click("cmdNext")
-            Next
+            Loop
             Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
-            Assert.Empty(run.Dialogs)
-            Assert.Equal(AllUnits.Length, run.Asked.Count)
+            ' The print exercise finds no printer here: it says so and the next unit starts.
+            Assert.Equal({"Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
+            Assert.Equal(units.Length - 1, run.Asked.Count)
             Assert.Equal(3, run.QuitMode)
+            ' Access is closed with the component.
             run.Manager.Dispose()
             Assert.Empty(Process.GetProcessesByName("MSACCESS"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheWorkingDatabaseStartsTheUnitAgain()
+        Using run As New AccessRun
+            run.Start("AU1x5502")
+            run.Access.CloseCurrentDatabase()
+            run.Click("cmdNext")
+            Assert.Equal({"La base de données AU1x5502 n'est plus ouverte. L'exercice va recommencer."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            ' The unit started again on a new copy of its database.
+            Assert.EndsWith("AU1x5502.accdb", run.Database.Name)
+            run.Access.DoCmd.OpenReport("EtatClients", Microsoft.Office.Interop.Access.AcView.acViewPreview)
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingAccessStartsTheUnitAgainInANewAccess()
+        Using run As New AccessRun
+            run.Start("AU1x5502")
+            Dim first As Microsoft.Office.Interop.Access.Application = run.Access
+            first.Quit()
+            run.Click("cmdNext")
+            Assert.Equal({"Access a été fermé. L'exercice va recommencer."}, run.Dialogs)
+            Assert.NotSame(first, run.Access)
+            Assert.Single(Process.GetProcessesByName("MSACCESS"))
+            run.Access.DoCmd.OpenReport("EtatClients", Microsoft.Office.Interop.Access.AcView.acViewPreview)
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADialogLeftOpenInAccessMakesTheLearnerWait()
+        Using run As New AccessRun
+            run.Start("AU1x5502")
+            run.Access.DoCmd.OpenReport("EtatClients", Microsoft.Office.Interop.Access.AcView.acViewPreview)
+            run.Access.StandInModalDialog = "Imprimer"
+            run.Click("cmdNext")
+            Assert.Equal({"Access est occupé : fermez la boîte de dialogue ouverte avant de valider."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            run.Access.StandInModalDialog = ""
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
         End Using
     End Sub
 

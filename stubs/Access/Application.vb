@@ -93,6 +93,21 @@ Namespace Microsoft.Office.Interop.Access
             _process = Nothing
         End Sub
 
+        ''' <summary>Deletes a control of a form open in design view.</summary>
+        Public Sub DeleteControl(ByVal FormName As String, ByVal ControlName As String)
+            CheckNotBusy()
+            Dim open As OpenObject = FindOpen(AcObjectType.acForm, FormName)
+            If open Is Nothing OrElse open.View <> AcCurrentView.acCurViewDesign Then Throw New COMException("The form '" & FormName & "' isn't open in Design view.", &H800A0846)
+            For Each section As Node In open.Node.Items("Section")
+                Dim control As Node = section.Find("Control", ControlName)
+                If control IsNot Nothing Then
+                    section.Children.Remove(control)
+                    Return
+                End If
+            Next
+            Throw New COMException("The control '" & ControlName & "' could not be found.", &H800A09F5)
+        End Sub
+
         ''' <summary>The current database (Nothing when none is open).</summary>
         Public Function CurrentDb() As Dao.Database
             CheckNotBusy()

@@ -1,0 +1,76 @@
+Imports Microsoft.Office.Interop.Access
+
+''' <summary>
+''' Each group of Access exercises run twice in a row: the first time the learner's action is made on
+''' the Access stand-in and the unit gives 100 with its well-done message; the second time nothing is
+''' done and it gives 0 with its first failing message.
+''' </summary>
+Public Class ExerciseTests
+
+    Private Shared Sub DoneThenNotDone(unit As String, learnerAction As Action(Of AccessRun), firstFailure As String)
+        Using run As New AccessRun
+            run.Start(unit, unit)
+            learnerAction(run)
+            run.Click("cmdNext")
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Empty(run.Dialogs)
+            Assert.Equal({100, 0}, run.Results.Select(Function(r) r.Score))
+            Assert.StartsWith("Bravo", run.Results(0).Message)
+            Assert.Equal(firstFailure, run.Results(1).Message)
+            Assert.Equal(3, run.QuitMode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DatabaseOpenedAU1x5101()
+        DoneThenNotDone("AU1x5101",
+                        Sub(run) run.Access.OpenCurrentDatabase(Path.Combine(run.PersonalFolder, "Access2010", "AU1x5101.accdb")),
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
+    Public Sub OrdersTableRedesignedAU1x5202()
+        DoneThenNotDone("AU1x5202",
+                        Sub(run)
+                            Dim fields As Dao.Fields = run.Database.TableDefs("Commandes").Fields
+                            fields.Delete("CodeClient")
+                            fields.Delete("Vendeur")
+                            fields("Reglement").Type = Dao.DataTypeEnum.dbBoolean
+                        End Sub,
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
+    Public Sub FormControlsDisabledAU1x5304()
+        DoneThenNotDone("AU1x5304",
+                        Sub(run)
+                            For Each control As Control In run.Access.Forms("FormSaisie").Controls
+                                CType(control, TextBox).Enabled = False
+                            Next
+                        End Sub,
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
+    Public Sub MarkedLabelDeletedAU1x5402()
+        DoneThenNotDone("AU1x5402",
+                        Sub(run) run.Access.DeleteControl("FormClients", "Nom_Etiquette"),
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
+    Public Sub ReportPreviewedAU1x5502()
+        DoneThenNotDone("AU1x5502",
+                        Sub(run) run.Access.DoCmd.OpenReport("EtatClients", AcView.acViewPreview),
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
+    Public Sub QueryRunAU1x5604()
+        DoneThenNotDone("AU1x5604",
+                        Sub(run) run.Access.DoCmd.OpenQuery("ReqClients", AcView.acViewNormal),
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+End Class
