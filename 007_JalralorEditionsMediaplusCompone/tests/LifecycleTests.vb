@@ -37,6 +37,9 @@ Public Class LifecycleTests
             Assert.Equal({"Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
             Assert.Equal(units.Length - 1, run.Asked.Count)
             Assert.Equal(3, run.QuitMode)
+            ' Nothing was done: the animated units give no points (their pages have no browser engine here).
+            Assert.Equal({0, 0}, run.Results.Skip(run.Results.Count - 2).Select(Function(r) r.Score))
+            Assert.Equal("L'animation n'a pas été suivie jusqu'à la fin.", run.Results.Last().Message)
             ' Access is closed with the component.
             run.Manager.Dispose()
             Assert.Empty(Process.GetProcessesByName("MSACCESS"))
