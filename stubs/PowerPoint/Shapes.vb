@@ -46,6 +46,17 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Dim s As Shape = NewShape(MsoShapeType.msoPlaceholder, baseName, left, top, width, height)
             s.PlaceholderKind = kind
             s.HasFrame = True
+            ' The sample text a master or layout placeholder shows (one paragraph per outline level).
+            If kind = PpPlaceholderType.ppPlaceholderTitle OrElse kind = PpPlaceholderType.ppPlaceholderCenterTitle Then
+                s.Store.SetText("Modifiez le style du titre")
+            ElseIf kind = PpPlaceholderType.ppPlaceholderBody OrElse kind = PpPlaceholderType.ppPlaceholderObject Then
+                s.Store.SetText(TextStore.OutlineSample)
+                For i As Integer = 0 To 4
+                    s.Store.Paras(i).IndentLevel = i + 1
+                Next
+            ElseIf kind = PpPlaceholderType.ppPlaceholderSubtitle Then
+                s.Store.SetText("Modifiez le style des sous-titres du masque")
+            End If
             Return s
         End Function
 

@@ -157,6 +157,12 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class TextStyle
         Friend ReadOnly Store As New TextStore
+        Friend Sub New()
+            Store.SetText(TextStore.OutlineSample)
+            For i As Integer = 0 To 4
+                Store.Paras(i).IndentLevel = i + 1
+            Next
+        End Sub
         Public ReadOnly Property TextFrame As TextFrame
             Get
                 Return New TextFrame(Store, Nothing)

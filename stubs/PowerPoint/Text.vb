@@ -50,6 +50,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     ''' <summary>The text of one shape (or one table cell).</summary>
     Friend Class TextStore
+        Public Const OutlineSample As String = "Modifiez les styles du texte du masque" & vbCr & "Deuxième niveau" & vbCr & "Troisième niveau" & vbCr & "Quatrième niveau" & vbCr & "Cinquième niveau"
         Public ReadOnly Chars As New List(Of Char)
         Public ReadOnly Fonts As New List(Of FontData)
         Public ReadOnly Paras As New List(Of ParaData) From {New ParaData}
