@@ -21,6 +21,7 @@ Friend NotInheritable Class OutlookRun
     Public QuitArgs As ComponentArgs
     Public QuitMode As Integer = -1
     Public ReadOnly Errors As New List(Of String)
+    Private ReadOnly pioThread As Thread = Thread.CurrentThread
 
     Public Sub New()
         AddHandler Manager.AskServer, Sub(serialized) Asked.Add(Read(serialized))
@@ -100,8 +101,10 @@ Friend NotInheritable Class OutlookRun
         End Get
     End Property
 
-    ''' <summary>Notes and closes with OK every message box that opens (they are modal on the form's thread).</summary>
+    ''' <summary>Notes and closes with OK every message box that opens (they are modal on the form's thread;
+    ''' other threads' message loops, such as the wait dialog's, are left alone).</summary>
     Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
+        If Thread.CurrentThread IsNot pioThread Then Return
         For Each box As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
             If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso box.Tag IsNot "answered" Then
                 box.Tag = "answered"
