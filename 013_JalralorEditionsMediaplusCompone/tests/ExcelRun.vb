@@ -139,12 +139,19 @@ Friend NotInheritable Class ExcelRun
     End Property
 
     ''' <summary>Notes and closes with OK every message box that opens (they are modal on the form's thread).</summary>
+    Private answering As Form
+
     Private Sub AnswerMessageBoxes(sender As Object, e As EventArgs)
+        ' A message box form can be shown again for the next message: the one being answered is
+        ' skipped until its answer has been given.
         For Each box As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
-            If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso box.Tag IsNot "answered" Then
-                box.Tag = "answered"
+            If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso box IsNot answering Then
+                answering = box
                 Dialogs.Add(box.Controls("txtMessage").Text)
-                box.BeginInvoke(New MethodInvoker(Sub() box.DialogResult = DialogResult.OK))
+                box.BeginInvoke(New MethodInvoker(Sub()
+                                                      box.DialogResult = DialogResult.OK
+                                                      answering = Nothing
+                                                  End Sub))
             End If
         Next
     End Sub

@@ -2,7 +2,7 @@
 ' A small formula evaluator for the stand-in's cells and Worksheet.Evaluate: numbers, text, TRUE/FALSE,
 ' cell and range references (other sheets too), defined names, + - * / ^ & % and comparisons, and
 ' the common functions (SUM, AVERAGE, MIN, MAX, COUNT, COUNTA, IF, AND, OR, NOT, ROUND, ABS,
-' ISERROR, ISNUMBER, CONCATENATE, SUMIF, COUNTIF, DATE, TODAY, NOW). French function names are read too.
+' ISERROR, ISNUMBER, CONCATENATE, SUMIF, COUNTIF, DATE, TODAY, NOW, PMT). French function names are read too.
 Imports System.Text.RegularExpressions
 
 Namespace Microsoft.Office.Interop.Excel
@@ -233,6 +233,12 @@ Namespace Microsoft.Office.Interop.Excel
                     Return Date.Today
                 Case "NOW", "MAINTENANT"
                     Return Date.Now
+                Case "PMT", "VPM"
+                    Dim rate As Double = ToNumber(Scalar(args(0))), periods As Double = ToNumber(Scalar(args(1))), present As Double = ToNumber(Scalar(args(2)))
+                    Dim future As Double = If(args.Count > 3, ToNumber(Scalar(args(3))), 0)
+                    If rate = 0 Then Return -(present + future) / periods
+                    Dim factor As Double = Math.Pow(1 + rate, periods)
+                    Return -(present * factor + future) * rate / ((factor - 1) * If(args.Count > 4 AndAlso ToBool(Scalar(args(4))), 1 + rate, 1))
                 Case "DATE"
                     Return New Date(CInt(ToNumber(Scalar(args(0)))), 1, 1).AddMonths(CInt(ToNumber(Scalar(args(1)))) - 1).AddDays(ToNumber(Scalar(args(2))) - 1)
             End Select

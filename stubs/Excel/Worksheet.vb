@@ -386,7 +386,14 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Values(Optional ByVal Index As Object = Nothing) As Object
             Get
                 Dim all As Object() = StandInFile.Items(_values)
-                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
+                If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then
+                    ' A 1-based array, as Excel gives it.
+                    Dim result As Array = Array.CreateInstance(GetType(Object), {all.Length}, {1})
+                    For i As Integer = 0 To all.Length - 1
+                        result.SetValue(all(i), i + 1)
+                    Next
+                    Return result
+                End If
                 Return all(CInt(Index) - 1)
             End Get
             Set(ByVal value As Object)
