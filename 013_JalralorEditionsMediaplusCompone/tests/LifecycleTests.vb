@@ -40,4 +40,56 @@ Public Class LifecycleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClosingTheWorkingWorkbookStartsTheUnitAgain()
+        Using run As New ExcelRun
+            run.Start("AU4x5107")
+            run.Workbook.Close()
+            run.Click("cmdNext")
+            Assert.Equal({"Le classeur de travail a été fermé. L'exercice va recommencer."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            ' The unit started again on a new copy of its file.
+            Assert.Equal("Exercice 4x5107.xlsx", run.Workbook.Name)
+            run.Sheet(1).Range("A9").ColumnWidth = 24
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingExcelStartsTheUnitAgainInANewExcel()
+        Using run As New ExcelRun
+            run.Start("AU4x5815")
+            Dim first As Microsoft.Office.Interop.Excel.Application = run.Excel
+            first.Quit()
+            run.Click("cmdNext")
+            Assert.Equal({"Excel a été fermé. L'exercice va recommencer."}, run.Dialogs)
+            Assert.NotSame(first, run.Excel)
+            Assert.Contains(Process.GetProcessesByName("EXCEL"), Function(p) p.Id = run.ExcelProcess.Id)
+            run.Workbook.Final = True
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExcelBusyMakesTheLearnerWait()
+        Using run As New ExcelRun
+            run.Start("AU4x5107")
+            ' A cell is being edited: Excel is not ready.
+            run.Excel.Ready = False
+            run.Click("cmdNext")
+            Assert.Equal({"Une boîte de dialogue est ouverte ou une cellule est en cours de saisie dans Excel. Terminez puis cliquez à nouveau."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+            ' The same workbook is still there: the learner goes on where he was.
+            run.Excel.Ready = True
+            run.Sheet(1).Range("A9").ColumnWidth = 24
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(100, Assert.Single(run.Results).Score)
+        End Using
+    End Sub
+
 End Class

@@ -44,7 +44,8 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Visible As Boolean
         Public Property DisplayAlerts As Boolean = True
         Public Property Interactive As Boolean = True
-        Public ReadOnly Property Ready As Boolean = True
+        ''' <summary>False while a cell is being edited (or a modal dialog is open): Excel does not take calls then.</summary>
+        Public Property Ready As Boolean = True
         Public Property EditDirectlyInCell As Boolean = True
         Public Property DisplayCommentIndicator As XlCommentDisplayMode = XlCommentDisplayMode.xlCommentIndicatorOnly
         Public Property ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1
