@@ -67,6 +67,23 @@ Public Class GroupTests
     End Sub
 
     <Fact>
+    Public Sub TasksAssigningTheOpenTask()
+        Using run As New OutlookRun
+            run.Start("AU7x5310")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+        Using run As New OutlookRun
+            run.Start("AU7x5310")
+            Dim task As TaskItem = CType(run.Outlook.ActiveInspector().CurrentItem, TaskItem)
+            task.Recipients.Add("Claire MOREAU (cmoreau@company.example)")
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AnimatedUnitWithoutItsPageStops()
         ' The page is there but no browser engine runs it here: the unit is shown, and Test reads no
         ' "Bravo" from the page, so it scores 0.
