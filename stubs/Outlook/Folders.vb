@@ -127,6 +127,13 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
+        ''' <summary>The view of that name or number, also when asked for by reflection with it.</summary>
+        Public ReadOnly Property Views(ByVal Index As Object) As View
+            Get
+                Return pioViews.Item(Index)
+            End Get
+        End Property
+
         Public ReadOnly Property CurrentView As View
             Get
                 Return If(pioCurrentView, pioViews.Item(1))
