@@ -551,8 +551,8 @@ Finally_Return:
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
 
-                ' If the common tasks returned NOK (Excel gone), try to find and close any file in jalralor folders
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.NOK Then
+                ' If the common tasks returned Break, try to find and close any file in jalralor folders
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Break Then
 
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
 

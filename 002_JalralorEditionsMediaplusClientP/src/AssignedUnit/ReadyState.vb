@@ -64,7 +64,7 @@ Public Class ReadyState
 		Reset = None : ResetRequired = None : Restart = None : Restarted = None : Retry = None : RetryOnError = None : RS_UnvailableTest = None
 		SEnuReadyStateError = None : Skipped = None : StateCancel = None : State_0_Uhlala_KO_4 = None : StopError = None : TestCompleteKo = None
 		Test_is_in_Edit_Mode_or_files_are_unsaved = None : UnexpectedError = None : Unknow = None : Unknown = None : Warning = None
-		WarningWithSuspendedResponse = None : Warning_Stop_Want_tobe_Continued = None
+		WarningWithSuspendedResponse = None : Warning_Stop_Want_tobe_Continued = None : Issue = None : Break = None : [Nothing] = None
 		ACTION_NEEDED = ShowDialogAndWaitForManualAction : IncorrectResolution = ShowDialogAndWaitForManualAction
 		Invalid = ShowDialogAndWaitForManualAction : PreconditionError = ShowDialogAndWaitForManualAction
 		PreRequisiteError = ShowDialogAndWaitForManualAction : ReadyButWaitingAdjustment = ShowDialogAndWaitForManualAction
