@@ -111,10 +111,20 @@ Friend NotInheritable Class AccessRun
         For Each box As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
             If box.Modal AndAlso box.Visible AndAlso box.Controls.ContainsKey("txtMessage") AndAlso box.Tag IsNot "answered" Then
                 box.Tag = "answered"
+                ' The same box may be shown again later: once closed it is answered anew.
+                AddHandler box.VisibleChanged, AddressOf ForgetAnswer
                 Dialogs.Add(box.Controls("txtMessage").Text)
                 box.BeginInvoke(New MethodInvoker(Sub() box.DialogResult = DialogResult.OK))
             End If
         Next
+    End Sub
+
+    Private Shared Sub ForgetAnswer(sender As Object, e As EventArgs)
+        Dim box As Form = CType(sender, Form)
+        If Not box.Visible Then
+            box.Tag = Nothing
+            RemoveHandler box.VisibleChanged, AddressOf ForgetAnswer
+        End If
     End Sub
 
     Private Shared Function Read(serialized As String) As ComponentArgs

@@ -20,22 +20,25 @@ Public Class LifecycleTests
         "AU1x5621", "AU1x5622",
         "AU1x588001", "AU1x588002"}
 
-    ' Their PreTest waits for the learner first: AU1x5112 for the PivotChart view of the table, AU1x5620 to
-    ' AU1x5622 for the pivot-table layout they check (see the README).
-    Private Shared ReadOnly WaitingUnits As String() = {"AU1x5112", "AU1x5620", "AU1x5621", "AU1x5622"}
-
     <Fact>
     Public Sub EveryUnitRunsItsSixPhasesAndTheListEndsWithQuit()
-        Dim units As String() = AllUnits.Except(WaitingUnits).ToArray()
         Using run As New AccessRun
-            run.Start(units)
-            Do While run.QuitMode = -1 AndAlso run.Exceptions.Count = 0
+            run.Start(AllUnits)
+            Dim clicks As Integer = 0
+            Do While run.QuitMode = -1 AndAlso run.Exceptions.Count = 0 AndAlso clicks < 2 * AllUnits.Length
+                clicks += 1
+                Dim shown As Integer = run.Dialogs.Count
                 run.Click("cmdNext")
+                ' AU1x5112 waits until the table is shown in PivotChart view, the exercise itself.
+                If run.Dialogs.Count > shown AndAlso run.Dialogs.Last().StartsWith("La table Clients") Then
+                    run.Access.DoCmd.OpenTable("Clients", Microsoft.Office.Interop.Access.AcView.acViewPivotChart)
+                End If
             Loop
             Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
             ' The print exercise finds no printer here: it says so and the next unit starts.
-            Assert.Equal({"Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
-            Assert.Equal(units.Length - 1, run.Asked.Count)
+            Assert.Equal({"La table Clients n'est pas affichée dans le bon mode. Affichez-la à nouveau avant de valider.",
+                          "Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
+            Assert.Equal(AllUnits.Length - 1, run.Asked.Count)
             Assert.Equal(3, run.QuitMode)
             ' Nothing was done: the animated units give no points (their pages have no browser engine here).
             Assert.Equal({0, 0}, run.Results.Skip(run.Results.Count - 2).Select(Function(r) r.Score))
