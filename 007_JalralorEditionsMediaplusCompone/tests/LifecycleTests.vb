@@ -99,4 +99,19 @@ Public Class LifecycleTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub QuittingWhileAccessIsBusyIsRefused()
+        Using run As New AccessRun
+            run.Start("AU1x5502")
+            run.Access.StandInModalDialog = "Imprimer"
+            run.Click("cmdQuit")
+            Assert.Equal({"Access est occupé : fermez la boîte de dialogue ouverte avant de valider."}, run.Dialogs)
+            Assert.Equal(-1, run.QuitMode)
+            run.Access.StandInModalDialog = ""
+            run.Click("cmdQuit")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.NotEqual(-1, run.QuitMode)
+        End Using
+    End Sub
+
 End Class
