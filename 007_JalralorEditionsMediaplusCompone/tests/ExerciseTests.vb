@@ -73,4 +73,15 @@ Public Class ExerciseTests
                         "Réponse A : la manipulation demandée n'a pas été réalisée.")
     End Sub
 
+    <Fact>
+    Public Sub PivotColumnsGroupedByWeeksAU1x5620()
+        DoneThenNotDone("AU1x5620",
+                        Sub(run)
+                            Dim pivot As Object = run.Access.Screen.ActiveDatasheet.PivotTable
+                            ' 5: by weeks, in the pivot table's own numbering
+                            pivot.activedata.columnaxis.fields.item(0).groupon = 5
+                        End Sub,
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
 End Class

@@ -979,10 +979,14 @@ Namespace Microsoft.Office.Interop.Access
                 Return If(_node.Has("Caption"), _node.Str("Caption"), _node.Name)
             End Get
         End Property
-        Public ReadOnly Property groupon As Integer
+        ''' <summary>The grouping of a date field's values (by years, months, weeks…).</summary>
+        Public Property groupon As Integer
             Get
                 Return _node.Int("GroupOn")
             End Get
+            Set(value As Integer)
+                _node.SetValue("GroupOn", value)
+            End Set
         End Property
         Public ReadOnly Property [function] As Integer
             Get
