@@ -95,7 +95,7 @@ Friend Class AU1x5612
 		Dim myParamFileInfos As Client.Plugin.Base.Component.FileInfos
 		Dim myParamFolderInfostoCopy As Client.Plugin.Base.Component.FolderInfos
 		Try
-			'<Créer un objet de type Client.Plugin.Base.Component.FolderInfos pour l'initialisation des chemins sources et destination>
+			'<Créer un objet de type Component.FolderInfos pour l'initialisation des chemins sources et destination>
 			myParamFolderInfostoCopy = New Client.Plugin.Base.Component.FolderInfos
 
 			' The source is the shared folder and the destination is the learner's personal
@@ -107,7 +107,7 @@ Friend Class AU1x5612
                'get the database file
                myParamFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
-               'Ajout de la liste des fichiers sources à copier vers la destination dans l'objet de type Client.Plugin.Base.Component.FileInfos
+               'Ajout de la liste des fichiers sources à copier vers la destination dans l'objet de type Component.FileInfos
                myParamFolderInfostoCopy.FileInfosList.Add(myParamFileInfos)
 
 			'<Copie du fichier de travail vers la destination>
