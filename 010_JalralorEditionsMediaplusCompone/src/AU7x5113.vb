@@ -164,6 +164,7 @@ Friend Class AU7x5113
             ' so today is shown in day mode.
             vue.Apply()
             vue.GoToDate(Today)
+            dDateToFind = Today
         Catch jalralorEx As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
@@ -217,6 +218,41 @@ Friend Class AU7x5113
     End Function
 #End Region
 
+#Region " Test "
+    ''' <summary>
+    ''' The checks run in this order, the first that fails giving its message: the calendar in its named
+    ''' view (A), that view in month mode (B), and a new appointment falling on dDateToFind (C).
+    ''' </summary>
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+        TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
+        result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
+        Try
+            result.Score = 0
+            If Not isCorrectCalendarView() Then
+                result.Message = Resources.GetStringValue("Html_Response_A")
+            ElseIf Not isMonthViewMode() Then
+                result.Message = Resources.GetStringValue("Html_Response_B")
+            ElseIf Not isCorrectDate() Then
+                result.Message = Resources.GetStringValue("Html_Response_C")
+            Else
+                result.Score = 100
+                result.Message = Resources.HtmlWellDone
+            End If
+        Catch jalralorEx As WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType.ToString, "Test")
+            Throw
+        Catch ex As Exception
+            Dim jalralorException As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & _
+                                                                       Me.GetType.ToString, ex)
+            jalralorException.ErrorNumber = enuExceptionNumber.AU7x5113_Test_Error
+            Trace.TraceError("Error : " & jalralorException.ToString())
+            TraceHelp.FinTrace(Me.GetType.ToString, "Test")
+            Throw jalralorException
+        End Try
+        TraceHelp.FinTrace(Me.GetType.ToString, "Test")
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+    End Function
+#End Region
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
@@ -297,6 +333,21 @@ Friend Class AU7x5113
         Return True
     End Function
 #End Region
+
+    ''' <summary>
+    ''' True when the calendar view shown is in month mode (InitComplete leaves it in day mode).
+    ''' </summary>
+    Private Function isMonthViewMode() As Boolean
+        Try
+            Return DirectCast(My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.CurrentView, OutlookInterop.CalendarView).CalendarViewMode = OutlookInterop.OlCalendarViewMode.olCalendarViewMonth
+        Catch ex As Exception
+            Dim jalralorException As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase du isMonthViewMode de la classe : " & _
+                                                                       Me.GetType.ToString, ex)
+            jalralorException.ErrorNumber = enuExceptionNumber.AU7x5113_isMonthViewMode_Error
+            Trace.TraceError("Error : " & jalralorException.ToString())
+            Throw jalralorException
+        End Try
+    End Function
 
     ''' <summary>
     ''' Opens a new appointment from the active explorer and returns True only when its start and

@@ -154,6 +154,16 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
 
     End Function
 
+    ''' <summary>
+    ''' The learner's appointments are those created from now on; the one asked for is tomorrow at 14:00
+    ''' (the appointment the other calendar units start from).
+    ''' </summary>
+    Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
+        dDateInit = Now
+        dDateToFind = Today.AddDays(1).AddHours(14)
+        Return MyBase.InitComplete()
+    End Function
+
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim oCalendarFolder As MAPIFolder = Nothing
 
@@ -203,6 +213,34 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
         Return MyBase.PreTest()
+    End Function
+
+    ''' <summary>
+    ''' 100 when one of the appointments created since InitComplete is the one asked for (findAppointment).
+    ''' </summary>
+    Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
+        TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
+        result = New Client.Plugin.Interfaces.AssignedUnit.Result
+        Try
+            If Not getListOfNewAppointment().Exists(AddressOf findAppointment) Then
+                result.Score = 0
+                result.Message = Resources.GetStringValue("Html_Response_A")
+            Else
+                result.Score = 100
+                result.Message = Resources.HtmlWellDone
+            End If
+        Catch oErr As Common.Exceptions.WindowsApplicationException
+            TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
+            Throw
+        Catch oEx As Exception
+            Dim oErr As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, oEx)
+            oErr.ErrorNumber = enuExceptionNumber.AU7x5301_Test_Error
+            Trace.TraceError("Error : " & oErr.ToString)
+            TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
+            Throw oErr
+        End Try
+        TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState

@@ -203,6 +203,24 @@ Friend Class AU7x5302
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>
+    ''' The appointment the learner makes recurring, as the other calendar units make it: tomorrow from
+    ''' 14:00 to 16:00, out of office, no reminder, tagged "JALRALOR" for PreTest, Test and TestComplete.
+    ''' </summary>
+    ''' -----------------------------------------------------------------------------
+    Public Overrides Function InitComplete() As ReadyState
+        Dim poAppointment As Microsoft.Office.Interop.Outlook.AppointmentItem = My.Component.ApplicationManager.Application.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olAppointmentItem)
+        poAppointment.Start = Today.AddDays(1).AddHours(14)
+        poAppointment.End = Today.AddDays(1).AddHours(16)
+        poAppointment.Subject = MyBase.Resources.GetStringValue("subject_appointment")
+        poAppointment.ReminderSet = False
+        poAppointment.BusyStatus = Microsoft.Office.Interop.Outlook.OlBusyStatus.olOutOfOffice
+        poAppointment.UserProperties.Add("JALRALOR", Microsoft.Office.Interop.Outlook.OlUserPropertyType.olText)
+        poAppointment.Save()
+        Return MyBase.InitComplete()
+    End Function
+
+    ''' -----------------------------------------------------------------------------
+    ''' <summary>
     ''' Pré-test
     ''' </summary>
     ''' -----------------------------------------------------------------------------

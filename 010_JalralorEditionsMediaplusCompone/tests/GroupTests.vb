@@ -67,6 +67,46 @@ Public Class GroupTests
     End Sub
 
     <Fact>
+    Public Sub CalendarViewInMonthMode()
+        Using run As New OutlookRun
+            run.Start("AU7x5113")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(B)", run.LastResult.Message)
+        End Using
+        Using run As New OutlookRun
+            run.Start("AU7x5113")
+            Dim view As CalendarView = CType(run.Outlook.ActiveExplorer().CurrentView, CalendarView)
+            view.CalendarViewMode = OlCalendarViewMode.olCalendarViewMonth
+            view.Apply()
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CalendarNewOutOfOfficeAppointment()
+        Using run As New OutlookRun
+            run.Start("AU7x5301")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+        Using run As New OutlookRun
+            run.Start("AU7x5301")
+            Dim appointment As AppointmentItem = CType(run.Outlook.CreateItem(OlItemType.olAppointmentItem), AppointmentItem)
+            appointment.Subject = "Réunion d'équipe"
+            appointment.Start = Date.Today.AddDays(1).AddHours(14)
+            appointment.End = Date.Today.AddDays(1).AddHours(16)
+            appointment.BusyStatus = OlBusyStatus.olOutOfOffice
+            appointment.ReminderSet = False
+            appointment.Save()
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TasksAssigningTheOpenTask()
         Using run As New OutlookRun
             run.Start("AU7x5310")

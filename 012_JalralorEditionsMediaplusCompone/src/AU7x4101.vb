@@ -195,6 +195,22 @@ Friend Class AU7x4101
 
 #End Region
 
+#Region "Step 3 - InitComplete"
+    ''' <summary>
+    ''' The mail of the exercise: a new mail tagged "JALRALOR" (PreTest finds it in its open window,
+    ''' TestComplete deletes it from the Drafts), saved, shown, and the window then in front noted for
+    ''' PreTest's isActiveWindow.
+    ''' </summary>
+    Public Overrides Function InitComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+        Dim oMailItem As Microsoft.Office.Interop.Outlook.MailItem = CType(My.Component.ApplicationManager.Application.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olMailItem), Microsoft.Office.Interop.Outlook.MailItem)
+        oMailItem.UserProperties.Add("JALRALOR", Microsoft.Office.Interop.Outlook.OlUserPropertyType.olText)
+        oMailItem.Save()
+        oMailItem.Display()
+        hwndTopMost = My.Component.ApplicationManager.getProcess.MainWindowHandle
+        Return MyBase.InitComplete
+    End Function
+#End Region
+
 #Region "Step 4 - PreTest"
     ''' <summary>Classe de quatrième intensité qui met la cible en condition pour le test.
     ''' </summary>

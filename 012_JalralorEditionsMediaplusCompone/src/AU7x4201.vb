@@ -192,6 +192,7 @@ Friend Class AU7x4201
 
             'revient à la date d'aujourd'hui
             calendrierViewDef.GoToDate(Today)
+            dDateToFind = Today
 
         Catch exWindowsApp As WindowsApplicationException
             Throw
@@ -240,6 +241,44 @@ Friend Class AU7x4201
         Return MyBase.PreTest()
     End Function
 
+
+    ''' <summary>
+    ''' The checks run in this order, the first that fails giving its message: the calendar in its named
+    ''' view (A), that view in month mode (B), and a new appointment falling on dDateToFind (C).
+    ''' </summary>
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+
+        Trace.WriteLine("DEBUT function " & Me.GetType().ToString & ".Test")
+        Trace.Indent()
+        result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
+
+        Try
+            result.Score = 0
+            If Not isCorrectCalendarView() Then
+                result.Message = Resources.GetStringValue("Html_Response_A")
+            ElseIf Not isMonthViewMode() Then
+                result.Message = Resources.GetStringValue("Html_Response_B")
+            ElseIf Not isCorrectDate() Then
+                result.Message = Resources.GetStringValue("Html_Response_C")
+            Else
+                result.Score = 100
+                result.Message = Resources.HtmlWellDone
+            End If
+
+        Catch exWindowsApp As WindowsApplicationException
+            Throw
+        Catch exp As Exception
+            Dim nee As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString, exp)
+            nee.ErrorNumber = enuExceptionNumber.AU7x4201_Test_Error
+            Trace.TraceError("Error : " & nee.ToString)
+            Throw nee
+        Finally
+            Trace.Unindent()
+            Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
+        End Try
+
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+    End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
@@ -322,6 +361,20 @@ Friend Class AU7x4201
 
         ' True is reached only when the folder, view type and view name checks all pass.
         Return True
+    End Function
+
+    ''' <summary>
+    ''' True when the calendar view shown is in month mode (InitComplete leaves it in day mode).
+    ''' </summary>
+    Private Function isMonthViewMode() As Boolean
+        Try
+            Return CType(My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.CurrentView, Microsoft.Office.Interop.Outlook.CalendarView).CalendarViewMode = Microsoft.Office.Interop.Outlook.OlCalendarViewMode.olCalendarViewMonth
+        Catch exp As Exception
+            Dim nee As New WindowsApplicationException("Une erreur est survenue durant la phase du isMonthViewMode de la classe : " & Me.GetType().ToString, exp)
+            nee.ErrorNumber = enuExceptionNumber.AU7x4201_isMonthViewMode_Error
+            Trace.TraceError("Error : " & nee.ToString)
+            Throw nee
+        End Try
     End Function
 
     Private Function isCorrectDate() As Boolean

@@ -147,6 +147,8 @@ Friend Class AU7x4202
             ' appointment created at 10:05 is collected and deleted in TestComplete, and one
             ' created at 09:55 is kept.
             dDateInit = Now()
+            ' The appointment asked for: tomorrow at 14:00, as the other calendar units make it.
+            dDateToFind = Today.AddDays(1).AddHours(14)
 
             Dim oInspector As OutlookInterop.Inspector = Nothing
             For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
@@ -233,6 +235,35 @@ Friend Class AU7x4202
         End Try
         ' The base PreTest is reached only when every check above returned Ready.
         Return MyBase.PreTest()
+    End Function
+
+    ''' <summary>
+    ''' 100 when one of the appointments created since InitComplete is the one asked for (findAppointment).
+    ''' </summary>
+    Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+        Trace.WriteLine("DEBUT function " & Me.GetType().ToString & ".Test")
+        Trace.Indent()
+        result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
+        Try
+            If Not getListOfNewAppointment().Exists(AddressOf findAppointment) Then
+                result.Score = 0
+                result.Message = Resources.GetStringValue("Html_Response_A")
+            Else
+                result.Score = 100
+                result.Message = Resources.HtmlWellDone
+            End If
+        Catch oEx As WindowsApplicationException
+            Throw
+        Catch oEx As Exception
+            Dim oNewException As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString, oEx)
+            oNewException.ErrorNumber = enuExceptionNumber.AU7x4202_Test_Error
+            Trace.TraceError("Error : " & oNewException.ToString)
+            Throw oNewException
+        Finally
+            Trace.Unindent()
+            Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
+        End Try
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState

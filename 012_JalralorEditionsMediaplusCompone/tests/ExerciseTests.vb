@@ -141,6 +141,56 @@ Public Class ExerciseTests
         End Using
     End Sub
 
+    ' Calendar: the calendar's view put in month mode, on today.
+    <Fact>
+    Public Sub MonthViewPassesAU7x4201()
+        Using run As New OutlookRun
+            run.Start("AU7x4201")
+            Dim view As CalendarView = CType(run.Outlook.ActiveExplorer().CurrentView, CalendarView)
+            view.CalendarViewMode = OlCalendarViewMode.olCalendarViewMonth
+            view.Apply()
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DayViewFailsAU7x4201()
+        Using run As New OutlookRun
+            run.Start("AU7x4201")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(B)", run.LastResult.Message)
+        End Using
+    End Sub
+
+    ' Calendar: a new appointment tomorrow from 14:00, out of office, without reminder.
+    <Fact>
+    Public Sub NewAppointmentPassesAU7x4202()
+        Using run As New OutlookRun
+            run.Start("AU7x4202")
+            Dim appointment As AppointmentItem = CType(run.Outlook.CreateItem(OlItemType.olAppointmentItem), AppointmentItem)
+            appointment.Subject = "Réunion JALRALOR"
+            appointment.Start = Date.Today.AddDays(1).AddHours(14)
+            appointment.End = Date.Today.AddDays(1).AddHours(16)
+            appointment.BusyStatus = OlBusyStatus.olOutOfOffice
+            appointment.ReminderSet = False
+            appointment.Save()
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NoNewAppointmentFailsAU7x4202()
+        Using run As New OutlookRun
+            run.Start("AU7x4202")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+    End Sub
+
     Private Const RecurrencePatternText As String = "http://schemas.microsoft.com/mapi/id/{00062002-0000-0000-C000-000000000046}/8232001E"
 
     Private Shared Function ExerciseContacts(run As OutlookRun) As IEnumerable(Of ContactItem)

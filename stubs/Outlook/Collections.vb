@@ -263,7 +263,14 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Resolved As Boolean
         Public Property Parent As Object
 
+        ''' <summary>
+        ''' A name that is a contact's full name, address or display name (in the Contacts folder or a subfolder
+        ''' shown as an address book) resolves to that contact: "FullName (Email1Address)"; another name stays as typed.
+        ''' </summary>
         Public Function Resolve() As Boolean
+            Dim contact As ContactItem = AddressBook(OutlookSession.CurrentNameSpace.GetDefaultFolder(OlDefaultFolders.olFolderContacts)).FirstOrDefault(
+                Function(c) c.Email1Address <> "" AndAlso {c.FullName, c.Email1Address, c.FullName & " (" & c.Email1Address & ")"}.Contains(Name, StringComparer.OrdinalIgnoreCase))
+            If contact IsNot Nothing Then Name = contact.FullName & " (" & contact.Email1Address & ")" : Address = contact.Email1Address
             Resolved = Name IsNot Nothing AndAlso Name.Trim() <> ""
             If Resolved AndAlso String.IsNullOrEmpty(Address) Then Address = Name
             Return Resolved
@@ -273,6 +280,10 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim owner As OutlookItem = TryCast(Parent, OutlookItem)
             If owner IsNot Nothing Then owner.Recipients.List.Remove(Me)
         End Sub
+
+        Private Shared Function AddressBook(ByVal folder As MAPIFolder) As IEnumerable(Of ContactItem)
+            Return folder.Contents.OfType(Of ContactItem)().Concat(folder.Folders.List.Where(Function(f) f.ShowAsOutlookAB).SelectMany(AddressOf AddressBook))
+        End Function
     End Class
 
     Public Class Recipients

@@ -54,7 +54,7 @@ Namespace Microsoft.Office.Interop.Outlook
                 End If
             Next
             For i As Integer = 1 To newItem.Controls.Count
-                If newItem.Controls(i) Is control Then OutlookItem.Create(NewKinds(control.Caption.Replace("&", ""))).Display()
+                If newItem.Controls(i) Is control Then DisplayNewItem(NewKinds(control.Caption.Replace("&", "")))
             Next
         End Sub
 

@@ -323,7 +323,15 @@ Namespace Microsoft.Office.Interop.Outlook
                 {"NewAppointment", OlItemType.olAppointmentItem}, {"NewMailMessage", OlItemType.olMailItem}, {"NewContact", OlItemType.olContactItem},
                 {"NewTask", OlItemType.olTaskItem}, {"NewNote", OlItemType.olNoteItem}, {"NewJournalEntry", OlItemType.olJournalItem}}
             Dim kind As OlItemType
-            If kinds.TryGetValue(idMso, kind) Then CType(OutlookItem.Create(kind), OutlookItem).Display()
+            If kinds.TryGetValue(idMso, kind) Then DisplayNewItem(kind)
+        End Sub
+
+        ''' <summary>A new item opened from the explorer; on a calendar, an appointment falls on the day the view shows.</summary>
+        Friend Sub DisplayNewItem(ByVal kind As OlItemType)
+            Dim item As OutlookItem = OutlookItem.Create(kind)
+            Dim view As CalendarView = TryCast(CurrentView, CalendarView)
+            If view IsNot Nothing AndAlso TypeOf item Is AppointmentItem Then CType(item, AppointmentItem).Start = view.ShownDate + CType(item, AppointmentItem).Start.TimeOfDay
+            item.Display()
         End Sub
 
         Public Property Caption As String = ""

@@ -189,6 +189,12 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub GoToDate(ByVal [Date] As Date)
             pdDate = [Date].Date
         End Sub
+
+        Friend ReadOnly Property ShownDate As Date
+            Get
+                Return pdDate
+            End Get
+        End Property
     End Class
 
     Public Class CardView

@@ -550,6 +550,8 @@ Namespace Tools
                   Return True
 
                End If
+               ' Mono on Unix lists no window: there an inspector is open while Outlook lists it.
+               If Environment.OSVersion.Platform = PlatformID.Unix Then Return My.Component.ApplicationManager.Application.Inspectors.Cast(Of Inspector)().Contains(oInspector)
 
             End If
             Return False

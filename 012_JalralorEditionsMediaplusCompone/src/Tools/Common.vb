@@ -584,6 +584,8 @@ Friend Class Common
         If Common.pioDialogBox.getHwndWindow(oInspector.Caption).ToInt32 <> 0 Then
           Return True
         End If
+        ' Mono on Unix lists no window: there an inspector is open while Outlook lists it.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then Return My.Component.ApplicationManager.Application.Inspectors.Cast(Of Inspector)().Contains(oInspector)
       End If
 
       Return False
