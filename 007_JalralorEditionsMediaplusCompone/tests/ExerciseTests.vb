@@ -74,6 +74,13 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub ClientsCountedByDepartmentAU1x5610()
+        DoneThenNotDone("AU1x5610",
+                        Sub(run) run.Database.QueryDefs("ReqCompteDept").SQL = "SELECT Clients.Departement, Count(Clients.CodeClient) AS NbClients FROM Clients GROUP BY Clients.Departement;",
+                        "Réponse B : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
     Public Sub PivotColumnsGroupedByWeeksAU1x5620()
         DoneThenNotDone("AU1x5620",
                         Sub(run)
