@@ -42,7 +42,15 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Function
 
         Friend Function AddPlaceholder(ByVal kind As PpPlaceholderType, ByVal left As Single, ByVal top As Single, ByVal width As Single, ByVal height As Single) As Shape
-            Dim baseName As String = If(kind = PpPlaceholderType.ppPlaceholderTitle OrElse kind = PpPlaceholderType.ppPlaceholderCenterTitle, "Titre", If(kind = PpPlaceholderType.ppPlaceholderSubtitle, "Sous-titre", "Espace réservé du contenu"))
+            Dim baseName As String
+            Select Case kind
+                Case PpPlaceholderType.ppPlaceholderTitle, PpPlaceholderType.ppPlaceholderCenterTitle : baseName = "Titre"
+                Case PpPlaceholderType.ppPlaceholderSubtitle : baseName = "Sous-titre"
+                Case PpPlaceholderType.ppPlaceholderDate : baseName = "Espace réservé de la date"
+                Case PpPlaceholderType.ppPlaceholderFooter : baseName = "Espace réservé du pied de page"
+                Case PpPlaceholderType.ppPlaceholderSlideNumber : baseName = "Espace réservé du numéro de diapositive"
+                Case Else : baseName = "Espace réservé du contenu"
+            End Select
             Dim s As Shape = NewShape(MsoShapeType.msoPlaceholder, baseName, left, top, width, height)
             s.PlaceholderKind = kind
             s.HasFrame = True

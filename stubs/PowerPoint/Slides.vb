@@ -122,6 +122,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
             If design IsNot Nothing Then
                 Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 36, 21.6, 648, 90)
                 Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 36, 126, 648, 356.4)
+                CustomLayouts.AddFooters(Shapes)
                 CustomLayouts.AddDefaults()
             End If
         End Sub
@@ -243,13 +244,22 @@ Namespace Microsoft.Office.Interop.PowerPoint
                         l.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderPicture, 141.1, 48.3, 432, 324)
                         l.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 141.1, 422.6, 432, 63.4)
                 End Select
+                AddFooters(l.Shapes)
                 List.Add(l)
             Next
+        End Sub
+
+        ' The date, footer and slide number placeholders every master and layout holds.
+        Friend Shared Sub AddFooters(ByVal shapes As Shapes)
+            shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderDate, 36, 500.5, 168, 28.8)
+            shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderFooter, 246, 500.5, 228, 28.8)
+            shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderSlideNumber, 516, 500.5, 168, 28.8)
         End Sub
 
         Public Function Add(ByVal Index As Integer) As CustomLayout
             Dim l As New CustomLayout(_master, "Disposition personnalisée")
             l.Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 36, 21.6, 648, 90)
+            AddFooters(l.Shapes)
             If Index < 1 OrElse Index > List.Count Then List.Add(l) Else List.Insert(Index - 1, l)
             Return l
         End Function
@@ -402,7 +412,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Name = "Diapositive" & SlideID
             If layout IsNot Nothing Then
                 For Each s As Shape In layout.Shapes.List
-                    If s.Type = MsoShapeType.msoPlaceholder Then Shapes.AddCopy(s).TextFrame.DeleteText()
+                    If s.Type = MsoShapeType.msoPlaceholder AndAlso s.PlaceholderKind <> PpPlaceholderType.ppPlaceholderDate AndAlso
+                       s.PlaceholderKind <> PpPlaceholderType.ppPlaceholderFooter AndAlso s.PlaceholderKind <> PpPlaceholderType.ppPlaceholderSlideNumber Then
+                        Shapes.AddCopy(s).TextFrame.DeleteText()
+                    End If
                 Next
             End If
             NotesPage = New SlideRange()
