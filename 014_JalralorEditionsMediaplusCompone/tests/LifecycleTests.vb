@@ -16,7 +16,7 @@ Public Class LifecycleTests
     ''' exercise files do not yet hold everything these units look up) and ask to start again;
     ''' AU2x5117 (InitComplete) and AU2x5312 (no unit resources when the component is disposed) fail.
     ''' </summary>
-    Friend Shared ReadOnly NotWalked As String() = {"AU2x5109", "AU2x5110", "AU2x5116", "AU2x5117", "AU2x5202", "AU2x5204", "AU2x5206", "AU2x5306", "AU2x5307", "AU2x5312", "AU2x5402", "AU2x5404", "AU2x5405", "AU2x5406", "AU2x5409", "AU2x5410", "AU2x5415", "AU2x5513", "AU2x5603", "AU2x5604", "AU2x5611", "AU2x599001", "AU2x599002", "AU2x599003", "AU2x599004", "AU2x599005", "AU2x599006", "AU2x599007", "AU2x599008"}
+    Friend Shared ReadOnly NotWalked As String() = {"AU2x5109", "AU2x5110", "AU2x5116", "AU2x5117", "AU2x5202", "AU2x5204", "AU2x5206", "AU2x5306", "AU2x5307", "AU2x5312", "AU2x5406", "AU2x5409", "AU2x5410", "AU2x5415", "AU2x5513", "AU2x5603", "AU2x5604", "AU2x5611", "AU2x599001", "AU2x599002", "AU2x599003", "AU2x599004", "AU2x599005", "AU2x599006", "AU2x599007", "AU2x599008"}
 
     <Fact>
     Public Sub EveryUnitRunsItsSixPhasesAndTheListEndsWithQuit()

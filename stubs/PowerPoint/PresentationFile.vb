@@ -170,7 +170,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
                        End Function
             Dim chartEl As New XElement(C + "chart")
             If chart.HasTitle Then chartEl.Add(New XElement(C + "title", New XElement(C + "overlay", New XAttribute("val", "0"))))
-            chartEl.Add(New XElement(C + "plotArea", axis("catAx", 1, False), axis("valAx", 2, False), axis("serAx", 3, True)))
+            Dim plot As New XElement(C + "barChart", New XElement(C + "barDir", New XAttribute("val", "col")), New XElement(C + "grouping", New XAttribute("val", "clustered")))
+            For i As Integer = 0 To chart.SeriesCount - 1
+                plot.Add(New XElement(C + "ser", New XElement(C + "idx", New XAttribute("val", i)), New XElement(C + "order", New XAttribute("val", i))))
+            Next
+            chartEl.Add(New XElement(C + "plotArea", New XElement(C + "layout"), plot, axis("catAx", 1, False), axis("valAx", 2, False), axis("serAx", 3, True)))
             If chart.HasLegend Then chartEl.Add(New XElement(C + "legend", New XElement(C + "legendPos", New XAttribute("val", LegendName(chart.Legend.Position))), New XElement(C + "overlay", New XAttribute("val", If(chart.Legend.IncludeInLayout, "0", "1")))))
             Return New XElement(C + "chartSpace", New XAttribute(XNamespace.Xmlns + "c", C.NamespaceName), New XAttribute(XNamespace.Xmlns + "a", A.NamespaceName),
                                 New XAttribute(Si + "type", chart.ChartType), New XAttribute(Si + "style", chart.ChartStyle), chartEl)
@@ -559,6 +563,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
                     Dim chartEl As XElement = space.Element(C + "chart")
                     ch.HasTitle = chartEl?.Element(C + "title") IsNot Nothing
                     ch.HasLegend = chartEl?.Element(C + "legend") IsNot Nothing
+                    If chartEl?.Element(C + "plotArea") IsNot Nothing Then ch.SeriesCount = chartEl.Element(C + "plotArea").Descendants(C + "ser").Count()
                 End If
                 s.ChartValue = ch
             End If

@@ -1017,6 +1017,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class Chart
+        ' The data series the chart shows (its data sheet's columns).
+        Friend SeriesCount As Integer = 3
         Public Property ChartType As Integer
         Public Property HasTitle As Boolean
         Public Property HasLegend As Boolean = True
