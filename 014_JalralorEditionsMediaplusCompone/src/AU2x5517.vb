@@ -517,11 +517,11 @@ Friend Class AU2x5517
                 If oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).DisplayName.ToLower.Trim = oPresentation.Slides.Item(1).Shapes.Item(iNumSubtitle).TextFrame2.TextRange.Text.ToLower.Trim Then
                     Select Case oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).EffectType
 
-                        Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectFly
+                        Case PPT.MsoAnimEffect.msoAnimEffectFly
                             iIndexBrusque = lnCptAnimation
                             bBrusque = True
 
-                        Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectWave
+                        Case PPT.MsoAnimEffect.msoAnimEffectWave
                             iIndexWave = lnCptAnimation
                             bWave = True
 
@@ -582,10 +582,10 @@ Friend Class AU2x5517
                         ' Subtitle effects other than Fly and Wave are ignored here;
                         ' CheckAnimObject has already rejected them.
                         Select Case oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).EffectType
-                            Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectFly
+                            Case PPT.MsoAnimEffect.msoAnimEffectFly
                                 iDelayBrusque = oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).Timing.TriggerDelayTime
 
-                            Case Microsoft.Office.Core.MsoAnimEffect.msoAnimEffectWave
+                            Case PPT.MsoAnimEffect.msoAnimEffectWave
                                 iDelayWave = oPresentation.Slides.Item(1).TimeLine.MainSequence.Item(lnCptAnimation).Timing.TriggerDelayTime
                         End Select
                 End Select

@@ -410,7 +410,7 @@ Friend Class AU2x5518
                 ' Any main-sequence effect set to hide after animation raises the flag,
                 ' including effects on shapes that carry neither tag. The flag is only acted
                 ' on after every other check has passed.
-                If oPresentation.Slides(2).TimeLine.MainSequence(cpt).EffectInformation.AfterEffect = Microsoft.Office.Core.MsoAnimAfterEffect.msoAnimAfterEffectHide Then
+                If oPresentation.Slides(2).TimeLine.MainSequence(cpt).EffectInformation.AfterEffect = ppt.MsoAnimAfterEffect.msoAnimAfterEffectHide Then
                     MessageIncorrect = True
                 End If
             Next

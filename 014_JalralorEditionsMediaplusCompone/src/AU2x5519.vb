@@ -725,7 +725,7 @@ Friend Class AU2x5519 : Inherits AssignedUnitModel
     ''' </summary>
     Private Function CheckAnimObject(ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal iNumTitle As Integer, ByVal iNumSubtitle As Integer, ByRef iIndexBrusque As Integer, ByRef iIndexWave As Integer) As Boolean
         Dim iIndexAnim As Integer
-        Dim oEffectType As Microsoft.Office.Core.MsoAnimEffect
+        Dim oEffectType As Microsoft.Office.Interop.PowerPoint.MsoAnimEffect
         Dim bAppBrusqueOk As Boolean = Nothing
         Dim bWaveOk As Boolean = Nothing
         Dim bResult As Boolean = Nothing

@@ -76,15 +76,6 @@ Namespace Microsoft.Office.Core
         msoTextEffect27 = 26
     End Enum
 
-    Public Enum MsoAnimEffect
-        msoAnimEffectFly = 2
-        msoAnimEffectWave = 111
-    End Enum
-
-    Public Enum MsoAnimAfterEffect
-        msoAnimAfterEffectHide = 2
-    End Enum
-
     Public Enum MsoFillType
         msoFillSolid = 1
         msoFillTextured = 4

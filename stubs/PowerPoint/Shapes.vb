@@ -7,6 +7,16 @@ Imports Microsoft.Office.Core
 
 Namespace Microsoft.Office.Interop.PowerPoint
 
+    Public Enum MsoAnimEffect
+        msoAnimEffectFly = 2
+        msoAnimEffectWave = 111
+    End Enum
+
+    Public Enum MsoAnimAfterEffect
+        msoAnimAfterEffectHide = 2
+    End Enum
+
+
     Public Enum PpPlaceholderType
         ppPlaceholderMixed = -2
         ppPlaceholderTitle = 1
