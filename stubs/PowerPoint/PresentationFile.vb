@@ -85,6 +85,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
                                                                                          New XElement(Dgm + kindPart(3), New XAttribute(XNamespace.Xmlns + "dgm", Dgm.NamespaceName), New XAttribute("uniqueId", kindPart(2)),
                                                                                                       New XElement(Dgm + "catLst", New XElement(Dgm + "cat", New XAttribute("type", SmartArt.CategoryOf(kindPart(2))), New XAttribute("pri", 1000))))))
                                                                       Next
+                                                                      rels.Add(New XElement(Rel + "Relationship", New XAttribute("Id", relId & "data"), New XAttribute("Type", RelBase & "diagramData"), New XAttribute("Target", "../diagrams/data" & diagramNo & ".xml")))
+                                                                      extra.Add(Part("/ppt/diagrams/data" & diagramNo & ".xml",
+                                                                                     New XElement(Dgm + "dataModel", New XAttribute(XNamespace.Xmlns + "dgm", Dgm.NamespaceName), New XAttribute(XNamespace.Xmlns + "si", Si.NamespaceName),
+                                                                                                  New XElement(Dgm + "ptLst", sa.AllNodes.List.Select(Function(nd) New XElement(Dgm + "pt", New XAttribute(Si + "level", nd.Level), New XElement(Dgm + "t", nd.Store.Text)))))))
                                                                   End If
                                                               End Sub))
                 root.Add(Part("/ppt/slides/slide" & i & ".xml", sld))
@@ -576,6 +580,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
                     sa.LayoutId = If(part(stem & "layout")?.Attribute("uniqueId")?.Value, sa.LayoutId)
                     sa.ColorId = If(part(stem & "colors")?.Attribute("uniqueId")?.Value, sa.ColorId)
                     sa.QuickStyleId = If(part(stem & "quickStyle")?.Attribute("uniqueId")?.Value, sa.QuickStyleId)
+                    Dim data As XElement = part(stem & "data")
+                    If data IsNot Nothing Then
+                        For Each pt As XElement In data.Descendants(Dgm + "pt")
+                            Dim node As SmartArtNode = sa.AllNodes.Add()
+                            node.Level = CInt(If(pt.Attribute(Si + "level")?.Value, "1"))
+                            node.Store.SetText(CStr(pt.Element(Dgm + "t")))
+                        Next
+                    End If
                 End If
                 s.SmartArtValue = sa
             End If
