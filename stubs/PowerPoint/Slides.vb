@@ -118,6 +118,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
             MyBase.New(pres)
             Me.Name = name
             Me.Design = design
+            TextStyles.Owner = Me
             CustomLayouts = New CustomLayouts(Me)
             If design IsNot Nothing Then
                 Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 36, 21.6, 648, 90)
@@ -148,8 +149,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class TextStyles
         Private ReadOnly _styles As New Dictionary(Of PpTextStyleType, TextStyle)
+        ''' <summary>The master whose body placeholder carries the body style (as the master view shows it).</summary>
+        Friend Owner As Master
         Default Public ReadOnly Property Item(ByVal Type As PpTextStyleType) As TextStyle
             Get
+                If Type = PpTextStyleType.ppBodyStyle AndAlso Owner IsNot Nothing Then
+                    Dim body As Shape = Owner.Shapes.List.FirstOrDefault(Function(sh) sh.TypeValue = MsoShapeType.msoPlaceholder AndAlso sh.PlaceholderKind = PpPlaceholderType.ppPlaceholderBody)
+                    If body IsNot Nothing Then Return New TextStyle(body.Store)
+                End If
                 If Not _styles.ContainsKey(Type) Then _styles(Type) = New TextStyle
                 Return _styles(Type)
             End Get
@@ -158,6 +165,9 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class TextStyle
         Friend ReadOnly Store As New TextStore
+        Friend Sub New(ByVal store As TextStore)
+            Me.Store = store
+        End Sub
         Friend Sub New()
             Store.SetText(TextStore.OutlineSample)
             For i As Integer = 0 To 4
