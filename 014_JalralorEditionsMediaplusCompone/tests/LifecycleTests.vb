@@ -13,8 +13,6 @@ Public Class LifecycleTests
     ''' Units that do not reach their Test here. The animated units 599001-599008 read their result
     ''' from the page's Flash object, which Mono's WebBrowser (no engine) does not give: Test fails.
     ''' AU2x5603 and AU2x5604 look for PowerPoint's visible main window, which the stand-in has not.
-    ''' The others find their exercise file different from what they check for (the stand-in
-    ''' exercise files do not yet hold everything these units look up) and ask to start again.
     ''' </summary>
     Friend Shared ReadOnly NotWalked As String() = {"AU2x5603", "AU2x5604", "AU2x599001", "AU2x599002", "AU2x599003", "AU2x599004", "AU2x599005", "AU2x599006", "AU2x599007", "AU2x599008"}
 
