@@ -57,6 +57,12 @@ Public Class ProgramDriver
         pioThread.SetApartmentState(ApartmentState.STA)
         pioThread.Start()
         pioMain = WaitForForm("Main")
+        ' The handle can exist before Load has listed the packages: wait for the list, or a later
+        ' Load would select the first package and component again over the test's choice.
+        For liTry As Integer = 1 To 300
+            If CInt(pioMain.Invoke(Function() Find(Of ComboBox)("cboComponentFolder").Items.Count)) > 0 Then Exit For
+            Thread.Sleep(100)
+        Next
     End Sub
 
     Public Sub SelectComponent(ByVal component As String)
@@ -123,7 +129,7 @@ Public Class ProgramDriver
             Next
             Thread.Sleep(100)
         Next
-        Throw New TimeoutException("No form " & typeName)
+        Throw New TimeoutException("No form " & typeName & "; open: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.GetType().Name & " " & f.Text)))
     End Function
 
 End Class
