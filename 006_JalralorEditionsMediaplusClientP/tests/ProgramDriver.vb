@@ -65,12 +65,33 @@ Public Class ProgramDriver
         Next
     End Sub
 
+    ' Picks the test package, then the component once the package's list is there: under Mono the
+    ' list can be filled again (first component selected) a little after the package changes, so
+    ' the choice is made until it holds.
     Public Sub SelectComponent(ByVal component As String)
-        pioMain.Invoke(Sub()
-                           Find(Of ComboBox)("cboPackageFolder").SelectedItem = PACKAGE
-                           Find(Of ComboBox)("cboComponentFolder").SelectedItem = component
-                       End Sub)
+        Dim liHeld As Integer = 0
+        For liTry As Integer = 1 To 300
+            Dim lbSelected As Boolean = CBool(pioMain.Invoke(Function() Choose(component)))
+            liHeld = If(lbSelected, liHeld + 1, 0)
+            If liHeld = 3 Then Return
+            Thread.Sleep(50)
+        Next
+        Throw New TimeoutException("Component " & component & " not selected")
     End Sub
+
+    Private Function Choose(ByVal component As String) As Boolean
+        Dim loPackages As ComboBox = Find(Of ComboBox)("cboPackageFolder")
+        Dim loComponents As ComboBox = Find(Of ComboBox)("cboComponentFolder")
+        If Not PACKAGE.Equals(loPackages.SelectedItem) Then
+            loPackages.SelectedItem = PACKAGE
+            Return False
+        End If
+        If Not component.Equals(loComponents.SelectedItem) Then
+            loComponents.SelectedItem = component
+            Return False
+        End If
+        Return True
+    End Function
 
     Public Sub SetText(ByVal controlName As String, ByVal text As String)
         pioMain.Invoke(Sub() Find(Of Control)(controlName).Text = text)
