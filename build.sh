@@ -20,8 +20,14 @@ set +e
 # one process per test assembly: the parts find their folders from where their assembly was loaded
 crashed=0
 for dll in "${dlls[@]}"; do
-  xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none > /tmp/xunit-one-$$.log 2>&1
-  rc=$?
+  for attempt in 1 2; do
+    xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none > /tmp/xunit-one-$$.log 2>&1
+    rc=$?
+    # Mono itself (libgdiplus/pango under Xvfb) now and then dies in native code: such a run, and
+    # only such a run (no summary), is run once more; test failures are never run again.
+    if [ $rc -eq 0 ] || grep -qE "Total: +[0-9]+" /tmp/xunit-one-$$.log || [ $attempt -eq 2 ]; then break; fi
+    echo "!! $dll: the runner died ($rc) before its summary; running it once more"
+  done
   cat /tmp/xunit-one-$$.log; cat /tmp/xunit-one-$$.log >> /tmp/xunit-$$.log
   # a run that ended without its summary (a crash) counts as one failure
   if [ $rc -ne 0 ] && ! grep -qE "Total: +[0-9]+" /tmp/xunit-one-$$.log; then crashed=$((crashed + 1)); echo "!! $dll: the runner ended with $rc"; fi
