@@ -27,7 +27,7 @@ for dll in "${dlls[@]}"; do
   for attempt in 1 2; do
     # the Office stand-ins of an earlier run end with it (each watches its test process); a run
     # waits, at most 2 minutes, until none is left, since the components count them by name
-    for _ in $(seq 120); do pgrep -x 'EXCEL|WINWORD|POWERPNT|OUTLOOK|MSACCESS' >/dev/null || break; sleep 1; done
+    for _ in $(seq 120); do ps -eo comm= | grep -qxE 'EXCEL|WINWORD|POWERPNT|OUTLOOK|MSACCESS' || break; sleep 1; done
     # each run is bounded: a run still going after TEST_TIMEOUT seconds is ended with its children
     timeout -k 10 "${TEST_TIMEOUT:-300}" xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none > /tmp/xunit-one-$$.log 2>&1
     rc=$?
