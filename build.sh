@@ -29,7 +29,7 @@ for dll in "${dlls[@]}"; do
     # waits, at most 2 minutes, until none is left, since the components count them by name
     for _ in $(seq 120); do ps -eo comm= | grep -qxE 'EXCEL|WINWORD|POWERPNT|OUTLOOK|MSACCESS' || break; sleep 1; done
     # each run is bounded: a run still going after TEST_TIMEOUT seconds is ended with its children
-    timeout -k 10 "${TEST_TIMEOUT:-300}" xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none > /tmp/xunit-one-$$.log 2>&1
+    timeout -k 10 "${TEST_TIMEOUT:-300}" xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" "$dll" -noappdomain -parallel none -verbose > /tmp/xunit-one-$$.log 2>&1
     rc=$?
     # Mono itself (libgdiplus/pango under Xvfb) now and then dies in native code or stops: such a
     # run, and only such a run (no summary), is run once more; test failures are never run again.
@@ -40,7 +40,7 @@ for dll in "${dlls[@]}"; do
   cat /tmp/xunit-one-$$.log >> /tmp/xunit-$$.log
   summary=$(grep -E "Total: +[0-9]+" /tmp/xunit-one-$$.log | sed 's/^ *//')
   if [ -n "$summary" ]; then echo "$summary"; else echo "!! $name: the runner ended with $rc and no summary"; crashed=$((crashed + 1)); fi
-  # a failing or crashed run is shown whole
+  # a failing or crashed run is shown whole (-verbose: each test as it starts and ends)
   if [ $rc -ne 0 ]; then cat /tmp/xunit-one-$$.log; fi
 done
 set -e
