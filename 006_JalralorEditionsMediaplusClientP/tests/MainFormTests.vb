@@ -45,6 +45,8 @@ Public Class MainFormTests
         Assert.True(received.AuList(0).MainFormStates.IsComportement(MainFormStates.EnuComportementState.PageNavigationDisplayed))
         Assert.False(received.AuList(4).MainFormStates.IsComportement(MainFormStates.EnuComportementState.PageNavigationDisplayed))
         Assert.True(received.AuList(5).MainFormStates.IsItem(MainFormStates.EnuItemsState.AllPointsDisplayed))
+        ' Next and Quit show on the toolbar for an interactive unit and a MES one.
+        Assert.All({received.AuList(0), received.AuList(4)}, Sub(au) Assert.True(au.MainFormStates.IsItem(MainFormStates.EnuItemsState.cmdTest_Visible Or MainFormStates.EnuItemsState.cmdQuit_Visible)))
     End Sub
 
     <Fact>

@@ -186,6 +186,9 @@ Public Class Main
 
                     .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.AllPointsDisplayed)
 
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.cmdTest_Visible)
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.cmdQuit_Visible)
+
                 Case AUStateModel.Interactif_Scorable
 
                     .MainFormStates.AddComportementState(V1.Forms.Parameters.MainFormStates.EnuComportementState.PageNavigationDisplayed)
@@ -205,6 +208,12 @@ Public Class Main
 
                     .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.AllPointsDisplayed)
                     .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.ValuationEnabled)
+
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.cmdTest_Visible)
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.cmdStartAgain_Visible)
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.cmdQuit_Visible)
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.AuCount_Visible)
+                    .MainFormStates.AddItemState(V1.Forms.Parameters.MainFormStates.EnuItemsState.AuCorrectAnswerCount_Visible)
 
                 ' Any other model leaves the unit without display states.
                 Case Else
