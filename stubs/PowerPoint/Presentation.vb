@@ -46,14 +46,13 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property HandoutMaster As Master
         Public ReadOnly Property PageSetup As New PageSetup
         Public ReadOnly Property SlideShowSettings As New SlideShowSettings(Me)
-        Public ReadOnly Property SectionProperties As New SectionProperties(Me)
+        Public ReadOnly Property SectionProperties As New SectionProperties
         Public ReadOnly Property Tags As New Tags
         Public ReadOnly Property PrintOptions As New PrintOptions
         Public Property Saved As MsoTriState = MsoTriState.msoTrue
         Public Property Final As Boolean
         Public Property SnapToGrid As MsoTriState = MsoTriState.msoTrue
         Public Property Password As String = ""
-        Public Property WritePassword As String = ""
         Public Property TemplateName As String = ""
         Public ReadOnly Property Signatures As New SignatureSet
         Public ReadOnly Property BuiltInDocumentProperties As New DocumentProperties
@@ -198,9 +197,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class PrintOptions
         Public Property OutputType As PpPrintOutputType = PpPrintOutputType.ppPrintOutputSlides
         Public Property RangeType As PpPrintRangeType = PpPrintRangeType.ppPrintAll
-        Public Property NumberOfCopies As Integer = 1
-        Public Property FrameSlides As MsoTriState = MsoTriState.msoFalse
-        Public Property PrintHiddenSlides As MsoTriState = MsoTriState.msoFalse
     End Class
 
     Public Class SlideShowSettings
@@ -213,11 +209,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property RangeType As PpSlideShowRangeType = PpSlideShowRangeType.ppShowAll
         Public Property AdvanceMode As PpSlideShowAdvanceMode = PpSlideShowAdvanceMode.ppSlideShowUseSlideTimings
         Public Property LoopUntilStopped As MsoTriState = MsoTriState.msoFalse
-        Public Property ShowType As Integer = 1
-        Public Property ShowWithNarration As MsoTriState = MsoTriState.msoTrue
         Public Property ShowWithAnimation As MsoTriState = MsoTriState.msoTrue
         Public Property SlideShowName As String = ""
-        Public Property ShowPresenterView As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property PointerColor As New ColorFormat
         Public ReadOnly Property NamedSlideShows As New NamedSlideShows
 
@@ -248,11 +241,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property Count As Integer
             Get
                 Return Ids.Count
-            End Get
-        End Property
-        Public ReadOnly Property SlideIDs As Object
-            Get
-                Return Ids.ToArray()
             End Get
         End Property
         Public Sub Delete()
@@ -308,13 +296,9 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class SectionProperties
-        Private ReadOnly _pres As Presentation
         Friend ReadOnly Names As New List(Of String)
         ' First slide (1-based index) of each section.
         Friend ReadOnly Firsts As New List(Of Integer)
-        Friend Sub New(ByVal pres As Presentation)
-            _pres = pres
-        End Sub
         Public ReadOnly Property Count As Integer
             Get
                 Return Names.Count
@@ -325,25 +309,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Function
         Public Function FirstSlide(ByVal sectionIndex As Integer) As Integer
             Return Firsts(sectionIndex - 1)
-        End Function
-        Public Function SlidesCount(ByVal sectionIndex As Integer) As Integer
-            Dim nextFirst As Integer = If(sectionIndex < Firsts.Count, Firsts(sectionIndex), _pres.Slides.Count + 1)
-            Return nextFirst - Firsts(sectionIndex - 1)
-        End Function
-        Public Function AddBeforeSlide(ByVal SlideIndex As Integer, ByVal sectionName As String) As Integer
-            Dim i As Integer = 0
-            While i < Firsts.Count AndAlso Firsts(i) < SlideIndex
-                i += 1
-            End While
-            Names.Insert(i, sectionName)
-            Firsts.Insert(i, SlideIndex)
-            Return i + 1
-        End Function
-        Public Function AddSection(ByVal sectionIndex As Integer, Optional ByVal sectionName As String = "") As Integer
-            Dim first As Integer = If(sectionIndex - 1 < Firsts.Count, Firsts(sectionIndex - 1), _pres.Slides.Count + 1)
-            Names.Insert(sectionIndex - 1, sectionName)
-            Firsts.Insert(sectionIndex - 1, first)
-            Return sectionIndex
         End Function
         Public Sub Rename(ByVal sectionIndex As Integer, ByVal sectionName As String)
             Names(sectionIndex - 1) = sectionName

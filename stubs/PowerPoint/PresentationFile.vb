@@ -596,7 +596,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 For Each child As XElement In el.Elements()
                     Dim g As Shape = ReadShape(child, owner, part)
                     If g IsNot Nothing Then
-                        g.ParentShape = s
                         s.Group.Add(g)
                     End If
                 Next

@@ -109,59 +109,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Return s
         End Function
 
-        Public Function AddLabel(ByVal Orientation As Integer, ByVal Left As Single, ByVal Top As Single, ByVal Width As Single, ByVal Height As Single) As Shape
-            Return AddTextbox(Orientation, Left, Top, Width, Height)
-        End Function
-
-        Public Function AddLine(ByVal BeginX As Single, ByVal BeginY As Single, ByVal EndX As Single, ByVal EndY As Single) As Shape
-            Return NewShape(CType(9, MsoShapeType), "Connecteur droit", BeginX, BeginY, EndX - BeginX, EndY - BeginY)
-        End Function
-
-        Public Function AddTextEffect(ByVal PresetTextEffect As MsoPresetTextEffect, ByVal Text As String, ByVal FontName As String, ByVal FontSize As Single, ByVal FontBold As MsoTriState, ByVal FontItalic As MsoTriState, ByVal Left As Single, ByVal Top As Single) As Shape
-            Dim s As Shape = NewShape(CType(15, MsoShapeType), "WordArt", Left, Top, 300, 60)
-            s.HasFrame = True
-            s.TextEffect.PresetTextEffect = PresetTextEffect
-            s.TextEffect.FontName = FontName
-            s.TextEffect.FontSize = FontSize
-            s.TextFrame.TextRange.Text = Text
-            Return s
-        End Function
-
         Public Function AddPicture(ByVal FileName As String, ByVal LinkToFile As MsoTriState, ByVal SaveWithDocument As MsoTriState, ByVal Left As Single, ByVal Top As Single, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
             If Not IO.File.Exists(FileName) Then Throw New COMException("Shapes.AddPicture : The specified file wasn't found.", &H80004005)
             Dim s As Shape = NewShape(If(LinkToFile = MsoTriState.msoTrue AndAlso SaveWithDocument = MsoTriState.msoFalse, MsoShapeType.msoLinkedPicture, MsoShapeType.msoPicture), "Image", Left, Top, If(Width < 0, 200, Width), If(Height < 0, 150, Height))
             s.SourceFile = FileName
             Return s
-        End Function
-
-        Public Function AddTable(ByVal NumRows As Integer, ByVal NumColumns As Integer, Optional ByVal Left As Single = 36, Optional ByVal Top As Single = 126, Optional ByVal Width As Single = 648, Optional ByVal Height As Single = 100) As Shape
-            Dim s As Shape = NewShape(MsoShapeType.msoTable, "Tableau", Left, Top, Width, Height)
-            s.TableValue = New Table(NumRows, NumColumns, Width / NumColumns)
-            Return s
-        End Function
-
-        Public Function AddChart(Optional ByVal Type As Integer = -1, Optional ByVal Left As Single = -1, Optional ByVal Top As Single = -1, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
-            Dim s As Shape = NewShape(MsoShapeType.msoChart, "Graphique", Math.Max(Left, 36), Math.Max(Top, 126), If(Width < 0, 648, Width), If(Height < 0, 356, Height))
-            s.ChartValue = New Chart With {.ChartType = Type}
-            Return s
-        End Function
-
-        Public Function AddSmartArt(ByVal Layout As Object, Optional ByVal Left As Single = -1, Optional ByVal Top As Single = -1, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
-            Dim s As Shape = NewShape(MsoShapeType.msoSmartArt, "Diagramme", Math.Max(Left, 36), Math.Max(Top, 126), If(Width < 0, 648, Width), If(Height < 0, 356, Height))
-            s.SmartArtValue = New SmartArt
-            Return s
-        End Function
-
-        Public Function AddMediaObject2(ByVal FileName As String, Optional ByVal LinkToFile As MsoTriState = MsoTriState.msoFalse, Optional ByVal SaveWithDocument As MsoTriState = MsoTriState.msoTrue, Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
-            Dim s As Shape = NewShape(MsoShapeType.msoMedia, IO.Path.GetFileNameWithoutExtension(FileName), Left, Top, If(Width < 0, 320, Width), If(Height < 0, 240, Height))
-            s.SourceFile = FileName
-            Dim ext As String = IO.Path.GetExtension(FileName).ToLowerInvariant()
-            s.MediaTypeValue = If(ext = ".wav" OrElse ext = ".mp3" OrElse ext = ".wma" OrElse ext = ".mid", PpMediaType.ppMediaTypeSound, PpMediaType.ppMediaTypeMovie)
-            Return s
-        End Function
-
-        Public Function AddMediaObject(ByVal FileName As String, Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1) As Shape
-            Return AddMediaObject2(FileName, MsoTriState.msoFalse, MsoTriState.msoTrue, Left, Top, Width, Height)
         End Function
 
         Public Function AddOLEObject(Optional ByVal Left As Single = 0, Optional ByVal Top As Single = 0, Optional ByVal Width As Single = -1, Optional ByVal Height As Single = -1, Optional ByVal ClassName As String = "", Optional ByVal FileName As String = "", Optional ByVal DisplayAsIcon As MsoTriState = MsoTriState.msoFalse, Optional ByVal IconFileName As String = "", Optional ByVal IconIndex As Integer = 0, Optional ByVal IconLabel As String = "", Optional ByVal Link As MsoTriState = MsoTriState.msoFalse) As Shape
@@ -241,11 +193,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Return _shape.PlaceholderKind
             End Get
         End Property
-        Public ReadOnly Property ContainedType As MsoShapeType
-            Get
-                Return MsoShapeType.msoAutoShape
-            End Get
-        End Property
     End Class
 
     Public Class Shape
@@ -261,7 +208,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Friend MediaTypeValue As PpMediaType = PpMediaType.ppMediaTypeOther
         Friend SourceFile As String = ""
         Friend Group As List(Of Shape)
-        Friend ParentShape As Shape
 
         Friend Sub New(ByVal owner As Shapes, ByVal type As MsoShapeType)
             Me.Owner = owner
@@ -276,8 +222,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property Height As Single
         Public Property Rotation As Single
         Public Property Visible As MsoTriState = MsoTriState.msoTrue
-        Public Property LockAspectRatio As MsoTriState = MsoTriState.msoFalse
-        Public Property AlternativeText As String = ""
         Public Property Title As String = ""
         Public Property ShapeStyle As MsoShapeStyleIndex = MsoShapeStyleIndex.msoShapeStyleNotAPreset
         Public ReadOnly Property Fill As New FillFormat
@@ -401,13 +345,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             End Get
         End Property
 
-        Public ReadOnly Property ParentGroup As Shape
-            Get
-                If ParentShape Is Nothing Then Throw New COMException("This shape is not in a group.", &H80048240)
-                Return ParentShape
-            End Get
-        End Property
-
         Public ReadOnly Property ZOrderPosition As Integer
             Get
                 Return Owner.List.IndexOf(Me) + 1
@@ -450,23 +387,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Sub Cut()
         End Sub
 
-        Public Sub ZOrder(ByVal ZOrderCmd As Integer)
-            Owner.List.Remove(Me)
-            If ZOrderCmd = 0 OrElse ZOrderCmd = 2 Then Owner.List.Add(Me) Else Owner.List.Insert(0, Me)
-        End Sub
-
-        Public Sub IncrementLeft(ByVal Increment As Single)
-            Left += Increment
-        End Sub
-
-        Public Sub IncrementTop(ByVal Increment As Single)
-            Top += Increment
-        End Sub
-
-        Public Sub IncrementRotation(ByVal Increment As Single)
-            Rotation += Increment
-        End Sub
-
         Public Sub ScaleHeight(ByVal Factor As Single, ByVal RelativeToOriginalSize As MsoTriState, Optional ByVal fScale As MsoScaleFrom = MsoScaleFrom.msoScaleFromTopLeft)
             Height *= Factor
         End Sub
@@ -493,7 +413,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 s.Group = New List(Of Shape)
                 For Each g As Shape In Group
                     Dim gc As Shape = g.CloneInto(target)
-                    gc.ParentShape = s
                     s.Group.Add(gc)
                 Next
             End If
@@ -574,7 +493,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             g.Group = New List(Of Shape)
             For Each s As Shape In List
                 owner.List.Remove(s)
-                s.ParentShape = g
                 g.Group.Add(s)
             Next
             Return g
@@ -586,7 +504,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Dim at As Integer = g.Owner.List.IndexOf(g)
                 g.Owner.List.Remove(g)
                 For Each s As Shape In g.Group
-                    s.ParentShape = Nothing
                     s.FormerGroup = g
                     g.Owner.List.Insert(Math.Max(0, at), s)
                     at += 1
@@ -637,8 +554,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property Transparency As Single
         Public Property GradientColorType As MsoGradientColorType
         Public Property PresetGradientType As MsoPresetGradientType
-        Public Property GradientStyle As Integer
-        Public Property GradientVariant As Integer
         Public Property TextureName As String = ""
         Public Property PictureFile As String = ""
         Public ReadOnly Property ForeColor As ColorFormat
@@ -658,39 +573,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Type = MsoFillType.msoFillSolid
             Visible = MsoTriState.msoTrue
         End Sub
-        Public Sub PresetGradient(ByVal Style As Integer, ByVal [Variant] As Integer, ByVal PresetGradientType As MsoPresetGradientType)
-            Type = MsoFillType.msoFillGradient
-            GradientColorType = MsoGradientColorType.msoGradientPresetColors
-            Me.PresetGradientType = PresetGradientType
-            GradientStyle = Style
-            GradientVariant = [Variant]
-            Visible = MsoTriState.msoTrue
-        End Sub
-        Public Sub TwoColorGradient(ByVal Style As Integer, ByVal [Variant] As Integer)
-            Type = MsoFillType.msoFillGradient
-            GradientStyle = Style
-            GradientVariant = [Variant]
-            Visible = MsoTriState.msoTrue
-        End Sub
-        Public Sub PresetTextured(ByVal PresetTexture As Integer)
-            Type = MsoFillType.msoFillTextured
-            TextureName = CStr(PresetTexture)
-            Visible = MsoTriState.msoTrue
-        End Sub
-        Public Sub UserTextured(ByVal TextureFile As String)
-            Type = MsoFillType.msoFillTextured
-            TextureName = TextureFile
-            Visible = MsoTriState.msoTrue
-        End Sub
-        Public Sub UserPicture(ByVal PictureFile As String)
-            Type = MsoFillType.msoFillPicture
-            Me.PictureFile = PictureFile
-            Visible = MsoTriState.msoTrue
-        End Sub
         Friend Sub CopyFrom(ByVal other As FillFormat)
             _rgb = other._rgb : _backRgb = other._backRgb : Visible = other.Visible : Type = other.Type
             Transparency = other.Transparency : GradientColorType = other.GradientColorType : PresetGradientType = other.PresetGradientType
-            GradientStyle = other.GradientStyle : TextureName = other.TextureName : PictureFile = other.PictureFile
+            TextureName = other.TextureName : PictureFile = other.PictureFile
         End Sub
     End Class
 
@@ -717,7 +603,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property Type As Integer
         Public Property OffsetX As Single
         Public Property OffsetY As Single
-        Public Property Blur As Single
         Public Property Size As Single = 100
         Public Property Transparency As Single
         Public ReadOnly Property ForeColor As New ColorFormat
@@ -728,29 +613,16 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property Visible As MsoTriState = MsoTriState.msoFalse
         Public Property Depth As Single
         Public Property BevelTopType As Integer = 1
-        Public Property BevelTopDepth As Single
-        Public Property BevelTopInset As Single
         Public Property PresetLighting As MsoLightRigType
         Public Property PresetMaterial As Integer
-        Public Property PresetThreeDFormat As Integer
         Public Property RotationX As Single
         Public Property RotationY As Single
         Public Property RotationZ As Single
-        Public Property FieldOfView As Single
-        Public ReadOnly Property ExtrusionColor As New ColorFormat
         Public ReadOnly Property PresetCamera As MsoPresetCamera
             Get
                 Return _camera
             End Get
         End Property
-        Public Sub SetPresetCamera(ByVal PresetCamera As MsoPresetCamera)
-            _camera = PresetCamera
-            Visible = MsoTriState.msoTrue
-        End Sub
-        Public Sub SetThreeDFormat(ByVal PresetThreeDFormat As Integer)
-            Me.PresetThreeDFormat = PresetThreeDFormat
-            Visible = MsoTriState.msoTrue
-        End Sub
     End Class
 
     Public Class TextEffectFormat
@@ -778,11 +650,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property ColorType As MsoPictureColorType = MsoPictureColorType.msoPictureAutomatic
         Public Property Brightness As Single = 0.5
         Public Property Contrast As Single = 0.5
-        Public Property CropLeft As Single
-        Public Property CropRight As Single
         Public Property CropTop As Single
-        Public Property CropBottom As Single
-        Public Property TransparentBackground As MsoTriState = MsoTriState.msoFalse
         Public Property TransparencyColor As Integer
         Public ReadOnly Property Crop As New Crop
     End Class
@@ -790,12 +658,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class Crop
         Public Property PictureWidth As Single
         Public Property PictureHeight As Single
-        Public Property PictureOffsetX As Single
-        Public Property PictureOffsetY As Single
-        Public Property ShapeWidth As Single
-        Public Property ShapeHeight As Single
-        Public Property ShapeLeft As Single
-        Public Property ShapeTop As Single
     End Class
 
     Public Class Adjustments
@@ -819,20 +681,14 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class OLEFormat
         Public Property ProgID As String = ""
-        Public Property FollowColors As Integer
         Public Sub Activate()
-        End Sub
-        Public Sub DoVerb(Optional ByVal Index As Integer = 0)
         End Sub
     End Class
 
     Public Class MediaFormat
         Public Property Volume As Single = 0.5
-        Public Property Muted As Boolean
         Public Property StartPoint As Integer
         Public Property EndPoint As Integer
-        Public Property FadeInDuration As Integer
-        Public Property FadeOutDuration As Integer
         Public ReadOnly Property Length As Integer
             Get
                 Return 10000
@@ -871,15 +727,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
             End Get
         End Property
         Public Property FirstRow As Boolean = True
-        Public Property FirstCol As Boolean
-        Public Property LastRow As Boolean
-        Public Property LastCol As Boolean
         Public Property HorizBanding As Boolean = True
-        Public Property VertBanding As Boolean
         Public ReadOnly Property Style As New TableStyle
-        Public Sub ApplyStyle(Optional ByVal StyleID As String = "", Optional ByVal SaveFormatting As Boolean = False)
-            Style.Id = StyleID
-        End Sub
         Friend Function Clone() As Table
             Dim t As New Table(0, 0, 0)
             t.Widths.AddRange(Widths)
@@ -1042,13 +891,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             If Not Axes_.ContainsKey(Type) Then Axes_(Type) = New Axis
             Return Axes_(Type)
         End Function
-        Public Function HasAxis(ByVal Index1 As Integer) As Boolean
-            Return True
-        End Function
-        Public Sub ApplyLayout(ByVal Layout As Integer, Optional ByVal ChartType As Object = Nothing)
-        End Sub
-        Public Sub SetElement(ByVal Element As Integer)
-        End Sub
     End Class
 
     Public Class ChartTitle
@@ -1068,7 +910,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class ChartData
-        Public Property IsLinked As Boolean
         Public Sub Activate()
         End Sub
         Public ReadOnly Property Workbook As Object
@@ -1179,10 +1020,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class ActionSetting
         Public Property Action As PpActionType = PpActionType.ppActionNone
-        Public Property ActionVerb As String = ""
         Public Property SlideShowName As String = ""
         Public Property Run As String = ""
-        Public Property ShowAndReturn As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Hyperlink As New Hyperlink
         Public ReadOnly Property SoundEffect As New SoundEffect
     End Class
@@ -1210,26 +1049,19 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class SoundEffect
         Public Property Type As PpSoundEffectType = PpSoundEffectType.ppSoundNone
         Public Property Name As String = ""
-        Public Sub ImportFromFile(ByVal FileName As String)
-            Type = PpSoundEffectType.ppSoundFile
-            Name = IO.Path.GetFileName(FileName)
-        End Sub
         Public Sub Play()
         End Sub
     End Class
 
     Public Class AnimationSettings
-        Public Property Animate As MsoTriState = MsoTriState.msoFalse
         Public Property EntryEffect As PpEntryEffect = PpEntryEffect.ppEffectNone
         Public Property AfterEffect As PpAfterEffect = PpAfterEffect.ppAfterEffectNothing
         Public Property TextLevelEffect As PpTextLevelEffect = PpTextLevelEffect.ppAnimateLevelNone
         Public Property TextUnitEffect As PpTextUnitEffect = PpTextUnitEffect.ppAnimateByParagraph
         Public Property AdvanceMode As Integer = 1
         Public Property AdvanceTime As Single
-        Public Property AnimationOrder As Integer
         Public Property AnimateBackground As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property SoundEffect As New SoundEffect
-        Public ReadOnly Property DimColor As New ColorFormat
         Public Property AnimateTextInReverse As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property PlaySettings As New PlaySettings
     End Class
@@ -1237,10 +1069,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class PlaySettings
         Public Property PlayOnEntry As MsoTriState = MsoTriState.msoFalse
         Public Property StopAfterSlides As Integer
-        Public Property PauseAnimation As MsoTriState = MsoTriState.msoFalse
-        Public Property HideWhileNotPlaying As MsoTriState = MsoTriState.msoFalse
         Public Property LoopUntilStopped As MsoTriState = MsoTriState.msoFalse
-        Public Property RewindMovie As MsoTriState = MsoTriState.msoFalse
     End Class
 
     Public Class SlideShowTransition
@@ -1261,29 +1090,10 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class TimeLine
         Public ReadOnly Property MainSequence As New Sequence
-        Public ReadOnly Property InteractiveSequences As New Sequences
-    End Class
-
-    Public Class Sequences
-        Inherits PpCollection(Of Sequence)
-        Public Function Add(Optional ByVal Index As Integer = -1) As Sequence
-            Dim s As New Sequence
-            List.Add(s)
-            Return s
-        End Function
     End Class
 
     Public Class Sequence
         Inherits PpCollection(Of Effect)
-        Public Function AddEffect(ByVal Shape As Shape, ByVal effectId As MsoAnimEffect, Optional ByVal Level As Integer = 0, Optional ByVal trigger As Integer = 1, Optional ByVal Index As Integer = -1) As Effect
-            Dim e As New Effect(Me, Shape, effectId)
-            e.Timing.TriggerType = trigger
-            If Index < 1 OrElse Index > List.Count Then List.Add(e) Else List.Insert(Index - 1, e)
-            Return e
-        End Function
-        Public Function FindFirstAnimationFor(ByVal Shape As Shape) As Effect
-            Return List.FirstOrDefault(Function(e) e.Shape Is Shape)
-        End Function
         Friend Sub Remove(ByVal e As Effect)
             List.Remove(e)
         End Sub
@@ -1328,7 +1138,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property TriggerDelayTime As Single
         Public Property Duration As Single = 0.5
         Public Property Speed As Single = 1
-        Public Property TriggerShape As Shape
     End Class
 
     Public Class EffectInformation

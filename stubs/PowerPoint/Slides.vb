@@ -19,7 +19,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public ReadOnly Property HeadersFooters As New HeadersFooters
         Public Property Name As String = ""
         Public Property FollowMasterBackground As MsoTriState = MsoTriState.msoTrue
-        Public Property DisplayMasterShapes As MsoTriState = MsoTriState.msoTrue
         Public ReadOnly Property Application As _Application
             Get
                 Return Pres.App
@@ -61,7 +60,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Class HeaderFooter
         Public Property Visible As MsoTriState = MsoTriState.msoFalse
         Public Property Text As String = ""
-        Public Property UseFormat As MsoTriState = MsoTriState.msoFalse
     End Class
 
     Public Class Designs
@@ -378,19 +376,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Throw New COMException("Slides.FindBySlideID : no slide with this id.", &H80048240)
         End Function
 
-        Public Function InsertFromFile(ByVal FileName As String, ByVal Index As Integer, Optional ByVal SlideStart As Integer = 1, Optional ByVal SlideEnd As Integer = -1) As Integer
-            Dim other As New Presentation(_pres.App)
-            PresentationFile.Read(other, IO.Path.GetFullPath(FileName))
-            If SlideEnd < 0 Then SlideEnd = other.Slides.Count
-            Dim n As Integer = 0
-            For i As Integer = SlideStart To SlideEnd
-                Dim copy As Slide = other.Slides(i).CopyTo(_pres)
-                Insert(Index + 1 + n, copy)
-                n += 1
-            Next
-            Return n
-        End Function
-
         Friend Sub Remove(ByVal s As Slide)
             Dim i As Integer = List.IndexOf(s) + 1
             List.Remove(s)
@@ -631,7 +616,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property Top As Single
         Public Property Width As Single = 720
         Public Property Height As Single = 540
-        Public Property BlackAndWhite As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Caption As String
             Get
                 Return Presentation.Name
@@ -701,7 +685,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
                 Return _window.Presentation.PrintOptions
             End Get
         End Property
-        Public Property DisplaySlideMiniature As MsoTriState = MsoTriState.msoFalse
         Public ReadOnly Property Type As PpViewType
             Get
                 Return _window.ViewType

@@ -162,7 +162,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     Public Enum PpMediaType
         ppMediaTypeMixed = -2
         ppMediaTypeOther = 1
-        ppMediaTypeSound = 2
         ppMediaTypeMovie = 3
     End Enum
 

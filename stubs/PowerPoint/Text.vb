@@ -31,8 +31,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public BulletType As PpBulletType = PpBulletType.ppBulletNone
         Public BulletCharacter As Integer = 8226
         Public BulletStyle As Integer = 1
-        Public BulletStartValue As Integer = 1
-        Public BulletRelativeSize As Single = 1
         Public BulletFontName As String = "Arial"
         Public BulletColor As Integer = 0
         Public SpaceBefore As Single
@@ -156,11 +154,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Property
 
         Public ReadOnly Property Ruler As New Ruler(Me)
-        Public Property MarginLeft As Single = 7.2
-        Public Property MarginRight As Single = 7.2
-        Public Property MarginTop As Single = 3.6
-        Public Property MarginBottom As Single = 3.6
-        Public Property WordWrap As MsoTriState = MsoTriState.msoTrue
         Public Property AutoSize As Integer
         Public Property Orientation As MsoOrientation = MsoOrientation.msoOrientationHorizontal
         Public Property VerticalAnchor As MsoVerticalAnchor = MsoVerticalAnchor.msoAnchorMiddle
@@ -411,16 +404,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Return New TextRange(Store, found.Start0, If(ReplaceWhat, "").Length)
         End Function
 
-        Public Function InsertAfter(Optional ByVal NewText As String = "") As TextRange
-            Store.Replace(Start0 + Len, 0, NewText)
-            Return New TextRange(Store, Start0 + Len, NewText.Length)
-        End Function
-
-        Public Function InsertBefore(Optional ByVal NewText As String = "") As TextRange
-            Store.Replace(Start0, 0, NewText)
-            Return New TextRange(Store, Start0, NewText.Length)
-        End Function
-
         Public Function TrimText() As TextRange
             Dim t As String = Text
             Dim s As Integer = 0
@@ -445,12 +428,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         End Sub
 
         Public ReadOnly Property ActionSettings As New ActionSettings
-
-        Public ReadOnly Property BoundLeft As Single
-            Get
-                Return 0
-            End Get
-        End Property
     End Class
 
     ''' <summary>The font of a text range: read from its first character, set on all of them.</summary>
@@ -634,22 +611,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
             End Get
             Set(ByVal value As Integer)
                 _format.Apply(Sub(p) p.BulletStyle = value)
-            End Set
-        End Property
-        Public Property StartValue As Integer
-            Get
-                Return _format.First().BulletStartValue
-            End Get
-            Set(ByVal value As Integer)
-                _format.Apply(Sub(p) p.BulletStartValue = value)
-            End Set
-        End Property
-        Public Property RelativeSize As Single
-            Get
-                Return _format.First().BulletRelativeSize
-            End Get
-            Set(ByVal value As Single)
-                _format.Apply(Sub(p) p.BulletRelativeSize = value)
             End Set
         End Property
         Public ReadOnly Property Font As BulletFont
