@@ -123,10 +123,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Return If(List.Count = 0, Nothing, List(0))
         End Function
 
-        Public Function GetLast() As Object
-            Return If(List.Count = 0, Nothing, List(List.Count - 1))
-        End Function
-
         Private Shared Function Matches(ByVal item As Object, ByVal filter As String) As Boolean
             For Each part As String In System.Text.RegularExpressions.Regex.Split(filter, "\s+and\s+", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 Dim m = System.Text.RegularExpressions.Regex.Match(part.Trim(), "^\[(?<p>[^\]]+)\]\s*(?<op><>|>=|<=|=|>|<)\s*'?(?<v>[^']*)'?$")
@@ -315,7 +311,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class Category
         Public Property Name As String
         Public Property Color As OlCategoryColor = OlCategoryColor.olCategoryColorNone
-        Public Property CategoryID As String = "{" & Guid.NewGuid().ToString().ToUpper() & "}"
     End Class
 
     Public Class Categories

@@ -160,34 +160,6 @@ Namespace Microsoft.Office.Interop.Outlook
         olOLE = 6
     End Enum
 
-    Public Enum OlSaveAsType
-        olTXT = 0
-        olRTF = 1
-        olTemplate = 2
-        olMSG = 3
-        olDoc = 4
-        olHTML = 5
-        olVCard = 6
-        olVCal = 7
-        olICal = 8
-        olMSGUnicode = 9
-    End Enum
-
-    Public Enum OlBodyFormat
-        olFormatUnspecified = 0
-        olFormatPlain = 1
-        olFormatHTML = 2
-        olFormatRichText = 3
-    End Enum
-
-    Public Enum OlTaskStatus
-        olTaskNotStarted = 0
-        olTaskInProgress = 1
-        olTaskComplete = 2
-        olTaskWaiting = 3
-        olTaskDeferred = 4
-    End Enum
-
     Public Enum OlNoteColor
         olBlue = 0
         olGreen = 1

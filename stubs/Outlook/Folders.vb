@@ -38,7 +38,6 @@ Namespace Microsoft.Office.Interop.Outlook
         End Sub
         Public Property EntryID As String = "0000000038A1BB1005E5101AA1BB08002B2A56C2" & Guid.NewGuid().ToString("N").ToUpper()
         Public Property ShowAsOutlookAB As Boolean = True
-        Public Property ShowItemCount As Integer
 
         Public ReadOnly Property Store As Store
             Get
@@ -86,12 +85,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Items As Items
             Get
                 Return New Items(Me, Contents)
-            End Get
-        End Property
-
-        Public ReadOnly Property UnReadItemCount As Integer
-            Get
-                Return Contents.OfType(Of MailItem)().Count(Function(m) m.UnRead)
             End Get
         End Property
 
@@ -183,10 +176,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim e As Explorer = OutlookSession.OpenExplorers.Add(Me, OlFolderDisplayMode.olFolderDisplayNormal)
             e.Display()
         End Sub
-
-        Public Function GetExplorer(Optional ByVal DisplayMode As Object = Nothing) As Explorer
-            Return New Explorer(Me)
-        End Function
     End Class
 
     Public Class Folder
@@ -222,7 +211,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property DisplayName As String
         Public ReadOnly Property StoreID As String = "0000000038A1BB1005E5101AA1BB08002B2A56C2" & Guid.NewGuid().ToString("N").ToUpper()
         Public ReadOnly Property ExchangeStoreType As OlExchangeStoreType = OlExchangeStoreType.olNotExchange
-        Public ReadOnly Property IsDataFileStore As Boolean = True
 
         Public ReadOnly Property FilePath As String
             Get

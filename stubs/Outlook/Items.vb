@@ -24,9 +24,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Saved As Boolean
         Public Property ConversationTopic As String
         Public Property ConversationIndex As String = Guid.NewGuid().ToString("N").ToUpper()
-        Public Property Sensitivity As Integer
-        Public Property Mileage As String
-        Public Property BillingInformation As String
 
         Public MustOverride ReadOnly Property [Class] As OlObjectClass
 
@@ -234,10 +231,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Dim mail As MailItem = TryCast(pioItem, MailItem)
             If mail IsNot Nothing AndAlso SchemaName.ToLowerInvariant() = "urn:schemas:httpmail:fromname" Then mail.SenderName = CStr(Value)
         End Sub
-
-        Public Sub DeleteProperty(ByVal SchemaName As String)
-            Values.Remove(SchemaName)
-        End Sub
     End Class
 
     Public Class MailItem
@@ -259,32 +252,13 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property CC As String = ""
         Public Property BCC As String = ""
         Public Property SenderName As String = ""
-        Public Property SenderEmailAddress As String = ""
         Public Property SentOn As Date = New Date(4501, 1, 1)
-        Public Property ReceivedTime As Date = Now
         Public Property Sent As Boolean
         Public Property ReadReceiptRequested As Boolean
         Public Property OriginatorDeliveryReportRequested As Boolean
         Public Property FlagStatus As OlFlagStatus = OlFlagStatus.olNoFlag
-        Public Property FlagRequest As String = ""
-        Public Property BodyFormat As OlBodyFormat = OlBodyFormat.olFormatHTML
-        Public Property DeferredDeliveryTime As Date = New Date(4501, 1, 1)
         Public Property TaskStartDate As Date = New Date(4501, 1, 1)
         Public Property TaskDueDate As Date = New Date(4501, 1, 1)
-        Public Property TaskSubject As String = ""
-        Public Property IsMarkedAsTask As Boolean
-
-        Public Sub MarkAsTask(ByVal MarkInterval As Integer)
-            IsMarkedAsTask = True
-            FlagStatus = OlFlagStatus.olFlagMarked
-        End Sub
-
-        Public Sub ClearTaskFlag()
-            IsMarkedAsTask = False
-            FlagStatus = OlFlagStatus.olNoFlag
-            TaskStartDate = New Date(4501, 1, 1)
-            TaskDueDate = New Date(4501, 1, 1)
-        End Sub
 
         ''' <summary>The HTML body; setting it also sets the plain body to its text.</summary>
         Public Property HTMLBody As String
@@ -319,12 +293,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Function Reply() As MailItem
             Return Answer("RE: ", SenderName)
-        End Function
-
-        Public Function ReplyAll() As MailItem
-            Dim m As MailItem = Answer("RE: ", SenderName)
-            m.CC = CC
-            Return m
         End Function
 
         Public Function Forward() As MailItem
@@ -383,9 +351,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return OlObjectClass.olSharing
             End Get
         End Property
-
-        Public Property RemoteName As String
-        Public Property SharingProvider As Integer
     End Class
 
     Public Class DocumentItem
@@ -423,26 +388,17 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property FirstName As String = ""
         Public Property LastName As String = ""
-        Public Property MiddleName As String = ""
         Public Property Title As String = ""
-        Public Property JobTitle As String = ""
         Public Property CompanyName As String = ""
         Public Property Department As String = ""
         Public Property BusinessTelephoneNumber As String = ""
-        Public Property MobileTelephoneNumber As String = ""
-        Public Property HomeTelephoneNumber As String = ""
-        Public Property BusinessFaxNumber As String = ""
         Public Property BusinessAddressStreet As String = ""
         Public Property BusinessAddressCity As String = ""
         Public Property BusinessAddressPostalCode As String = ""
         Public Property BusinessAddressCountry As String = ""
         Public Property Email1Address As String = ""
-        Public Property Email1DisplayName As String = ""
-        Public Property Email2Address As String = ""
-        Public Property WebPage As String = ""
         Public Property HasPicture As Boolean
         Public Property BusinessCardLayoutXml As String = ""
-        Public Property Birthday As Date = New Date(4501, 1, 1)
 
         Public Property FullName As String
             Get
@@ -455,14 +411,6 @@ Namespace Microsoft.Office.Interop.Outlook
             End Set
         End Property
 
-        Public Property FileAs As String
-            Get
-                Return If(LastName <> "", LastName & ", " & FirstName, FirstName)
-            End Get
-            Set(ByVal value As String)
-            End Set
-        End Property
-
         Public ReadOnly Property BusinessAddress As String
             Get
                 Return String.Join(vbCrLf, New String() {BusinessAddressStreet, (BusinessAddressPostalCode & " " & BusinessAddressCity).Trim(), BusinessAddressCountry}.Where(Function(s) s <> ""))
@@ -472,10 +420,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Sub AddPicture(ByVal Path As String)
             If Not System.IO.File.Exists(Path) Then Throw New System.IO.FileNotFoundException(Path)
             HasPicture = True
-        End Sub
-
-        Public Sub RemovePicture()
-            HasPicture = False
         End Sub
     End Class
 
@@ -498,36 +442,15 @@ Namespace Microsoft.Office.Interop.Outlook
             End Get
         End Property
 
-        Public Property DLName As String
-            Get
-                Return Subject
-            End Get
-            Set(ByVal value As String)
-                Subject = value
-            End Set
-        End Property
-
         Public ReadOnly Property MemberCount As Integer
             Get
                 Return Recipients.Count
             End Get
         End Property
 
-        Public Sub AddMember(ByVal Recipient As Recipient)
-            Recipients.List.Add(Recipient)
-        End Sub
-
-        Public Sub AddMembers(ByVal Recipients As Recipients)
-            Me.Recipients.List.AddRange(Recipients.List)
-        End Sub
-
         Public Function GetMember(ByVal Index As Integer) As Recipient
             Return Recipients.Item(Index)
         End Function
-
-        Public Sub RemoveMember(ByVal Recipient As Recipient)
-            Recipients.List.Remove(Recipient)
-        End Sub
     End Class
 
     Public Class AppointmentItem
@@ -553,16 +476,10 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public Property Location As String = ""
-        Public Property AllDayEvent As Boolean
         Public Property BusyStatus As OlBusyStatus = OlBusyStatus.olBusy
         Public Property MeetingStatus As OlMeetingStatus = OlMeetingStatus.olNonMeeting
         Public Property ReminderSet As Boolean = True
-        Public Property ReminderMinutesBeforeStart As Integer = 15
         Public Property RecurrenceState As OlRecurrenceState = OlRecurrenceState.olApptNotRecurring
-        Public Property IsRecurring As Boolean
-        Public Property Organizer As String = ""
-        Public Property OptionalAttendees As String = ""
-        Public Property RequiredAttendees As String = ""
 
         Public Property Start As Date
             Get
@@ -620,18 +537,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Property StartDate As Date = New Date(4501, 1, 1)
         Public Property DueDate As Date = New Date(4501, 1, 1)
-        Public Property Status As OlTaskStatus = OlTaskStatus.olTaskNotStarted
-        Public Property PercentComplete As Integer
-        Public Property Complete As Boolean
         Public Property ReminderSet As Boolean
-        Public Property ReminderTime As Date = New Date(4501, 1, 1)
         Public Property Owner As String = ""
-
-        Public Sub MarkComplete()
-            Complete = True
-            PercentComplete = 100
-            Status = OlTaskStatus.olTaskComplete
-        End Sub
     End Class
 
     ''' <summary>A note's subject is the first line of its body.</summary>
@@ -691,8 +598,6 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public Property Type As String = "Phone call"
-        Public Property Companies As String = ""
-        Public Property ContactNames As String = ""
         Public Property Duration As Integer
 
         Public Property Start As Date
@@ -712,14 +617,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Duration = CInt((value - pdStart).TotalMinutes)
             End Set
         End Property
-
-        Public Sub StartTimer()
-            pdStart = Now
-        End Sub
-
-        Public Sub StopTimer()
-            Duration = CInt((Now - pdStart).TotalMinutes)
-        End Sub
     End Class
 
 End Namespace

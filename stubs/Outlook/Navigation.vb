@@ -6,8 +6,6 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class NavigationFolder
         Public Property DisplayName As String
         Public Property Folder As MAPIFolder
-        Public Property IsSelected As Boolean
-        Public Property IsRemovable As Boolean = True
     End Class
 
     Public Class NavigationFolders
@@ -124,8 +122,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return OutlookSession.Modules
             End Get
         End Property
-
-        Public Property IsCollapsed As Boolean
     End Class
 
 End Namespace

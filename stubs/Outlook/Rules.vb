@@ -23,7 +23,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public ReadOnly Property Body As New TextRuleCondition
         Public ReadOnly Property BodyOrSubject As New TextRuleCondition
         Public ReadOnly Property Subject As New TextRuleCondition
-        Public ReadOnly Property MessageHeader As New TextRuleCondition
     End Class
 
     Public Class MoveOrCopyRuleAction

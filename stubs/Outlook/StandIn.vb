@@ -264,10 +264,6 @@ Namespace Microsoft.Office.Interop.Outlook
             s = s.Trim().TrimEnd("Z"c)
             Return Date.ParseExact(s, If(s.Length = 8, "yyyyMMdd", "yyyyMMdd'T'HHmmss"), Globalization.CultureInfo.InvariantCulture)
         End Function
-
-        Public Function CreateRecipient(ByVal RecipientName As String) As Recipient
-            Return New Recipient With {.Name = RecipientName}
-        End Function
     End Class
 
     Public Class [NameSpace]
@@ -395,14 +391,6 @@ Namespace Microsoft.Office.Interop.Outlook
             Return Folder Is pioFolder
         End Function
 
-        Public Sub AddToSelection(ByVal Item As Object)
-            If Not pioSelection.Contains(Item) Then pioSelection.Add(Item)
-        End Sub
-
-        Public Sub ClearSelection()
-            pioSelection.Clear()
-        End Sub
-
         Public Sub ClearSearch()
         End Sub
 
@@ -444,24 +432,13 @@ Namespace Microsoft.Office.Interop.Outlook
         End Function
     End Class
 
+    ''' <summary>Named by a declaration of the Outlook 2007 component only.</summary>
     Public Class Pages
-        Inherits StandInCollection(Of Object)
-
-        Friend Sub New(ByVal parent As Object)
-            MyBase.New(parent)
-        End Sub
-
-        Public Function Add(Optional ByVal Name As Object = Nothing) As Object
-            Dim page As Object = If(Name, "P." & (List.Count + 2).ToString())
-            List.Add(page)
-            Return page
-        End Function
     End Class
 
     Public Class _Inspector
         Private ReadOnly pioItem As OutlookItem
         Private ReadOnly pioCommandBars As New CommandBars()
-        Private ReadOnly pioPages As New Pages(Me)
         Friend ActivatedAt As Long
 
         Friend Sub New(ByVal item As OutlookItem)
@@ -473,7 +450,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Top As Integer
         Public Property Width As Integer = 800
         Public Property Height As Integer = 600
-        Public ReadOnly Property EditorType As Integer = OlBodyFormat.olFormatHTML
 
         Public ReadOnly Property Application As Application
             Get
@@ -499,22 +475,6 @@ Namespace Microsoft.Office.Interop.Outlook
                 Return pioCommandBars
             End Get
         End Property
-
-        Public ReadOnly Property ModifiedFormPages As Pages
-            Get
-                Return pioPages
-            End Get
-        End Property
-
-        Public ReadOnly Property WordEditor As Object
-            Get
-                Return Nothing
-            End Get
-        End Property
-
-        Public Function IsWordMail() As Boolean
-            Return False
-        End Function
 
         Public Sub Display(Optional ByVal Modal As Object = Nothing)
             pioItem.Display()

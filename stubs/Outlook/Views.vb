@@ -8,7 +8,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property Name As String
         Public Property SaveOption As OlViewSaveOption = OlViewSaveOption.olViewSaveOptionThisFolderEveryone
         Public Property Standard As Boolean
-        Public Property LockUserChanges As Boolean
         Public Property Language As String = ""
         Public Property XML As String = ""
         Public Property Filter As String = ""
@@ -146,7 +145,6 @@ Namespace Microsoft.Office.Interop.Outlook
         Public Property AutomaticGrouping As Boolean = True
         Public Property ShowItemsInGroups As Boolean = True
         Public Property AlwaysExpandConversation As Boolean
-        Public Property ShowConversationByDate As Boolean
         Public Property ShowReadingPane As Boolean = True
 
         Public Overrides Sub Reset()
@@ -168,7 +166,6 @@ Namespace Microsoft.Office.Interop.Outlook
         End Property
 
         Public Property CalendarViewMode As OlCalendarViewMode = OlCalendarViewMode.olCalendarViewWeek
-        Public Property DayWeekTimeScale As Integer = 30
         Public Property DaysInMultiDayMode As Integer = 1
 
         ''' <summary>The dates the view shows around the date it was last moved to.</summary>

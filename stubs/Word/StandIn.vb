@@ -116,9 +116,4 @@ Namespace Microsoft.Office.Interop.Word
         wdPropertyWords = 15
     End Enum
 
-    Public Enum WdSaveFormat
-        wdFormatDocument = 0
-        wdFormatXMLDocument = 12
-    End Enum
-
 End Namespace
