@@ -374,13 +374,6 @@ Namespace Microsoft.Office.Interop.Access
                 Return open.Form
             End Get
         End Property
-        Public ReadOnly Property ActiveReport As Report
-            Get
-                Dim open As OpenObject = _application.OpenObjects.FindLast(Function(o) o.Type = AcObjectType.acReport)
-                If open Is Nothing Then Throw New COMException("The expression you entered requires the control to be in the active window.", &H800A09E2)
-                Return CType(open.Form, Report)
-            End Get
-        End Property
     End Class
 
     ''' <summary>A saved object of the database, as the navigation pane lists it.</summary>
@@ -401,11 +394,6 @@ Namespace Microsoft.Office.Interop.Access
         Public ReadOnly Property Type As AcObjectType
             Get
                 Return _type
-            End Get
-        End Property
-        Public ReadOnly Property IsLoaded As Boolean
-            Get
-                Return _application.FindOpen(_type, Name) IsNot Nothing
             End Get
         End Property
         ''' <summary>The view the object is open in (design when it is not open).</summary>

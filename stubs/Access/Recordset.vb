@@ -73,9 +73,6 @@ Namespace Microsoft.Office.Interop.Access.Dao
         Public Sub MoveNext()
             _position += 1
         End Sub
-        Public Sub MovePrevious()
-            _position -= 1
-        End Sub
         Public Sub MoveLast()
             _position = _rows.Count - 1
         End Sub

@@ -46,7 +46,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Interactive As Boolean = True
         ''' <summary>False while a cell is being edited (or a modal dialog is open): Excel does not take calls then.</summary>
         Public Property Ready As Boolean = True
-        Public Property EditDirectlyInCell As Boolean = True
         Public Property DisplayCommentIndicator As XlCommentDisplayMode = XlCommentDisplayMode.xlCommentIndicatorOnly
         Public Property ReferenceStyle As XlReferenceStyle = XlReferenceStyle.xlA1
         Public Property DefaultFilePath As String = IO.Path.GetFullPath(Environment.GetFolderPath(Environment.SpecialFolder.Personal))
@@ -146,10 +145,6 @@ Namespace Microsoft.Office.Interop.Excel
             If GetCustomListNum(ListArray) = 0 Then _customLists.Add(ToStrings(ListArray))
         End Sub
 
-        Public Function GetCustomListContents(ByVal ListNum As Integer) As Object
-            Return _customLists(ListNum - 1)
-        End Function
-
         Public Sub DeleteCustomList(ByVal ListNum As Integer)
             _customLists.RemoveAt(ListNum - 1)
         End Sub
@@ -193,8 +188,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class SpellingOptions
         Public Property DictLang As Integer = 1036
-        Public Property UserDict As String = "CUSTOM.DIC"
-        Public Property IgnoreCaps As Boolean = True
     End Class
 
     Public Class AddIns
@@ -277,7 +270,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Zoom As Object = 100
         Public Property View As XlWindowView = XlWindowView.xlNormalView
         Public Property DisplayFormulas As Boolean
-        Public Property DisplayGridlines As Boolean = True
         Public Property ScrollRow As Integer = 1
         Public Property ScrollColumn As Integer = 1
         Public Property SplitRow As Integer

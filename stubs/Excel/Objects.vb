@@ -71,14 +71,6 @@ Namespace Microsoft.Office.Interop.Excel
             If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return New ChartGroups(GroupList)
             Return GroupList(CInt(Index) - 1)
         End Function
-
-        Public Sub SetSourceData(ByVal Source As Range, Optional ByVal PlotBy As Object = Nothing)
-            SeriesList.Clear()
-            For Each column As Range In Source.Columns
-                Dim values As Object() = column.CellList().Skip(1).Select(Function(c) c.CellValue()).ToArray()
-                SeriesList.Add(New Series With {.Name = CStr(column.CellList()(0).Text), .Values = values})
-            Next
-        End Sub
     End Class
 
     Public Class ChartTitle
@@ -140,11 +132,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return _items(CInt(Index) - 1)
             End Get
         End Property
-        Public Function NewSeries() As Series
-            Dim series As New Series
-            _items.Add(series)
-            Return series
-        End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return _items.GetEnumerator()
         End Function
@@ -154,7 +141,6 @@ Namespace Microsoft.Office.Interop.Excel
         Private ReadOnly _points As New List(Of Point)
         Private _values As Object = New Object() {}
         Public Property Name As String = ""
-        Public Property XValues As Object
         Public Property HasDataLabels As Boolean
         Public Property ChartType As XlChartType = XlChartType.xlColumnClustered
         Public ReadOnly Property Format As New ChartFormat
@@ -201,10 +187,6 @@ Namespace Microsoft.Office.Interop.Excel
         End Function
         Public Function DataLabels(Optional ByVal Index As Object = Nothing) As Object
             Return New DataLabels(Me, _points)
-        End Function
-        Public Function ApplyDataLabels(Optional ByVal Type As Object = Nothing) As Object
-            HasDataLabels = True
-            Return Nothing
         End Function
     End Class
 
@@ -313,8 +295,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property CategoryNames As Object = New Object() {}
         Public Property MajorUnit As Double = 1
         Public Property MajorUnitIsAuto As Boolean = True
-        Public Property MinimumScale As Double
-        Public Property MaximumScale As Double
         Public Property HasTitle As Boolean
         Public Property TickLabelPosition As XlTickLabelPosition = XlTickLabelPosition.xlTickLabelPositionNextToAxis
         Public ReadOnly Property TickLabels As New TickLabels
@@ -478,19 +458,12 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The table's whole range (headers included), e.g. "$A$1:$D$90".</summary>
         Public Property Address As String = "$A$1:$A$2"
         Public Property ShowTotals As Boolean
-        Public Property ShowAutoFilter As Boolean = True
         Public Property TableStyle As Object = "TableStyleMedium2"
         Public ReadOnly Property AutoFilter As New AutoFilter
         Public ReadOnly Property Sort As New Sort
         Public ReadOnly Property Range As Range
             Get
                 Return _sheet.Range(Address)
-            End Get
-        End Property
-        Public ReadOnly Property HeaderRowRange As Range
-            Get
-                Dim r As Range = Range
-                Return r.Resize(1)
             End Get
         End Property
         Public ReadOnly Property DataBodyRange As Range
@@ -660,7 +633,6 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class SparkPoints
         Public ReadOnly Property Markers As New SparkColor
         Public ReadOnly Property Lowpoint As New SparkColor
-        Public ReadOnly Property Highpoint As New SparkColor
     End Class
 
     Public Class SparkColor

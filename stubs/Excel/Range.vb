@@ -130,13 +130,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return text
             End Get
         End Property
-
-        ''' <summary>The address without $ signs, e.g. "H4:K7".</summary>
-        Friend ReadOnly Property PlainAddress As String
-            Get
-                Return Address(False, False)
-            End Get
-        End Property
 #End Region
 
 #Region "Cells"
@@ -215,18 +208,6 @@ Namespace Microsoft.Office.Interop.Excel
             Get
                 Dim a As Integer() = Areas(0)
                 Return New Range(Sheet, a(0), a(1), a(2), a(3), RangeKind.Columns)
-            End Get
-        End Property
-
-        Public ReadOnly Property EntireRow As Range
-            Get
-                Return New Range(Sheet, Areas(0)(0), 1, Areas(0)(2), Worksheet.MaxColumns)
-            End Get
-        End Property
-
-        Public ReadOnly Property EntireColumn As Range
-            Get
-                Return New Range(Sheet, 1, Areas(0)(1), Worksheet.MaxRows, Areas(0)(3))
             End Get
         End Property
 
@@ -402,18 +383,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public Property FormulaArray As Object
-            Get
-                Return Formula
-            End Get
-            Set(ByVal value As Object)
-                Formula = value
-                For Each cell As Range In CellList()
-                    cell.FirstData(True).HasArray = True
-                Next
-            End Set
-        End Property
-
         Public ReadOnly Property HasFormula As Object
             Get
                 Dim all As List(Of Range) = CellList()
@@ -448,17 +417,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return Convert.ToString(v, Globalization.CultureInfo.CurrentCulture)
             End Get
         End Property
-
-        Public Function ClearContents() As Object
-            For Each cell As Range In CellList()
-                Dim data As CellData = cell.FirstData(False)
-                If data IsNot Nothing Then
-                    data.Value = Nothing
-                    data.Formula = ""
-                End If
-            Next
-            Return Nothing
-        End Function
 
         Public Function Clear() As Object
             For Each cell As Range In CellList()
@@ -691,21 +649,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public Function AddComment(Optional ByVal Text As Object = Nothing) As Comment
-            Dim data As CellData = FirstData(True)
-            If data.Comment IsNot Nothing Then Throw New System.Runtime.InteropServices.COMException("The cell already has a comment.")
-            data.Comment = New Comment(Me) With {.TextValue = If(Text Is Nothing, "", CStr(Text))}
-            Return data.Comment
-        End Function
-
-        Public Function ClearComments() As Object
-            For Each cell As Range In CellList()
-                Dim data As CellData = cell.FirstData(False)
-                If data IsNot Nothing Then data.Comment = Nothing
-            Next
-            Return Nothing
-        End Function
-
         ''' <summary>Reads the cell's note, or (with Text) writes it, creating the comment when missing.</summary>
         Public Function NoteText(Optional ByVal Text As Object = Nothing, Optional ByVal Start As Object = Nothing, Optional ByVal Length As Object = Nothing) As String
             Dim data As CellData = FirstData(Text IsNot Nothing)
@@ -740,11 +683,6 @@ Namespace Microsoft.Office.Interop.Excel
             Me.Name = name
         End Sub
         Public ReadOnly Property Name As String
-        Public ReadOnly Property NameLocal As String
-            Get
-                Return Name
-            End Get
-        End Property
         Public ReadOnly Property Value As String
             Get
                 Return Name

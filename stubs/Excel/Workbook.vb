@@ -187,7 +187,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Final As Boolean
         Public ReadOnly Property [ReadOnly] As Boolean
         Public ReadOnly Property Theme As New OfficeTheme
-        ''' <summary>Built-in document properties by name (Last Print Date only once printed).</summary>
+        ''' <summary>Built-in document properties by name (the stand-in sets none: Last Print Date reads as never printed).</summary>
         Public ReadOnly Property BuiltinDocumentProperties As New DocumentProperties
 
         Public ReadOnly Property Sheets As Sheets
@@ -247,10 +247,6 @@ Namespace Microsoft.Office.Interop.Excel
             End If
             _application.Workbooks.Remove(Me)
         End Sub
-
-        Public Sub PrintOut(Optional ByVal From As Object = Nothing, Optional ByVal [To] As Object = Nothing, Optional ByVal Copies As Object = Nothing, Optional ByVal Preview As Object = Nothing)
-            BuiltinDocumentProperties.SetValue("Last Print Date", Date.Now)
-        End Sub
     End Class
 
     ''' <summary>The built-in document properties, read late-bound by name (item, then value).</summary>
@@ -266,10 +262,6 @@ Namespace Microsoft.Office.Interop.Excel
                 Return found
             End Get
         End Property
-
-        Friend Sub SetValue(ByVal name As String, ByVal value As Object)
-            _items(name) = New DocumentProperty With {.Name = name, .Value = value}
-        End Sub
     End Class
 
     Public Class DocumentProperty

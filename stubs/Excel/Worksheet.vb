@@ -38,7 +38,6 @@ Namespace Microsoft.Office.Interop.Excel
         Public ReadOnly Property ListObjects As ListObjects
         Public ReadOnly Property QueryTables As New QueryTables
         Public ReadOnly Property AutoFilter As New AutoFilter
-        Public Property AutoFilterMode As Boolean
         Public Property FilterMode As Boolean
         Friend ReadOnly ChartObjectList As New List(Of ChartObject)
         Friend ReadOnly ScenarioList As New List(Of Scenario)
@@ -128,15 +127,6 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        Public ReadOnly Property UsedRange As Range
-            Get
-                If CellStore.Count = 0 Then Return Range("A1")
-                Dim cells As IEnumerable(Of Long) = CellStore.Keys
-                Return New Range(Me, CInt(cells.Min(Function(k) k \ MaxColumns)), CInt(cells.Min(Function(k) k Mod MaxColumns)),
-                                 CInt(cells.Max(Function(k) k \ MaxColumns)), CInt(cells.Max(Function(k) k Mod MaxColumns)))
-            End Get
-        End Property
-
         Friend Function UsedRowCount() As Integer
             Dim rows As Integer = If(CellStore.Count = 0, 0, CInt(CellStore.Keys.Max(Function(k) k \ MaxColumns)))
             Return Math.Max(rows, If(RowProps.Count = 0, 0, RowProps.Keys.Max()))
@@ -191,13 +181,6 @@ Namespace Microsoft.Office.Interop.Excel
             If Index Is Nothing OrElse TypeOf Index Is System.Reflection.Missing Then Return all
             Return all.Item(Index)
         End Function
-
-        Public Sub ShowAllData()
-            FilterMode = False
-            For Each f As Filter In AutoFilter.FilterList
-                f.On = False
-            Next
-        End Sub
     End Class
 
     ''' <summary>One cell's content and formats (format names such as "Font.Bold" map to values).</summary>
@@ -216,29 +199,11 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property PrintTitleColumns As String = ""
         Public Property Orientation As XlPageOrientation = XlPageOrientation.xlPortrait
         Public Property Zoom As Object = 100
-        Public Property FitToPagesWide As Object = 1
-        Public Property FitToPagesTall As Object = 1
-        Public Property CenterHorizontally As Boolean
-        Public Property CenterVertically As Boolean
         Public Property LeftMargin As Double = 51.0236220472441
-        Public Property RightMargin As Double = 51.0236220472441
-        Public Property TopMargin As Double = 53.8582677165354
-        Public Property BottomMargin As Double = 53.8582677165354
-        Public Property CenterHeader As String = ""
-        Public Property CenterFooter As String = ""
-        Public Property LeftHeader As String = ""
-        Public Property RightHeader As String = ""
-        Public Property LeftFooter As String = ""
-        Public Property RightFooter As String = ""
-        Public Property PrintGridlines As Boolean
-        Public Property PaperSize As Integer = 9
     End Class
 
     Public Class Outline
         Public Property SummaryRow As XlSummaryRow = XlSummaryRow.xlSummaryBelow
-        Public Property SummaryColumn As Integer = 1
-        Public Sub ShowLevels(Optional ByVal RowLevels As Object = Nothing, Optional ByVal ColumnLevels As Object = Nothing)
-        End Sub
     End Class
 
     Public Class Tab
@@ -274,10 +239,6 @@ Namespace Microsoft.Office.Interop.Excel
         End Sub
     End Class
 
-    Public Class HPageBreak
-        Inherits VPageBreak
-    End Class
-
     Public Class AutoFilter
         Friend ReadOnly FilterList As New List(Of Filter)
         Public ReadOnly Property Filters As Filters
@@ -311,8 +272,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Class Filter
         Public Property [On] As Boolean
-        Public Property Criteria1 As Object
-        Public Property Criteria2 As Object
         Public Property [Operator] As Integer
     End Class
 

@@ -27,10 +27,6 @@ Namespace Microsoft.Office.Core
             Return _pressed.TryGetValue(idMso, pressed) AndAlso pressed
         End Function
 
-        Public Sub SetPressedMso(ByVal idMso As String, ByVal pressed As Boolean)
-            _pressed(idMso) = pressed
-        End Sub
-
         Public Function GetEnabledMso(ByVal idMso As String) As Boolean
             Return True
         End Function

@@ -248,12 +248,6 @@ Namespace Microsoft.Office.Core
                 Return Items(iSig - 1)
             End Get
         End Property
-        ''' <summary>Adds a signature by the given signer (the stand-in signs without a certificate).</summary>
-        Public Function AddSignature(ByVal signer As String) As Signature
-            Dim s As New Signature(Me, signer)
-            Items.Add(s)
-            Return s
-        End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return New List(Of Signature)(Items).GetEnumerator()
         End Function
@@ -266,11 +260,6 @@ Namespace Microsoft.Office.Core
             Me.Signer = signer
         End Sub
         Public ReadOnly Property Signer As String
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                Return True
-            End Get
-        End Property
         Public Sub Delete()
             _set.Items.Remove(Me)
         End Sub
