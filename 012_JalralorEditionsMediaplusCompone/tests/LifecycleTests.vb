@@ -1,3 +1,5 @@
+Imports Microsoft.Win32
+
 ''' <summary>
 ''' Every unit of the component through its phases, and the PreTest branches that send a unit back to
 ''' its start, as the WinApp runs them through Interop.Manager on the Outlook stand-in.
@@ -64,6 +66,41 @@ Public Class LifecycleTests
             Assert.Contains(run.Dialogs, Function(d) d.StartsWith(ItemsAltered))
             Assert.Equal("AU7x4112", run.CurrentUnit)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The package enables the Outlook 2007 context: with no default mail profile in the registry the
+    ''' component's start runs it (up to the registry import, which has no regedit here), with one it
+    ''' does not; the unit opens either way. The registry is left as it was found.
+    ''' </summary>
+    <Fact>
+    Public Sub TheOutlookContextRunsFromTheComponentStart()
+        Const Profiles As String = "Software\Microsoft\Windows NT\CurrentVersion\Windows Messaging Subsystem\Profiles"
+        Dim found As Object = Registry.GetValue("HKEY_CURRENT_USER\" & Profiles, "DefaultProfile", Nothing)
+        Dim trace As New IO.StringWriter
+        Dim listener As New TextWriterTraceListener(trace)
+        System.Diagnostics.Trace.Listeners.Add(listener)
+        Try
+            For Each profile As String In {Nothing, "Outlook"}
+                Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Profiles)
+                    If profile Is Nothing Then key.DeleteValue("DefaultProfile", False) Else key.SetValue("DefaultProfile", profile)
+                End Using
+                trace.GetStringBuilder().Clear()
+                Using run As New OutlookRun
+                    run.Start("AU7x4102")
+                    listener.Flush()
+                    Assert.Equal(profile Is Nothing, trace.ToString().Contains("Outlook2007Context.StartCmd"))
+                    Assert.Equal(profile IsNot Nothing, trace.ToString().Contains("No initialization required"))
+                    Assert.Equal("AU7x4102", run.CurrentUnit)
+                End Using
+            Next
+        Finally
+            ' Left in the listeners (the component's threads may be tracing), writing nowhere.
+            listener.Writer = IO.TextWriter.Null
+            Using key As RegistryKey = Registry.CurrentUser.CreateSubKey(Profiles)
+                If found Is Nothing Then key.DeleteValue("DefaultProfile", False) Else key.SetValue("DefaultProfile", found)
+            End Using
+        End Try
     End Sub
 
 End Class
