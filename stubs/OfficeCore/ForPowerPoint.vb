@@ -255,11 +255,9 @@ Namespace Microsoft.Office.Core
 
     Public Class Signature
         Private ReadOnly _set As SignatureSet
-        Friend Sub New(ByVal owner As SignatureSet, ByVal signer As String)
+        Friend Sub New(ByVal owner As SignatureSet)
             _set = owner
-            Me.Signer = signer
         End Sub
-        Public ReadOnly Property Signer As String
         Public Sub Delete()
             _set.Items.Remove(Me)
         End Sub

@@ -158,9 +158,8 @@ Namespace Microsoft.Office.Interop.Outlook
     Public Class Selection
         Inherits StandInCollection(Of Object)
 
-        Friend Sub New(ByVal parent As Object, ByVal members As IEnumerable(Of Object))
+        Friend Sub New(ByVal parent As Object)
             MyBase.New(parent)
-            List.AddRange(members)
         End Sub
     End Class
 

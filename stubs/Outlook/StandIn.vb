@@ -275,7 +275,6 @@ Namespace Microsoft.Office.Interop.Outlook
 
     Public Class _Explorer
         Private pioFolder As MAPIFolder
-        Private ReadOnly pioSelection As New List(Of Object)
         Private ReadOnly pioCommandBars As New CommandBars()
         Friend ActivatedAt As Long
 
@@ -377,13 +376,12 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public ReadOnly Property Selection As Selection
             Get
-                Return New Selection(Me, pioSelection.Where(Function(o) pioFolder IsNot Nothing AndAlso pioFolder.Contents.Contains(o)))
+                Return New Selection(Me)
             End Get
         End Property
 
         Public Sub SelectFolder(ByVal Folder As MAPIFolder)
             pioFolder = Folder
-            pioSelection.Clear()
             Caption = Folder.Name & " - Microsoft Outlook"
         End Sub
 

@@ -609,7 +609,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
     End Class
 
     Public Class ThreeDFormat
-        Private _camera As MsoPresetCamera
         Public Property Visible As MsoTriState = MsoTriState.msoFalse
         Public Property Depth As Single
         Public Property BevelTopType As Integer = 1
@@ -619,10 +618,6 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Public Property RotationY As Single
         Public Property RotationZ As Single
         Public ReadOnly Property PresetCamera As MsoPresetCamera
-            Get
-                Return _camera
-            End Get
-        End Property
     End Class
 
     Public Class TextEffectFormat
