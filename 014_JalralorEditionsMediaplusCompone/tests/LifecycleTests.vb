@@ -29,6 +29,9 @@ Public Class LifecycleTests
             Assert.Empty(run.Dialogs)
             Assert.Equal(units.Length, run.Asked.Count)
             Assert.Equal(3, run.QuitMode)
+            ' Nothing was done in any unit, so none scores 100.
+            Dim results As List(Of Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) = run.Results
+            Assert.Empty(units.Where(Function(unit, i) results(i).Score = 100))
             ' PowerPoint is closed with the component.
             run.Manager.Dispose()
             Assert.Empty(Process.GetProcessesByName("POWERPNT").Where(Function(p) Not p.HasExited))

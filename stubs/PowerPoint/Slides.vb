@@ -398,8 +398,8 @@ Namespace Microsoft.Office.Interop.PowerPoint
         Friend Sub New(ByVal pres As Presentation, ByVal layout As CustomLayout, ByVal isNotes As Boolean)
             MyBase.New(pres)
             If isNotes Then
-                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 90, 54, 540, 405)
-                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 72, 484, 576, 324)
+                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderTitle, 90, 54, 540, 405).TextFrame.DeleteText()
+                Shapes.AddPlaceholder(PpPlaceholderType.ppPlaceholderBody, 72, 484, 576, 324).TextFrame.DeleteText()
                 Return
             End If
             _layout = layout
