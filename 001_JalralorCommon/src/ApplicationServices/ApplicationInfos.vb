@@ -22,10 +22,10 @@ Namespace ApplicationServices
                 Me.pisAssemblyName = .AssemblyName
                 Me.pioVersion = .Version
                 For Each obj As System.Reflection.Assembly In .LoadedAssemblies
-                    ' Keeps only objects whose runtime type name is exactly
-                    ' System.Reflection.Assembly. Any derived type is skipped, so this list can be
+                    ' Keeps only assemblies that are not dynamic. Dynamic assemblies are skipped,
+                    ' so this list can be
                     ' shorter than LoadedAssemblies.
-                    If obj.GetType().ToString() = "System.Reflection.Assembly" Then
+                    If Not obj.IsDynamic Then
                         Me.picolLoadedAssemblies.Add(New Assemby(obj))
                     End If
                 Next
