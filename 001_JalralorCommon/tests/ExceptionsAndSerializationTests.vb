@@ -25,6 +25,13 @@ Public Class ExceptionsAndSerializationTests
     End Sub
 
     <Fact>
+    Public Sub BaseException_ReportsANullDataValue()
+        Dim ex As New BaseException("failed")
+        ex.Data.Add("outputFile", Nothing)
+        Assert.Contains("outputFile : ", ex.ToString())
+    End Sub
+
+    <Fact>
     Public Sub XmlFormatterAndGZip_RoundTrips()
         Dim file As String = Path.Combine(Path.GetTempPath(), "order-" & Guid.NewGuid().ToString("N") & ".xml")
         Try

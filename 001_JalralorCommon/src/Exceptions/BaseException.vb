@@ -68,7 +68,7 @@ Namespace Exceptions
                     Environment.NewLine, _
                     vbTab, _
                     _key, _
-                    Me.Data(_key).ToString())
+                    Convert.ToString(Me.Data(_key)))
             Next
 
             ' With no inner exception, the section after "Inner Exception :" stays empty.
