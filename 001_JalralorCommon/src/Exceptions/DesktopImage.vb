@@ -50,6 +50,7 @@ Namespace Exceptions
             ' The source origin is the screen's own X and Y, copied to 0,0 of a bitmap the size of
             ' the screen bounds.
             DesktopGraphic.CopyFromScreen(DeskTopSize.X, DeskTopSize.Y, 0, 0, DeskTopSize.Size, CopyPixelOperation.SourceCopy)
+            DesktopGraphic.Dispose()
 
             jpgEncoderParams = Nothing
             jpgEncoder = Nothing
@@ -59,6 +60,7 @@ Namespace Exceptions
             ms = New IO.MemoryStream
 
             ScreenShot.Save(ms, jpgEncoder, jpgEncoderParams)
+            ScreenShot.Dispose()
 
             ' ReDim takes the upper bound, so Length - 1 yields exactly Length bytes.
             ReDim Me.piabytDesktopImage(CInt(ms.Length) - 1)
