@@ -146,11 +146,15 @@ Namespace Exceptions
                                 Me.AddDataValues(Of Object)(piValue, baseKey & pioPropertyInfo.Name)
 
                             Case "System.Collections.Generic.List`1[[System.String, mscorlib, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]]"
-                                piasListString = CType(Me.piGetValue(Of T)(args, pioPropertyInfo), List(Of String))
-                                baseKey &= pioPropertyInfo.Name & "."
-                                For piCount2 = 0 To piasListString.Count - 1
-                                    AddDataValues(Of String)(piasListString(piCount2), baseKey & piCount2.ToString())
-                                Next
+                                piValue = Me.piGetValue(Of T)(args, pioPropertyInfo)
+                                piasListString = TryCast(piValue, List(Of String))
+                                If piasListString Is Nothing Then
+                                    Me.Data.Add(baseKey & pioPropertyInfo.Name, piValue.ToString())
+                                Else
+                                    For piCount2 = 0 To piasListString.Count - 1
+                                        AddDataValues(Of String)(piasListString(piCount2), baseKey & pioPropertyInfo.Name & "." & piCount2.ToString())
+                                    Next
+                                End If
 
                         End Select
                     Next
