@@ -21,8 +21,10 @@ Namespace Reflection
             Dim assStrongName As String
             Dim assVersion As String
 
-            assStrongName = args.Name.Split(New Char() {","c})(0)
-            assVersion = args.Name.Split(New Char() {","c})(3)
+            Dim nameParts() As String = args.Name.Split(New Char() {","c})
+            If nameParts.Length < 4 Then Return Nothing
+            assStrongName = nameParts(0)
+            assVersion = nameParts(3)
 
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(Assembly).ToString(), System.Reflection.MethodBase.GetCurrentMethod.ToString))
             Trace.Indent()
