@@ -44,6 +44,9 @@ Namespace Runtime.Serialization
 
                 oXmlSerializer.Serialize(serializedObject, value)
 
+                Trace.Unindent()
+                Trace.WriteLine(String.Format("END : {0} : {1}", GetType(XmlFormatter).ToString(), System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+
             Catch ex As Exception
                 Dim newJalralorEx As New BaseException("Une erreur est survenue durant la sérialisation XML d'un objet", ex)
                 newJalralorEx.Data.Add("value.GetType", value.GetType.ToString)
@@ -69,7 +72,7 @@ Namespace Runtime.Serialization
         Public Overloads Shared Sub Serialize(Of T)(ByVal value As T, ByRef outputFile As String)
 
             Dim oSerializer As System.Xml.Serialization.XmlSerializer
-            Dim oWriter As TextWriter
+            Dim oWriter As TextWriter = Nothing
 
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(XmlFormatter).ToString(), System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -90,6 +93,7 @@ Namespace Runtime.Serialization
                 Dim newJalralorEx As New BaseException("Une erreur est survenue durant la sérialisation XML d'un objet", ex)
                 newJalralorEx.Data.Add("value.GetType", value.GetType.ToString)
                 newJalralorEx.Data.Add("outputFile", outputFile)
+                If oWriter IsNot Nothing Then oWriter.Dispose()
                 newJalralorEx.ErrorNumber = CInt(enuExceptionNumber.Serialize_Error_2)
 
                 Trace.TraceError("Error : " & newJalralorEx.ToString)
@@ -113,7 +117,7 @@ Namespace Runtime.Serialization
 
             Dim serializer As System.Xml.Serialization.XmlSerializer
             Dim res As Object
-            Dim reader As TextReader
+            Dim reader As TextReader = Nothing
 
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(XmlFormatter).ToString(), System.Reflection.MethodInfo.GetCurrentMethod.ToString))
 
@@ -135,6 +139,7 @@ Namespace Runtime.Serialization
                 Dim newJalralorEx As New BaseException("Une erreur est survenue durant la désérialisation XML d'un objet", ex)
                 newJalralorEx.Data.Add("GetType(T)", GetType(T).ToString)
                 newJalralorEx.Data.Add("inputFile", inputFile)
+                If reader IsNot Nothing Then reader.Dispose()
                 newJalralorEx.ErrorNumber = CInt(enuExceptionNumber.Deserialize_Error_1)
 
                 Trace.TraceError("Error : " & newJalralorEx.ToString)
@@ -165,7 +170,7 @@ Namespace Runtime.Serialization
             Try
 
                 serializer = New System.Xml.Serialization.XmlSerializer(GetType(T))
-                reader = New MemoryStream(System.Text.Encoding.Default.GetBytes(xmlString))
+                reader = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlString))
                 res = serializer.Deserialize(reader)
                 reader.Close()
                 reader.Dispose()
