@@ -239,17 +239,18 @@ Namespace SqlClient.ConnectionString.ProviderBase
 				Throw localException
 			End If
 
-			'Initialize _providers
-			_providers = New SqlConnectionStringProviderCollection()
+			'Initialize the new providers collection
+			Dim providerCollection As New SqlConnectionStringProviderCollection()
 
 			'Instantiate new providers
-			System.Web.Configuration.ProvidersHelper.InstantiateProviders( section.Providers, Providers, GetType( SqlConnectionStringProvider ) )
+			System.Web.Configuration.ProvidersHelper.InstantiateProviders( section.Providers, providerCollection, GetType( SqlConnectionStringProvider ) )
 			' The collection is frozen after loading. A reload builds a new collection rather than
 			' changing this one.
-			Providers.SetReadOnly()
+			providerCollection.SetReadOnly()
+			_providers = providerCollection
 
 			'Initialize _defaultProvider
-			_defaultProvider = Providers( section.Default )
+			_defaultProvider = providerCollection( section.Default )
 
 			'If the default provider is not set correctly, throw exception
 			If _defaultProvider Is Nothing Then
