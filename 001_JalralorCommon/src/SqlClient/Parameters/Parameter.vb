@@ -33,6 +33,7 @@ Namespace SqlClient.Parameters
 		End Property
 
 		Public Overridable Function GetValue() As String Implements IParameter.GetValue
+			If Me._value Is Nothing Then Return ""
 			Return Me._value.ToString()
 		End Function
 
