@@ -62,14 +62,17 @@ Namespace SqlClient.Parameters
 			' Add stores "+" and the number, so 2 gives "+2". Remove stores "-2" and Replace
 			' stores "2".
 			Me._value = "+" & Convert.ToInt32(value).ToString()
+			Me._hasValue = True
 		End Sub
 
 		Public Overridable Shadows Sub Remove(ByVal value As T)
 			Me._value = "-" & Convert.ToInt32(value).ToString()
+			Me._hasValue = True
 		End Sub
 
 		Public Overridable Shadows Sub Replace(ByVal value As T)
 			Me._value = Convert.ToInt32(value).ToString()
+			Me._hasValue = True
 		End Sub
 
 	End Class
