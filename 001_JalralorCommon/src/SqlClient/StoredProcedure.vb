@@ -145,7 +145,7 @@ Namespace SqlClient
             Get
                 ' Lines are built with Environment.NewLine, which is vbCrLf on Windows. For
                 ' example, "a" vbCrLf "b" becomes "a<br/>&nbsp;b".
-                Return _listParamsValue.Replace(vbCrLf, "<br/>&nbsp;")
+                Return System.Net.WebUtility.HtmlEncode(_listParamsValue).Replace(vbCrLf, "<br/>&nbsp;")
             End Get
         End Property
 
