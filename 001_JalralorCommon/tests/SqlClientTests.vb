@@ -70,6 +70,14 @@ Public Class SqlClientTests
         End Property
     End Class
 
+    ''' <summary>The paging pass answers with an error status, so no reader is opened.</summary>
+    Private Class RefusedPage
+        Inherits ListUsers
+        Public Overloads Overrides Sub Execute(ByVal sqlCnxManager As SqlConnectionManager, ByRef dataReader As SqlDataReader)
+            _status.Number = 50
+        End Sub
+    End Class
+
     Private Class SaveUser
         Inherits StoredProcedureWriter
         Public State As New WriteStateParameter(Of UserState)(UserState.Locked)
@@ -146,6 +154,18 @@ Public Class SqlClientTests
         Assert.Equal(18, cmd.Parameters("@liAge").Value)
         Assert.Equal("3", cmd.Parameters("@lsStates").Value)
         Assert.Null(table)
+    End Sub
+
+    <Fact>
+    Public Sub Reader_AnErrorStatusWithoutRows_IsReturned()
+        UseConfiguration(ProvidersConfig("direct"))
+        Dim reader As New RefusedPage()
+        Dim table As DataTable = Nothing
+        Using manager As New SqlConnectionManager("Mediaplus")
+            reader.Execute(manager, table)
+        End Using
+        Assert.Equal(50, reader.Status.Number)
+        Assert.Equal(0, table.Rows.Count)
     End Sub
 
     <Fact>

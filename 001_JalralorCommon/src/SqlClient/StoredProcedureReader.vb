@@ -103,10 +103,17 @@ Namespace SqlClient
 
             Catch ex1 As Exceptions.SqlException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex2 As BaseException
 
+                Trace.Unindent()
+                Throw
+
+            Catch ex3 As Exception
+
+                Trace.Unindent()
                 Throw
 
             End Try
@@ -135,9 +142,9 @@ Namespace SqlClient
                         ' Lecture du nombre de pages max.
                         .ExecuteNonQuery()
 
-                        ' The status is read only when @loReturnStatus is not the first parameter.
+                        ' The status is read only when @loReturnStatus is declared.
                         ' @soReturnStatus must then exist too, or the indexer throws.
-                        If .Parameters.IndexOf("@loReturnStatus") > 0 Then
+                        If .Parameters.IndexOf("@loReturnStatus") >= 0 Then
 
                             If Not .Parameters("@loReturnStatus").Value Is Nothing Then
 
@@ -194,7 +201,7 @@ Namespace SqlClient
                     dataReader = .ExecuteReader(CommandBehavior.CloseConnection)
 
                     ' Récupération du statut de retour 
-                    If .Parameters.IndexOf("@loReturnStatus") > 0 Then
+                    If .Parameters.IndexOf("@loReturnStatus") >= 0 Then
 
                         ' ADO.NET fills a reader command's output parameters only after the reader
                         ' is closed. The values read here therefore predate this ExecuteReader,
@@ -228,10 +235,12 @@ Namespace SqlClient
 
                 ' Exceptions already wrapped by this library pass through, so they are not wrapped
                 ' twice.
+                Trace.Unindent()
                 Throw
 
             Catch ex2 As BaseException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex3 As System.Data.SqlClient.SqlException
@@ -288,12 +297,26 @@ Namespace SqlClient
                 Execute(sqlCnxManager, reader)
 
                 dataTable = New DataTable(_sqlCommand.CommandText)
-                dataTable.Load(reader)
 
-                ' Closing the reader releases the connection and lets ADO.NET fill the output
-                ' parameters.
-                reader.Close()
-                reader = Nothing
+                ' Aucun reader n'est ouvert si la première passe de pagination retourne une erreur.
+                If Not IsNothing(reader) Then
+
+                    dataTable.Load(reader)
+
+                    ' Closing the reader releases the connection and lets ADO.NET fill the output
+                    ' parameters.
+                    reader.Close()
+                    reader = Nothing
+
+                    ' Relecture du statut une fois le reader fermé
+                    With _sqlCommand
+                        If .Parameters.IndexOf("@loReturnStatus") >= 0 AndAlso .Parameters("@loReturnStatus").Value IsNot Nothing Then
+                            Me._status.Number = CInt(.Parameters("@loReturnStatus").Value)
+                            Me._status.Description = .Parameters("@soReturnStatus").Value.ToString
+                        End If
+                    End With
+
+                End If
 
                 If Not Status.Number = 1 Then
 
@@ -304,12 +327,17 @@ Namespace SqlClient
 
                 End If
 
+                ' Réallocation des paramètres de sortie
+                GetOutputParameters()
+
             Catch ex1 As Exceptions.SqlException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex2 As BaseException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex3 As Exception
@@ -323,6 +351,10 @@ Namespace SqlClient
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, MethodBase.GetCurrentMethod.ToString))
 
                 Throw readStoredProcedureException
+
+            Finally
+
+                If Not IsNothing(reader) Then reader.Close()
 
             End Try
 
