@@ -81,10 +81,17 @@ Namespace SqlClient
 
             Catch ex1 As Exceptions.SqlException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex2 As BaseException
 
+                Trace.Unindent()
+                Throw
+
+            Catch ex3 As Exception
+
+                Trace.Unindent()
                 Throw
 
             End Try
@@ -101,9 +108,9 @@ Namespace SqlClient
                     ' under SET NOCOUNT ON.
                     _nbRowsAffected = .ExecuteNonQuery()
 
-                    ' Same rule as the reader: the status is read only when @loReturnStatus is not
-                    ' the first parameter, and @soReturnStatus must then exist.
-                    If .Parameters.IndexOf("@loReturnStatus") > 0 Then
+                    ' The status is read only when @loReturnStatus exists, at any position,
+                    ' and @soReturnStatus must then exist.
+                    If .Parameters.IndexOf("@loReturnStatus") >= 0 Then
 
                         If Not .Parameters("@loReturnStatus").Value Is Nothing Then
 
@@ -135,10 +142,12 @@ Namespace SqlClient
 
             Catch ex1 As Exceptions.SqlException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex2 As BaseException
 
+                Trace.Unindent()
                 Throw
 
             Catch ex3 As System.Data.SqlClient.SqlException
