@@ -30,6 +30,7 @@ Public Class ComponentLifecycleTests
     Public Sub New()
         TestComponent.Manager.Log.Clear()
         TestComponent.AssignedUnits.Unit.PreTestStates.Clear()
+        TestComponent.AssignedUnits.Unit.TestCompleteStates.Clear()
         AddHandler component.AskServer, Sub(serialized) asked.Add(Read(serialized))
         AddHandler component.Quit, Sub(serialized, mode)
                                        quitArgs = Read(serialized)
@@ -156,6 +157,18 @@ Public Class ComponentLifecycleTests
         Assert.Equal("Time is up.", first.Message)
         Assert.Contains("1.TestComplete", TestComponent.Manager.Log)
         Assert.DoesNotContain("1.Test", TestComponent.Manager.Log)
+        Assert.Equal(-1, quitMode)
+    End Sub
+
+    <Fact>
+    Public Sub UnitTimeOutThatMovesOnLeavesTheNextUnitToTheLearner()
+        Start(TimerMode.PerAU, firstUnitTime:=1)
+        TestComponent.AssignedUnits.Unit.TestCompleteStates.Enqueue(New ReadyState(ReadyState.EnuReadyState.ShowDialogAndGoToNextAU, New MessageBoxContent With {.Message = "The workbook was closed"}))
+
+        WaitFor(Function() TestComponent.Manager.Log.Contains("2.InitComplete"))
+
+        Assert.Equal({"Time is up.", "The workbook was closed"}, dialogs)
+        Assert.DoesNotContain("2.TestComplete", TestComponent.Manager.Log)
         Assert.Equal(-1, quitMode)
     End Sub
 

@@ -78,8 +78,14 @@ Namespace TestComponent.AssignedUnits
             Return MyBase.PreTest()
         End Function
 
+        ''' <summary>
+        ''' States TestComplete returns, one a call, before it finds the unit done.
+        ''' </summary>
+        Public Shared ReadOnly TestCompleteStates As New Queue(Of Base.AssignedUnit.ReadyState)
+
         Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
             Manager.Log.Add(Me.Id & ".TestComplete")
+            If TestCompleteStates.Count > 0 Then Return TestCompleteStates.Dequeue()
             Return MyBase.TestComplete()
         End Function
 

@@ -1437,6 +1437,7 @@ Namespace V1.Component
 
             Dim contextAssembly As System.Reflection.Assembly
             Dim contextInitializer As Interfaces.V1.Component.IContextInitializer = Nothing
+            Dim waitDialog As Forms.WaitDialogManager = Nothing
 
             Try
                 ' Init Context
@@ -1451,7 +1452,6 @@ Namespace V1.Component
                 ' Check if component could be initialized, within Component Interface
                 If contextInitializer.MustInitialize(Me.pioConfig.InitContext.Parameters) Then
                     Trace.TraceInformation("Initializing context...")
-                    Dim waitDialog As Forms.WaitDialogManager = Nothing
 
                     ' Start Wait Dialog
                     If Me.pioConfig.InitContext.WaitDialog.ShowDialog Then
@@ -1476,12 +1476,18 @@ Namespace V1.Component
                 contextInitializer = Nothing
 
             Catch ex As Exception
+                ' Stop Wait Dialog
+                If waitDialog IsNot Nothing Then
+                    waitDialog.CloseSplashScreen(Forms.WaitDialogManager.WaitDialogShowState.None)
+                    waitDialog = Nothing
+                End If
                 ' Do not foward to base class but to trace
                 Dim newEx As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue lors du chargement de l'assembly de ressource (InitContext)", ex)
                 newEx.Data.Add("ResourceAssemblyFilePath", System.IO.Path.Combine(rootPath, fileName))
                 Trace.TraceError("Error : " & newEx.ToString)
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                Exit Sub
             End Try
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
@@ -1650,6 +1656,7 @@ Namespace V1.Component
 
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                Exit Sub
 
             Catch ex As System.Exception
 
@@ -1661,6 +1668,7 @@ Namespace V1.Component
                 Trace.TraceError("Error : " & newEx.ToString)
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                Exit Sub
 
             End Try
 
@@ -1785,6 +1793,7 @@ Namespace V1.Component
 
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                Exit Sub
 
             Catch ex As System.Exception
 
@@ -1796,6 +1805,7 @@ Namespace V1.Component
                 Trace.TraceError("Error : " & newEx.ToString)
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                Exit Sub
 
             End Try
             Trace.Unindent()
@@ -1849,16 +1859,18 @@ Namespace V1.Component
                         ' Send results to the server
                         RaiseEvent AskServer(Me.GetResults)
 
-                        Do
-                            testCompleteReturnedValue = Me.ManageTestCompleteCurrentAU
-                            If Not testCompleteReturnedValue Then System.Threading.Thread.Sleep(3000)
-                        Loop While Not testCompleteReturnedValue
+                        testCompleteReturnedValue = Me.ManageTestCompleteCurrentAU
+                        If Not testCompleteReturnedValue Then
+                            Trace.Unindent()
+                            Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
+                            Exit Sub
+                        End If
 
                         ' Manage next AU
                         Me.ManageGoToNextAU()
 
                         ' Start timer
-                        If Me.SharedArgs.Timer.IsEnabled Then Me.FormsManager.Timer.Start()
+                        If Not Me.disposedValue AndAlso Me.SharedArgs.Timer.IsEnabled Then Me.FormsManager.Timer.Start()
 
                     Case Interfaces.V1.Component.Timer.EnuTimerMode.Global
                         ' Fill results
@@ -1926,6 +1938,7 @@ Namespace V1.Component
                     If pioFormsManager IsNot Nothing Then
                         RemoveHandler Me.FormsManager.OnQuit, AddressOf Me.FormsManagerOnQuit
                         RemoveHandler Me.FormsManager.OnNext, AddressOf Me.FormsManagerOnNext
+                        RemoveHandler Me.FormsManager.OnHelp, AddressOf Me.FormsManagerOnHelp
                         RemoveHandler Me.FormsManager.OnStartAgain, AddressOf Me.FormsManagerOnStartAgain
                         RemoveHandler Me.FormsManager.OnLessonVideo, AddressOf Me.FormsManagerOnLessonVideo
                         RemoveHandler Me.FormsManager.OnSolutionVideo, AddressOf Me.FormsManagerOnSolutionVideo
