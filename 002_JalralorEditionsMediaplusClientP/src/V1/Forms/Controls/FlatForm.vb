@@ -46,7 +46,7 @@ Public Class FlatForm
             ' 300) and form (400, 280) give an offset of (100, 20).
             InitialCursorY = Cursor.Position.Y - Me.Top
         End If
-        MyBase.OnMouseMove(e)
+        MyBase.OnMouseDown(e)
     End Sub
 
     Private Sub PanelTitle_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PanelTitle.MouseMove
