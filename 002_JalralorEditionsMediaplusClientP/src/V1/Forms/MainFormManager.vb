@@ -270,7 +270,7 @@ Namespace V1.Forms
                 If pioMainFormConfiguration.Location.X = 0 And pioMainFormConfiguration.Location.Y = 0 Then
                     ' Default spot, scaled from the primary screen. For example, a 1920-pixel-wide
                     ' screen and a 400-pixel background give X = (1920 - 400) * 0.95 = 1444.
-                    pioMainFormConfiguration.Location = New Point(CInt((s.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95), CInt((s.Bounds.Height - My.Resources.V1.bg_full.Width) * 0.8))
+                    pioMainFormConfiguration.Location = New Point(CInt((s.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95), CInt((s.Bounds.Height - My.Resources.V1.bg_full.Height) * 0.8))
                 End If
 
                 'show on last screen
@@ -287,7 +287,7 @@ Namespace V1.Forms
                 ' from the screen tested here.
                 If pioMainFormConfiguration.Location.X > largeur Or pioMainFormConfiguration.Location.X < xdScreen.X _
                     Or pioMainFormConfiguration.Location.Y > hauteur Or pioMainFormConfiguration.Location.Y < xdScreen.Y Then
-                    pioMainFormConfiguration.Location = New Point(CInt((s.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95), CInt((s.Bounds.Height - My.Resources.V1.bg_full.Width) * 0.8))
+                    pioMainFormConfiguration.Location = New Point(CInt((s.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95), CInt((s.Bounds.Height - My.Resources.V1.bg_full.Height) * 0.8))
                 End If
                 Form.Location = Me.pioMainFormConfiguration.Location
 
