@@ -350,7 +350,7 @@ Namespace V1.Forms
                 ' 400 wide image, x = (1920 - 400) * 0.95 = 1444.
                 If pioMainFormConfiguration.Location.X = 0 And pioMainFormConfiguration.Location.Y = 0 Then
                     Dim x As Integer = (currentScreen.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95
-                    Dim y As Integer = (currentScreen.Bounds.Height - My.Resources.V1.bg_full.Width) * 0.8
+                    Dim y As Integer = (currentScreen.Bounds.Height - My.Resources.V1.bg_full.Height) * 0.8
                     pioMainFormConfiguration.Location = New Point(x, y)
                 End If
 
@@ -363,7 +363,7 @@ Namespace V1.Forms
                 'Si le positionnement sauvegardé est hors limite, le repositionner
                 If pioMainFormConfiguration.Location.X > right Or pioMainFormConfiguration.Location.Y > bottom Then
                     Dim x As Integer = (currentScreen.Bounds.Width - My.Resources.V1.bg_full.Width) * 0.95
-                    Dim y As Integer = (currentScreen.Bounds.Height - My.Resources.V1.bg_full.Width) * 0.8
+                    Dim y As Integer = (currentScreen.Bounds.Height - My.Resources.V1.bg_full.Height) * 0.8
                     pioMainFormConfiguration.Location = New Point(x, y)
                 End If
 
@@ -394,10 +394,11 @@ Namespace V1.Forms
             If Not Me.disposedValue Then
 
                 If disposing Then
-                    ' Only the displayed form is closed and disposed here; the fields are cleared
-                    ' on every call.
+                    ' The displayed form is closed and both forms are disposed here; the fields
+                    ' are cleared on every call.
                     pioMainForm.Close()
                     pioMainForm.Dispose()
+                    pioMainFormBase.Dispose()
                 End If
 
             End If
