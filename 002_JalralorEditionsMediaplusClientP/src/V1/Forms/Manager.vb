@@ -483,6 +483,7 @@ Namespace V1.Forms
 
 					' Retirer les eventHandlers
 					RemoveHandler pioMainFormManager.Form.BtnQuitter.Click, AddressOf piMainForm_cmdQuitOnClick
+					RemoveHandler pioMainFormManager.Form.btnSuivant.Click, AddressOf piMainForm_cmdNextOnClick
 					' RemoveHandler on a handler that is not attached does nothing. This is
 					' harmless when Dispose runs from inside a click handler while the buttons are
 					' locked.
