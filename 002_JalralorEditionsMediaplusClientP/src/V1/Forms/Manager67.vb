@@ -264,6 +264,7 @@ Namespace V1.Forms
 						  RemoveHandler pioMainFormManager.Form.cmdStartAgain.Click, AddressOf piMainForm_cmdStartAgainOnClick
 						  RemoveHandler pioMainFormManager.Form.cmdLesson.Click, AddressOf piMainForm_cmdLessonOnClick
 						  RemoveHandler pioMainFormManager.Form.cmdSolution.Click, AddressOf piMainForm_cmdSolutionOnClick
+						  RemoveHandler pioMainFormManager.Form.cmdHelp.Click, AddressOf piMainForm_cmdHelpOnClick
 						  RemoveHandler pioHtmlPlayerManager.Form.cmdQuit.Click, AddressOf piHtmlPlayerForm_cmdQuitOnClick
 						  ' The timer handlers are detached before the timer and forms are
 						  ' disposed, so no Tick or Finished handler runs against a closed form.
