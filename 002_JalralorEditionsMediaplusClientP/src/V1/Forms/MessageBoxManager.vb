@@ -15,6 +15,8 @@ Namespace V1.Forms
         ''' </summary>
         Private pioMessageBox As New MessageBox
         Private pioResources As ResourceManager
+        Private pioDefaultPanelHeight As Integer
+        Private pioDefaultFormHeight As Integer
 
         Private Const _assemblyTypeName As String = "MessageBox"
 
@@ -23,6 +25,8 @@ Namespace V1.Forms
             MyBase.New(resourceAssembly)
 
             pioResources = New ResourceManager(_assemblyTypeName, resourceAssembly)
+            pioDefaultPanelHeight = pioMessageBox.PanelMessage.Height
+            pioDefaultFormHeight = pioMessageBox.Height
         End Sub
 
         ''' <summary>
@@ -66,6 +70,9 @@ Namespace V1.Forms
                 If messageSize.Height > 60 Then
                     pioMessageBox.PanelMessage.Height = messageSize.Height + 22
                     pioMessageBox.Height = 169 + (messageSize.Height - 60)
+                Else
+                    pioMessageBox.PanelMessage.Height = pioDefaultPanelHeight
+                    pioMessageBox.Height = pioDefaultFormHeight
                 End If
 
                 ' Blocks until the form closes. A click on a button whose DialogResult is set
