@@ -153,6 +153,11 @@ Namespace V1.Forms
         ''' instead of being given an image.
         ''' </summary>
         Private Sub SetIcon(ByVal icon As Windows.Forms.MessageBoxIcon)
+            If pioMessageBox.imgIcon.Image IsNot Nothing Then
+                pioMessageBox.imgIcon.Image.Dispose()
+                pioMessageBox.imgIcon.Image = Nothing
+            End If
+            pioMessageBox.imgIcon.Visible = True
             Select Case icon
                 Case MessageBoxIcon.Error
                     ' ToBitmap builds a new Bitmap on every call, so each dialog gets its own
