@@ -169,6 +169,7 @@ Namespace V1.Forms
                 ' nothing until Init runs again.
                 _workerThread.Abort()
                 _workerThread = Nothing
+                _threadARE.Close()
                 _threadARE = Nothing
             Catch ex As Exception
             End Try
