@@ -132,6 +132,7 @@ Partial Public Class WaitDialog
                 Else
                     ' While the form is hidden, only the target is stored; the first tick after
                     ' showing starts moving towards it.
+                    If Pourcent > 100 Then Pourcent = 99
                     Me.iGoToValue = Pourcent
                 End If
 
@@ -166,7 +167,7 @@ Partial Public Class WaitDialog
             ' 0 takes 49 ticks, about 9.8 s.
             If Me.progressBlock.Value1 < Me.iGoToValue - 1 Then
                 Me.progressBlock.Value1 += 1
-                Me.LabelProgress.Text = Me.iGoToValue.ToString + " %"
+                Me.LabelProgress.Text = Me.progressBlock.Value1.ToString + " %"
                 Me.TimerProgress.Enabled = True
             End If
 
