@@ -119,6 +119,7 @@ Partial Public Class WaitDialog67
                     Me.ProgressBarLoad.Style = ProgressBarStyle.Blocks
                     ' While the form is hidden, only the style and target are set; the first tick
                     ' after showing moves towards the target.
+                    If Pourcent > 100 Then Pourcent = 99
                     Me.iGoToValue = Pourcent
                 End If
 
