@@ -19,6 +19,7 @@ Namespace V1
         ''' for every plugin in the process.
         ''' </summary>
         Private Shared pioPluginResMan As System.Resources.ResourceManager = Nothing
+        Private Shared pioInstanceCount As Integer = 0
         Private Enum enuExceptionNumber As Integer
             ''' <summary>
             ''' These codes are set as ErrorNumber on the wrapped exceptions, so they identify which
@@ -41,6 +42,7 @@ Namespace V1
         ''' </remarks>
         Public Sub New(ByVal typeName As String, ByVal resourceAssembly As System.Reflection.Assembly)
             GetResourceManager(typeName, resourceAssembly)
+            System.Threading.Interlocked.Increment(pioInstanceCount)
         End Sub
 
 #End Region
@@ -126,7 +128,7 @@ Namespace V1
             Dim lngCode As String
 
             ' Only the first instance computes the language. Later instances keep it even if their
-            ' dll name carries another suffix, until Dispose clears the shared field.
+            ' dll name carries another suffix, until the last live instance is disposed.
             If Not pioPluginResMan Is Nothing Then
                 Exit Sub
             End If
@@ -170,6 +172,7 @@ Namespace V1
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType().ToString, System.Reflection.MethodBase.GetCurrentMethod().ToString))
                 'EndTrace
+                Exit Sub
             End Try
 
             'NewTrace
@@ -243,8 +246,8 @@ Namespace V1
         Friend Shared Function GetPluginStringValue(ByVal name As String) As String
             Dim res As String = ""
 
-            ' This needs a prior instance to have set the shared manager. Otherwise, and after any
-            ' Dispose, the field is Nothing here.
+            ' This needs a prior instance to have set the shared manager. Otherwise, and after the
+            ' last live instance is disposed, the field is Nothing here.
             res = pioPluginResMan.GetString(name)
             If res = Nothing Then
                 res = ""
@@ -266,9 +269,9 @@ Namespace V1
             If Not pioTypedResMan Is Nothing Then
                 pioTypedResMan = Nothing
             End If
-            ' Clearing the shared field affects every other live instance. The next new instance
-            ' recomputes the language from its own dll name.
-            If Not pioPluginResMan Is Nothing Then
+            ' The shared field is cleared only when the last live instance is disposed. The next new
+            ' instance recomputes the language from its own dll name.
+            If Not disposedValue AndAlso System.Threading.Interlocked.Decrement(pioInstanceCount) <= 0 Then
                 pioPluginResMan = Nothing
             End If
 
