@@ -12,9 +12,12 @@ Friend Class TraceResult
     End Sub
 
     Private Sub TraceResult_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
-        ' Every close is cancelled, including Close() from TraceManager.Dispose, so the form only
-        ' ever hides or is disposed.
-        e.Cancel = True
+        ' A user close, including Close() from TraceManager.Dispose, is cancelled and the form is
+        ' hidden instead; other closes such as application exit or shutdown proceed.
+        If e.CloseReason = CloseReason.UserClosing Then
+            e.Cancel = True
+            Me.Hide()
+        End If
     End Sub
 
     Private Sub TraceBrowser_DocumentCompleted(ByVal sender As Object, ByVal e As WebBrowserDocumentCompletedEventArgs) Handles TraceBrowser.DocumentCompleted
