@@ -253,7 +253,9 @@ Namespace Diagnostics
                 If rkCurent.SubKeyCount > 0 Then
                     ' The first search already shortened the host, so this looks under the domain
                     ' key for the remaining label, e.g. "www" beneath "example.com".
-                    rkCurent = CheckForDnsSubKey(rkCurent, sUrlHost)
+                    Dim rkDomain As RegistryKey = rkCurent
+                    rkCurent = CheckForDnsSubKey(rkDomain, sUrlHost)
+                    rkDomain.Close()
                 End If
 
                 'If no sub key matches, we return false
@@ -455,7 +457,7 @@ Namespace Diagnostics
                      subKeyName.EndsWith("." & sKeyName, StringComparison.InvariantCultureIgnoreCase) = True Then
                         'If host name ends with the registry key name, we have a match and we remove the registry key name from the host name
 
-                        subKeyName = subKeyName.Replace(sKeyName, "")
+                        subKeyName = subKeyName.Substring(0, subKeyName.Length - sKeyName.Length)
                         If subKeyName.EndsWith(".") Then
                             subKeyName = subKeyName.Remove(subKeyName.Length - 1, 1)
                         End If
