@@ -205,6 +205,10 @@ Public Class Manager
     Private Function GetConfigXml(ByVal assemblyFolder As String, ByRef XmlDoc As System.Xml.XmlDocument) As Component.XmlConfig.Root
         Dim fullPathAssembly As String = ""
         Dim xmlConfig As Component.XmlConfig.Root
+#Region "Log"
+        Trace.WriteLine(String.Format("BEGIN : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
+        Trace.Indent()
+#End Region
 
         Try
             ' Get the content of the XMLConfig
@@ -223,12 +227,12 @@ Public Class Manager
             xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(fullPathAssembly)
             ' Log
 #Region "Log"
+            XmlDoc = New Xml.XmlDocument()
+            XmlDoc.Load(fullPathAssembly)
             Trace.TraceInformation(String.Format("Returned value : {0}", "Ok"))
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
 #End Region
-            XmlDoc = New Xml.XmlDocument()
-            XmlDoc.Load(fullPathAssembly)
             Return xmlConfig
         Catch ebase As Exceptions.BaseException
             Runtime.Serialization.BinaryFormatter.Serialize(ebase, pisSerializedException)
@@ -365,6 +369,7 @@ Public Class Manager
             If Not pioComponentManager Is Nothing Then
                 pioComponentManager.Dispose()
             End If
+            pioComponentManager = Nothing
 
             ' Récupération de la config
             assemblyPath = CombineInsideFolder(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), assemblyFolder)
