@@ -332,6 +332,7 @@ Namespace Diagnostics.TraceListeners
             If Me.InvokeRequired Then
                 ' Invoke is synchronous: the tracing thread waits until the UI thread has added
                 ' the row. This is how a busy or frozen browser holds up the application.
+                If pioAppendMessage Is Nothing Then Exit Sub
                 Me.Invoke(pioAppendMessage, _
                  New Object() {messageType, message, dateTime, _
                   source, threadId, callstack})
@@ -401,17 +402,18 @@ Namespace Diagnostics.TraceListeners
             Dim sameType As Boolean = False
             Dim lastDiv As HtmlElement = Nothing
 
-            ' Text is only added to an existing row when the body's last child is a DIV of class
+            ' Text is only added to an existing row when the table's last row is of class
             ' WriteLine from the same thread, or one with no thread cell. Otherwise a new row is
             ' added.
-            If 0 < Me.Document.Body.Children.Count AndAlso _
-              Me.Document.Body.Children(Me.Document.Body.Children.Count - 1).TagName = "DIV" Then
-                lastDiv = Me.Document.Body.Children(Me.Document.Body.Children.Count - 1)
+            Dim table As HtmlElement = GetTableBody()
+            If table IsNot Nothing AndAlso 0 < table.Children.Count AndAlso _
+              table.Children(table.Children.Count - 1).TagName = "TR" Then
+                lastDiv = table.Children(table.Children.Count - 1)
                 sameType = _
                   lastDiv.GetAttribute("className") = MessageType.WriteLine.ToString _
                   And _
                   (Me.GetMessageSpan(lastDiv, SpanType.ThreadId) Is Nothing _
-                  Or Me.GetMessageSpan(lastDiv, SpanType.ThreadId).InnerText = threadId.ToString)
+                  OrElse Me.GetMessageSpan(lastDiv, SpanType.ThreadId).InnerText = threadId.ToString)
             End If
 
             If sameType Then
@@ -487,7 +489,7 @@ Namespace Diagnostics.TraceListeners
             ' stored trimmed. For example, 8 spaces → 4em and 3 spaces → 1.5em.
             Dim spaceCount As Integer = value.ToString().Length - value.ToString().TrimStart().Length
             If spaceCount > 0 Then _
-            span.Style = "padding-left:" & (spaceCount / 2.0).ToString & "em"
+            span.Style = "padding-left:" & (spaceCount / 2.0).ToString(System.Globalization.CultureInfo.InvariantCulture) & "em"
             ' InnerText stores the value as text, so HTML in a message is shown literally.
             span.InnerText = value.ToString().TrimStart()
             parentElement.AppendChild(span)
