@@ -201,6 +201,7 @@ Namespace Exceptions
             graph = Graphics.FromImage(myImage)
 
             graph.CopyFromScreen(bounds.X, bounds.Y, 0, 0, bounds.Size, CopyPixelOperation.SourceCopy)
+            graph.Dispose()
 
             myImageEncoderParameters = Nothing
             imageCodecInfo = Nothing
@@ -209,9 +210,11 @@ Namespace Exceptions
 
             myMemoryStream = New MemoryStream()
             myImage.Save(myMemoryStream, imageCodecInfo, myImageEncoderParameters)
-            ReDim Me.piabytDesktopImage(CInt(myMemoryStream.Length))
+            ReDim Me.piabytDesktopImage(CInt(myMemoryStream.Length) - 1)
             myMemoryStream.Position = 0
             myMemoryStream.Read(Me.piabytDesktopImage, 0, CInt(myMemoryStream.Length))
+            myMemoryStream.Dispose()
+            myImage.Dispose()
 
         End Sub
 
