@@ -140,11 +140,11 @@ Namespace Exceptions
                                 AddDataValues(Of Object)(value, baseKey & property1.Name)
                             Case "System.Collections.Generic.List`1[[System.String, mscorlib, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089]]"
                                 ' Tableau de chaine de caractere
-                                Dim myListOfString As List(Of String) = piGetValue(args, property1)
+                                Dim myListOfString As List(Of String) = TryCast(piGetValue(args, property1), List(Of String))
                                 Dim i As Integer
-                                baseKey &= property1.Name & "."
-                                For i = 0 To myListOfString.Count - 1
-                                    AddDataValues(Of String)(myListOfString(i), baseKey & i.ToString)
+                                Dim listKey As String = baseKey & property1.Name & "."
+                                For i = 0 To If(myListOfString Is Nothing, 0, myListOfString.Count) - 1
+                                    AddDataValues(Of String)(myListOfString(i), listKey & i.ToString)
                                 Next
                         End Select
 
