@@ -120,7 +120,7 @@ Public Class Main
             siValue = GetPrivateProfileString(sectionName, keyName, fileName)
             ' The entry lives until the INI file changes or the cache evicts it. There is no
             ' time limit.
-            oCache.Add(siCacheKey, siValue, New System.Web.Caching.CacheDependency(fileName), System.Web.Caching.Cache.NoAbsoluteExpiration, System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
+            oCache.Insert(siCacheKey, siValue, New System.Web.Caching.CacheDependency(fileName), System.Web.Caching.Cache.NoAbsoluteExpiration, System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.Normal, Nothing)
 
         End If
 
