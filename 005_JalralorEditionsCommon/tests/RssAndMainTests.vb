@@ -29,6 +29,26 @@ Public Class RssAndMainTests
     End Sub
 
     <Fact>
+    Public Sub Writer_WritesDatesInRfc822AndNoneForAnItemWithout()
+        Dim released As New Date(2024, 1, 2, 10, 0, 0, DateTimeKind.Utc)
+        Dim feed As New Writer()
+        feed.Prologue = New Writer.RSSPrologue With {.Title = "Mediaplus", .PubDate = released}
+        feed.AddItem(New Writer.RSSItem With {.Title = "Release", .PubDate = released})
+        feed.AddItem(New Writer.RSSItem With {.Title = "Undated"})
+
+        Dim sw As New StringWriter()
+        Dim xw As New Xml.XmlTextWriter(sw)
+        feed.WriteRSSFeed(xw)
+        xw.Flush()
+
+        Dim channel = XDocument.Parse(sw.ToString()).Root.Element("channel")
+        Assert.Equal("Tue, 02 Jan 2024 10:00:00 GMT", channel.Element("pubDate").Value)
+        Dim items = channel.Elements("item").ToList()
+        Assert.Equal("Tue, 02 Jan 2024 10:00:00 GMT", items(0).Element("pubDate").Value)
+        Assert.Null(items(1).Element("pubDate"))
+    End Sub
+
+    <Fact>
     Public Sub Main_ConstantsAndDateConversions()
         Dim common As New Main()
         Assert.Equal("|", common(enuConstantesList.Plugin_Separator_Major))

@@ -80,7 +80,7 @@ Namespace RSS
             Get
                 Item = CType(Nothing, RSSItem)
 
-                If picolItems(key) IsNot Nothing Then
+                If picolItems.Contains(key) Then
                     Item = CType(picolItems.Item(key), RSSItem)
                 End If
             End Get
@@ -167,13 +167,13 @@ Namespace RSS
                     .WriteElementString("category", pioPrologue.Category.Trim())
                 End If
                 If pioPrologue.PubDate IsNot Nothing Then
-                    .WriteElementString("pubDate", CDate(pioPrologue.PubDate).ToString)
+                    .WriteElementString("pubDate", CDate(pioPrologue.PubDate).ToUniversalTime().ToString("r"))
                 End If
                 If pioPrologue.TimeToLive > 0 Then
                     .WriteElementString("ttl", pioPrologue.TimeToLive.ToString)
                 End If
                 If pioPrologue.Language IsNot Nothing Then
-                    .WriteElementString("Language", pioPrologue.Language.Trim())
+                    .WriteElementString("language", pioPrologue.Language.Trim())
                 End If
                 If pioPrologue.Image.URL IsNot Nothing Then
                     .WriteStartElement("image")
@@ -187,7 +187,9 @@ Namespace RSS
                     .WriteEndElement()
                 End If
                 If pioPrologue.CDATA IsNot Nothing Then
-                    .WriteElementString("content:encoded", "<![CDATA[ " + pioPrologue.CDATA + " ]]>")
+                    .WriteStartElement("content:encoded")
+                    .WriteCData(pioPrologue.CDATA)
+                    .WriteEndElement()
                 End If
 
                 '// for each item
@@ -206,8 +208,8 @@ Namespace RSS
                     If oiRSSItem.Description.Trim().Length > 0 Then
                         .WriteElementString("description", oiRSSItem.Description.Trim())
                     End If
-                    If oiRSSItem.PubDate IsNot DBNull.Value Then
-                        .WriteElementString("pubDate", CDate(oiRSSItem.PubDate).ToString)
+                    If oiRSSItem.PubDate IsNot Nothing AndAlso oiRSSItem.PubDate IsNot DBNull.Value Then
+                        .WriteElementString("pubDate", CDate(oiRSSItem.PubDate).ToUniversalTime().ToString("r"))
                     End If
                     If oiRSSItem.Language.Trim().Length > 0 Then
                         .WriteElementString("dc:language", oiRSSItem.Language.Trim())
