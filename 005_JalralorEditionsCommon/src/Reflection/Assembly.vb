@@ -31,6 +31,7 @@ Namespace Reflection
             Dim osLDBDException As BaseException                                    ' Objet de gestion de message d'exception pour le comportement courant
 
             ' Obtention de la partie identifiante de l'assembly courant
+            If args.Name.Split(CChar(",")).Length < 4 Then Return Nothing
             siAssemblyFullName = args.Name.Split(CChar(","))(0)
             ' Obtention de la partie de spécification de la version
             siAssemblyFullDefinition = args.Name.Split(CChar(","))(3)
