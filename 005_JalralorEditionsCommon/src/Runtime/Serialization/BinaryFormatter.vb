@@ -65,7 +65,7 @@ Namespace Runtime.Serialization
         Serialize(Of T)(value, oStream)
 
         oStream.Position = 0
-        ReDim serializedObject(CInt(oStream.Length))
+        ReDim serializedObject(CInt(oStream.Length) - 1)
         oStream.Read(serializedObject, 0, CInt(oStream.Length))
 
         Trace.Unindent()
