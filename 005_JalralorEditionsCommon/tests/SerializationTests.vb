@@ -40,6 +40,13 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub XmlFormatter_DeserializeString_ReadsTheXmlOfAStringWriter()
+        Dim sw As New StringWriter()
+        Call New Xml.Serialization.XmlSerializer(GetType(Settings)).Serialize(sw, Sample())
+        Assert.Equal("Excel", XmlFormatter.DeserializeString(Of Settings)(sw.ToString()).Name)
+    End Sub
+
+    <Fact>
     Public Sub BinaryFormatter_ByteArrayRoundTrip()
         Dim bytes As Byte() = Nothing
         Dim list As New List(Of String) From {"a", "b"}

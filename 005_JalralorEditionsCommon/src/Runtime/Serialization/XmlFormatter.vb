@@ -29,7 +29,7 @@ Namespace Runtime.Serialization
         Trace.WriteLine(String.Format("END : {0} : {1}", GetType(XmlFormatter).ToString(), MethodInfo.GetCurrentMethod().ToString()))
       Catch oCurrentException As Exception
         Dim oException As New BaseException("Une erreur est survenue durant la sérialisation XML d'un objet", oCurrentException)
-        oException.Data.Add("value.GetType", value.GetType().ToString)
+        oException.Data.Add("value.GetType", If(value Is Nothing, "Nothing", value.GetType().ToString))
         oException.ErrorNumber = enuExceptionNumber.Serialize_Error_1
         Trace.TraceError("Error : " & oException.ToString())
         Trace.Unindent()
@@ -44,7 +44,7 @@ Namespace Runtime.Serialization
     ''' <remarks></remarks>
     Public Shared Sub Serialize(Of T)(ByVal value As T, ByRef outputFile As String)
       Dim oSerializer As XmlSerializer
-      Dim oWriter As TextWriter
+      Dim oWriter As TextWriter = Nothing
 
       Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(XmlFormatter).ToString(), MethodInfo.GetCurrentMethod().ToString()))
       Trace.Indent()
@@ -58,7 +58,8 @@ Namespace Runtime.Serialization
         Trace.WriteLine(String.Format("END : {0} : {1}", GetType(XmlFormatter).ToString(), MethodInfo.GetCurrentMethod().ToString()))
       Catch oCurrentException As Exception
         Dim oException As New BaseException("Une erreur est survenue durant la sérialisation XML d'un objet", oCurrentException)
-        oException.Data.Add("value.GetType", value.GetType().ToString)
+        oException.Data.Add("value.GetType", If(value Is Nothing, "Nothing", value.GetType().ToString))
+        If oWriter IsNot Nothing Then oWriter.Dispose()
         oException.Data.Add("outputFile", outputFile)
         oException.ErrorNumber = enuExceptionNumber.Serialize_Error_2
         Trace.TraceError("Error : " & oException.ToString())
@@ -75,7 +76,7 @@ Namespace Runtime.Serialization
     Public Shared Function Deserialize(Of T)(ByVal inputFile As String) As T
       Dim oDeserializedObject As Object
       Dim oSerializer As XmlSerializer
-      Dim oReader As TextReader
+      Dim oReader As TextReader = Nothing
 
       Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(XmlFormatter).ToString(), MethodInfo.GetCurrentMethod().ToString()))
       Trace.Indent()
@@ -91,6 +92,7 @@ Namespace Runtime.Serialization
       Catch oCurrentException As Exception
         Dim oException As New BaseException("Une erreur est survenue durant la désérialisation XML d'un objet", oCurrentException)
         oException.Data.Add("GetType(T)", GetType(T).ToString)
+        If oReader IsNot Nothing Then oReader.Dispose()
         oException.Data.Add("inputFile", inputFile)
         oException.ErrorNumber = enuExceptionNumber.Deserialize_Error_1
         Trace.TraceError("Error : " & oException.ToString())
@@ -105,7 +107,7 @@ Namespace Runtime.Serialization
     ''' <returns> Objet deserialisé </returns>
     ''' <remarks></remarks>
     Public Shared Function DeserializeString(Of T)(ByVal xmlString As String) As T
-      Dim oDeserialize As Stream
+      Dim oDeserialize As TextReader
       Dim oDeserializedObject As Object
       Dim oSerializer As XmlSerializer
 
@@ -113,7 +115,7 @@ Namespace Runtime.Serialization
       Trace.Indent()
       Try
         oSerializer = New XmlSerializer(GetType(T))
-        oDeserialize = New MemoryStream(Text.Encoding.Default.GetBytes(xmlString))
+        oDeserialize = New StringReader(xmlString)
         oDeserializedObject = oSerializer.Deserialize(oDeserialize)
         oDeserialize.Close()
         oDeserialize.Dispose()
