@@ -38,6 +38,16 @@ Public Class SecurityTests
     End Sub
 
     <Fact>
+    Public Sub Symmetric_DecryptGivesBackTheBytesAndNoMore()
+        Dim bytes As Byte() = {7, 0, 255, 42}
+        Dim cipher As Data = Nothing
+        Assert.Equal(enuFunctionReturnState._General_Traitement_OK, New Symmetric("first phrase").Encrypt(New Data(bytes), cipher))
+        Dim plain As Data = Nothing
+        Assert.Equal(enuFunctionReturnState._General_Traitement_OK, New Symmetric("first phrase").Decrypt(cipher, plain))
+        Assert.Equal(bytes, plain.Bytes)
+    End Sub
+
+    <Fact>
     Public Sub DataProtectionConfigurationProvider_EncryptsAndDecryptsASection()
         Dim doc As New Xml.XmlDocument()
         doc.LoadXml("<connectionStrings><add name=""Main"" connectionString=""Data Source=srv;Password=secret"" /></connectionStrings>")

@@ -135,8 +135,15 @@ Namespace Security.Encryption
         oMemoryStream = New MemoryStream(oiCipherText.Bytes)
         oCryptoStream = New CryptoStream(oMemoryStream, oDecryptor, CryptoStreamMode.Read)
 
-        ReDim ooPlainText.Bytes(oiCipherText.Bytes.Length)
-        oiCount = oCryptoStream.Read(ooPlainText.Bytes, 0, ooPlainText.Bytes.Length)
+        Dim yaPlainText(oiCipherText.Bytes.Length) As Byte
+        Dim iRead As Integer
+        oiCount = 0
+        Do
+            iRead = oCryptoStream.Read(yaPlainText, oiCount, yaPlainText.Length - oiCount)
+            oiCount += iRead
+        Loop While iRead > 0
+        ReDim Preserve yaPlainText(oiCount - 1)
+        ooPlainText.Bytes = yaPlainText
 
         oMemoryStream.Close()
         oCryptoStream.Close()
