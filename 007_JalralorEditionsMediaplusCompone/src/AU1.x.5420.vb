@@ -371,10 +371,8 @@ Class AU1x5420 : Inherits AssignedUnitModel
             oReport = My.Component.ApplicationManager.Application.Reports(Resources.GetStringValue("Var_Report"))
 
             oSection = oReport.Section(MsAccess.AcSection.acGroupLevel1Header)
-            oSection.InSelection = True
 
             oLabel = oSection.Controls(Resources.GetStringValue("Var_Label1Name"))
-            oLabel.InSelection = True
 
             For j As Integer = 0 To oSection.Controls.Count - 1
                 ' Counts every selected control in the header, whatever its type, so a

@@ -60,6 +60,20 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub ThreeOfTheFourLabelsSelectedAU1x5420()
+        Using run As New AccessRun
+            run.Start("AU1x5420")
+            Dim header As Section = run.Access.Reports("EtatClients").Section(AcSection.acGroupLevel1Header)
+            For Each name As String In {"Etiquette2", "Etiquette3", "Etiquette4"}
+                CType(header.Controls(name), Label).InSelection = True
+            Next
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal("Réponse A : la manipulation demandée n'a pas été réalisée.", Assert.Single(run.Results).Message)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReportPreviewedAU1x5502()
         DoneThenNotDone("AU1x5502",
                         Sub(run) run.Access.DoCmd.OpenReport("EtatClients", AcView.acViewPreview),
