@@ -514,8 +514,11 @@ Friend Class AU1x5105
 			Throw objWindowsApplicationException
 
 		Finally
-			' Only the local references are dropped here; the Finally runs on every early return
-			' as well.
+			' The recordset is closed and the local references are dropped here; the Finally runs
+			' on every early return as well.
+			If Rs IsNot Nothing Then
+				Rs.Close()
+			End If
 			Db = Nothing
 			Tbd = Nothing
 			Rs = Nothing
