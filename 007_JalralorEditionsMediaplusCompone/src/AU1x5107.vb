@@ -340,7 +340,7 @@ Class AU1x5107
 
             '==> Vérifier si l'élève renseigne l'adresse d'accueil
             If IsDBNull(rs.Fields(tInitFieldTable.Item(CInt(Resources.GetStringValue("Var_OrderAdress")))).Value) OrElse
-                rs.Fields(tInitFieldTable.Item(3)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Adress").ToLower Then
+                rs.Fields(tInitFieldTable.Item(CInt(Resources.GetStringValue("Var_OrderAdress")))).Value.ToString.ToLower <> Resources.GetStringValue("Var_Adress").ToLower Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
@@ -375,6 +375,7 @@ Class AU1x5107
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw pobjWindowsException
         Finally
+            If rs IsNot Nothing Then rs.Close()
             db = Nothing
             rs = Nothing
         End Try
