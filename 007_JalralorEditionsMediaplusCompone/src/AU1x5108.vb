@@ -471,6 +471,7 @@ Friend Class AU1x5108
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet")
             Throw woEx
         Finally
+            If oRecordset IsNot Nothing Then oRecordset.Close()
             oRecordset = Nothing
             dCurrentDate = Nothing
         End Try
