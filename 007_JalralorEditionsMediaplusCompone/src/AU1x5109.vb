@@ -186,6 +186,7 @@ Friend Class AU1x5109
 
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If bFindDialog Then My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("ReplaceDialog")
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -430,6 +431,10 @@ Friend Class AU1x5109
                 If sTextEnd.IndexOf((Me.Resources.GetStringValue("Var_TextEnd") & " ").ToLower) <> -1 Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "FindText", "True")
                     Return False
+                End If
+                If bSpaceBefore = False Then
+                    TraceHelp.FinTrace(Me.GetType.ToString, "FindText", "True")
+                    Return True
                 End If
             End If
             TraceHelp.FinTrace(Me.GetType.ToString, "FindText", "False")
