@@ -299,7 +299,7 @@ Class AU1x5110
        Try
          '0) définition des objets
          db = Actions.ApplicationManager.Application.CurrentDb
-         tb = Actions.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("Var_Table"))
+         tb = db.TableDefs(Me.Resources.GetStringValue("Var_Table"))
 
          '1) Vérification du nombre d'enregistement trouvé
          If tb.RecordCount <> CType(Me.Resources.GetStringValue("Var_CountRecord"), Integer) Then
@@ -350,6 +350,7 @@ Class AU1x5110
        'Libérer tous les types objets créés
        db = Nothing
        tb = Nothing
+       If rs IsNot Nothing Then rs.Close()
        rs = Nothing
      End Try
 
