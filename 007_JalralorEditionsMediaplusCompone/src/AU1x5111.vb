@@ -476,6 +476,7 @@ Friend Class AU1x5111
             Throw ex2
 
         Finally
+            If rDatabase IsNot Nothing Then rDatabase.Close()
             rDatabase = Nothing
         End Try
 
