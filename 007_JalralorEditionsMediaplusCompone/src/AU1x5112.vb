@@ -297,7 +297,7 @@ Friend Class AU1x5112
                 Return oReadyState
             End If
 
-            oReadyState = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), AcCurrentView.acCurViewPivotChart, Resources)
+            oReadyState = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), AcCurrentView.acCurViewDatasheet, Resources)
             If Not oReadyState.ReadyState = 1 Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
@@ -522,6 +522,7 @@ Friend Class AU1x5112
             Throw (oWEx)
 
         Finally
+            If oRecordSet IsNot Nothing Then oRecordSet.Close()
             oRecordSet = Nothing
 
         End Try

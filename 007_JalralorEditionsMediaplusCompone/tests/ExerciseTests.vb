@@ -30,6 +30,17 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub ClientsFilteredOnTheCityAU1x5112()
+        DoneThenNotDone("AU1x5112",
+                        Sub(run)
+                            Dim sheet As Form = run.Access.Screen.ActiveDatasheet
+                            sheet.Filter = "([Clients].[Ville]=""Lyon"")"
+                            sheet.FilterOn = True
+                        End Sub,
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
     Public Sub OrdersTableRedesignedAU1x5202()
         DoneThenNotDone("AU1x5202",
                         Sub(run)

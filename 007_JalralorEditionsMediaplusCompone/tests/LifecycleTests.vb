@@ -27,17 +27,11 @@ Public Class LifecycleTests
             Dim clicks As Integer = 0
             Do While run.QuitMode = -1 AndAlso run.Exceptions.Count = 0 AndAlso clicks < 2 * AllUnits.Length
                 clicks += 1
-                Dim shown As Integer = run.Dialogs.Count
                 run.Click("cmdNext")
-                ' AU1x5112 waits until the table is shown in PivotChart view, the exercise itself.
-                If run.Dialogs.Count > shown AndAlso run.Dialogs.Last().StartsWith("La table Clients") Then
-                    run.Access.DoCmd.OpenTable("Clients", Microsoft.Office.Interop.Access.AcView.acViewPivotChart)
-                End If
             Loop
             Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
             ' The print exercise finds no printer here: it says so and the next unit starts.
-            Assert.Equal({"La table Clients n'est pas affichée dans le bon mode. Affichez-la à nouveau avant de valider.",
-                          "Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
+            Assert.Equal({"Aucune imprimante n'est installée : l'exercice est passé."}, run.Dialogs)
             Assert.Equal(AllUnits.Length - 1, run.Asked.Count)
             Assert.Equal(3, run.QuitMode)
             ' Nothing was done: the animated units give no points (their pages have no browser engine here).
