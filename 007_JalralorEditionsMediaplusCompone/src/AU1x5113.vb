@@ -734,7 +734,8 @@ Friend Class AU1x5113
             TraceHelp.FinTrace(Me.GetType().ToString(), "FindTownTitle")
             Throw soEx
         Finally
-            ' Cleared on every exit path, including the early return with ShowDialogAndStartAgain.
+            ' Closed and cleared on every exit path, including the early return with ShowDialogAndStartAgain.
+            If DAO_ IsNot Nothing Then DAO_.Close()
             DAO_ = Nothing
         End Try
     End Function
