@@ -324,7 +324,8 @@ Friend Class AU1x5203
             Dim ObjTable As DAO.TableDef
             ' A table name not found in TableDefs raises an error, which is wrapped as a Test
             ' error rather than returned as a learner message.
-            ObjTable = My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("var_tableCommandes_Name"))
+            CurrentDb = My.Component.ApplicationManager.Application.CurrentDb
+            ObjTable = CurrentDb.TableDefs(Resources.GetStringValue("var_tableCommandes_Name"))
 
             ' A wrong answer is a normal outcome. The method returns an Ok state with a
             ' response message and leaves the score unset; only the success path sets it to
