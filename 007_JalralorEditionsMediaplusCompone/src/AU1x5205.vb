@@ -304,7 +304,8 @@ Class AU1x5205
 		DebutTrace(Me.GetType.ToString, "Test")
 
 		Try
-			oTableDef = ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name"))
+			oMyDB = ApplicationManager.Application.CurrentDb
+			oTableDef = oMyDB.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name"))
 
 			' PreTest has already checked the field against the table. If it is missing
 			' anyway, DAO raises, and the error is reported as AU1x5205_Test_Error.
@@ -359,10 +360,10 @@ Class AU1x5205
 			' mask is therefore rebuilt around the current culture's date separator before it
 			' is compared.
 			sUserInputMask = oField.Properties(iPropInex).Value.ToString.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 2, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
-			sUserInputMask = oField.Properties(iPropInex).Value.ToString.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 5, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
+			sUserInputMask = sUserInputMask.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 5, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
 
 			sRes_InputMask = oField.Properties(iPropInex).Value.ToString.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 4, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
-			sRes_InputMask = oField.Properties(iPropInex).Value.ToString.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 7, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
+			sRes_InputMask = sRes_InputMask.Replace(cCommon.safeSubstring(oField.Properties(iPropInex).Value.ToString, 7, 1), Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DateSeparator)
 
 			' The answer passes if either normalised mask equals the locale mask. There are
 			' two candidates because the separator sits at different positions depending on
