@@ -279,7 +279,8 @@ Friend Class AU1x5206
 
         Try
             'recuperation du field sur la table 
-            TableDefs = My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("var_tableArticles_Name"))
+            CurrentDatabase = My.Component.ApplicationManager.Application.CurrentDb
+            TableDefs = CurrentDatabase.TableDefs(Resources.GetStringValue("var_tableArticles_Name"))
             fldColl = TableDefs.Fields(Resources.GetStringValue("var_FieldCodeCat_Name"))
 
             Dim bNeedRowSourceTypeProperty As Boolean = False
@@ -356,10 +357,9 @@ Friend Class AU1x5206
             Dim ListeValueParam As New List(Of String)
 
             Dim sListSeparator As String
-            ' The character at index 5 of the row source is taken as the list separator. In
-            ' "ABC";"DEF" that character is the semicolon, so this split depends on the first
-            ' entry being three characters inside double quotes.
-            sListSeparator = commonTools.safeSubstring(fldColl.Properties.Item("rowsource").Value.ToString, 5, 1)
+            ' The first semicolon or comma found outside quotes in the row source is taken as
+            ' the list separator, whatever the length or quoting of the entries.
+            sListSeparator = FindListSeparator(fldColl.Properties.Item("rowsource").Value.ToString)
             ListeValueParam.AddRange(fldColl.Properties.Item("rowsource").Value.ToString.Split(CChar(sListSeparator)))
 
             ' The row source must split into exactly as many entries as there are expected
@@ -429,6 +429,20 @@ Friend Class AU1x5206
         Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
 
 
+    End Function
+
+    Private Function FindListSeparator(ByVal rowSource As String) As Char
+        Dim quote As Char = ChrW(0)
+        For Each c As Char In rowSource
+            If quote <> ChrW(0) Then
+                If c = quote Then quote = ChrW(0)
+            ElseIf c = Chr(34) OrElse c = Chr(39) Then
+                quote = c
+            ElseIf c = ";"c OrElse c = ","c Then
+                Return c
+            End If
+        Next
+        Return ";"c
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
