@@ -219,6 +219,7 @@ Friend Class AU1x5210
 
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim ofDB As Microsoft.Office.Interop.Access.Dao.Database = Nothing
+        Dim soRecordset As Microsoft.Office.Interop.Access.Dao.Recordset = Nothing
 
         ' Replaced before the Try, so a score left in the caller's variable from an earlier
         ' call never carries over, even when the test throws.
@@ -226,7 +227,6 @@ Friend Class AU1x5210
 
         DebutTrace(Me.GetType.ToString, "Test")
         Try
-            Dim soRecordset As Microsoft.Office.Interop.Access.Dao.Recordset
 
             ' The check relies on RecordCount giving the full table count. DAO reports that
             ' for a table-type recordset, but a dynaset counts only the records visited so far
@@ -257,6 +257,7 @@ Friend Class AU1x5210
             FinTrace(Me.GetType.ToString, "Test")
             Throw woEx
         Finally
+            If soRecordset IsNot Nothing Then soRecordset.Close()
             ofDB = Nothing
         End Try
         FinTrace(Me.GetType.ToString, "Test", "Ok")
