@@ -223,7 +223,7 @@ Friend Class AU1x5304
 
                 For objControlsIndex = 0 To objForm.Controls.Count() - 1
                     objControl = objForm.Controls(objControlsIndex)
-                    tInitControlForm.Add({objControl.Name, objControl.GetType().Name})
+                    tInitControlForm.Add({objControl.Name, TypeName(objControl)})
                 Next
 
             Catch ex As WindowsApplicationException
@@ -398,7 +398,7 @@ Friend Class AU1x5304
 
                 ' Vérifie qu'aucun contrôle de la form n'est activé
                 For objControlsIndex = 0 To objForm.Controls.Count() - 1
-                    If CType(objForm.Controls(objControlsIndex), Microsoft.Office.Interop.Access.TextBox).Enabled = True Then
+                    If TypeOf objForm.Controls(objControlsIndex) Is Microsoft.Office.Interop.Access.TextBox AndAlso CType(objForm.Controls(objControlsIndex), Microsoft.Office.Interop.Access.TextBox).Enabled = True Then
                         result.Message = Me.Resources.GetStringValue("Html_Response_A")
                         TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_A")
                         Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
