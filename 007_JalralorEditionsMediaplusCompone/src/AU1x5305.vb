@@ -247,7 +247,7 @@ Friend Class AU1x5305
                 tctrl = tfrm.Controls(i)
                 ' Stores the pair in the same name-then-type order that ControlFormOK receives
                 ' in PreTest.
-                Me.tInitControlForm.Add(New String() {tctrl.Name, tctrl.GetType.Name})
+                Me.tInitControlForm.Add(New String() {tctrl.Name, TypeName(tctrl)})
             Next
         Catch ex As BaseException.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
