@@ -415,6 +415,8 @@ Friend Class AU1x5307
             TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
             Throw resultex
         Finally
+            If rs1 IsNot Nothing Then rs1.Close()
+            If rs2 IsNot Nothing Then rs2.Close()
             rs1 = Nothing
             rs2 = Nothing
         End Try
