@@ -462,11 +462,10 @@ Friend Class AU1x5413
             Next
 
         Catch generatedExceptionName As Exception
-            ' Any error while walking the controls returns 0, so Test shows response A instead of
-            ' raising AU1x5413_Test_Error. oLine may already be set by then, but the zero branch
-            ' never reads it.
-            Call TraceHelp.FinTrace(Me.GetType.ToString, "countLine", "0")
-            Return 0
+            ' Any error while walking the controls is passed on to Test, which raises
+            ' AU1x5413_Test_Error. oLine may already be set by then, but Test does not grade it.
+            Call TraceHelp.FinTrace(Me.GetType.ToString, "countLine")
+            Throw
         Finally
             oCommon = Nothing
         End Try
