@@ -250,7 +250,7 @@ Friend Class AU1x5507
 
              If pioUserParameters.regCustomRightMargin_Value = 360045 Then
 
-                 setCustomMarginValue("CustomLeftMargin", 720090, Resources)
+                 setCustomMarginValue("CustomRightMargin", 720090, Resources)
              End If
          End If
 
@@ -701,6 +701,7 @@ Friend Class AU1x5507
 
      ' ouvrir la registry 
      keyAccessSettings = Registry.CurrentUser.OpenSubKey(resources.GetStringValue("var_registryPath_AccessSettings"), False)
+     Try
      ' A missing key or a missing value both give -1. -1 is therefore the "absent" marker used
      ' by PreInit, InitComplete and TestComplete, and a stored value of -1 cannot be told apart
      ' from absence.
@@ -726,6 +727,11 @@ Friend Class AU1x5507
          TraceHelp.FinTrace(Me.GetType().ToString(), "getCustomMarginValue")
          Return -1
      End If
+     Finally
+         If Not (keyAccessSettings Is Nothing) Then
+             keyAccessSettings.Close()
+         End If
+     End Try
 
  End Function
  ''' <summary>
