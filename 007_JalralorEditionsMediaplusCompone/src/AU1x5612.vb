@@ -410,12 +410,10 @@ Friend Class AU1x5612
                    End If
 
                    If myForm.Controls.Count = 1 Then
-                       If Not TypeOf (myForm.Controls.Item(0)) Is Microsoft.Office.Interop.Access.TextBox Then
-                           If CType(myForm.Controls.Item(0), Microsoft.Office.Interop.Access.TextBox).Name.ToLower <> Resources.GetStringValue("var_fieldCount_Name").ToLower Then
-                               result.Message = Resources.GetStringValue("Html_Response_C")
-                               Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                               Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
-                           End If
+                       If Not TypeOf (myForm.Controls.Item(0)) Is Microsoft.Office.Interop.Access.TextBox OrElse CType(myForm.Controls.Item(0), Microsoft.Office.Interop.Access.TextBox).Name.ToLower <> Resources.GetStringValue("var_fieldCount_Name").ToLower Then
+                           result.Message = Resources.GetStringValue("Html_Response_C")
+                           Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
+                           Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                        End If
                        ' The shown value is compared case-insensitively with var_countDept. A
                        ' Nothing value throws here, and that is wrapped as AU1x5612_Test_Error
@@ -488,6 +486,7 @@ Friend Class AU1x5612
                                Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
                                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                            End If
+                           c = CType(myForm.Controls.Item(0), Microsoft.Office.Interop.Access.TextBox).Value.ToString.ToLower
                            If c <> Resources.GetStringValue("var_countDept").ToLower Then
                                result.Message = Resources.GetStringValue("Html_Response_C")
                                Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
@@ -501,6 +500,7 @@ Friend Class AU1x5612
                                Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
                                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                            End If
+                           dept = CType(myForm.Controls.Item(1), Microsoft.Office.Interop.Access.TextBox).Value.ToString.ToLower
                            If dept <> Resources.GetStringValue("var_countDept").ToLower Then
                                result.Message = Resources.GetStringValue("Html_Response_C")
                                Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
