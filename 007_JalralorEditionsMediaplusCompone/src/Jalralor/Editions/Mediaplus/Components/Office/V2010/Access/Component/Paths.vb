@@ -54,12 +54,17 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Access.Comp
             Dim sProgApp As String = ""
             TraceHelp.DebutTrace("Paths", "ReturnTemplatePath")
             _CU = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(oresource.GetStringValue("var_registryPath_CommonGeneral"), False)
+            If _CU Is Nothing Then
+                TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
+                Return
+            End If
             If _CU.GetValue("UserTemplates") Is Nothing Then
                 sDossierModele = _CU.GetValue("Templates", 0).ToString
                 pisModeles = Path.GetFullPath(Path.Combine(Path.GetFullPath(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft")).ToString, sDossierModele)).ToString
             Else
                 pisModeles = _CU.GetValue("UserTemplates").ToString()
             End If
+            _CU.Close()
             TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
         End Sub
 
