@@ -157,6 +157,7 @@ Namespace My.Component
                     ' Waits for the lock file to disappear: up to 201 checks with a 10 ms sleep
                     ' each, about two seconds plus the time spent collecting. The lock path comes
                     ' from replacing ".accdb", for example C:\x\Ex.accdb gives C:\x\Ex.laccdb.
+                    If sPathWorkingFile <> "" Then
                     For i As Integer = 0 To 200
                         Dim oFIleLaccdb As New IO.FileInfo(sPathWorkingFile.Replace(".accdb", ".laccdb"))
                         If Not oFIleLaccdb.Exists Then
@@ -172,8 +173,9 @@ Namespace My.Component
                             System.Threading.Thread.Sleep(10)
                         End If
                     Next
-                    ' If the lock file is still there after every check, the whole application is
-                    ' disposed instead.
+                    End If
+                    ' If the lock file is still there after every check, or no path was given, the
+                    ' whole application is disposed instead.
                     If Not Existe AndAlso Not ApplicationManager.Application Is Nothing Then
                         ApplicationManager.Dispose()
                     End If
