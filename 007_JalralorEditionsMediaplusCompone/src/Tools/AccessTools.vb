@@ -67,7 +67,7 @@ Namespace Tools
                     If sfield.ToLower.Contains(" as ") Then
                         tListFields.Add(sfield.Substring(sfield.IndexOf(" as ") + 4))
                     Else
-                        tListFields.Add(sfield)
+                        tListFields.Add(sfield.Trim)
                     End If
                 Next
 
@@ -382,6 +382,8 @@ Namespace Tools
             ' it, and the connector without its "e_" prefix.
             For Each sCriteriaOperator As String In [Enum].GetNames(GetType(MyQuery.eSQLCriteria))
 
+                sCriteria = sSQLCriteriaString
+                iIndexPrevious = 0
                 While sCriteria.ToLower.IndexOf(" " & sCriteriaOperator.ToLower.Replace("e_", "") & " ") <> -1
                     sCriteria = sCriteria.Substring(sCriteria.ToLower.IndexOf(" " & sCriteriaOperator.ToLower.Replace("e_", "") & " "))
                     iIndex = sSQLCriteriaString.ToLower.IndexOf(sCriteria.ToLower) - 1
@@ -400,6 +402,14 @@ Namespace Tools
             End If
 
             tListOpeCriteria.Sort(New sortByIndex)
+
+            ' Each text runs from the end of the previous connector up to the position of its entry.
+            iIndexPrevious = 0
+            For Each oOpeCriteria As Object() In tListOpeCriteria
+                iIndex = Math.Min(CInt(oOpeCriteria(0)), sSQLCriteriaString.Length - 1)
+                oOpeCriteria(1) = sSQLCriteriaString.Substring(iIndexPrevious, iIndex - iIndexPrevious + 1)
+                iIndexPrevious = iIndex + oOpeCriteria(2).ToString.Length + 3
+            Next
 
             tListOfCriteria = New List(Of String())
 
