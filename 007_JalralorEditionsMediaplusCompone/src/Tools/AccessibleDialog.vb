@@ -147,12 +147,12 @@ Public Class AccessibleDialog
 
     <System.Runtime.InteropServices.DllImport("oleacc.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetStateText(ByVal lStateBit As UInt32, <System.Runtime.InteropServices.Out()> _
-                ByVal lpszState As System.Text.StringBuilder, ByVal cchState As Long) As Long
+                ByVal lpszState As System.Text.StringBuilder, ByVal cchState As Integer) As Long
     End Function
 
     <System.Runtime.InteropServices.DllImport("oleacc.dll", CharSet:=CharSet.Auto, SetLastError:=True)> _
     Private Shared Function GetRoleText(ByVal lRole As UInt32, <System.Runtime.InteropServices.Out()> _
-                ByVal lpszRole As System.Text.StringBuilder, ByVal cchRoleMax As Long) As Long
+                ByVal lpszRole As System.Text.StringBuilder, ByVal cchRoleMax As Integer) As Long
     End Function
 
     ''' <summary>
@@ -602,9 +602,9 @@ Public Class AccessibleDialog
                         End If
                     End If
                 Else
-                    ' For a simple element, the name is read with the loop index as child ID. On a
+                    ' For a simple element, the entry is the child ID and the name is read with it. On a
                     ' match the container itself is returned, so the caller acts on the container.
-                    If parent.accName(i) = sName Then
+                    If parent.accName(accChildArray(i)) = sName Then
                         TraceHelp.FinTrace("AccessibleDialog", "FindAccessibleItem")
                         Return parent
                     End If
