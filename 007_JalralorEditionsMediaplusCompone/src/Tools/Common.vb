@@ -221,6 +221,7 @@ Namespace Tools
             ' in oList1.
             If oList1.Count <> oList2.Count Then Return False
             For i As Integer = 0 To oList1.Count - 1
+                If oList1(i).Length <> oList2(i).Length Then Return False
                 For y As Integer = 0 To oList1(i).Length - 1
                     If oList1(i)(y).ToString <> oList2(i)(y).ToString Then Return False
                 Next
