@@ -27,7 +27,7 @@ Namespace Tools
 				oControlAcces = My.Component.ApplicationManager.Application.Forms.Item(sNameForm).Controls.Item(i)
 				' The second entry is the type name of the runtime object, not the Access
 				' ControlType number that getControlType returns.
-				oListForm.Add(New String() {oControlAcces.Name, oControlAcces.GetType.Name})
+				oListForm.Add(New String() {oControlAcces.Name, TypeName(oControlAcces)})
 			Next
 			TraceHelp.FinTrace("MyForm", "GetControlNameType")
 			Return oListForm
@@ -60,7 +60,7 @@ Namespace Tools
 					bForm = True
 					For j As Integer = 0 To My.Component.ApplicationManager.Application.Forms.Item(i).Controls.Count - 1
 						oControlAcces = My.Component.ApplicationManager.Application.Forms.Item(i).Controls.Item(j)
-						oListControl.Add(New String() {oControlAcces.Name, oControlAcces.GetType.Name})
+						oListControl.Add(New String() {oControlAcces.Name, TypeName(oControlAcces)})
 					Next
 				End If
 			Next
@@ -76,7 +76,7 @@ Namespace Tools
 							                        Item(i), MFControl.SubForm).Form
 							For j As Integer = 0 To oFormAcces.Controls.Count - 1
 								oControlAcces = oFormAcces.Controls.Item(j)
-								oListControl.Add(New String() {oControlAcces.Name, oControlAcces.GetType.Name})
+								oListControl.Add(New String() {oControlAcces.Name, TypeName(oControlAcces)})
 							Next
 						End If
 					End If
@@ -250,6 +250,7 @@ Namespace Tools
 			Catch ex As System.Exception
 				TraceHelp.FinTrace("MyForm", "getControlType")
 				iType = 0
+				Return iType
 			End Try
 			TraceHelp.FinTrace("MyForm", "getControlType")
 			Return iType
