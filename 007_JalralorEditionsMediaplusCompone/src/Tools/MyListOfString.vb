@@ -61,12 +61,14 @@ Namespace Tools
 				TraceHelp.FinTrace(Me.GetType.ToString(), "Equals")
 				Return Equals(obj)
 			End If
-			' Each item here counts at most once, at its first match anywhere in the target.
+			' Each item here counts at most once, at its first match among target items not yet used.
 			' iCount therefore ranges from 0 to Count. Example: {"a","b"} against {"b","a"} counts
 			' 2 and gives True.
+			Dim bUtilise(oListeCible.Count - 1) As Boolean
 			For i As Integer = 0 To Count - 1
 				For j As Integer = 0 To oListeCible.Count - 1
-					If Item(i) = oListeCible.Item(j) Then
+					If Not bUtilise(j) AndAlso Item(i) = oListeCible.Item(j) Then
+						bUtilise(j) = True
 						iCount = iCount + 1
 						Exit For
 					End If
