@@ -133,10 +133,9 @@ Namespace Tools
             TraceHelp.DebutTrace(Me.GetType.ToString, "getPivotData")
             Try
                 TraceHelp.FinTrace(Me.GetType.ToString, "getPivotData")
-                ' This ignores oPivotTable and reads the active datasheet again on every call, so
-                ' each result reflects whatever datasheet is active at that moment, not the one
-                ' captured in the constructor.
-                Return CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access._Application).Screen.ActiveDatasheet.PivotTable.GetType().InvokeMember("activedata", System.Reflection.BindingFlags.GetProperty, Nothing, CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access._Application).Screen.ActiveDatasheet.PivotTable, New Object() {})
+                ' This reads oPivotTable, the pivot table captured in the constructor, so each
+                ' result reflects that table whatever datasheet is active at that moment.
+                Return oPivotTable.GetType().InvokeMember("activedata", System.Reflection.BindingFlags.GetProperty, Nothing, oPivotTable, New Object() {})
             Catch ex As Exception
                 TraceHelp.FinTrace(Me.GetType.ToString, "getPivotData")
                 Return Nothing
