@@ -115,6 +115,9 @@ Public Class Outlook2013Context
         Threading.Thread.Sleep(500)
         oProcessLogs = System.Diagnostics.Process.GetProcessesByName("OUTLOOK", ".")
         lProcess = CountProcess(oProcessLogs)
+        For Each p As Process In oProcessLogs
+          p.Dispose()
+        Next p
       Loop While lProcess <= 0
 
       ' Attente de la fin d'Outlook
@@ -123,6 +126,8 @@ Public Class Outlook2013Context
     Catch ex As Exception
       ' Errors are only traced, so InitializeContext returns normally even when setup fails.
       Trace.TraceError("An error has occured : " & ex.ToString)
+    Finally
+      oProcess.Dispose()
     End Try
   End Sub
 
@@ -174,9 +179,12 @@ Public Class Outlook2013Context
 
         If Not app.Session Is Nothing Then
           If Not app.Session.CurrentUser Is Nothing Then
-            ' The loop also ends once the current user resolves. On that path Quit is never
-            ' called, so Outlook is left running.
-            bInteropExit = app.Session.CurrentUser.Resolved
+            ' The loop also ends once the current user resolves. On that path Outlook is
+            ' closed here.
+            If app.Session.CurrentUser.Resolved AndAlso Not bInteropExit Then
+              DirectCast(app, Microsoft.Office.Interop.Outlook._Application).Quit()
+              bInteropExit = True
+            End If
           End If
         End If
       Loop Until Me.bInteropExit = True
