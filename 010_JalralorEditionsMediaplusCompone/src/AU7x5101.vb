@@ -112,6 +112,7 @@ Class AU7x5101
         Catch ex As Exception
             Dim oMyNewEx As Common.Exceptions.WindowsApplicationException _
               = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString(), ex)
+            oMyNewEx.ErrorNumber = enuExceptionNumber.AU7x5101_PreInit_Error
             Trace.TraceError("Error : " & oMyNewEx.ToString)
             AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
             Throw oMyNewEx
