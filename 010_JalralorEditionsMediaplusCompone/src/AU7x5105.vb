@@ -379,9 +379,9 @@ Friend Class AU7x5105
             ' with score 0 and its message. A means a country paragraph was left as it was. B
             ' means the signature is unchanged. C means the text of body 1 or 2 was altered. D
             ' means the formatting matches neither expected body. Countries are compared
-            ' case-sensitively. A key missing from both the baseline and the edit gives "" on
+            ' ignoring case. A key missing from both the baseline and the edit gives "" on
             ' both sides and counts as unchanged.
-            If sInitCountry1 = sCountry1 Or sInitCountry2 = sCountry2 Or sInitCountry3 = sCountry3 Then
+            If sInitCountry1.ToLower = sCountry1.ToLower Or sInitCountry2.ToLower = sCountry2.ToLower Or sInitCountry3.ToLower = sCountry3.ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
