@@ -453,22 +453,22 @@ Friend Class AU7x5109
             Next
 
         Catch ex As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
+            TraceHelp.FinTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
             Throw
         Catch ex As Exception
             Dim ioEx As New WindowsApplicationException("Une erreur est survenue durant la phase du getResponseMailFromInspector de la " & _
                                                         "classe : " & Me.GetType().ToString(), ex)
             ioEx.ErrorNumber = CType(enuExceptionNumber.AU7x5109_getResponseMailFromInspector_Error, System.Int32)
             Trace.TraceError("Error : " & ioEx.ToString())
-            TraceHelp.DebutTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
+            TraceHelp.FinTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
             Throw ioEx
         Finally
             'Lib de la mémoire
             io_MAPIFolder = Nothing
             m_Inspector = Nothing
         End Try
-        'declenchement du trace
-        TraceHelp.DebutTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
+        'arret du trace
+        TraceHelp.FinTrace(Me.GetType().ToString(), "getResponseMailFromInspector")
 
         Return ioList
 
