@@ -409,7 +409,9 @@ Friend Class AU7x5110
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "closeAllForwardWindow")
         Try
-            For Each pioCurrentInspector In My.Component.ApplicationManager.Application.Inspectors
+            Dim pioInspectors As Inspectors = My.Component.ApplicationManager.Application.Inspectors
+            For iIndex As Integer = pioInspectors.Count To 1 Step -1
+                pioCurrentInspector = pioInspectors.Item(iIndex)
                 ' Matches the subject from the resources rather than mailSubject, so only
                 ' forwards of the sample message are closed. olDiscard closes them without
                 ' saving, so any unsent draft is lost.
