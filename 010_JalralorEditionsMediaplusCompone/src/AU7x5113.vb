@@ -299,11 +299,12 @@ Friend Class AU7x5113
 
             ' The folder  : calendar
             Dossier = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderCalendar)
-            ' The folder paths are compared without case and by Contains. A subfolder of the
+            ' The folder paths are compared without case, as the same path or a path below it. A subfolder of the
             ' default calendar also passes, for example "\\Mailbox\Calendar\Team" contains
             ' "\\Mailbox\Calendar".
             If (My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder Is Nothing) OrElse _
-                (Not My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath.ToLower.Contains(Dossier.FolderPath.ToLower)) Then
+                (Not (My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath.ToLower = Dossier.FolderPath.ToLower OrElse _
+                      My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath.ToLower.StartsWith(Dossier.FolderPath.ToLower & "\"))) Then
                 Return False
             End If
 
@@ -417,14 +418,14 @@ Friend Class AU7x5113
             End If
 
         Catch jalralorException As WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType.ToString, "isCorrectDate")
+            TraceHelp.FinTrace(Me.GetType.ToString, "isCorrectDate")
             Throw
         Catch ex As Exception
             Dim jalralorException As WindowsApplicationException = New WindowsApplicationException("Une erreur est survenue durant la phase du isCorrectDate de la classe : " & _
                                                                        Me.GetType.ToString, ex)
             jalralorException.ErrorNumber = enuExceptionNumber.AU7x5113_isCorrectDate_Error
             Trace.TraceError("Error : " & jalralorException.ToString())
-            TraceHelp.DebutTrace(Me.GetType.ToString, "isCorrectDate")
+            TraceHelp.FinTrace(Me.GetType.ToString, "isCorrectDate")
             Throw jalralorException
         End Try
     End Function
