@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports Microsoft.Win32
 Imports OutlookInterop = Microsoft.Office.Interop.Outlook
 ''' <summary>
@@ -403,7 +404,7 @@ Friend Class AU7x5115
             ' Rebuilt at teardown, so contacts created after Test ran are also removed.
             oListContact = getListOfNewContact()
 
-            For Each myItem In myMAPIFolder.Items
+            For Each myItem In myMAPIFolder.Items.Cast(Of Object)().ToList()
                 If TypeOf myItem Is OutlookInterop.ContactItem Then
                     oCurrentContact = DirectCast(myItem, OutlookInterop.ContactItem)
                     ' Identity is by CreationTime only. Any folder contact created at the same
@@ -421,7 +422,8 @@ Friend Class AU7x5115
 
             ' A second pass closes windows still showing a new contact. This catches contacts
             ' that were never in the folder, which the loop above cannot reach.
-            For Each objInspectors In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                objInspectors = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf objInspectors.CurrentItem Is OutlookInterop.ContactItem Then
                     oCurrentContact = DirectCast(objInspectors.CurrentItem, OutlookInterop.ContactItem)
                     If oListContact.Exists(AddressOf equalItem) Then
@@ -621,8 +623,8 @@ Friend Class AU7x5115
             If rc.GetValue("ConfirmAddress") IsNot Nothing Then
                 ' Read as an integer, because it is written back as a DWord.
                 pioUserParameters.confirmAddress = CInt(rc.GetValue("ConfirmAddress"))
-                rc.Close()
             End If
+            rc.Close()
         End If
 
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "saveRegistryKey")
@@ -643,7 +645,7 @@ Friend Class AU7x5115
             If rc Is Nothing Then
                 ' The key may have been removed while the exercise ran. It is recreated and
                 ' then reopened, because it must be writable to set the value.
-                Registry.CurrentUser.CreateSubKey(sReg)
+                Registry.CurrentUser.CreateSubKey(sReg).Close()
                 rc = Registry.CurrentUser.OpenSubKey(sReg, True)
             End If
             rc.SetValue("ConfirmAddress", pioUserParameters.confirmAddress, RegistryValueKind.DWord)
@@ -655,8 +657,8 @@ Friend Class AU7x5115
             If rc IsNot Nothing Then
                 If rc.GetValue("ConfirmAddress") IsNot Nothing Then
                     rc.DeleteValue("ConfirmAddress")
-                    rc.Close()
                 End If
+                rc.Close()
             End If
         End If
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "restoreRegistryKey")
