@@ -407,7 +407,8 @@ Friend Class AU7x5116
 
             ' For each new task in the folder: the marker is removed, any open editor is
             ' closed without saving, then the task is deleted.
-            For Each oTask In oFolder.Items
+            For i As Integer = oFolder.Items.Count To 1 Step -1
+                oTask = oFolder.Items(i)
                 oCurrentTask = oTask
                 If oListTask.Exists(AddressOf equalItem) Then
                     If oCurrentTask.UserProperties("JALRALOR") IsNot Nothing Then
@@ -425,7 +426,8 @@ Friend Class AU7x5116
 
             ' A second pass closes, without saving, editors of new tasks that were not in the
             ' folder, such as tasks that were never saved.
-            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf oInspector.CurrentItem Is TaskItem Then
                     oCurrentTask = oInspector.CurrentItem
                     If oListTask.Exists(AddressOf equalItem) Then
