@@ -223,7 +223,8 @@ Friend Class AU7x5117
             ' Removes notes in the Notes folder that carry the JALRALOR property. Any open
             ' inspector on such a note is closed with olDiscard first, so no window stays open
             ' on a deleted item.
-            For Each oNoteOL In oNotesOL.Items
+            For iNote As Integer = oNotesOL.Items.Count To 1 Step -1
+                oNoteOL = CType(oNotesOL.Items.Item(iNote), Microsoft.Office.Interop.Outlook.NoteItem)
                 If oNoteOL.ItemProperties("JALRALOR") IsNot Nothing Then
                     If pioCommon.isInspectorOpened(oNoteOL.GetInspector) Then CType(oNoteOL.GetInspector, Microsoft.Office.Interop.Outlook.Inspector).Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
                     oNoteOL.Delete()
@@ -372,7 +373,8 @@ Friend Class AU7x5117
 
             ' oCurrentNote must hold the stored note before equalItem is called through
             ' Exists. Inspectors on matching notes are closed with olDiscard before Delete.
-            For Each oNoteOL In oNotesOL.Items
+            For i = oNotesOL.Items.Count To 1 Step -1
+                oNoteOL = CType(oNotesOL.Items.Item(i), Microsoft.Office.Interop.Outlook.NoteItem)
                 oCurrentNote = oNoteOL
                 If oListNote.Exists(AddressOf equalItem) Then
                     If pioCommon.isInspectorOpened(oCurrentNote.GetInspector) Then CType(oCurrentNote.GetInspector, Microsoft.Office.Interop.Outlook.Inspector).Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
@@ -384,7 +386,8 @@ Friend Class AU7x5117
             ' A note open in an inspector that was never saved is not in the Notes folder, so
             ' the loop above cannot reach it. Closing it with olDiscard removes it without
             ' saving.
-            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf oInspector.CurrentItem Is Microsoft.Office.Interop.Outlook.NoteItem Then
                     oCurrentNote = CType(oInspector.CurrentItem, Microsoft.Office.Interop.Outlook.NoteItem)
                     If oListNote.Exists(AddressOf equalItem) Then oInspector.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
