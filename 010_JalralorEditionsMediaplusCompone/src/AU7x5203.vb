@@ -341,7 +341,7 @@ Friend Class AU7x5203
 
             ' Every inbox subfolder whose EntryID appears in the new list is deleted, so any
             ' extra folders the learner made are removed along with the expected one.
-            For Each oCurrentFolder In oInboxFolder.Folders
+            For Each oCurrentFolder In oListFinalFolder.ToArray()
                 Me.oCurrentFolder = oCurrentFolder
                 If oListFinalFolder.Exists(AddressOf equalItem) Then
                     pioJalralorManager.deleteJalralorItem(oCurrentFolder, Me.Resources)
