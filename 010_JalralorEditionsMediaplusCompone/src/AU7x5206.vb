@@ -428,7 +428,12 @@ Friend Class AU7x5206
 
             ' The folder is found by the EntryID saved in Init, so it is still found after a
             ' rename.
-            myFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetFolderFromID(pisFolderId)
+            myFolder = Nothing
+            Try
+                myFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetFolderFromID(pisFolderId)
+            Catch exFolder As System.Runtime.InteropServices.COMException
+                myFolder = Nothing
+            End Try
 
             If Not myFolder Is Nothing Then
 
