@@ -541,8 +541,8 @@ Friend Class AU7x5211
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".deleteJalralorSignature")
         Trace.Indent()
 
-        ' Every exception is caught here and only traced, so a failed deletion never stops
-        ' InitComplete or TestComplete. However, the first failure skips all of the remaining
+        ' Every exception is traced here and raised again, so a failed deletion stops
+        ' InitComplete or TestComplete. The first failure skips all of the remaining
         ' deletion steps.
         Try
             strSignFolder = getFolderSignature()
@@ -556,9 +556,8 @@ Friend Class AU7x5211
             'Suppression du répertoire JALRALOR_Files dans le dossier Signature (ex : Signatures\JALRALOR_Files)
             If IO.Directory.Exists(strJalralorPath) Then
 
-                ' Directory.Delete without the recursive flag throws on a non-empty folder, so the
-                ' files are removed first. A subfolder inside would still make the Delete throw,
-                ' which ends up in the catch below.
+                ' The files are removed first, then the folder is deleted with the recursive flag
+                ' so that any subfolder inside is removed as well.
                 For Each FicJalralorSupp As String In IO.Directory.GetFiles(strJalralorPath)
 
                     IO.File.Delete(FicJalralorSupp)
@@ -566,7 +565,7 @@ Friend Class AU7x5211
                 Next
 
                 'On supprime ensuite le répertoire
-                IO.Directory.Delete(strJalralorPath)
+                IO.Directory.Delete(strJalralorPath, True)
 
             End If
 
@@ -581,7 +580,7 @@ Friend Class AU7x5211
                 Next
 
                 'On supprime ensuite le répertoire
-                IO.Directory.Delete(PathJalralorSignDir)
+                IO.Directory.Delete(PathJalralorSignDir, True)
 
             End If
 
@@ -610,6 +609,7 @@ Friend Class AU7x5211
             Dim oEx As New WindowsApplicationException("Une erreur est survenue durant la phase du deleteJalralorSignature de la classe : " & Me.GetType.ToString, ex)
 
             Trace.TraceError("Error : " & oEx.ToString)
+            Throw oEx
         Finally
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".deleteJalralorSignature")
@@ -631,6 +631,7 @@ Friend Class AU7x5211
         appRegKey = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "getFolderSignature")
         appRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(strGeneralKey, False)
+        Try
 
         ' It falls back to "Signatures" when either the key or the value is absent. The same
         ' string is used both as the registry value name and as the default folder name.
@@ -653,6 +654,11 @@ Friend Class AU7x5211
             Return "Signatures"
         End If
 
+        Finally
+            If appRegKey IsNot Nothing Then
+                appRegKey.Close()
+            End If
+        End Try
 
     End Function
 #End Region
