@@ -620,7 +620,7 @@ Partial Friend Class AU7x5212
             Next
 
         Catch eWex As Common.Exceptions.WindowsApplicationException
-            TraceHelp.DebutTrace(Me.GetType().ToString, "getMailsOpened")
+            TraceHelp.FinTrace(Me.GetType().ToString, "getMailsOpened")
             Throw
 
         Catch ex As Exception
@@ -629,14 +629,14 @@ Partial Friend Class AU7x5212
             eWex.ErrorNumber = CType(enuExceptionNumber.AU7x5212_getMailsOpened_Error, Integer)
             Trace.TraceError("Error : " & eWex.ToString)
 
-            TraceHelp.DebutTrace(Me.GetType().ToString, "getMailsOpened")
+            TraceHelp.FinTrace(Me.GetType().ToString, "getMailsOpened")
             Throw eWex
         Finally
             oInspector = Nothing
             omail = Nothing
         End Try
 
-        TraceHelp.DebutTrace(Me.GetType().ToString, "getMailsOpened")
+        TraceHelp.FinTrace(Me.GetType().ToString, "getMailsOpened")
         Return olstMailUser
 
     End Function
@@ -762,7 +762,10 @@ Partial Friend Class AU7x5212
                 ' Without a Namespaces value, the move-folder MRU list is cleared instead, and
                 ' pioUserParameters.namespaces is left unset, so there is nothing to restore
                 ' later.
-                pioCommon.deleteMruValues(pioCommon.getMruRegKey(), Tools.Common.eMruType.moveFolderMRU)
+                Using oMruKey As Microsoft.Win32.RegistryKey = pioCommon.getMruRegKey()
+                    pioCommon.deleteMruValues(oMruKey, Tools.Common.eMruType.moveFolderMRU)
+                End Using
+                regKeyError.Close()
             End If
         End If
 
@@ -784,7 +787,7 @@ Partial Friend Class AU7x5212
             ' missing in the meantime is created first, so the value can still be restored.
             regKeyError = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(OutlookPath, True)
             If (regKeyError Is Nothing) Then
-                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(OutlookPath)
+                Microsoft.Win32.Registry.CurrentUser.CreateSubKey(OutlookPath).Close()
                 regKeyError = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(OutlookPath, True)
             End If
             ' The value is written as Binary regardless of the kind it had when it was read.
