@@ -318,7 +318,11 @@ Friend Class AU7x5215
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
 
             ' Looks up the folder created in Init by its EntryID, not by the name it has now.
-            oJalralorFolder = ApplicationManager.Application.GetNamespace("MAPI").GetFolderFromID(pisFolderId)
+            Try
+                oJalralorFolder = ApplicationManager.Application.GetNamespace("MAPI").GetFolderFromID(pisFolderId)
+            Catch exFolder As System.Runtime.InteropServices.COMException
+                oJalralorFolder = Nothing
+            End Try
 
             If oJalralorFolder IsNot Nothing Then
                 oJalralorFolder.Name = "JALRALOR"

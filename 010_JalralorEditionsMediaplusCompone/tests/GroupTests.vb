@@ -44,6 +44,25 @@ Public Class GroupTests
     End Sub
 
     <Fact>
+    Public Sub InboxFolderDeletedForGoodStillEndsTheUnit()
+        ' The folder the unit made is deleted for good: TestComplete finds it no more and still ends the unit.
+        Using run As New OutlookRun
+            run.Start("AU7x5215")
+            Dim inbox As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox)
+            Dim deleted As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems)
+            For Each folder As MAPIFolder In inbox.Folders
+                If folder.Name <> ExerciseFolder Then
+                    folder.Delete()
+                    deleted.Folders(folder.Name).Delete()
+                End If
+            Next
+            run.Click("cmdNext")
+            Assert.Empty(run.Errors)
+            Assert.Equal(1, run.Asked.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CalendarGroupOfTwoContactsCalendars()
         Using run As New OutlookRun
             run.Start("AU7x5407")
