@@ -266,7 +266,9 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
 
             ' Matching is by creation time only, through equalItem, so a calendar item created
             ' at exactly the same moment as a listed one is treated as listed.
-            For Each oAppointment In oCalendarFolder.Items
+            Dim oItems As Microsoft.Office.Interop.Outlook.Items = oCalendarFolder.Items
+            For iIndex As Integer = oItems.Count To 1 Step -1
+                oAppointment = CType(oItems.Item(iIndex), AppointmentItem)
                 oCurrentAppointment = oAppointment
 
                 If oListAppointment.Exists(AddressOf equalItem) Then
@@ -284,7 +286,8 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
 
             ' Closes the remaining windows of listed appointments, such as new ones that were
             ' never saved to the calendar folder.
-            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf (oInspector.CurrentItem) Is AppointmentItem Then
                     oCurrentAppointment = CType(oInspector.CurrentItem, AppointmentItem)
                     If oListAppointment.Exists(AddressOf equalItem) Then
