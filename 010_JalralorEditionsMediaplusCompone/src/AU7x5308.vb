@@ -373,7 +373,8 @@ Friend Class AU7x5308
             ' Open inspectors of new lists are closed first, with their unsaved changes
             ' discarded. Then the matching items are deleted from the default Contacts folder
             ' and from the training folder.
-            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
 
                 If TypeOf oInspector.CurrentItem Is DistListItem AndAlso pioCommon.isInspectorOpened(oInspector) Then
 
@@ -393,7 +394,8 @@ Friend Class AU7x5308
 
             oJalralorFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderContacts)
 
-            For Each oItem As Object In oJalralorFolder.Items
+            For i As Integer = oJalralorFolder.Items.Count To 1 Step -1
+                Dim oItem As Object = oJalralorFolder.Items(i)
 
 
                 If TypeOf oItem Is DistListItem Then
@@ -413,7 +415,8 @@ Friend Class AU7x5308
 
             oJalralorFolder = pioJalralorManager.getJalralorFolder(OlDefaultFolders.olFolderContacts, Resources)
 
-            For Each oItem As Object In oJalralorFolder.Items
+            For i As Integer = oJalralorFolder.Items.Count To 1 Step -1
+                Dim oItem As Object = oJalralorFolder.Items(i)
 
                 If TypeOf oItem Is DistListItem Then
 
