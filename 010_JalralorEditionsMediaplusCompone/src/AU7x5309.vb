@@ -420,7 +420,7 @@ Class AU7x5309
                         Return False
                     Else
                         If poGroupByNode.ChildNodes.Item(0).ChildNodes.Count > 0 Then
-                            If poGroupByNode.ChildNodes.Item(0).ChildNodes.Item(0).Name.ToLower = Me.Resources.GetStringValue("var_CategoryField_Name").ToLower Then
+                            If poGroupByNode.ChildNodes.Item(0).ChildNodes.Item(0).Name.ToLower <> Me.Resources.GetStringValue("var_CategoryField_Name").ToLower Then
                                 TraceHelp.FinTrace(Me.GetType.ToString(), "isGroupByCategory")
                                 Return False
                             End If
