@@ -126,7 +126,8 @@ Friend Class AU7x5401
             Dim fsOutlook = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderDeletedItems)
             Dim listMail = fsOutlook.Items.Restrict(strFilter)
 
-            For Each pioItem In listMail
+            For pioIdx As Integer = listMail.Count To 1 Step -1
+                Dim pioItem As Object = listMail.Item(pioIdx)
                 Try
                     ' Delete is called late-bound because Restrict can return items of any type. A
                     ' failed delete is ignored so that one item does not stop the setup.
@@ -154,7 +155,9 @@ Friend Class AU7x5401
 
             ' The move-folder list is cleared for the exercise, and TestComplete writes the saved
             ' values back.
-            pioCommon.deleteMruValues(pioCommon.getMruRegKey(), Tools.Common.eMruType.moveFolderMRU)
+            Using pioMruKey As Microsoft.Win32.RegistryKey = pioCommon.getMruRegKey()
+                pioCommon.deleteMruValues(pioMruKey, Tools.Common.eMruType.moveFolderMRU)
+            End Using
             pioMessage = CType(My.Component.ApplicationManager.Application.CreateItem(OlItemType.olMailItem), MailItem)
             ' The JALRALOR user property marks this item so the loop below can find it in Deleted
             ' Items.
@@ -167,7 +170,8 @@ Friend Class AU7x5401
 
             ' Deleting from Deleted Items removes an item for good, and only mail items carrying
             ' the JALRALOR property are touched.
-            For Each pioItems In pio_fsOutlook.Items
+            For pioIdx As Integer = pio_fsOutlook.Items.Count To 1 Step -1
+                Dim pioItems As Object = pio_fsOutlook.Items.Item(pioIdx)
                 If TypeOf pioItems Is MailItem Then
                     pioMessage = CType(pioItems, MailItem)
                     If Not pioMessage.UserProperties.Item("JALRALOR") Is Nothing Then
@@ -389,6 +393,9 @@ Friend Class AU7x5401
             ' This writes back the move-folder values that Init cleared.
             pioRegKey = pioCommon.getMruRegKey()
             pioCommon.restoreMruValues(pioRegKey, pioUserParameters)
+            If Not pioRegKey Is Nothing Then
+                pioRegKey.Close()
+            End If
 
             My.Component.TestComplete.FinalTasks(Me.Resources)
 
