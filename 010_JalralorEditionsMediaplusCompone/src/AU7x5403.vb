@@ -350,7 +350,8 @@ Friend Class AU7x5403
             oListNewOpenedShareItem = Me.getListOfNewOpenedShareItem
 
             'on la ferme
-            For Each objInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iCpt As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                objInspector = My.Component.ApplicationManager.Application.Inspectors(iCpt)
                 ' TypeOf is checked before the item is used, because an inspector can show any
                 ' kind of Outlook item.
                 If TypeOf objInspector.CurrentItem Is OutlookInterop.SharingItem Then
