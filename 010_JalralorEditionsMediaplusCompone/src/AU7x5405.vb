@@ -175,7 +175,7 @@ Friend Class AU7x5405
             oMailItemMoved.GetInspector.Activate()
 
             '// Body du mail
-            sInitBodyMail = oMailItem.Body
+            sInitBodyMail = oMailItemMoved.Body
 
             '//Vider le dossier Jalralor
             pioCommon.emptyTheFolder(Resources, Paths)
