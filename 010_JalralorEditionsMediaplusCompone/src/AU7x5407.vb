@@ -405,25 +405,31 @@ Partial Friend Class AU7x5407
             Dim oGroup As OutlookApi.NavigationGroup = getJalralorCalendarGroup()
 
             Dim oInitGroup As OutlookApi.NavigationGroup
-            Dim iTotFolders, iIndex As Integer
+            Dim iTotFolders, iIndex, iPos, iCount As Integer
 
             If Not oGroup Is Nothing Then
 
                 iTotFolders = oGroup.NavigationFolders.Count
+                iPos = 1
 
-                ' Count is read once and every pass works on Item(1), so each pass relies on
-                ' addFolder or removeFolder taking that first folder out of oGroup before the next
-                ' pass.
+                ' Count is read once and every pass works on Item(iPos). A folder that addFolder
+                ' or removeFolder could not take out of oGroup is skipped on the next pass.
                 For iIndex = 1 To iTotFolders
+
+                    iCount = oGroup.NavigationFolders.Count
 
                     ' A folder found in another group is given back to that group. A folder with
                     ' no other group is only removed from this one.
-                    oInitGroup = getInitGroup(oGroup.NavigationFolders.Item(1))
+                    oInitGroup = getInitGroup(oGroup.NavigationFolders.Item(iPos))
 
                     If Not oInitGroup Is Nothing Then
-                        addFolder(oInitGroup, oGroup.NavigationFolders.Item(1))
+                        addFolder(oInitGroup, oGroup.NavigationFolders.Item(iPos))
                     Else
-                        removeFolder(oGroup, oGroup.NavigationFolders.Item(1))
+                        removeFolder(oGroup, oGroup.NavigationFolders.Item(iPos))
+                    End If
+
+                    If oGroup.NavigationFolders.Count = iCount Then
+                        iPos += 1
                     End If
 
                 Next iIndex
