@@ -378,7 +378,9 @@ Friend Class AU7x5413
             ' The list is rebuilt here so the cleanup covers entries made after Test ran.
             oListJournalItem = getListOfNewJournalItem()
 
-            For Each oJournalItem In oJournalFolder2.Items()
+            Dim oJournalItems As Microsoft.Office.Interop.Outlook.Items = oJournalFolder2.Items()
+            For iIndex As Integer = oJournalItems.Count To 1 Step -1
+                oJournalItem = CType(oJournalItems.Item(iIndex), Microsoft.Office.Interop.Outlook.JournalItem)
                 oCurrentJournalItem = oJournalItem
 
                 ' Only entries whose creation time matches a new entry are touched. Any open
@@ -396,7 +398,8 @@ Friend Class AU7x5413
 
             ' This second pass closes editors of new entries that were never saved and so are not
             ' in the Journal folder.
-            For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf oInspector.CurrentItem Is Microsoft.Office.Interop.Outlook.JournalItem Then
                     oCurrentJournalItem = CType(oInspector.CurrentItem, Microsoft.Office.Interop.Outlook.JournalItem)
                     If oListJournalItem.Exists(AddressOf equalItem) Then
