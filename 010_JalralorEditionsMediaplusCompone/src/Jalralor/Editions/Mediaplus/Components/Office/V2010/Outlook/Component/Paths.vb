@@ -103,6 +103,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Com
 
             ' The key is opened read-only.
             okey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(oresource.GetStringValue("Var_RegistryPath_GeneralCommon"), False)
+            If okey IsNot Nothing Then
             'Chemin permettant de stocker les modèles utilisateur
             If okey.GetValue("UserTemplates") Is Nothing = True Then
                 'Récupération du modèle par defaut
@@ -113,6 +114,8 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Com
             Else
                 ' "UserTemplates" is used as stored, not combined with AppData.
                 pisModeles = okey.GetValue("UserTemplates").ToString
+            End If
+            okey.Close()
             End If
 
             TraceHelp.FinTrace("ApplicationManager", "ReturnTemplatePath")
