@@ -314,8 +314,8 @@ Namespace My.Component
         End Sub
 
         ''' <summary>
-        ''' Adds the IDs of all processes with this name in the current session; 0 means none was
-        ''' found. With exactly one such process the result is its ID, e.g. a single process 4120
+        ''' Returns the ID of the most recently started process with this name in the current
+        ''' session; 0 means none was found. With exactly one such process the result is its ID, e.g. a single process 4120
         ''' gives 4120.
         ''' </summary>
         Private Shared Function GetTotalProcessID(ByVal processName As String) As Integer
@@ -324,8 +324,12 @@ Namespace My.Component
             ' "." is the local machine.
             Dim tProcess As Diag.Process() = Diag.Process.GetProcessesByName(processName, ".")
             Dim tfoundedProcess As Diag.Process() = Array.FindAll(Of Diag.Process)(tProcess, AddressOf findProcess)
+            Dim latestStart As DateTime = DateTime.MinValue
             For Each prc As Diag.Process In tfoundedProcess
-                itotalPid = itotalPid + prc.Id
+                If prc.StartTime > latestStart Then
+                    latestStart = prc.StartTime
+                    itotalPid = prc.Id
+                End If
             Next
             Diag.Trace.WriteLine("FIN function GetTotalProcessID")
             Return itotalPid
@@ -396,9 +400,9 @@ Namespace My.Component
 
                 If pioProcess IsNot Nothing Then
                     pioProcess.CloseMainWindow()
+                    pioProcess.Kill()
                     pioProcess.Close()
                     pioProcess.Dispose()
-                    pioProcess.Kill()
                 End If
 
             Catch ex As System.Exception
