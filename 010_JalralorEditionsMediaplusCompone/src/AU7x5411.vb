@@ -347,9 +347,8 @@ Friend Class AU7x5411
             'vérifie si l'utilisateur a exécuté l'exercice précédent
             For iContact As Int32 = 9 To 16
                 ofoundcontact = pioJalralorManager.getObjectTaggedFromFolder("contact_" & iContact.ToString, oJalralorFolder)
-                ' A missing contact comes back as Nothing from the lookup and is passed to
-                ' isCorrectContact as is.
-                If My.Component.PreTest.isCorrectContact(ofoundcontact, Me.Resources, True) = False Then
+                ' A missing contact comes back as Nothing from the lookup and is not checked.
+                If ofoundcontact IsNot Nothing AndAlso My.Component.PreTest.isCorrectContact(ofoundcontact, Me.Resources, True) = False Then
                     With msgbox
                         .Message = Me.Resources.GetStringValue("General_Message_D")
                         .Title = Me.Resources.GetStringValue("MessageBox_Title_Warning")

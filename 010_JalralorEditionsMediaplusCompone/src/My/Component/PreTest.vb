@@ -481,6 +481,7 @@ Partial Friend NotInheritable Class PreTest
             TraceHelp.FinTrace("PreTest", "isCorrectMail")
 
             duplicateEx.ErrorNumber = enuExceptionNumber.PreTest_isCorrectMail_Error
+            Throw duplicateEx
 
         End Try
 
@@ -1147,6 +1148,7 @@ Partial Friend NotInheritable Class PreTest
             TraceHelp.FinTrace("PreTest", "isCorrectContact")
 
             duplicateEx.ErrorNumber = enuExceptionNumber.PreTest_isCorrectMail_Error
+            Throw duplicateEx
 
         End Try
 
