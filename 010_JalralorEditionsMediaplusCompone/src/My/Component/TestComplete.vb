@@ -223,8 +223,8 @@ Namespace My.Component
         Friend Shared Function CloseFile(ByVal sNameWindow As String, ByVal resources As Client.Plugin.Base.V1.AssignedUnit.ResourceManager) As Client.Plugin.Base.AssignedUnit.ReadyState
 
             Dim msgboxContent As New Client.Plugin.Base.V1.Forms.MessageBoxContent()
-            ' When the name has no dot this stays 1, so the fallback search uses only the first
-            ' character.
+            ' When the name has no dot this is set to the full length, so the fallback search uses
+            ' the whole name.
             Dim nPosition As Integer = 1
             Dim hWndControlFile As IntPtr
 
@@ -236,6 +236,8 @@ Namespace My.Component
                 If sNameWindow.IndexOf(".") <> -1 Then
                     ' Example: "report.docx" gives 6, so the fallback searches "report".
                     nPosition = sNameWindow.IndexOf(".")
+                Else
+                    nPosition = sNameWindow.Length
                 End If
 
                 'on cherche si la fenetre existe toujours elle doit etre détruite ( fermeture excel ou word)
@@ -254,8 +256,8 @@ Namespace My.Component
                         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, msgboxContent)
                     End If
                 Else
-                    ' Some windows show the file name without its extension. An empty name makes
-                    ' Substring throw here, and that error is wrapped below.
+                    ' Some windows show the file name without its extension. An empty name gives
+                    ' an empty title here.
                     hWndControlFile = pioDialogBox.getHwndWindow(sNameWindow.Substring(0, nPosition))
                     If hWndControlFile.ToInt32 <> 0 Then
                         If (pioDialogBox.GetText(hWndControlFile).Contains("Microsoft Word") = True Or pioDialogBox.GetText(hWndControlFile).Contains("Microsoft Excel") = True) Then
