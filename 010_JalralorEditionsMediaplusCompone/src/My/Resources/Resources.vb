@@ -33,7 +33,7 @@ Namespace My.Resources
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
                     ' The base name has to match the embedded resource name exactly, or every
                     ' GetString lookup finds nothing.
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Resources", GetType(Resources).Assembly)
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Resources", GetType(Resources).Assembly)
                     resourceMan = temp
                 End If
                 Return resourceMan
