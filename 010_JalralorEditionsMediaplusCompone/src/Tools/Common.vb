@@ -215,7 +215,7 @@ Namespace Tools
             If Not oExplorer.CurrentFolder Is Nothing Then
                If Not userParameters.currentDefaultFolderType = Me.getCurrentDefaultFolderType(oExplorer.CurrentFolder) AndAlso
                   Not userParameters.currentDefaultFolderType = 0 Then
-                  ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(userParameters.currentDefaultFolderType)
+                  oExplorer.CurrentFolder = ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(userParameters.currentDefaultFolderType)
                End If
 
                ' A missing or renamed view makes getView return Nothing, and the folder keeps its
@@ -463,7 +463,7 @@ Namespace Tools
 
             ' Any failure of the late-bound Close call is ignored.
             oitem.GetType.InvokeMember("close", System.Reflection.BindingFlags.InvokeMethod, _
-                                                   Nothing, oitem, New Object() {})
+                                                   Nothing, oitem, New Object() {OlInspectorClose.olDiscard})
 
          Catch oEx As Exception
 
@@ -666,6 +666,7 @@ Namespace Tools
          Dim oList As List(Of String) = New List(Of String)
          Dim s As String = ""
          Dim oKey As RegistryKey = Nothing
+         Dim oParentKey As RegistryKey = Nothing
 
          TraceHelp.DebutTrace(Me.GetType.ToString, "getMruRegKey")
 
@@ -680,11 +681,15 @@ Namespace Tools
 
             ' The key is opened writable because the returned key is written by restoreMruValues
             ' and cleared by deleteMruValues.
-            oKey = oKey.OpenSubKey(s, True)
+            oParentKey = oKey
+            oKey = oParentKey.OpenSubKey(s, True)
+            oParentKey.Close()
 
             If Not oKey Is Nothing Then
 
-               oKey = oKey.OpenSubKey(PATH_REG_NAME_OFFICE14_SERVICES_EXTENDER, True)
+               oParentKey = oKey
+               oKey = oParentKey.OpenSubKey(PATH_REG_NAME_OFFICE14_SERVICES_EXTENDER, True)
+               oParentKey.Close()
 
                If Not oKey Is Nothing Then
 
@@ -694,6 +699,10 @@ Namespace Tools
 
             End If
 
+         End If
+
+         If Not oKey Is Nothing Then
+            oKey.Close()
          End If
 
          TraceHelp.FinTrace(Me.GetType.ToString, "getMruRegKey")
@@ -871,6 +880,7 @@ Namespace Tools
                End If
 
             End If
+            _Key.Close()
          Else
 
             TraceHelp.FinTrace(Me.GetType.ToString, "isMinToTray")
