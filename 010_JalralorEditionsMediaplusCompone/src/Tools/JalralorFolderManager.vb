@@ -419,7 +419,8 @@ Namespace Tools
 
             Try
                 'fermeture des fenêtres inspectors
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                     ' An inspector is closed either when its item carries an exercise tag or when
                     ' it is a mail stored under an exercise folder. Contacts rely on the tag test
                     ' alone, since isInspectorFromJalralorFolder only checks mail items.
@@ -432,7 +433,8 @@ Namespace Tools
                     oInspector = Nothing
                 Next
                 'fermeture des fenêtres explorers
-                For Each oExplorer In My.Component.ApplicationManager.Application.Explorers
+                For iExplorer As Integer = My.Component.ApplicationManager.Application.Explorers.Count To 1 Step -1
+                    oExplorer = My.Component.ApplicationManager.Application.Explorers.Item(iExplorer)
                     ' Matching is done on a case-insensitive substring of the folder path, so any
                     ' folder whose path contains the exercise folder name counts, subfolders
                     ' included.
@@ -948,8 +950,6 @@ Namespace Tools
 
 
             Catch bex As WindowsApplicationException
-                Trace.Unindent()
-                Trace.WriteLine("FIN function JalralorFolderManager.createCalendarMessage")
                 Throw
             Catch ex As Exception
                 Dim BEx As New WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction JalralorFolderManager.createCalendarMessage pour la création d'un mail avec un calendrier publié dans le dossier JALRALOR exercice", ex)
@@ -1296,7 +1296,8 @@ Namespace Tools
                     oFilterItems.IncludeRecurrences = False
                     oFilterItems.Sort("[Start]")
 
-                    For Each oItem In oFilterItems
+                    For iItem As Integer = oFilterItems.Count To 1 Step -1
+                        oItem = CType(oFilterItems.Item(iItem), AppointmentItem)
                         If oItem.Subject.ToLower = sSubjectAppointment.ToLower Then
 
                             'on ferme l'inspector
