@@ -121,7 +121,7 @@ Public Class UIManager
     Private Declare Auto Function GetStateText Lib "oleacc.dll" _
       (ByVal lStateBit As UInt32, _
       <Out()> ByVal lpszState As StringBuilder, _
-      ByVal cchState As Long) As Long
+      ByVal cchState As Integer) As Integer
 
     ''' <summary>
     ''' Valeur lagles associées aux DISPID_ACC_ROLE pour les rôles en clair
@@ -134,7 +134,7 @@ Public Class UIManager
     Private Declare Auto Function GetRoleText Lib "oleacc.dll" _
         (ByVal lRole As UInt32, _
         <Out()> ByVal lpszRole As StringBuilder, _
-        ByVal cchRoleMax As Long) As Long
+        ByVal cchRoleMax As Integer) As Integer
 #End Region
 
 #Region "Membres"
@@ -228,6 +228,10 @@ Public Class UIManager
 
         TraceHelp.DebutTrace("UIManager", "getAccessibleChildByName")
         oIObjWin = getAccessibleObjectFromWindow(hwnd, lTypeObject)
+        If oIObjWin Is Nothing Then
+            TraceHelp.FinTrace("UIManager", "getAccessibleChildByName")
+            Return Nothing
+        End If
         ' Only descendants of the window's object are searched; the object itself is never
         ' compared.
         IobjChildList = getAccessibleChildrenList(oIObjWin)
