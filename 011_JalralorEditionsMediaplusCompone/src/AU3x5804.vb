@@ -258,6 +258,12 @@ Friend Class AU3x5804
                 Return ioReadyState
             End If
 
+            ioReadyState = My.Component.PreTest.CountSectionOk(resources, oDoc, 2) ' Assure qu'il y a deux sections dans le document
+            If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
+                Return ioReadyState
+            End If
+
             ' Headers must be plain text with no field, content control or shape. The footer,
             ' by contrast, must carry exactly one field.
             ioReadyState = ContentHeaderOK(resources, oDoc)
@@ -275,12 +281,6 @@ Friend Class AU3x5804
             ' Runs after TextChangeHeaderOK, which has already limited section 1's primary
             ' header to one paragraph, so Paragraphs(1) covers all of it.
             ioReadyState = TextAlignOK(resources, oDoc)
-            If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-                Return ioReadyState
-            End If
-
-            ioReadyState = My.Component.PreTest.CountSectionOk(resources, oDoc, 2) ' Assure qu'il y a deux sections dans le document
             If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
