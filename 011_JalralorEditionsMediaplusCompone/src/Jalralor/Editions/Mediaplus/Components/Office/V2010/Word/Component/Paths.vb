@@ -168,18 +168,19 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Word.Compon
 
             ' UserTemplates takes precedence and is used exactly as stored. Only the Templates
             ' fallback is combined and normalized.
-            If oRegistryCU.GetValue("UserTemplates") Is Nothing Then
+            If oRegistryCU Is Nothing OrElse oRegistryCU.GetValue("UserTemplates") Is Nothing Then
 
                 ' Templates is combined under ApplicationData\Microsoft. A value of "Templates"
                 ' gives ApplicationData\Microsoft\Templates, while a rooted value is used as it
                 ' stands.
-                StrTemplates = oRegistryCU.GetValue("Templates", 0).ToString
+                StrTemplates = If(oRegistryCU Is Nothing, "Templates", oRegistryCU.GetValue("Templates", "Templates").ToString)
                 ' On assemble donc les 2 cheimns
                 pisModeles = (IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetFullPath(IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft")).ToString, StrTemplates))).ToString
             Else
                 pisModeles = oRegistryCU.GetValue("UserTemplates").ToString()
             End If
 
+            If oRegistryCU IsNot Nothing Then oRegistryCU.Close()
             TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
         End Sub
     End Class
