@@ -270,6 +270,7 @@ Namespace My.Component
 						.Icon = MessageBoxIcon.Exclamation
 					End With
 					TraceHelp.FinTrace("PreInit", "IsValidApplication", "ShowDialogAndImmediateExit")
+					If regSubKey IsNot Nothing Then regSubKey.Close()
 					Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndImmediateExit, params)
 				Else
 					regSubKey.Close()
