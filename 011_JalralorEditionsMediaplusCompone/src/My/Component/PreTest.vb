@@ -442,14 +442,14 @@ Namespace My.Component
 
                 End If
 
-                ' Each column of the document's first table is fetched by index. Word raises an
+                ' Each column of the table at iIndexTable is fetched by index. Word raises an
                 ' error when a single column is requested from a table whose rows have different
                 ' cell widths, so merged or split cells end up in the catch below.
                 Try
                     ' With iCountColumn at 0 or less the loop does not run and the table passes
                     ' this step.
                     For i = 1 To iCountColumn
-                        oColumn = oDocument.Tables.Item(1).Columns.Item(i)
+                        oColumn = oDocument.Tables.Item(iIndexTable).Columns.Item(i)
                     Next i
 
                 Catch IndexOutOfRangeException As Exception
