@@ -40,7 +40,7 @@ Namespace My.Component
             For Each c As Char In text
 
                 ' Get the entity part if the char is over 127
-                If Asc(c) > 127 Then
+                If AscW(c) > 127 Then
                     ' Create the entity string
                     resultText.Append(String.Format("&#{0};", Convert.ToInt32(c)))
                 Else
