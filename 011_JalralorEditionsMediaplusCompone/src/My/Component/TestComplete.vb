@@ -111,6 +111,8 @@ Namespace My.Component
                 TraceHelp.FinTrace("TestComplete", "RestoreParamApplication")
                 'throw the standard exception
                 Throw windowsCommonException
+            Finally
+                If regKey IsNot Nothing Then regKey.Close()
             End Try
             TraceHelp.FinTrace("TestComplete", "RestoreParamApplication")
         End Sub
