@@ -195,9 +195,12 @@ Namespace Tools
 			Dim PrbFind As SystemAccessibleObject = Nothing
 			Dim saWordWindow As SystemAccessibleObject = SystemAccessibleObject.FromWindow(My.Component.ApplicationManager.getProcess.MainWindowHandle, AccessibleObjectID.OBJID_CLIENT)
 			TraceHelp.DebutTrace(Me.GetType().ToString(), "FindExemple")
-			' When no match is found PrbFind is Nothing and the next call throws; nothing here
-			' catches it.
+			' When no match is found PrbFind is Nothing and the function returns False.
 			PrbFind = FindAccessibleItem("Onglet Fichier", 43, saWordWindow)
+			If PrbFind Is Nothing Then
+				TraceHelp.FinTrace(Me.GetType().ToString(), "FindExemple")
+				Return False
+			End If
 			PrbFind.DoDefaultAction()
 			TraceHelp.FinTrace(Me.GetType().ToString(), "FindExemple")
 			Return True
