@@ -227,7 +227,6 @@ Namespace Tools
                     ' There is no early return here. One mismatch among the 12 colours is enough
                     ' to clear the colour flag.
                     If Not oTheme.ThemeColorScheme.Colors(CType(i + 1, Microsoft.Office.Core.MsoThemeColorSchemeIndex)).RGB = tOpulentcolors(i) Then
-                        TraceHelp.FinTrace(Me.GetType().ToString(), "IsVerveThemeOpulentColorAspectFont", "False")
                         vTabReturn(0) = False
                     End If
                 Next
@@ -236,7 +235,6 @@ Namespace Tools
                 'major font
                 For i As Integer = 0 To 2
                     If Not oTheme.ThemeFontScheme.MajorFont.Item(CType(i + 1, Microsoft.Office.Core.MsoFontLanguageIndex)).Name = tOpulentMajorFont(i) Then
-                        TraceHelp.FinTrace(Me.GetType().ToString(), "IsVerveThemeOpulentColorAspectFont", "False")
                         vTabReturn(1) = False
                     End If
                 Next
@@ -244,7 +242,6 @@ Namespace Tools
                 'minor font
                 For i As Integer = 0 To 2
                     If Not oTheme.ThemeFontScheme.MinorFont.Item(CType(i + 1, Microsoft.Office.Core.MsoFontLanguageIndex)).Name = tOpulentMinorFont(i) Then
-                        TraceHelp.FinTrace(Me.GetType().ToString(), "IsVerveThemeOpulentColorAspectFont", "False")
                         vTabReturn(2) = False
                     End If
                 Next
