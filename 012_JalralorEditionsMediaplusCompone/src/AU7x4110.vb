@@ -366,7 +366,7 @@ Friend Class AU7x4110
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
-            ElseIf oItemResponse.CC Is Nothing AndAlso oItemResponse.CC.ToLower.Replace(" ", "") <> Me.Resources.GetStringValue("contact-4_property_name").ToLower.Replace(" ", "") Then
+            ElseIf oItemResponse.CC Is Nothing OrElse oItemResponse.CC.ToLower.Replace(" ", "") <> Me.Resources.GetStringValue("contact-4_property_name").ToLower.Replace(" ", "") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
@@ -505,7 +505,8 @@ Friend Class AU7x4110
             'depuis un iteration de la boucle. Dans les tests, il arrive que 2 mails de réponses soit ouvert donc 2 passadges minimums.
             For nPassage As Integer = 1 To 2
 
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     ' This matches on the mail-4 subject from resources, not on an open item.
                     ' It therefore works in InitComplete, where mail-4 has not been displayed
                     ' yet.

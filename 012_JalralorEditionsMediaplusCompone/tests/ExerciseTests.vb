@@ -204,4 +204,25 @@ Public Class ExerciseTests
         Return calendar.Items.OfType(Of AppointmentItem)().First(Function(a) a.UserProperties("JALRALOR") IsNot Nothing)
     End Function
 
+    ' Mail: the reply to mail-4 goes to contacts 1, 2, 3 and 5, with contact 4 in copy.
+    <Fact>
+    Public Sub ReplyWithAnotherCopyFailsAU7x4110()
+        Using run As New OutlookRun
+            run.Start("AU7x4110")
+            Dim exercise As MAPIFolder = run.Outlook.Session.GetDefaultFolder(OlDefaultFolders.olFolderInbox).Folders("JALRALOR Exercice")
+            Dim mail As MailItem = Nothing
+            For Each item As Object In exercise.Items
+                If CType(item, MailItem).Subject = "Réunion du service 4" Then mail = CType(item, MailItem)
+            Next
+            mail.Display()
+            Dim reply As MailItem = mail.Reply()
+            reply.To = "Paul MARTIN; Julie DURAND; Marc LEROY; Luc PETIT"
+            reply.CC = "Paul MARTIN"
+            reply.Display()
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(B)", run.LastResult.Message)
+        End Using
+    End Sub
+
 End Class
