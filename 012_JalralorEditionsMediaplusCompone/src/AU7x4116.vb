@@ -448,13 +448,12 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             pathSignature = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft\Signatures")
             pathDirInfo = System.IO.Path.Combine(pathSignature, Me.Resources.GetStringValue("var_signaturename") & "_" & Me.Resources.GetStringValue("var_directoryinfo"))
             If IO.Directory.Exists(pathDirInfo) Then
-                ' Directory.Delete is not recursive here, so the folder's files are removed
-                ' first. A subfolder would still make it throw, and the catch below would then
-                ' skip the three file deletions too, because they share the same Try.
+                ' The folder's files are removed first, then Directory.Delete runs recursively
+                ' so any subfolder is removed with it.
                 For Each sFile As String In IO.Directory.GetFiles(pathDirInfo)
                     IO.File.Delete(sFile)
                 Next
-                IO.Directory.Delete(pathDirInfo)
+                IO.Directory.Delete(pathDirInfo, True)
             End If
             ' Each of the .txt, .rtf and .htm signature files is deleted only if present. A
             ' missing one is not an error.
