@@ -743,6 +743,9 @@ Friend Class AU7x4117
                 ' The move-folder MRU values are cleared only when the Namespaces value is absent.
                 ' When it is present, the MRU values are left as they are here.
                 pioCommon.deleteMruValues(pioCommon.getMruRegKey(), Tools.Common.eMruType.moveFolderMRU)
+
+                'Fermeture de la clé de registre
+                rgkRootKey.Close()
             End If
         End If
 
@@ -763,7 +766,7 @@ Friend Class AU7x4117
             rgkRootKey = Registry.CurrentUser.OpenSubKey(sFullKeyPath, True)
 
             If rgkRootKey Is Nothing Then
-                Registry.CurrentUser.CreateSubKey(sFullKeyPath)
+                Registry.CurrentUser.CreateSubKey(sFullKeyPath).Close()
                 rgkRootKey = Registry.CurrentUser.OpenSubKey(sFullKeyPath, True)
             End If
 
