@@ -280,7 +280,9 @@ Friend Class AU7x4120
                 oListContact = getListOfNewContact()
 
                 'closing des fenetres folder
-                For Each oObject In oDefaultFolder.Items
+                Dim oItems As MSOutlook.Items = oDefaultFolder.Items
+                For iIndex As Integer = oItems.Count To 1 Step -1
+                    oObject = oItems.Item(iIndex)
                     If TypeOf oObject Is MSOutlook.ContactItem Then
                         ' equalItem reads oCurrentContact, so it must be set before Exists is
                         ' called.
@@ -294,7 +296,8 @@ Friend Class AU7x4120
 
                 ' Second pass: closes windows of new contacts that are not in the folder, such as
                 ' ones that were never saved. Their changes are discarded.
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     If TypeOf oInspector.CurrentItem Is MSOutlook.ContactItem Then
                         oCurrentContact = DirectCast(oInspector.CurrentItem, MSOutlook.ContactItem)
                         If oListContact.Exists(AddressOf equalItem) Then
@@ -450,8 +453,8 @@ Friend Class AU7x4120
         ' value it already had.
         If oKey IsNot Nothing AndAlso oKey.GetValue("ConfirmAddress") IsNot Nothing Then
             pioUserParameters.confirmAddress = CType(oKey.GetValue("ConfirmAddress"), Integer)
-            oKey.Close()
         End If
+        If oKey IsNot Nothing Then oKey.Close()
     End Sub
 
     Private Sub restoreRegistryKey()
@@ -465,7 +468,7 @@ Friend Class AU7x4120
             ' If the subkey is missing, it is created and then reopened writable before the value
             ' is set.
             If oKey Is Nothing Then
-                Registry.CurrentUser.CreateSubKey(sKeyPath)
+                Registry.CurrentUser.CreateSubKey(sKeyPath).Close()
                 oKey = Registry.CurrentUser.OpenSubKey(sKeyPath, True)
             End If
             oKey.SetValue("ConfirmAddress", pioUserParameters.confirmAddress, RegistryValueKind.DWord)
@@ -474,8 +477,8 @@ Friend Class AU7x4120
             oKey = Registry.CurrentUser.OpenSubKey(sKeyPath, True)
             If oKey IsNot Nothing AndAlso oKey.GetValue("ConfirmAddress") IsNot Nothing Then
                 oKey.DeleteValue("ConfirmAddress")
-                oKey.Close()
             End If
+            If oKey IsNot Nothing Then oKey.Close()
 
         End If
     End Sub
