@@ -459,7 +459,9 @@ Friend Class AU7x4121
                 oListMail = getListOfNewMails()
                 ' Only mail windows that are still open are considered. Other inspector types
                 ' are skipped.
-                For Each oInspector In CType(CType(My.Component.ApplicationManager.Application, Application).Inspectors, Inspectors)
+                Dim oInspectors As Inspectors = CType(CType(My.Component.ApplicationManager.Application, Application).Inspectors, Inspectors)
+                For nIndex As Integer = oInspectors.Count To 1 Step -1
+                    oInspector = oInspectors.Item(nIndex)
                     ' The cleanup depends on these two lines running in this order. equalItem
                     ' reads oCurrentMail, so it must be set before Exists is called. A match
                     ' is made on CreationTime only, so any open mail sharing a creation time
