@@ -271,9 +271,9 @@ Friend Class AU7x4123
                 oListDistlist(0).GetInspector.Activate()
             End If
 
-            ' The member check searches every new list, not only the list that matched the
-            ' name. The score is 100 when any new list has at least one expected address.
-            oDistlist = oListDistlist.Find(AddressOf findContact)
+            ' The member check searches only new lists that have the expected name. The score
+            ' is 100 when such a list has at least one expected address.
+            oDistlist = oListDistlist.Find(AddressOf findNameAndContact)
 
             If oDistlist Is Nothing Then
                 result.Score = 0 'l’adresse du contact n’est pas exacte
@@ -331,7 +331,8 @@ Friend Class AU7x4123
                 oListDistlist = getListOfNewListDist()
 
                 'on ferme toutes les Distlist ouverts a l'ajout
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     ' Open forms holding a new list are closed with olDiscard, dropping any
                     ' unsaved edits, before the stored items are deleted.
                     If TypeOf (oInspector.CurrentItem) Is Microsoft.Office.Interop.Outlook.DistListItem Then
@@ -348,7 +349,8 @@ Friend Class AU7x4123
 
                 ' Only the default contacts folder is scanned here. New lists stored in the
                 ' Jalralor contacts folder are not deleted by this loop.
-                For Each oItem In oContactFolder.Items
+                For iPos As Integer = oContactFolder.Items.Count To 1 Step -1
+                    Dim oItem As Object = oContactFolder.Items.Item(iPos)
                     If TypeOf (oItem) Is Microsoft.Office.Interop.Outlook.DistListItem Then
                         oCurrentDistList = CType(oItem, Microsoft.Office.Interop.Outlook.DistListItem)
                         ' equalItem again relies on oCurrentDistList, which is set on the
@@ -482,9 +484,8 @@ Friend Class AU7x4123
         ' Outlook member indexes start at 1 and run up to MemberCount inclusive.
         For i As Integer = 1 To item.MemberCount
             ' findContactName compares against this shared field, so it has to be set before
-            ' each Exists call. The member address is compared as stored and is not
-            ' lower-cased.
-            sMemberAddress = item.GetMember(i).Address
+            ' each Exists call. The member address is lower-cased before the comparison.
+            sMemberAddress = LCase(item.GetMember(i).Address)
             If oListcontact.Exists(AddressOf findContactName) = True Then
                 Return True
             End If
@@ -501,6 +502,10 @@ Friend Class AU7x4123
         Return False
     End Function
 
+
+    Private Function findNameAndContact(ByVal item As Microsoft.Office.Interop.Outlook.DistListItem) As Boolean
+        Return findName(item) AndAlso findContact(item)
+    End Function
 
     Private Function findName(ByVal item As Microsoft.Office.Interop.Outlook.DistListItem) As Boolean
         ' In Visual Basic, comparing a string with Nothing is also true for an empty string.
