@@ -394,12 +394,12 @@ Friend Class AU7x4201
             For Each Insp In My.Component.ApplicationManager.Application.Inspectors
                 If TypeOf Insp.CurrentItem Is Microsoft.Office.Interop.Outlook.AppointmentItem AndAlso _
                    pioCommon.isInspectorOpened(Insp) Then
-                    ListInspect.Add(Insp)
                     ' Each appointment window already open is tagged with this property before
                     ' the new appointment is created, so the new one can be found below as the
                     ' only open appointment with no user properties. The tags are removed
-                    ' again once the new appointment is closed.
+                    ' again in the Finally block.
                     CType(Insp.CurrentItem, Microsoft.Office.Interop.Outlook.AppointmentItem).UserProperties.Add("JALRALOR", Microsoft.Office.Interop.Outlook.OlUserPropertyType.olText)
+                    ListInspect.Add(Insp)
                 End If
             Next
 
@@ -424,6 +424,8 @@ Friend Class AU7x4201
                 End If
             Next
 
+            If Appoint Is Nothing Then Return False
+
             'vérifie qu'il n'y a aucunes modifs saisis dans le rendez vous, dans le but de pourvoir le fermer
             DebAppoint = Appoint.Start
             EndAppoint = Appoint.End
@@ -431,10 +433,6 @@ Friend Class AU7x4201
             ' the calendar. Start and End are read first because the item is not used after
             ' closing.
             Appoint.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
-
-            For i As Integer = 0 To ListInspect.Count - 1
-                CType(ListInspect(i).CurrentItem, Microsoft.Office.Interop.Outlook.AppointmentItem).UserProperties("JALRALOR").Delete()
-            Next
 
             ' Only the calendar day is compared, never the time. Both dates are formatted the
             ' same way, so for example 09:00 and 09:30 on the same day count as equal. Both
@@ -449,6 +447,9 @@ Friend Class AU7x4201
             Trace.TraceError("Error : " & nee.ToString)
             Throw nee
         Finally
+            For i As Integer = 0 To ListInspect.Count - 1
+                CType(ListInspect(i).CurrentItem, Microsoft.Office.Interop.Outlook.AppointmentItem).UserProperties("JALRALOR").Delete()
+            Next
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".isCorrectDate")
         End Try
