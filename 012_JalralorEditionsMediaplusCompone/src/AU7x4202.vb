@@ -3,6 +3,7 @@ Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook.AssignedUnits.Tools
 
 Imports OutlookInterop = Microsoft.Office.Interop.Outlook
+Imports System.Linq
 ''' <summary>
 ''' Cette classe gère les rendez-vous créés dans le calendrier
 ''' </summary>
@@ -296,17 +297,19 @@ Friend Class AU7x4202
                 oListAppointment = getListOfNewAppointment()
 
                 ' Suppression du champs personnalisé JALRALOR dans les éléments Rendez-vous
-                For Each oCurrentItem In pioFolders.Items
+                For Each oCurrentItem In pioFolders.Items.Cast(Of OutlookInterop.AppointmentItem)().ToList()
 
                     ' This must be set before Exists, because equalItem compares against this
                     ' field.
                     oCurrentAppointment = oCurrentItem
 
-                    If oListAppointment.Exists(AddressOf equalItem) = True Then
+                    If Not oCurrentAppointment.UserProperties.Item("JALRALOR") Is Nothing Then
+                        Dim bSaved As Boolean = oCurrentAppointment.Saved
+                        oCurrentAppointment.UserProperties.Item("JALRALOR").Delete()
+                        If bSaved Then oCurrentAppointment.Save()
+                    End If
 
-                        If Not oCurrentAppointment.UserProperties.Item("JALRALOR") Is Nothing Then
-                            oCurrentAppointment.UserProperties.Item("JALRALOR").Delete()
-                        End If
+                    If oListAppointment.Exists(AddressOf equalItem) = True Then
 
 
                         ' Closing with olDiscard drops unsaved edits in the open window before
@@ -324,7 +327,7 @@ Friend Class AU7x4202
                 ' This second pass closes windows for listed appointments that were not found
                 ' in the default calendar folder, such as items that were never saved. Their
                 ' edits are discarded.
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors.Cast(Of OutlookInterop.Inspector)().ToList()
                     If TypeOf oInspector.CurrentItem Is OutlookInterop.AppointmentItem Then
                         oCurrentAppointment = DirectCast(oInspector.CurrentItem, OutlookInterop.AppointmentItem)
                         If oListAppointment.Exists(AddressOf equalItem) = True Then
