@@ -321,8 +321,11 @@ Friend Class AU7x4205
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
             End If
 
-            lioWindows = pioDialogBox.getHwndWindow(Resources.GetStringValue("var_dialogboxnames"))
-            ' A zero handle means no window with that name is open, which is answered with
+            For Each lstrDialogBoxName As String In Resources.GetStringValue("var_dialogboxnames").Split(";"c)
+                lioWindows = pioDialogBox.getHwndWindow(lstrDialogBoxName)
+                If lioWindows.ToInt32 <> 0 Then Exit For
+            Next
+            ' A zero handle means no window with any of those names is open, which is answered with
             ' Html_Response_C.
             If lioWindows.ToInt32 = 0 Then
                 result.Score = 0
