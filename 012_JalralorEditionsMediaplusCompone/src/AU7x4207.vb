@@ -226,7 +226,7 @@ Friend Class AU7x4207
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As ReadyState
 
         Dim oFileInfo As FileInfo
-        Dim fileStream As StreamReader
+        Dim fileStream As StreamReader = Nothing
         Dim filePath As String = ""
         Dim htmlRender1 As String = ""
         Dim htmlRender2 As String = ""
@@ -288,6 +288,7 @@ Friend Class AU7x4207
         Finally
             Trace.Unindent()
             Trace.WriteLine("FIN function " + Me.GetType.ToString + ".Test")
+            If fileStream IsNot Nothing Then fileStream.Close()
         End Try
 
         ' Reached only after the score is set to 100.
