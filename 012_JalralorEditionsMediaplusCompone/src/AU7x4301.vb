@@ -290,7 +290,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
                 ' scoring are also removed.
                 oListFinalFolder = getListOfNewFolder()
 
-                For Each oFolder In oOutlookDefaultFolder.Folders
+                For Each oFolder In oListFinalFolder
                     ' Must be set before Exists, because equalItem reads it.
                     oCurrentFolder = oFolder
                     If oListFinalFolder.Exists(AddressOf equalItem) Then
