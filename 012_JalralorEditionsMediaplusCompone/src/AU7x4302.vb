@@ -343,9 +343,18 @@ Friend Class AU7x4302
             oAttachments = getAttachments(item)
             If oAttachments IsNot Nothing Then
                 If CType(oAttachments, Attachments).Count = 0 Then
-                    ' An item with zero attachments still passes when this named property,
-                    ' read as a string, is not empty. Only an empty value fails the folder.
-                    [property] = CType(item, MailItem).PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/id/{00062008-0000-0000-C000-000000000046}/8596001F").ToString
+                    ' A mail item with zero attachments still passes when this named property,
+                    ' read as a string, is not empty. A non-mail item, or an empty or unreadable
+                    ' value, fails the folder.
+                    Dim oMail As MailItem = TryCast(item, MailItem)
+                    If oMail Is Nothing Then
+                        Return False
+                    End If
+                    Try
+                        [property] = oMail.PropertyAccessor.GetProperty("http://schemas.microsoft.com/mapi/id/{00062008-0000-0000-C000-000000000046}/8596001F").ToString
+                    Catch ex As System.Exception
+                        Return False
+                    End Try
                     If [property].ToString = "" Then
                         Return False
                     End If
