@@ -145,7 +145,8 @@ Friend Class AU7x4303
             ' Deleting an item that is already in Deleted Items removes it for good. Only
             ' mails carrying the JALRALOR property are affected, so the user's own deleted
             ' mail stays untouched.
-            For Each pioMail As Object In pioSourceFolder.Items
+            For liIndex As Integer = pioSourceFolder.Items.Count To 1 Step -1
+                Dim pioMail As Object = pioSourceFolder.Items.Item(liIndex)
                 ' Deleted Items can hold non-mail items, and the cast to MailItem would fail
                 ' on them.
                 If TypeOf pioMail Is OutlookInterop.MailItem Then
