@@ -677,7 +677,13 @@ Friend Class AU7x4305
             ' This runs on every exit from the method, including the early True and False
             ' returns and a wrapped exception. After the columns have been read, it removes a
             ' view named "JALRALOR" from the Jalralor folder.
-            If oFld.Views("JALRALOR") IsNot Nothing Then oFld.Views("JALRALOR").Delete()
+            If oFld IsNot Nothing Then
+                Try
+                    If oFld.Views("JALRALOR") IsNot Nothing Then oFld.Views("JALRALOR").Delete()
+                Catch exCleanup As System.Exception
+                    Trace.TraceWarning("Warning : " & exCleanup.ToString)
+                End Try
+            End If
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".hasFieldCategory")
         End Try
