@@ -387,9 +387,10 @@ Friend Class AU7x4306
                 ' after dDateInit are also removed.
                 oListJournalItem = getListOfNewJournalItem()
 
-                For Each oCurrentJournalItem In oCurrentFolder.Items
+                For iIndex As Integer = oCurrentFolder.Items.Count To 1 Step -1
+                    oCurrentJournalItem = oCurrentFolder.Items(iIndex)
 
-                    ' The loop variable is the local, while equalItem reads the field, so both
+                    ' The current item is the local, while equalItem reads the field, so both
                     ' are set.
                     Me.oCurrentJournalItem = oCurrentJournalItem
 
@@ -404,7 +405,8 @@ Friend Class AU7x4306
                 Next
 
                 'Suppression des ressources crées par l'utilisateur différemment
-                For Each oInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     If TypeOf oInspector.CurrentItem Is Microsoft.Office.Interop.Outlook.JournalItem Then
                         Me.oCurrentJournalItem = oInspector.CurrentItem
                         If oListJournalItem.Exists(AddressOf Me.equalItem) Then
