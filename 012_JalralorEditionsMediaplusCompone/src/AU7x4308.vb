@@ -315,7 +315,8 @@ Friend Class AU7x4308
                 '--------------------------------------------------------------------------------
                 'Si l'inspect contient un share item
                 oListNewOpenedShareItem = getListOfNewOpenedShareItem()
-                For Each x In My.Component.ApplicationManager.Application.Inspectors
+                For i As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    x = My.Component.ApplicationManager.Application.Inspectors.Item(i)
                     If TypeOf (x.CurrentItem) Is Microsoft.Office.Interop.Outlook.SharingItem Then
                         oCurrentShareItem = DirectCast(x.CurrentItem, Microsoft.Office.Interop.Outlook.SharingItem)
                         ' Only inspectors showing a new sharing item are closed, and olDiscard
