@@ -148,10 +148,10 @@ Public Class Paths
 
         ' A UserTemplates value wins. Otherwise Templates is taken as relative to
         ' AppData\Microsoft, so "Templates" gives "%APPDATA%\Microsoft\Templates".
-        If nav.GetValue("UserTemplates") Is Nothing Then
+        If nav Is Nothing OrElse nav.GetValue("UserTemplates") Is Nothing Then
             'dossier modèle non renseigné dans policie utilsiateur
 
-            ChaineUserModels = nav.GetValue("Templates", 0).ToString
+            If nav IsNot Nothing Then ChaineUserModels = nav.GetValue("Templates", "").ToString
 
             pisModeles = IO.Path.Combine(IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft").ToString, ChaineUserModels).ToString
 
@@ -161,6 +161,8 @@ Public Class Paths
 
 
         End If
+
+        If nav IsNot Nothing Then nav.Close()
 
     End Sub
 
