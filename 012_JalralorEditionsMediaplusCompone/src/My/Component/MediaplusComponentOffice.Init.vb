@@ -29,6 +29,8 @@ Friend NotInheritable Class Init
 
         Dim hwndActiveExplorer As IntPtr
 
+        Trace.Indent()
+
         Try
 
             'récupération de la fenêtre active ( Explorer )
