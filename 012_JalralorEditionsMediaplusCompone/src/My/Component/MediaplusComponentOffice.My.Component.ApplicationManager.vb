@@ -239,8 +239,8 @@ Friend NotInheritable Class ApplicationManager
         Trace.Indent()
 
         Try
-            If Not o Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(pioApplication) Then
-                Runtime.InteropServices.Marshal.FinalReleaseComObject(pioApplication)
+            If Not o Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(o) Then
+                Runtime.InteropServices.Marshal.FinalReleaseComObject(o)
             End If
 
         Catch ex As Exception
@@ -293,6 +293,7 @@ Friend NotInheritable Class ApplicationManager
             iiIDParentProcess = GetTotalProcessID(processName)
 
             'Ajout suite à qualification 06.02.013 du CR du 09.02.2015
+            bAppliExist = False
             If Not iiIDParentProcess = 0 Then
                 'pour ne pas fermer l'application OUTLOOK ouvert par un utilisateur
                 '  (pour une utilisation hors MEDIAPLUS)
