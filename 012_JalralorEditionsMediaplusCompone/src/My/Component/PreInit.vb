@@ -243,6 +243,9 @@ Namespace My.Component
                 windowsApplicationException2.ErrorNumber = enuExceptionNumber.PreInit_SaveParamUser_Error
                 Throw windowsApplicationException2
             Finally
+                If (keyTemp IsNot Nothing) Then
+                    keyTemp.Close()
+                End If
                 System.Diagnostics.Trace.Unindent()
                 System.Diagnostics.Trace.WriteLine("FIN function Pre-Init.SaveParamUser")
 
@@ -306,8 +309,8 @@ Namespace My.Component
             Try
 
                 ' If a search has not ever been done, then set the flag as true, so that it wont show the dialog box
-                If (Microsoft.Win32.Registry.CurrentUser.OpenSubKey(registryWDSKeyString, False) Is Nothing) AndAlso _
-                    (Microsoft.Win32.Registry.CurrentUser.OpenSubKey(registryWSKeyString, False) Is Nothing) Then
+                If (Not currentUserSubKeyExists(registryWDSKeyString)) AndAlso _
+                    (Not currentUserSubKeyExists(registryWSKeyString)) Then
 
                     ' The key is opened writable because a value may be set below. OpenSubKey
                     ' returns Nothing when the key does not exist, and then nothing is written.
@@ -342,6 +345,15 @@ Namespace My.Component
             End Try
 
         End Sub
+
+        Private Shared Function currentUserSubKeyExists(ByVal keyPath As String) As Boolean
+            Dim testKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(keyPath, False)
+            If (testKey Is Nothing) Then
+                Return False
+            End If
+            testKey.Close()
+            Return True
+        End Function
 
         ''' <summary>
         ''' Checks that the application's ProgID is registered on this machine before any other
