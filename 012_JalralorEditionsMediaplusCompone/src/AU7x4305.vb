@@ -438,7 +438,7 @@ Friend Class AU7x4305
                 objContact = CType(pioJalralorManager.getObjectTaggedFromFolder("contact_" & i_contact.ToString, oFld), ContactItem)
 
                 'Check if all custom category labels are present in the contact
-                If Not My.Component.PreTest.isCorrectContact(objContact, Resources, True) Then
+                If objContact IsNot Nothing AndAlso Not My.Component.PreTest.isCorrectContact(objContact, Resources, True) Then
 
                     With objMsgBoxContent
                         .Message = Resources.GetStringValue("General_Message_D")

@@ -480,7 +480,7 @@ Partial Friend NotInheritable Class PreTest
                 Return False
             End If
 
-            If oMail.To.ToLower <> sTemp.ToLower Then
+            If oMail.To IsNot Nothing AndAlso oMail.To.ToLower <> sTemp.ToLower Then
                 Return False
             End If
 
@@ -489,7 +489,7 @@ Partial Friend NotInheritable Class PreTest
                 Return False
             End If
 
-            If oMail.CC.ToLower <> sTemp.ToLower Then
+            If oMail.CC IsNot Nothing AndAlso oMail.CC.ToLower <> sTemp.ToLower Then
                 Return False
             End If
 
@@ -498,7 +498,7 @@ Partial Friend NotInheritable Class PreTest
                 Return False
             End If
 
-            If oMail.BCC.ToLower <> sTemp.ToLower Then
+            If oMail.BCC IsNot Nothing AndAlso oMail.BCC.ToLower <> sTemp.ToLower Then
                 Return False
             End If
 
@@ -512,6 +512,7 @@ Partial Friend NotInheritable Class PreTest
             Dim exOut As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction Pre-test.isCorrectMail pour la vérification d'un mail correct dans le dossier JALRALOR exercice", exThrown)
             System.Diagnostics.Trace.TraceError("Error : " & exOut.ToString)
             exOut.ErrorNumber = enuExceptionNumber.PreTest_isCorrectMail_Error
+            Throw exOut
 
         Finally
 
@@ -1086,6 +1087,7 @@ Partial Friend NotInheritable Class PreTest
             Dim exOut As New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de la fonction Pre-test.isCorrectMail pour la vérification d'un mail correct dans le dossier JALRALOR exercice", exThrown)
             System.Diagnostics.Trace.TraceError("Error : " & exOut.ToString)
             exOut.ErrorNumber = enuExceptionNumber.PreTest_isCorrectMail_Error
+            Throw exOut
 
         Finally
 
