@@ -289,6 +289,8 @@ Namespace My.Component
                 ' without its extension: "report.docx" gives 6 and "report".
                 If (sNameWindow.IndexOf(".") <> -1) Then
                     iPos = sNameWindow.IndexOf(".")
+                Else
+                    iPos = sNameWindow.Length
                 End If
 
                 ' The window is looked up first by the full name passed in.
