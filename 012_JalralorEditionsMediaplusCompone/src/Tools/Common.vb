@@ -192,7 +192,7 @@ Friend Class Common
 
           If userParameters.currentDefaultFolderType <> Me.getCurrentDefaultFolderType(.CurrentFolder) _
           AndAlso userParameters.currentDefaultFolderType <> 0 Then
-            My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(userParameters.currentDefaultFolderType)
+            .CurrentFolder = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(userParameters.currentDefaultFolderType)
           End If
 
           ' getView returns Nothing for an unknown view name, and in that case the current view is
@@ -713,20 +713,22 @@ Friend Class Common
     ' which is opened writable along with the MRU subkey because restoreMruValues and
     ' deleteMruValues write into it. If any step is missing, the result is Nothing. The caller
     ' owns the returned key.
-    osubkey = Registry.CurrentUser.OpenSubKey(msKeyRootProfiles, False)
-    If Not osubkey Is Nothing Then
-      If Not osubkey.GetValue(msKeyDefaultProfile) Is Nothing Then
-        sname = osubkey.GetValue(msKeyDefaultProfile).ToString
-        osubkey = osubkey.OpenSubKey(sname, True)
-        If Not osubkey Is Nothing Then
-          osubkey = osubkey.OpenSubKey(msKeyRootMRU, True)
-          If Not osubkey Is Nothing Then
-            Return osubkey
-          End If
+    Using oroot As RegistryKey = Registry.CurrentUser.OpenSubKey(msKeyRootProfiles, False)
+      If Not oroot Is Nothing Then
+        If Not oroot.GetValue(msKeyDefaultProfile) Is Nothing Then
+          sname = oroot.GetValue(msKeyDefaultProfile).ToString
+          Using oprofile As RegistryKey = oroot.OpenSubKey(sname, True)
+            If Not oprofile Is Nothing Then
+              osubkey = oprofile.OpenSubKey(msKeyRootMRU, True)
+              If Not osubkey Is Nothing Then
+                Return osubkey
+              End If
+            End If
+          End Using
         End If
-      End If
 
-    End If
+      End If
+    End Using
 
     Return Nothing
 
