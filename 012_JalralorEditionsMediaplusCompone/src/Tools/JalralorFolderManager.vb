@@ -290,7 +290,8 @@ Namespace Tools
             Try
                 ' The olDiscard option closes the item without saving, so unsaved edits to sample
                 ' items are lost.
-                For Each oInsp In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oInsp = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     If isInspectorJalralorTagged(oInsp) Or isInspectorFromJalralorFolder(oInsp, resources) Then
                         oInsp.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
                     End If
