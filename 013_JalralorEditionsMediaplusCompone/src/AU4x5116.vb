@@ -107,6 +107,7 @@ Friend Class AU4x5116
             Dim vo As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, voExcpt)
             vo.ErrorNumber = enuExceptionNumber.AU4x5116_PreInit_Error
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
+            Throw vo
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -161,6 +162,7 @@ Friend Class AU4x5116
             Dim vo As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, voExcpt)
             vo.ErrorNumber = enuExceptionNumber.AU4x5116_Init_Error
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
+            Throw vo
         Finally
             ' Only the local references are dropped. The workbook is not closed and stays open
             ' for the user.
