@@ -377,10 +377,10 @@ Friend Class AU4x5117
                 ' On Closing, files in the exercise folders are closed anyway, and Closing is
                 ' still returned unless that close fails.
                 If ioReadyState.ReadyState = ReadyState.EnuReadyState.Closing Then
-                    ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    Dim ioCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    If ioCloseState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return ioReadyState
+                        Return ioCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
