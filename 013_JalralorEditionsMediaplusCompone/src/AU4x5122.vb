@@ -315,6 +315,7 @@ Friend Class AU4x5122
             wbWork = Nothing
         End Try
 
+        TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
         ' The base PreTest is reached only when every check passed.
         Return MyBase.PreTest()
 
