@@ -205,6 +205,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          TraceHelp.FinTrace(Me.GetType.ToString, "Init")
          Throw exception
       Finally
+         If Not regkey Is Nothing Then regkey.Close()
          oneworkbook = Nothing
          myFilesInfo = Nothing
          myFoldersInfo = Nothing
@@ -573,6 +574,8 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          Trace.TraceError("Error : " & exception.ToString)
          TraceHelp.FinTrace(Me.GetType.ToString, "ResetRegistry")
          Throw exception
+      Finally
+         If Not regkey Is Nothing Then regkey.Close()
       End Try
    End Sub
 
