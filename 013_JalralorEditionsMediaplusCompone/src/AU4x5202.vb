@@ -445,6 +445,8 @@ Friend Class AU4x5202
                 ' This is reached whenever the inner block throws, normally because no cell
                 ' still holds the search text. A replacement with empty text also leaves no
                 ' match, so a blank B9 or G8 turns this path into a failure with score 0.
+                'On reinitialise le texte de la recherche
+                oDialogBox.SetTextObject(iHwndListDialogBox(0), New System.Text.StringBuilder(sFindText))
                 If EmptyReplace(oExcelSheet1) Then
 
                     oActiveSheet.Activate()
