@@ -446,13 +446,12 @@ Friend Class AU4x5416
             objResult = My.Component.TestComplete.CommonTasks(Me.Resources)
             If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
                 ' Only NotReady leads to closing the exercise files; any other non-ready state is
-                ' returned untouched. If the close succeeds, objResult now holds its AreReady and
-                ' that is what gets returned, not the original NotReady.
+                ' returned untouched. If the close succeeds, the original NotReady is returned.
                 If objResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
-                    objResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+                    Dim objCloseResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If objCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return objResult
+                        Return objCloseResult
                     End If
                 End If
 
@@ -546,7 +545,7 @@ Friend Class AU4x5416
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "oTextBox", "Ok")
-        Return objShape
+        Return Nothing
         '--fincode--
     End Function
 #End Region
