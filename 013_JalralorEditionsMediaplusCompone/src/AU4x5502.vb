@@ -372,10 +372,10 @@ Class AU4x5502
         Dim iRes1, iRes2 As Integer
 
         ' These arrays are built again here rather than shared with InitComplete. The
-        ' aCustomListSheet3 items are listed in a different order than in InitComplete, and
+        ' aCustomListSheet3 items are listed in the same order as in InitComplete, because
         ' GetCustomListNum compares order as well as values.
         Dim aCustomListSheet2 As Object = {Resources.GetStringValue("Var_CustomList1"), Resources.GetStringValue("Var_CustomList2"), Resources.GetStringValue("Var_CustomList3"), Resources.GetStringValue("Var_CustomList4"), Resources.GetStringValue("Var_CustomList5")}
-        Dim aCustomListSheet3 As Object = {Resources.GetStringValue("Var_CustomList1"), Resources.GetStringValue("Var_CustomList2"), Resources.GetStringValue("Var_CustomList6"), Resources.GetStringValue("Var_CustomList4"), Resources.GetStringValue("Var_CustomList5")}
+        Dim aCustomListSheet3 As Object = {Resources.GetStringValue("Var_CustomList1"), Resources.GetStringValue("Var_CustomList2"), Resources.GetStringValue("Var_CustomList3"), Resources.GetStringValue("Var_CustomList6"), Resources.GetStringValue("Var_CustomList5")}
 
         ' result is replaced before the Try, so the caller always receives a fresh Result, even
         ' when an exception follows.
