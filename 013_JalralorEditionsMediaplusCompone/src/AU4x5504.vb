@@ -481,7 +481,8 @@ Friend Class AU4x5504
         Dim outlinelevel As String = ""
         TraceHelp.DebutTrace(Me.GetType.ToString, "isOutlineCorrect")
         Try
-            ' The level checks run only when the sheet puts summary rows below their detail.
+            ' The level checks run only when the sheet puts summary rows below their detail;
+            ' any other summary position is a wrong outline.
             ' Changing the ranges or the level table here changes the expected answer.
             If osheet.Outline.SummaryRow = OFF.Excel.XlSummaryRow.xlSummaryBelow Then
                 For j As Integer = 3 To 22
@@ -505,6 +506,9 @@ Friend Class AU4x5504
                         End If
                     End If
                 Next
+            Else
+                TraceHelp.FinTrace(Me.GetType.ToString, "isOutlineCorrect", "False")
+                Return False
             End If
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
 

@@ -22,6 +22,18 @@ Public Class ExerciseTests
         End Using
     End Sub
 
+    ''' <summary>A wrong answer: the unit gives 0 with this message.</summary>
+    Private Shared Sub WrongAnswer(unit As String, learnerAction As Action(Of ExcelRun), message As String)
+        Using run As New ExcelRun
+            run.Start(unit)
+            learnerAction(run)
+            run.Click("cmdNext")
+            Assert.True(run.Exceptions.Count = 0, String.Join(vbLf, run.Exceptions))
+            Assert.Equal(0, Assert.Single(run.Results).Score)
+            Assert.Equal(message, run.Results(0).Message)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub WorkbookBasicsColumnWidenedAU4x5107()
         DoneThenNotDone("AU4x5107", Sub(run) run.Sheet(1).Range("A9").ColumnWidth = 24,
@@ -59,6 +71,16 @@ Public Class ExerciseTests
     Public Sub ListsCustomListCreatedAU4x5502()
         DoneThenNotDone("AU4x5502", Sub(run) run.Excel.AddCustomList(New String() {"Nord", "Sud", "Est", "Ouest", "Centre"}),
                         "La liste personnalisée n'a pas été créée.")
+    End Sub
+
+    <Fact>
+    Public Sub OutlineWithSummariesAboveIsWrongAU4x5504()
+        WrongAnswer("AU4x5504",
+                    Sub(run)
+                        run.Sheet(1).Outline.SummaryRow = XlSummaryRow.xlSummaryAbove
+                        run.Sheet(1).Range("A4:A8").Group()
+                    End Sub,
+                    "La manipulation demandée n'est pas réalisée (B).")
     End Sub
 
     <Fact>
