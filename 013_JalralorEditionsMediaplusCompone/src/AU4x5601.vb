@@ -748,6 +748,7 @@ End Property
             ' the 2 to 19 range checked by hasNoOutline.
             For p As Integer = 2 To 24
                 strTmp = CType(oSheet.Rows(p), Microsoft.Office.Interop.Excel.Range).OutlineLevel.ToString
+                bolTrouve = False
                 If p = Niv1 AndAlso strTmp <> "1" Then
                     FinTrace(Me.GetType.ToString(), "OutlineCorrect", "False")
                     Return False

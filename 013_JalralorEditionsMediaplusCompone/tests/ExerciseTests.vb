@@ -84,6 +84,24 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub SubtotalsOutlineWithADetailRowTooHighIsWrongAU4x5601()
+        WrongAnswer("AU4x5601",
+                    Sub(run)
+                        Dim sheet As Worksheet = run.Sheet(1)
+                        sheet.Range("B4").Value = "Nord"
+                        sheet.Range("B22").Value = "Sud"
+                        sheet.Range("B24").Value = "Total"
+                        ' Grand total on row 24, subtotals on rows 5, 8, 11 and 23, details at
+                        ' level 3, but detail row 6 left at the subtotals' level.
+                        sheet.Range("A2:A23").OutlineLevel = 3
+                        For Each row As String In {"5", "6", "8", "11", "23"}
+                            sheet.Range("A" & row).OutlineLevel = 2
+                        Next
+                    End Sub,
+                    "La manipulation demandée n'est pas réalisée (B).")
+    End Sub
+
+    <Fact>
     Public Sub TablesTotalRowAU4x5604()
         DoneThenNotDone("AU4x5604",
                         Sub(run)
