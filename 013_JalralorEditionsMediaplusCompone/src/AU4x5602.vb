@@ -524,7 +524,7 @@ Friend Class AU4x5602
 				' header in row 1. The address is absolute A1 style, so the text must match
 				' with the dollar signs. A table over A1:D90 with no header, or one extra row,
 				' falls through to the "no matching table" case.
-				If oList.DataBodyRange.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, , ) = "$A$2:$D$90" Then
+				If oList.DataBodyRange IsNot Nothing AndAlso oList.DataBodyRange.Address(, , Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1, , ) = "$A$2:$D$90" Then
 					TraceHelp.FinTrace(Me.GetType.ToString, "getListObject", "retour de la liste")
 					' The return value is taken before Finally runs, so setting oList to
 					' Nothing there does not change what the caller receives. If the loop
