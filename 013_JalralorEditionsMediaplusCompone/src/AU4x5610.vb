@@ -511,7 +511,7 @@ Friend Class AU4x5610
                         ' followed by one character. For example, with mnIndice = 4 the range
                         ' is read from index 5 to 10. Only the 6-character ranges A4:F20 and
                         ' A4:F19 are accepted.
-                        If msSum.Substring((mnIndice + 1), 6) <> "A4:F20" And msSum.Substring((mnIndice + 1), 6) <> "A4:F19" Then
+                        If Mid(msSum, mnIndice + 2, 6) <> "A4:F20" And Mid(msSum, mnIndice + 2, 6) <> "A4:F19" Then
 
                             result.Score = 0
                             result.Message = CStr(Me.Resources.GetStringValue("Html_Response_C"))
