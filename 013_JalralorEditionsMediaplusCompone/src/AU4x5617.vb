@@ -389,9 +389,9 @@ Friend Class AU4x5617
             End If
 
             'Si le 2ème paramètre n'est pas A33: ou A32: ou si le premier caractère suivant est inférieur à D ou si les 2 caractères suivants ne sont pas 77 alors test echoué
-            If Not sFormula.Substring(vVLookUpBegin + 5, 4) = "A33:" And Not sFormula.Substring(vVLookUpBegin + 5, 4) = "A32:" Or (Asc(sFormula.Substring(vVLookUpBegin + 9, 1)) < 68) Or Not sFormula.Substring(vVLookUpBegin + 10, 2) = "77" Then
+            If Not sFormula.Substring(vVLookUpBegin + 5, 4) = "A33:" And Not sFormula.Substring(vVLookUpBegin + 5, 4) = "A32:" OrElse (Asc(sFormula.Substring(vVLookUpBegin + 9, 1)) < 68) OrElse Not sFormula.Substring(vVLookUpBegin + 10, 2) = "77" Then
                 ' The condition reads as ((not A33: and not A32:) or column letter below "D"
-                ' or row not "77"). VB's And binds tighter than Or. 68 is the character code
+                ' or row not "77"). VB's And binds tighter than OrElse. 68 is the character code
                 ' of "D", so an end column of D or any later letter passes, and the end row
                 ' must be exactly 77.
                 result.Score = 0
