@@ -425,6 +425,7 @@ Friend Class AU4x5704
         Dim aSecondFormula As String()
         Dim sParam1 As String = ""
         Dim sParam2 As String = ""
+        Dim sFirstCondition As String = ""
 
         oComClass = New Tools.Common
         ' Each marker sits in a one-element array because String.Split with a String() splits
@@ -601,6 +602,14 @@ Friend Class AU4x5704
                         End If
                     Next
 
+                    ' Les deux comparaisons doivent porter sur deux villes différentes
+                    If aSecondFormula(0).ToLower = aSecondFormula(1).ToLower Then
+                        result.Score = 0
+                        result.Message = Resources.GetStringValue("Html_Response_F")
+                        TraceHelp.FinTrace(Me.GetType.ToString(), "CheckRangeContent", "Html_Response_F")
+                        Return False
+                    End If
+
                     ' Vérifie si le bon critère été utilisé
                     If aSecondFormula(2).ToLower <> (Chr(34) & Resources.GetStringValue("Var_Criteria").ToLower.Replace(" ", "") & Chr(34)).ToLower Then
                         result.Score = 0
@@ -652,6 +661,16 @@ Friend Class AU4x5704
                                 End If
 
                                 If (aSecondFormula(iCountThirdFormula).ToLower <> ("C" & oCell.Row.ToString & "=" & Chr(34) & sParam1 & Chr(34)).ToLower) And (aSecondFormula(iCountThirdFormula).ToLower <> ("C" & oCell.Row.ToString & "=" & Chr(34) & sParam2 & Chr(34)).ToLower) Then
+                                    result.Score = 0
+                                    result.Message = Resources.GetStringValue("Html_Response_F")
+                                    TraceHelp.FinTrace(Me.GetType.ToString(), "CheckRangeContent", "Html_Response_F")
+                                    Return False
+                                End If
+
+                                ' Les deux SI doivent porter sur deux villes différentes
+                                If iCountSecondFormula = 1 Then
+                                    sFirstCondition = aSecondFormula(iCountThirdFormula).ToLower
+                                ElseIf aSecondFormula(iCountThirdFormula).ToLower = sFirstCondition Then
                                     result.Score = 0
                                     result.Message = Resources.GetStringValue("Html_Response_F")
                                     TraceHelp.FinTrace(Me.GetType.ToString(), "CheckRangeContent", "Html_Response_F")

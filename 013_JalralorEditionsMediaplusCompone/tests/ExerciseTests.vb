@@ -102,6 +102,17 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub ConditionTestingOneTownTwiceIsWrongAU4x5704()
+        WrongAnswer("AU4x5704",
+                    Sub(run)
+                        For row As Integer = 33 To 77
+                            run.Sheet(2).Range("F" & row).Formula = String.Format("=IF(OR(C{0}=""Paris"",C{0}=""Paris""),""Nord"","""")", row)
+                        Next
+                    End Sub,
+                    "La manipulation demandée n'est pas réalisée (F).")
+    End Sub
+
+    <Fact>
     Public Sub TablesTotalRowAU4x5604()
         DoneThenNotDone("AU4x5604",
                         Sub(run)
