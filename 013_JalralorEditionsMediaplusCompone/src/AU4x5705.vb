@@ -495,10 +495,10 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
                 ' KoEndAu still closes every file in the exercise folders before that state is
                 ' returned. Other non-Ok states are returned with the files left as they are.
                 If oResult.ReadyState = ReadyState.EnuReadyState.KoEndAu Then
-                    oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
+                    Dim oCloseResult As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
+                    If Not oCloseResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
-                        Return oResult
+                        Return oCloseResult
                     End If
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
