@@ -304,10 +304,11 @@ Friend Class AU4x5818
             End If
 
             ' Réactiver les valeurs initiales de l'option de récupération (Etat du bouton et valeur temporisation)
-            My.Component.ApplicationManager.Application.AutoRecover.Enabled = bRecupActive
+            My.Component.ApplicationManager.Application.AutoRecover.Enabled = True
             ' Time is written after Enabled, matching the order the values were saved in
             ' InitComplete.
             My.Component.ApplicationManager.Application.AutoRecover.Time = iTime
+            My.Component.ApplicationManager.Application.AutoRecover.Enabled = bRecupActive
 
             ' Restaurer paramètre utilisateur
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
