@@ -53,14 +53,15 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.Compo
             ' A set UserTemplates value takes priority and is used as stored, without
             ' normalisation.
             If oregmodele.GetValue("UserTemplates") Is Nothing Then
-                ' With no Templates value the default 0 becomes the text "0". A relative value
+                ' With no Templates value the default "Templates" is used. A relative value
                 ' such as "Templates" becomes AppData\Microsoft\Templates. A rooted value replaces
                 ' that base.
-                templatesPath = oregmodele.GetValue("Templates", 0).ToString()
+                templatesPath = oregmodele.GetValue("Templates", "Templates").ToString()
                 pisModeles = System.IO.Path.GetFullPath(System.IO.Path.Combine(System.IO.Path.GetFullPath(System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString(), "Microsoft")).ToString(), templatesPath)).ToString()
             Else
                 pisModeles = oregmodele.GetValue("UserTemplates").ToString()
             End If
+            oregmodele.Close()
             TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
         End Sub
 
