@@ -125,6 +125,7 @@ Namespace My.Component
                 ' The workbook is closed only after Run returns, because the macro name
                 ' "File!Module.GetRep" refers to this open workbook.
                 _Workbook.Close()
+                _Workbook = Nothing
 
 
                 ' Verifie s'il existe des infobulles
@@ -151,6 +152,7 @@ Namespace My.Component
                 TraceHelp.FinTrace(NameOf(PreInit), "SaveParamUsers")
                 Throw MonExc
             Finally
+                If Not _Workbook Is Nothing Then _Workbook.Close(False)
                 _Workbook = Nothing
                 _RegistryKey = Nothing
             End Try
