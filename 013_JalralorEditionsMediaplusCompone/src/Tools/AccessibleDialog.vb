@@ -138,12 +138,12 @@ Public Class AccessibleDialog
    Private Declare Auto Function GetStateText Lib "oleacc.dll" ( _
    ByVal lStateBit As UInt32, _
    <Out()> ByVal lpszState As StringBuilder, _
-   ByVal cchState As Long) As Int64
+   ByVal cchState As Integer) As Integer
 
    Private Declare Auto Function GetRoleText Lib "oleacc.dll" ( _
       ByVal lRole As UInteger, _
       <Out()> ByVal lpszRole As StringBuilder, _
-      ByVal cchRoleMax As Long) As Int64
+      ByVal cchRoleMax As Integer) As Integer
 
    ''' <summary>
    ''' Fonction principale, qui permet d'avoir des informations sur n'importe quel objet MSAA que l'on cible
@@ -673,7 +673,7 @@ Public Class AccessibleDialog
                ' An entry that is not a COM object is a simple element named through its parent.
                ' On a match the parent itself is returned, so the caller's action goes to the
                ' parent.
-               If parent.accName(index) = sName Then
+               If parent.accName(oChildList(index)) = sName Then
                   TraceHelp.FinTrace(Me.GetType.ToString, "FindAccessibleItem")
                   Return parent
                End If
@@ -739,6 +739,10 @@ Public Class AccessibleDialog
 
       'Click sur l'onglet fichier
       oAcc = FindAccessibleItem2("Onglet Fichier", 43, oAccWord)
+      If oAcc Is Nothing Then
+         TraceHelp.FinTrace(Me.GetType.ToString, "FindJALRALORGroup")
+         Return False
+      End If
       oAcc.DoDefaultAction()
 
       ' Polls until Options appears after the File tab opens, with no pause and no limit. The call
@@ -749,7 +753,7 @@ Public Class AccessibleDialog
       oAcc.DoDefaultAction()
 
       TraceHelp.FinTrace(Me.GetType.ToString, "FindJALRALORGroup")
-      ' Always True, whatever the clicks did.
+      ' True once both clicks are made, whatever they did.
       Return True
    End Function
 
