@@ -28,7 +28,7 @@ Namespace Tools
             If oRange.HasFormula Then
                 ' The "=" is removed so the formula can be passed as an argument inside the
                 ' wrapper call.
-                formula = Replace(oRange.Formula.ToString(), "=", "")
+                formula = Replace(oRange.Formula.ToString(), "=", "", 1, 1)
                 ' The formula is wrapped in the function named by the "IsErrorFormula" resource
                 ' and evaluated on the sheet; only a Boolean result is returned as is, and
                 ' anything else counts as no error.
@@ -51,9 +51,14 @@ Namespace Tools
             Dim oValue As String
             TraceHelp.DebutTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
             Try
-                ' Any exception while reading the value or converting it to String counts as an
-                ' error value.
-                oValue = oRange.Value()
+                ' An integer error code, or any exception while reading the value or converting
+                ' it to String, counts as an error value.
+                Dim oRaw As Object = oRange.Value()
+                If TypeOf oRaw Is Integer Then
+                    TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
+                    Return True
+                End If
+                oValue = oRaw
             Catch ex As Exception
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return True
