@@ -55,8 +55,8 @@ Public Class DialogBox
     ''' </summary>
     Public Enum enuWindowStyle As Integer
         Minimize = &H20000000
-        Maximize = &H10000000
-        Dialog = &H4000000
+        Maximize = &H1000000
+        Dialog = &H400000
     End Enum
 
     ''' <summary>
