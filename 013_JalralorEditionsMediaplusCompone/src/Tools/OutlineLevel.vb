@@ -366,7 +366,7 @@ Namespace Tools
         Public Function isModifiedOutline() As Boolean
             TraceHelp.DebutTrace(Me.GetType.ToString, "isModifiedOutline")
             Try
-                If pilListA_Correct <> 2 Then
+                If pilListA_Correct <> 20 Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "isModifiedOutline")
                     Return True
                 Else
