@@ -408,7 +408,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
 
     Try
         'Check the color of the pen used in the slide show
-        If ((pioPresentation.SlideShowSettings.PointerColor.SchemeColor = 0) AndAlso (pioPresentation.SlideShowSettings.PointerColor.RGB = CInt(Resources.GetStringValue("Var_PointerColor")))) Then
+        If Not ((pioPresentation.SlideShowSettings.PointerColor.SchemeColor = 0) AndAlso (pioPresentation.SlideShowSettings.PointerColor.RGB = CInt(Resources.GetStringValue("Var_PointerColor")))) Then
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_C")
 #If TRACE Then

@@ -72,4 +72,10 @@ Public Class ExerciseTests
         AssertDone("AU2x5610", Sub(run) run.Presentation.Final = True)
     End Sub
 
+    <Fact>
+    Public Sub SlideShow_PenSetToTheExerciseColour()
+        AssertNotDone("AU2x5524", "Réponse C")
+        AssertDone("AU2x5524", Sub(run) run.Presentation.SlideShowSettings.PointerColor.RGB = 255)
+    End Sub
+
 End Class
