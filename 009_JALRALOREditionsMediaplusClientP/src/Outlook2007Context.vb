@@ -117,12 +117,17 @@ Public Class Outlook2007Context
                 Thread.Sleep(500)
                 Dim Process As Process() = System.Diagnostics.Process.GetProcessesByName("OUTLOOK", ".")
                 i = Me.CountProcess(Process)
+                For Each proc As Process In Process
+                    proc.Dispose()
+                Next
             Loop Until i > 0
             WaitForExitOutlook()
         Catch ex As Exception
             ' Errors are only traced, so InitializeContext returns normally even when no profile
             ' was imported.
             System.Diagnostics.Trace.TraceError("An error has occured : " & ex.ToString)
+        Finally
+            p.Dispose()
         End Try
     End Sub
 
@@ -163,7 +168,8 @@ Public Class Outlook2007Context
 
     ''' <summary>
     ''' Connects to the Outlook started above through COM and polls every 100 ms until its session
-    ''' user resolves or bInteropExit is set. Any exception is traced and the COM object released.
+    ''' user resolves, then closes it, or until bInteropExit is set. Any exception is traced and the
+    ''' COM object released.
     ''' </summary>
     Private Sub WaitForExitOutlook()
         Try
@@ -174,7 +180,10 @@ Public Class Outlook2007Context
                 ' Session and CurrentUser can be Nothing before logon, so both are checked before
                 ' Resolved is read.
                 If app.Session IsNot Nothing AndAlso app.Session.CurrentUser IsNot Nothing Then
-                    bInteropExit = app.Session.CurrentUser.Resolved
+                    If app.Session.CurrentUser.Resolved AndAlso Not bInteropExit Then
+                        app.Quit()
+                        bInteropExit = True
+                    End If
                 End If
             Loop Until bInteropExit = True
             ReleaseInterop()
