@@ -249,7 +249,7 @@ Friend Class AU1x5303
                 ctl = frm.Controls(i)
                 ' The stored type name comes from the .NET type of the interop object, so
                 ' PreTest must derive the type name the same way for the comparison to match.
-                tInitControlForm.Add({ctl.Name, ctl.GetType.Name})
+                tInitControlForm.Add({ctl.Name, TypeName(ctl)})
             Next
 
         Catch ex As WindowsApplicationException
