@@ -276,7 +276,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                 ioControl = CType(ioForm.Controls.Item(i), Microsoft.Office.Interop.Access.Control)
                 'Remplire la liste sListControlForm (Name, Type)
                 'Remplire le tableau de 2 dimensions tInitControlForm
-                tInitControlForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                tInitControlForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
             Next
             '+ Ouverture de la sous formulaire
             My.Component.ApplicationManager.Application.DoCmd.OpenForm(Resources.GetStringValue("Var_SubForm"), Microsoft.Office.Interop.Access.AcFormView.acNormal, , , Microsoft.Office.Interop.Access.AcFormOpenDataMode.acFormPropertySettings, Microsoft.Office.Interop.Access.AcWindowMode.acWindowNormal)
@@ -290,7 +290,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                 ioControl = CType(ioSubform.Controls.Item(i), Microsoft.Office.Interop.Access.Control)
                 'Remplire la liste sListControlForm (Name, Type)
                 'Remplire le tableau de 2 dimensions tInitControlForm
-                tInitControlSubForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                tInitControlSubForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
             Next
             'Fermer la sous-formulaire
             My.Component.ApplicationManager.Application.DoCmd.Close(AcObjectType.acForm, Resources.GetStringValue("Var_SubForm"), AcCloseSave.acSavePrompt)
@@ -688,7 +688,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                 ioControl = CType(ioForm.Controls.Item(i), Microsoft.Office.Interop.Access.Control)
                 'Remplire la liste sListControlForm (Name, Type)
                 'Remplire le tableau de 2 dimensions tFinalControlForm
-                tFinalControlForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                tFinalControlForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
             Next
 
             'Comparer les deux listes de noms de formulaire tInitControlForm et sListControlForm
@@ -911,7 +911,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                     ' the form was already open, so Finally will not close it.
                     For j As Integer = 0 To My.Component.ApplicationManager.Application.Forms(sNameSubForm).Controls.Count - 1
                         ioControl = CType(My.Component.ApplicationManager.Application.Forms(sNameSubForm).Controls.Item(j), Microsoft.Office.Interop.Access.Control)
-                        tFinalControlForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                        tFinalControlForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
                     Next
                 End If
             Next
@@ -927,7 +927,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                             ' snapshot taken in InitComplete.
                             For j As Integer = 0 To DirectCast((My.Component.ApplicationManager.Application.Forms.Item(sNameForm).Controls.Item(i)), Microsoft.Office.Interop.Access.SubForm).Form.Controls.Count - 1
                                 ioControl = CType(DirectCast((My.Component.ApplicationManager.Application.Forms.Item(sNameForm).Controls.Item(i)), Microsoft.Office.Interop.Access.SubForm).Form.Controls.Item(j), Microsoft.Office.Interop.Access.Control)
-                                tFinalControlForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                                tFinalControlForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
                             Next
                         End If
                     End If
@@ -940,7 +940,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                     My.Component.ApplicationManager.Application.DoCmd.OpenForm(Resources.GetStringValue("Var_SubForm"), Microsoft.Office.Interop.Access.AcFormView.acNormal, , , Microsoft.Office.Interop.Access.AcFormOpenDataMode.acFormPropertySettings, Microsoft.Office.Interop.Access.AcWindowMode.acWindowNormal)
                     For j As Integer = 0 To My.Component.ApplicationManager.Application.Forms.Item(sNameSubForm).Controls.Count - 1
                         ioControl = CType(My.Component.ApplicationManager.Application.Forms.Item(sNameSubForm).Controls.Item(j), Microsoft.Office.Interop.Access.Control)
-                        tFinalControlForm.Add(New String() {ioControl.Name, ioControl.GetType.Name})
+                        tFinalControlForm.Add(New String() {ioControl.Name, TypeName(ioControl)})
                     Next
                 End If
             End If
