@@ -372,7 +372,8 @@ Friend Class AU1x5204
 
         Try
 
-            vriTabDef = ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("var_tableCommandes_Name"))
+            laiADOcon = ApplicationManager.Application.CurrentDb
+            vriTabDef = laiADOcon.TableDefs(Resources.GetStringValue("var_tableCommandes_Name"))
             ' DAO raises an error if the table or field name from the resources is not found.
             ' That error ends up in the generic catch and is rethrown as AU1x5204_Test_Error.
             vriaicField = vriTabDef.Fields(Resources.GetStringValue("var_FieldNumCom_Name"))
