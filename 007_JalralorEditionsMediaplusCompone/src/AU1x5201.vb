@@ -224,7 +224,8 @@ Friend Class AU1x5201
             Dim pioTmpTableDef As TableDef
             ' This table was just found by getObjectInCurrentDb, so the TableDefs lookup
             ' expects it to be there.
-            pioTmpTableDef = My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name"))
+            pioTMPDb = My.Component.ApplicationManager.Application.CurrentDb
+            pioTmpTableDef = pioTMPDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name"))
 
             ' This count is checked before the names, so message C can only appear when the
             ' table has exactly two fields.
