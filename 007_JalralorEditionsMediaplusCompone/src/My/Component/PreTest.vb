@@ -564,7 +564,8 @@ Friend NotInheritable Class PreTest
         TraceHelp.DebutTrace("PreTest", "IsValidPrimaryKey")
 
         Try
-            testTableDef = ApplicationManager.Application.CurrentDb.TableDefs(sNameTable)
+            Dim oDb As Microsoft.Office.Interop.Access.Dao.Database = ApplicationManager.Application.CurrentDb
+            testTableDef = oDb.TableDefs(sNameTable)
 
             ' The primary key fields from getListOfPrimaryFields are compared with olistinit
             ' through MyListOfString.Equals. An unknown table makes the TableDefs lookup above
@@ -606,7 +607,8 @@ Friend NotInheritable Class PreTest
         Dim t As Microsoft.Office.Interop.Access.Dao.TableDef
 
         Try
-            t = ApplicationManager.Application.CurrentDb.TableDefs(sNameTable)
+            Dim oDb As Microsoft.Office.Interop.Access.Dao.Database = ApplicationManager.Application.CurrentDb
+            t = oDb.TableDefs(sNameTable)
             ' iNumber must equal the count exactly, so more or fewer rows both fail. DAO reports
             ' RecordCount as -1 for a linked table, so such a table never matches a nonnegative
             ' iNumber. CInt throws OverflowException above Int32.MaxValue, and the catch wraps
