@@ -303,7 +303,8 @@ Friend Class AU7x5307
     ''' </summary>
     Public Sub closeCalendarMessageWindow()
         TraceHelp.DebutTrace(Me.GetType().ToString(), "closeCalendarMessageWindow")
-        For Each orInspector As Inspector In My.Component.ApplicationManager.Application.Inspectors
+        For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+            Dim orInspector As Inspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
             If TypeOf orInspector.CurrentItem Is SharingItem Then
                 If pioCommon.isInspectorOpened(orInspector) Then
                     If DirectCast(orInspector.CurrentItem, SharingItem).ConversationTopic() = Resources.GetStringValue("var_subject") Then
