@@ -412,7 +412,8 @@ Friend Class AU7x5406
             oListMail = getListOfNewMails()
             ' The list is rebuilt because the learner may have opened or closed mails since Test
             ' ran.
-            For Each oInspector As MSOUTL.Inspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInspector As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                Dim oInspector As MSOUTL.Inspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInspector)
                 If TypeOf (oInspector.CurrentItem) Is MSOUTL.MailItem AndAlso pioCommon.isInspectorOpened(oInspector) = True Then
 
                     ' oCurrentMail is a field because equalItem, the Exists predicate below, reads
