@@ -418,7 +418,8 @@ Friend Class AU7x4112
         Dim loInspector As Microsoft.Office.Interop.Outlook.Inspector = Nothing
         Try
 
-            For Each loInspector In My.Component.ApplicationManager.Application.Inspectors
+            For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                loInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
 
                 If loInspector.Caption.ToLower.StartsWith(Resources.GetStringValue("var_forwardCaption").ToLower() & " " & Resources.GetStringValue("mail-1_property_subject").ToLower()) Then
                     loInspector.Close(Microsoft.Office.Interop.Outlook.OlInspectorClose.olDiscard)
