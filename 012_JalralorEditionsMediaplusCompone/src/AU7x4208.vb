@@ -325,7 +325,8 @@ Friend Class AU7x4208
                 oListTask = getListOfNewTask()
 
                 '// Get task item
-                For Each oCurrentOlTask In objOlMapiFolder.Items()
+                For iTask As Integer = objOlMapiFolder.Items.Count To 1 Step -1
+                    oCurrentOlTask = objOlMapiFolder.Items(iTask)
 
                     ' Indique la Tâche Courante au WS
                     Me.oCurrentTask = oCurrentOlTask
@@ -346,7 +347,8 @@ Friend Class AU7x4208
                 Next
 
                 ' Fermer l'inspecteur correspondant à cet item
-                For Each oCurrentOlInspector In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oCurrentOlInspector = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     If TypeOf (oCurrentOlInspector.CurrentItem) Is TaskItem Then
                         ' Sets the comparison target that equalItem reads in the Exists call
                         ' below.
