@@ -495,7 +495,8 @@ Friend Class AU7x4210
 
 
                 'fermeture des fenetres editions des noteItem
-                For Each oOeItem In My.Component.ApplicationManager.Application.Inspectors
+                For iInsp As Integer = My.Component.ApplicationManager.Application.Inspectors.Count To 1 Step -1
+                    oOeItem = My.Component.ApplicationManager.Application.Inspectors.Item(iInsp)
                     ' This second pass closes edit windows of new notes that the folder pass did
                     ' not reach, discarding their content.
                     If TypeOf oOeItem.CurrentItem Is MSOutlook.NoteItem Then
