@@ -512,14 +512,14 @@ Friend Class AU4x5112
 
                 If ready.ReadyState = ReadyState.EnuReadyState.Mp Then
 
-                    ' ready is overwritten by the close result, so the value returned below is
-                    ' that result and not the original Mp state.
-                    ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
+                    ' The close result is kept apart, so the Mp state is what is returned below
+                    ' unless the close fails.
+                    Dim readyClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
-                    If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                    If readyClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
-                        Return ready
+                        Return readyClose
                     End If
 
 
