@@ -292,16 +292,16 @@ Friend Class AU4x5124
                 ' it is.
                 If readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Unknow Then
                     'Fermeture de tout les fichiers dans les dossiers Jalralor
-                    readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Me.Resources), Resources)
-                    If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+                    Dim closeState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Me.Resources), Resources)
+                    If closeState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return readyState
+                        Return closeState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                ' After CloseAllFilesInJalralorFolders succeeds, readyState holds True. It is
-                ' returned here, so the edit-mode check, the settings restore and
-                ' MyBase.TestComplete are skipped on that path.
+                ' After CloseAllFilesInJalralorFolders succeeds, readyState still holds the
+                ' common tasks' state. It is returned here, so the edit-mode check, the settings
+                ' restore and MyBase.TestComplete are skipped on that path.
                 Return readyState
             End If
 
