@@ -35,6 +35,7 @@ Namespace My.Component
                 oMacro = ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(SourceFilePath, Resource.GetStringValue("File_Macro"))))
                 ApplicationManager.Application.Run(Resource.GetStringValue("File_Macro") & "!" & Resource.GetStringValue("ModuleName_Macro") & ".SetRep", StudentFolderPath)
                 oMacro.Close(False)
+                oMacro = Nothing
                 ' The exercise workbook opened before stays the active one.
                 If oActive IsNot Nothing Then oActive.Activate()
 
@@ -55,6 +56,7 @@ Namespace My.Component
                 TraceHelp.FinTrace("Init", "FinalTasks")
                 Throw LocalEx
             Finally
+                If oMacro IsNot Nothing Then oMacro.Close(False)
                 oMacro = Nothing
                 oActive = Nothing
                 oRegistryCU = Nothing
