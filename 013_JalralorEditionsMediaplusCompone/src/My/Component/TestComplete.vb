@@ -127,6 +127,7 @@ Namespace My.Component
                     oMacro = ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(sPathFileMacro, resources.GetStringValue("File_Macro"))))
                     ApplicationManager.Application.Run(resources.GetStringValue("File_Macro") & "!" & resources.GetStringValue("ModuleName_Macro") & ".SetRep", userParameters.OldFilePath)
                     oMacro.Close(False)
+                    oMacro = Nothing
 
                     oRegistryCU = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\Toolbars", True)
                     If oRegistryCU IsNot Nothing Then
@@ -144,6 +145,7 @@ Namespace My.Component
             Catch ex As Exception
                 Throw Wrap(ex, enuExceptionNumber.TestComplete_RestoreParamUser_Error, "RestoreParamUser")
             Finally
+                If oMacro IsNot Nothing Then oMacro.Close(False)
                 oMacro = Nothing
                 oRegistryCU = Nothing
             End Try
