@@ -269,7 +269,7 @@ Friend Class AU2x5212
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
-            oReadyState = My.Component.PreTest.MoreWordsOK(Resources, oPresentation, 2, 2, CStr(Resources.GetStringValue("Var_GroupWord")), CInt(Resources.GetStringValue("Var_NumberWordInGroup")))
+            oReadyState = My.Component.PreTest.MoreWordsOK(Resources, oPresentation, 2, oShapeStateJALRALOR2.ShapeIndex, CStr(Resources.GetStringValue("Var_GroupWord")), CInt(Resources.GetStringValue("Var_NumberWordInGroup")))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
