@@ -456,10 +456,10 @@ Friend Class AU2x5103
                 If iieReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Cancel Then
                     ' If this cleanup itself fails, its state is returned instead of the
                     ' Cancel state.
-                    iieReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If iieReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                    Dim iieCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    If iieCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return iieReadyState
+                        Return iieCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
