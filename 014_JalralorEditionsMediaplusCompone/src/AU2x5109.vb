@@ -525,10 +525,10 @@ Friend Class AU2x5109
             ' CommonTasks state is returned if that close succeeds.
             If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SkipTestComplete Then
-                    oAUReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-                    If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
+                    If oCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return oAUReadyState
+                        Return oCloseState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
