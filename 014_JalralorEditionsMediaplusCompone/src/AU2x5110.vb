@@ -91,6 +91,7 @@ Friend Class AU2x5110
             rds = My.Component.PreInit.initAU(Resources)
             ' Each check returns its non-Ok state directly, and the later steps do not run.
             If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return rds
             End If
 
@@ -474,11 +475,11 @@ Friend Class AU2x5110
                 ' Only the Ko state closes the files in the working and template folders
                 ' before leaving. If that close fails, its own state is returned instead.
                 If rds.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateKo Then
-                    rds = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                    Dim rdsClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' Other non-Ok states from CommonTasks skip this close entirely.
-                    If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+                    If rdsClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
-                        Return rds
+                        Return rdsClose
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
