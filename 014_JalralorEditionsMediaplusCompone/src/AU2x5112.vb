@@ -83,6 +83,7 @@ Friend Class AU2x5112
         Try
             tmpReturn = My.Component.PreInit.initAU(Resources)
             If tmpReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return tmpReturn
             End If
             ' "Vérification de l'installation du logiciel Microsoft Powerpoint"
