@@ -557,13 +557,11 @@ Friend Class AU2x5114
             sContent = oReader.ReadToEnd
             oReader.Close()
 
-            sContent.Replace(Chr(10), "")
-
             ' A word is removed only where it is immediately followed by a carriage return
-            ' (Chr(13)). The match is case-sensitive and plain text, so it also matches when
-            ' the word forms the end of a longer entry.
+            ' and line feed (Chr(13) & Chr(10)). The match is case-sensitive and plain text, so
+            ' it also matches when the word forms the end of a longer entry.
             For i As Integer = 0 To WordsToDelete.Length - 1
-                sContent = sContent.Replace(WordsToDelete(i) & Chr(13), "")
+                sContent = sContent.Replace(WordsToDelete(i) & Chr(13) & Chr(10), "")
             Next
 
 
