@@ -65,6 +65,7 @@ Friend Class AU2x5115
             Dim oReturn As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
             ' A failure here returns at once, and later checks are skipped.
             If (oReturn.ReadyState <> ReadyState.EnuReadyState.Ok) Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReturn
             End If
 
@@ -319,7 +320,7 @@ Friend Class AU2x5115
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
-            ElseIf (oPresentation.Slides(2).Shapes(iShapeIndex).TextFrame.TextRange.Paragraphs(4).Text = Resources.GetStringValue("Var_BlueWord")) Then
+            ElseIf (oPresentation.Slides(2).Shapes(iShapeIndex).TextFrame.TextRange.Paragraphs(4).Text.Trim() = Resources.GetStringValue("Var_BlueWord")) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
