@@ -437,7 +437,7 @@ Friend Class AU2x5117
             exapp.ErrorNumber = CInt(enuExceptionNumber.AU2x5117_SlideShowOK_Error)
             Trace.TraceError("Error : " & exapp.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "SlideShowOK")
-            Throw ex
+            Throw exapp
         End Try
     End Function
 
