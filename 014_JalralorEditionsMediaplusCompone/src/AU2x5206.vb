@@ -648,14 +648,14 @@ Class AU2x5206
             End With
 
             'verifie si le slidemaster ou le custom layout ont été modifiés
-            If CInt(oPresentation.SlideMaster.TextStyles(MsPpt.PpTextStyleType.ppBodyStyle).Levels(1).ParagraphFormat.Bullet.Character) <> CInt(Me.Resources.GetStringValue("Var_InitialBullet_8")) And _
+            If CInt(oPresentation.SlideMaster.TextStyles(MsPpt.PpTextStyleType.ppBodyStyle).Levels(1).ParagraphFormat.Bullet.Character) <> CInt(Me.Resources.GetStringValue("Var_InitialBullet_8")) Or _
                oPresentation.SlideMaster.TextStyles(MsPpt.PpTextStyleType.ppBodyStyle).Levels(1).ParagraphFormat.Bullet.Font.Name <> Me.Resources.GetStringValue("Var_InitialFont_8") Or _
                oPresentation.SlideMaster.TextStyles(MsPpt.PpTextStyleType.ppBodyStyle).Levels(2).ParagraphFormat.Bullet.Visible = OfficeCore.MsoTriState.msoFalse Then
-                ' Reached when level 1 of the body master style has both a different bullet
-                ' character than Var_InitialBullet_8 and a different font than Var_InitialFont_8,
-                ' or when level 2 hides its bullet. And binds tighter than Or in VB, so changing
-                ' only the character, or only the font, does not trigger the dialog. For example,
-                ' a new character in the original font passes this check.
+                ' Reached when level 1 of the body master style has a different bullet
+                ' character than Var_InitialBullet_8 or a different font than Var_InitialFont_8,
+                ' or when level 2 hides its bullet. Changing only the character, or only the
+                ' font, is enough to trigger the dialog. For example, a new character in the
+                ' original font does not pass this check.
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, msgBox)
             End If
@@ -663,7 +663,7 @@ Class AU2x5206
             ' Same rule applied to shape 2 of oCustomLayout, with its paragraphs 1 and 2 standing
             ' for body levels 1 and 2. If oCustomLayout is Nothing, this access fails and surfaces
             ' as AU2x5206_CheckLayout_Error.
-            If CInt(oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Bullet.Character) <> CInt(Me.Resources.GetStringValue("Var_InitialBullet_8")) And _
+            If CInt(oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Bullet.Character) <> CInt(Me.Resources.GetStringValue("Var_InitialBullet_8")) Or _
                oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Bullet.Font.Name <> Me.Resources.GetStringValue("Var_InitialFont_8") Or _
                oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).ParagraphFormat.Bullet.Visible = OfficeCore.MsoTriState.msoFalse Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")

@@ -78,4 +78,15 @@ Public Class ExerciseTests
         AssertDone("AU2x5524", Sub(run) run.Presentation.SlideShowSettings.PointerColor.RGB = 255)
     End Sub
 
+    <Fact>
+    Public Sub Masters_OnlyTheMasterBulletCharacterChangedStartsAgainAU2x5206()
+        Using run As New PowerPointRun
+            run.Start("AU2x5206")
+            run.Presentation.SlideMaster.TextStyles(PpTextStyleType.ppBodyStyle).Levels(1).ParagraphFormat.Bullet.Character = 167
+            run.Click("cmdNext")
+            Assert.Equal({"La disposition de la diapositive a changé. L'exercice va recommencer."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+        End Using
+    End Sub
+
 End Class
