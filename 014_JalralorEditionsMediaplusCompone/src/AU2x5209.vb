@@ -350,15 +350,15 @@ Friend Class AU2x5209
                 ' the first-line indent. Keep each resource pair ordered that way (for example
                 ' 1.2 then 1.5), or no value can pass.
                 fTabTitle2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftIndent_Cm1"))
-                fTabFirst1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Cm1"))
+                fTabFirst2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Cm1"))
                 fTabBody1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftIndent_Cm2"))
-                fTabFirst2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Cm2"))
+                fTabFirst1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Cm2"))
             Else
                 ' Same bound roles as the metric branch; only the resource keys differ.
                 fTabTitle2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftIndent_Pouce1"))
-                fTabFirst1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Pouce1"))
+                fTabFirst2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Pouce1"))
                 fTabBody1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftIndent_Pouce2"))
-                fTabFirst2 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Pouce2"))
+                fTabFirst1 = oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_FirstIndent_Pouce2"))
             End If
 
             'Verify the indentlevel of paragraphs [5;7]
