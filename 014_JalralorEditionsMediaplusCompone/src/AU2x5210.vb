@@ -184,7 +184,7 @@ Friend Class AU2x5210
             iShapeCount = oTag.TagDesignSM(oPresentation, 0)
 
             ' Tache InitCompleteLayout
-            oCustomLayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(3).CustomLayout.Name, oPresentation, 1)
+            oCustomLayout = oCommon.GetMasterCustomLayout(oPresentation.Slides(2).CustomLayout.Name, oPresentation, 1)
             iShapelayout = oTag.TagSlideMasterLayout(oCustomLayout)
 
             'récupère les paramétres d'indentation du paragraphe 3
