@@ -497,8 +497,8 @@ Friend Class AU2x5215
 
             '2 formes par Slide
             For numPres As Integer = oListPres.Count - 1 To 0 Step -1
-                ' The flag is reset for each presentation, so after the loop it holds the result
-                ' of the last one checked, index 0. An empty list leaves it False.
+                ' Presentations without two shapes on every slide are removed from the list, so
+                ' after the loop the flag is True if at least one remains. An empty list leaves it False.
                 bFoundWith2Shape = True
                 For numSlide As Integer = 1 To 4
                     If oListPres.Item(numPres).Slides(numSlide).Shapes.Count <> 2 Then
@@ -508,6 +508,7 @@ Friend Class AU2x5215
                     End If
                 Next
             Next
+            bFoundWith2Shape = oListPres.Count > 0
 
             'Les présentations ont le layout attendu
             For Each oPres In oListPres

@@ -79,6 +79,20 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub Presentations_NewPresentationFoundAfterAnOtherOneAU2x5215()
+        ' The first new four-slide presentation has no shapes; the later one is the learner's answer.
+        AssertDone("AU2x5215", Sub(run)
+                                   Dim other As Presentation = run.PowerPoint.Presentations.Add()
+                                   Dim made As Presentation = run.PowerPoint.Presentations.Add()
+                                   For i As Integer = 1 To 4
+                                       other.Slides.Add(i, PpSlideLayout.ppLayoutBlank)
+                                       made.Slides.Add(i, PpSlideLayout.ppLayoutText)
+                                   Next
+                                   made.SlideMaster.CustomLayouts(6).Name = "CustomLayoutName"
+                               End Sub)
+    End Sub
+
+    <Fact>
     Public Sub Masters_OnlyTheMasterBulletCharacterChangedStartsAgainAU2x5206()
         Using run As New PowerPointRun
             run.Start("AU2x5206")
