@@ -74,6 +74,7 @@ Friend Class AU2x5303
             PreInitResult = My.Component.PreInit.initAU(Resources)
             If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 'on sort et on retourne le réultat négatif
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PreInitResult
             End If
 
