@@ -71,7 +71,10 @@ Friend Class AU2x5310
             oReadyState = MpClientPGP.PreInit.initAU(Me.Resources)
             ' The library and resources must be ready before the installation check. Any
             ' non-Ok state is returned as it is.
-            If oReadyState.ReadyState <> MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
+            If oReadyState.ReadyState <> MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
+                Return oReadyState
+            End If
 
             ' Test si l'application est installée
             oReadyState = MpClientPGP.PreInit.isApplicationInstalled(Me.Resources)
