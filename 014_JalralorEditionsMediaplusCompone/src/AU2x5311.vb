@@ -570,8 +570,10 @@ Friend Class AU2x5311
                                 mySourceTextEffect = oPresentation.Slides(1).Shapes(iCount).TextEffect
                             Catch e As Exception
                                 oReturn.WordArtExist = False
+                                mySourceTextEffect = Nothing
                             End Try
 
+                            If Not mySourceTextEffect Is Nothing Then
                             oReturn.WordArtExist = True
                             oReturn.WordArtText = mySourceTextEffect.Text
                             ' The learner's text was saved into WordArtText above, with its
@@ -589,6 +591,7 @@ Friend Class AU2x5311
                             ' The saved text is written back so the shape ends with the same
                             ' text it had before the preset effect was read.
                             mySourceTextEffect.Text = oReturn.WordArtText
+                            End If
                         End If
                     End If
                 End If
