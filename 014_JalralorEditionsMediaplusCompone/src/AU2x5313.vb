@@ -430,7 +430,7 @@ Class AU2x5313
             ' stale title index or layout.
             oShapeStateTitle = Nothing
             oCustomlayout = Nothing
-            oCommon = Nothing
+            oCommon = New Tools.Common()
         End Try
         FinTrace(Me.GetType.ToString, "TestComplete")
         Return MyBase.TestComplete()
