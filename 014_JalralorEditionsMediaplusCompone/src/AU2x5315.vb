@@ -36,8 +36,8 @@ Friend Class AU2x5315
     ''' </summary>
     Private oReturn As ShapeState
     ''' <summary>
-    ''' Created only once, when the instance is built. The Finally in TestComplete sets it to
-    ''' Nothing, so after TestComplete this instance no longer holds a tag helper for PreTest.
+    ''' Created when the instance is built. The Finally in TestComplete sets it to Nothing,
+    ''' and PreTest creates it again when it is Nothing.
     ''' </summary>
     Private oTag As New Tag
     Public Overrides ReadOnly Property [Guid]() As System.Guid
@@ -158,10 +158,10 @@ Friend Class AU2x5315
             'Sinon poserprobleme quand on utilise un raccourci pour fermer toutes les applications
             ApplicationManager.Application.Activate()
 
-            ' The PowerPoint Open arguments are ReadOnly = msoTrue, Untitled = msoFalse and
+            ' The PowerPoint Open arguments are ReadOnly = msoFalse, Untitled = msoFalse and
             ' WithWindow = msoTrue. A window is requested so that ActiveWindow below refers to
             ' this presentation.
-            oPresentation = ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoTrue, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentation = ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             If oPresentation IsNot Nothing Then
                 'maximise la fenetre powerpoint
                 ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
@@ -308,6 +308,7 @@ Friend Class AU2x5315
             End If
 
             'Check la présence de la forme tagué et son activation
+            If oTag Is Nothing Then oTag = New Tag
             oReturn = oTag.CheckPresentationShape(ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagWordArt"))
 
             'Vérifie que la forme créée par le candidat existe toujours
