@@ -394,11 +394,11 @@ Friend Class AU2x5321
                ' and then returns. Any other state that is not Ok returns at once.
                If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Error] Then
-                       oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                       If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                       Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
+                       If Not oCloseState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                            ' trace
                            TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
-                           Return oReadyState
+                           Return oCloseState
                        End If
                    End If
                    ' trace
