@@ -64,6 +64,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
         Try
             currentST = My.Component.PreInit.initAU(Resources)
             If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return currentST
             End If
 
