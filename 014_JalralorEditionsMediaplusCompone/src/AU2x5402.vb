@@ -346,6 +346,7 @@ Friend Class AU2x5402
             ' passed to ActiveSlide and TagShapes. The object check compares against the
             ' shapes tagged there.
             If loResultat.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loResultat
             End If
 
@@ -442,6 +443,11 @@ Friend Class AU2x5402
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                         Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
+                Else
+                    result.Score = 0
+                    result.Message = Me.Resources.GetStringValue("Html_Response_A")
+                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
 
             Catch exout As ArgumentOutOfRangeException

@@ -103,4 +103,11 @@ Public Class ExerciseTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Selection_TwoShapesSelectedScoreZeroAU2x5402()
+        Dim r = Score("AU2x5402", Sub(run) run.Presentation.Slides(4).Shapes.SelectAll())
+        Assert.Equal(0, r.Score)
+        Assert.StartsWith("Réponse A", r.Message)
+    End Sub
+
 End Class
