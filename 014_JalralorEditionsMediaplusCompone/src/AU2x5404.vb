@@ -392,6 +392,7 @@ Friend Class AU2x5404
             ' GetBaseStringValue.
             rs = My.Component.PreTest.ObjectDeletedOrAdded(Resources, oPresentation, 4, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName1"))
             If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return rs
             End If
 
@@ -812,8 +813,20 @@ Friend Class AU2x5404
                         Return False
                     End If
 
+                Else
+                    ' ----------
+                    ' Fin Trace
+                    ' ----------
+                    TraceHelp.FinTrace(Me.GetType().ToString(), "GetGraphInformation", "False -> c:chart")
+                    Return False
                 End If ' End If c:chart
 
+            Else
+                ' ----------
+                ' Fin Trace
+                ' ----------
+                TraceHelp.FinTrace(Me.GetType().ToString(), "GetGraphInformation", "False -> pkg:xmlData")
+                Return False
             End If ' End If pkg:xmlData
 
             ' ----------
