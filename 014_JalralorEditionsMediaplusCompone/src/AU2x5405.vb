@@ -275,6 +275,7 @@ Friend Class AU2x5405
             ' Looks at slide 4, the same slide whose shapes were tagged in InitComplete.
             enuReadyState_P = My.Component.PreTest.ObjectDeletedOrAdded(Resources, objPres_P, 4, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName1"))
             If Not (enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                FinTrace(Me.GetType.ToString(), "PreTest")
                 Return enuReadyState_P
             End If
 
@@ -313,8 +314,8 @@ Friend Class AU2x5405
         ' when the chart check throws.
         result = New Client.Plugin.Interfaces.AssignedUnit.Result()
 
-        objPres_P = My.Component.ApplicationManager.Application.ActivePresentation
         Try
+            objPres_P = My.Component.ApplicationManager.Application.ActivePresentation
             ' The first shape on slide 4 must be a chart, or the Chart access throws and the
             ' failure is reported under the Test error number instead of a score. ChartStyle
             ' comes back as an Object, so it is compared as text: a style of 19 gives "19" and
@@ -368,10 +369,10 @@ Friend Class AU2x5405
                 If enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Nok Then
                     ' The working folder and the template folder are both passed, so files
                     ' left open from either are closed.
-                    enuReadyState_P = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
-                    If Not (enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                    Dim enuCloseState_P As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)
+                    If Not (enuCloseState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return enuReadyState_P
+                        Return enuCloseState_P
                     End If
                 End If
                 FinTrace(Me.GetType.ToString, "TestComplete")
