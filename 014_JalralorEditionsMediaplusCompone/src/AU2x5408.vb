@@ -71,6 +71,7 @@ Friend Class AU2x5408
             ' returned as is, so later checks and the settings save are skipped.
             CurrentResult = My.Component.PreInit.initAU(Resources)
             If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return CurrentResult
             End If
 
@@ -374,7 +375,7 @@ Friend Class AU2x5408
                         If item.IsTag = False Then
                             IsTagger = True
                             ' 3 on récupere l'index de la table
-                            i += 1
+                            i = item.ShapeNumber
                             Exit For
                         End If
                     Next

@@ -110,4 +110,9 @@ Public Class ExerciseTests
         Assert.StartsWith("Réponse A", r.Message)
     End Sub
 
+    <Fact>
+    Public Sub Tables_TableAddedAfterThePlaceholdersAU2x5408()
+        AssertDone("AU2x5408", Sub(run) run.Presentation.Slides(2).Shapes.AddTable(4, 3))
+    End Sub
+
 End Class

@@ -123,6 +123,12 @@ Namespace Microsoft.Office.Interop.PowerPoint
             Return s
         End Function
 
+        Public Function AddTable(ByVal NumRows As Integer, ByVal NumColumns As Integer, Optional ByVal Left As Single = 36, Optional ByVal Top As Single = 126, Optional ByVal Width As Single = 648, Optional ByVal Height As Single = 100) As Shape
+            Dim s As Shape = NewShape(MsoShapeType.msoTable, "Tableau", Left, Top, Width, Height)
+            s.TableValue = New Table(NumRows, NumColumns, Width / NumColumns)
+            Return s
+        End Function
+
         Public Function Range(Optional ByVal Index As Object = Nothing) As ShapeRange
             Dim l As New List(Of Shape)
             If Index Is Nothing Then
