@@ -307,6 +307,7 @@ Friend Class AU2x5410
             'slide 2
             kRetour = My.Component.PreTest.ObjectDeletedOrAdded(resources, myPresentation, 2, resources.GetStringValue("Var_TagName"), True, 1, resources.GetBaseStringValue("Var_ObjectName2"))
             If kRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return kRetour
             End If
 
