@@ -247,6 +247,7 @@ Friend Class AU2x5415
 
             oReturn = My.Component.PreTest.ObjectDeletedOrAdded(Resources, oActivePresentation, 3, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName3"))
             If oReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReturn
             End If
 
@@ -587,7 +588,7 @@ Friend Class AU2x5415
             oEx.ErrorNumber = enuExceptionNumber.AU2x5415_StyleSmartArtOk_Error
             Trace.TraceError("Error : " & oEx.ToString)
             Call TraceHelp.FinTrace(Me.GetType.ToString, "StyleSmartArtOk")
-            Throw oExcept
+            Throw oEx
         Finally
             oXMLPresentation = Nothing
             m_nsmgr = Nothing
