@@ -389,6 +389,7 @@ Friend Class AU2x5503
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 presentationComparaison.Close()
+                presentationComparaison = Nothing
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             End If
 
@@ -398,11 +399,13 @@ Friend Class AU2x5503
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 presentationComparaison.Close()
+                presentationComparaison = Nothing
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             End If
 
             'Fermeture du document en mémoire
             presentationComparaison.Close()
+            presentationComparaison = Nothing
 
             ' The score is all or nothing: 100 only when the file, template, colours and fonts all
             ' pass, otherwise 0.
@@ -421,6 +424,13 @@ Friend Class AU2x5503
         Finally
             'Libération des objets
             presentationElève = Nothing
+            If Not presentationComparaison Is Nothing Then
+                Try
+                    presentationComparaison.Close()
+                Catch exClose As Exception
+                    Trace.TraceError("Error : " & exClose.ToString)
+                End Try
+            End If
             presentationComparaison = Nothing
         End Try
 
