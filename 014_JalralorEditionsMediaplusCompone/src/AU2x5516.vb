@@ -481,7 +481,7 @@ Friend Class AU2x5516
             ' shape's text. Effects that do not match are skipped by this loop and left to the
             ' order check below.
             For j = 1 To oPresentation.Slides(1).TimeLine.MainSequence.Count
-                If oPresentation.Slides(1).TimeLine.MainSequence(j).DisplayName.Trim = oPresentation.Slides(1).Shapes(nIndexShapeJALRALOR2).TextFrame2.TextRange.Text.ToLower().Trim Then
+                If oPresentation.Slides(1).TimeLine.MainSequence(j).DisplayName.Trim().ToLower() = oPresentation.Slides(1).Shapes(nIndexShapeJALRALOR2).TextFrame2.TextRange.Text.ToLower().Trim Then
                     If Not (nNbTagJALRALOR2 = 1) Then
                         If oPresentation.Slides(1).TimeLine.MainSequence(j).EffectType <> MsoAnimEffect.msoAnimEffectFly Then
                             result.Score = 0

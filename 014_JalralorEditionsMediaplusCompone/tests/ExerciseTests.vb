@@ -115,4 +115,18 @@ Public Class ExerciseTests
         AssertDone("AU2x5408", Sub(run) run.Presentation.Slides(2).Shapes.AddTable(4, 3))
     End Sub
 
+    <Fact>
+    Public Sub Animations_SubtitleWaveBeforeFlyAU2x5516()
+        Dim r = Score("AU2x5516", Sub(run)
+                                      Dim slide As Slide = run.Presentation.Slides(1)
+                                      slide.Shapes(1).AnimationSettings.EntryEffect = 3588
+                                      slide.Shapes(1).AnimationSettings.TextLevelEffect = PpTextLevelEffect.ppAnimateByAllLevels
+                                      slide.TimeLine.MainSequence.AddEffect(slide.Shapes(1), MsoAnimEffect.msoAnimEffectFly)
+                                      slide.TimeLine.MainSequence.AddEffect(slide.Shapes(2), MsoAnimEffect.msoAnimEffectWave)
+                                      slide.TimeLine.MainSequence.AddEffect(slide.Shapes(2), MsoAnimEffect.msoAnimEffectFly)
+                                  End Sub)
+        Assert.Equal(0, r.Score)
+        Assert.StartsWith("Réponse F", r.Message)
+    End Sub
+
 End Class

@@ -1095,6 +1095,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
 
     Public Class Sequence
         Inherits PpCollection(Of Effect)
+        Public Function AddEffect(ByVal Shape As Shape, ByVal effectId As MsoAnimEffect) As Effect
+            Dim e As New Effect(Me, Shape, effectId)
+            List.Add(e)
+            Return e
+        End Function
         Friend Sub Remove(ByVal e As Effect)
             List.Remove(e)
         End Sub
