@@ -63,6 +63,7 @@ Friend Class AU2x5606
             oReadyState = My.Component.PreInit.initAU(Me.Resources)
 
             If (oReadyState.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
 
@@ -180,7 +181,7 @@ Friend Class AU2x5606
             My.Component.InitComplete.CommonTasks(oPresentation)
 
             'Afficher les propriétés
-            If My.Component.ApplicationManager.Application.CommandBars.GetPressedMso("FileProperties") Then
+            If Not My.Component.ApplicationManager.Application.CommandBars.GetPressedMso("FileProperties") Then
                 My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileProperties")
             End If
 
@@ -430,9 +431,9 @@ Friend Class AU2x5606
             e.ErrorNumber = enuExceptionNumber.AU2x5606_GetPropertyContentState_Error
             Trace.TraceError("Error : " & e.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "GetPropertyContentState", """")
-            ' Errors other than WindowsApplicationException are logged and swallowed here, never
-            ' rethrown. Test then compares this empty string like any typed value.
-            Return ""
+            ' Errors other than WindowsApplicationException are logged and wrapped with this
+            ' function's number, then thrown to Test.
+            Throw e
         Finally
             ' This runs on every exit, after the FinTrace call of whichever path was taken.
             Trace.Unindent()
