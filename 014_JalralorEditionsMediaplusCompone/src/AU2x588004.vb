@@ -72,6 +72,7 @@ Friend Class AU2x588004 : Inherits AssignedUnitModel
         Try
             Dim PioReadyState As ReadyState = My.Component.PreInit.initAU(Me.Resources)
             If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PioReadyState
             End If
             Dim afile As String = PioTools.CombineUrl(Me.Paths.BaseAnimatedAusUri, _
