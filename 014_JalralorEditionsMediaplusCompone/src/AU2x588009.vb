@@ -80,6 +80,7 @@ Friend Class AU2x588009
             ' When initAU does not succeed, its state is returned as is and the file check and
             ' the base PreInit do not run.
             If iraReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.COM_SUCCESS Then
+                TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return iraReadyState
             End If
 
