@@ -105,6 +105,8 @@ Friend Class AU2x588013
             oReadyState = My.Component.PreInit.initAU(Resources)
             ' A failed prerequisite state is passed back unchanged, and MyBase.PreInit is skipped.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                'Log Fin 
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
 
