@@ -222,12 +222,12 @@ Friend Class AU2x599001
             CheckNotDone = CBool(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "NoCheck"))
 
             ' On a pass the "ItemsChecked" variable is listed. On a fail the "ItemsNotChecked"
-            ' variable is listed, HTML-encoded. Both are stored in ItemsNotChecked.
+            ' variable is listed. Both are HTML-encoded and stored in ItemsNotChecked.
             If result.Score = 100 Then
                 ' ToString on a missing variable throws, and the error is reported as a Test
                 ' failure.
                 ItemsNotChecked = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsChecked").ToString
-                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), ItemsNotChecked)
+                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(ItemsNotChecked))
             Else
                 ItemsNotChecked = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsNotChecked").ToString
 
