@@ -219,7 +219,7 @@ Friend Class AU2x599007
                 ' traiter les items cochés
                 strItemsChecked = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", {"ItemsChecked"}).ToString()
 
-                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), strItemsChecked)
+                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(strItemsChecked))
 
                 ' Faux
             Else
