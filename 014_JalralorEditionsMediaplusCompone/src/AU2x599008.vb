@@ -230,10 +230,10 @@ Friend Class AU2x599008
             blnNoCheck = CBool(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", New Object() {"NoCheck"}))
 
             If result.Score = 100 Then
-                ' A null return makes ToString throw, which is reported as Test_Error; unlike
-                ' the other branches, this string is passed without HtmlEncode.
+                ' A null return makes ToString throw, which is reported as Test_Error; like
+                ' the other branches, this string is passed through HtmlEncode.
                 strItemsProperties = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", New Object() {"ItemsChecked"}).ToString
-                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), strItemsProperties)
+                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(strItemsProperties))
             Else
                 strItemsProperties = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", New Object() {"ItemsNotChecked"}).ToString
                 ' Both failure messages list the items not checked; NoCheck only chooses
