@@ -34,9 +34,9 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.
         ''' <remarks></remarks>
         Public Property TemplatePath() As String
             Get
-                ' The registry is read again on every Get. When the Office 14.0 keys exist, this
-                ' overwrites any value assigned through the setter.
-                Me.ReturnTemplatePath()
+                ' The registry is read only while no value has been assigned or read yet, so a value
+                ' assigned through the setter is kept.
+                If String.IsNullOrEmpty(pisModeles) Then Me.ReturnTemplatePath()
                 Return pisModeles
             End Get
             Set(ByVal value As String)
@@ -68,7 +68,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.
                 ' This is a case-insensitive substring test, so a match anywhere in the path
                 ' counts. With a folder value of "Templates", "...\Microsoft\Templates" is
                 ' returned unchanged and "D:\Modeles" becomes "D:\Modeles\Templates". Each access
-                ' to TemplatePath queries the registry again.
+                ' to TemplatePath queries the registry while no path is known yet.
                 If Me.TemplatePath.ToLower.IndexOf(oresource.GetStringValue("Templates_Folder").ToLower) = -1 Then
                     Return IO.Path.GetFullPath(IO.Path.Combine(Me.TemplatePath, oresource.GetStringValue("Templates_Folder")))
                 Else
@@ -151,14 +151,13 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.
             TraceHelp.DebutTrace("Paths", "ReturnTemplatePath")
             'on cherche si l'utilisateur en cours a déjà lancé PowerPoint sur le poste
             'bien souvent l'utilisateur n'a pas lancé PowerPoint et donc aucune clé de registre n'existe (routine du setup natif qui fait cela)
-            oRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common", False)
+            oRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\General", False)
             ' When either key is missing, pisModeles keeps its previous value, which is "" until
             ' the setter is used. FinTrace is still called so it pairs with DebutTrace.
-            If oRegKey Is Nothing OrElse oRegKey.OpenSubKey("General") Is Nothing Then
+            If oRegKey Is Nothing Then
                 TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
                 Return
             End If
-            oRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\General", False)
             ' Without UserTemplates, the folder becomes ApplicationData\Microsoft\<Templates
             ' value>. For example, a value of "Templates" gives
             ' "<ApplicationData>\Microsoft\Templates".
@@ -174,6 +173,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.
                 ' backslash.
                 Me.pisModeles = oRegKey.GetValue("UserTemplates").ToString
             End If
+            oRegKey.Close()
             TraceHelp.FinTrace("Paths", "ReturnTemplatePath")
         End Sub
 
