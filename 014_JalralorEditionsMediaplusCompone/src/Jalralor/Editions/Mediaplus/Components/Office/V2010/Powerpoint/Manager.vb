@@ -126,7 +126,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint
 
             Try
 
-            Catch ex As Exception
+            Finally
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.[GetType]().ToString(), "ResumeApplicationLayout")
             End Try
 
@@ -138,7 +138,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint
 
             Try
 
-            Catch ex As Exception
+            Finally
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.[GetType]().ToString(), "SuspendApplicationLayout")
             End Try
 
