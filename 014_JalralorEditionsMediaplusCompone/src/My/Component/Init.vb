@@ -85,8 +85,8 @@ Namespace My.Component
                     oRegKey.Close()
                 End If
                 'mise à jour pour le ScreenTips
-                oRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars", True)
-                ' ScreenTipScheme is reset to 0 only when it already exists under Office 12.0; it
+                oRegKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\Toolbars", True)
+                ' ScreenTipScheme is reset to 0 only when it already exists under Office 14.0; it
                 ' is never created here.
                 If (oRegKey IsNot Nothing) AndAlso oRegKey.GetValue("ScreenTipScheme") IsNot Nothing Then
                     oRegKey.SetValue("ScreenTipScheme", 0, Microsoft.Win32.RegistryValueKind.DWord)
@@ -107,6 +107,7 @@ Namespace My.Component
 				TraceHelp.FinTrace("Init", "FinalTasks")
 				Throw exectionAssignedUnit
 			Finally
+				If oRegKey IsNot Nothing Then oRegKey.Close()
 				oRegKey = Nothing
 			End Try
 
@@ -120,6 +121,7 @@ Namespace My.Component
         Friend Shared Sub SaveParamPresentation(ByVal userparameters As Tools.UserParameters)
             Try
                 TraceHelp.DebutTrace("Init", "SaveParamPresentation")
+                TraceHelp.FinTrace("Init", "SaveParamPresentation")
             Catch ex As Common.Exceptions.WindowsApplicationException
                 TraceHelp.FinTrace("Init", "SaveParamPresentation")
                 Throw
