@@ -172,7 +172,7 @@ Namespace My.Component
                 End If
 
                 'Récupération des infobulles
-                regKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars")
+                regKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\Toolbars")
                 If Not regKey Is Nothing Then
                     ' Without this key, DisplayToolTips keeps its default. When the key exists but
                     ' the value is missing, "0" is used.
