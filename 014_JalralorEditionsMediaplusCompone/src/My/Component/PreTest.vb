@@ -524,7 +524,6 @@ Namespace My.Component
                     .Icon = MessageBoxIcon.Warning
                 End With
 
-                TraceHelp.FinTrace("PreTest", "TagShapeOk", "ShowDialogAndStartAgain")
                 If (oReturn.LessShape) Then
                     TraceHelp.FinTrace("PreTest", "TagShapeOk", "ShowDialogAndStartAgain")
                     Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageContent)
