@@ -10,7 +10,7 @@ Friend NotInheritable Class Test
     Dim result As New System.Text.StringBuilder()
 
     For Each Ch As Char In text
-      If Asc(Ch) > 127 Then
+      If AscW(Ch) > 127 OrElse Ch = "<"c OrElse Ch = ">"c OrElse Ch = "&"c OrElse Ch = """"c OrElse Ch = "'"c Then
         ' Writes the UTF-16 code unit as a decimal entity, so é becomes &#233;.
         result.Append(String.Format("&#{0};", Convert.ToInt32(Ch)))
       Else
