@@ -97,7 +97,7 @@ Friend NotInheritable Class TestComplete
                 If userParameters.OldDefaultPath <> "" Then
                     key.SetValue("Default", userParameters.OldDefaultPath)
                 Else
-                    key.DeleteValue("Default")
+                    key.DeleteValue("Default", False)
                 End If
 
                 If userParameters.OldSoundPath <> "" Then
@@ -126,7 +126,7 @@ Friend NotInheritable Class TestComplete
                 End If
                 key.Close()
             End If
-            key = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\12.0\Common\Toolbars", True)
+            key = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\14.0\Common\Toolbars", True)
             If Not key Is Nothing Then
                 ' ScreenTipScheme is only overwritten when it already exists; it is never created
                 ' here.
@@ -148,6 +148,8 @@ Friend NotInheritable Class TestComplete
             Trace.TraceError("Error : " & appEx.ToString)
             TraceHelp.FinTrace("TestComplete", "RestoreParamApplication")
             Throw appEx
+        Finally
+            If Not key Is Nothing Then key.Close()
         End Try
 
     End Sub
@@ -161,6 +163,7 @@ Friend NotInheritable Class TestComplete
 
         Try
             ' Rien pour l'instant
+            TraceHelp.FinTrace("TestComplete", "RestoreParamPresentation")
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace("TestComplete", "RestoreParamPresentation")
@@ -186,7 +189,7 @@ Friend NotInheritable Class TestComplete
         Try
             ' Sets SignatureUISettings to 2 while the working files are saved. The return value is
             ' True only if this call created the key or value, or changed the stored value. Only
-            ' in that case does the end of the loop set it to 0 again.
+            ' in that case does the end of the method set it to 0 again.
             boolSignature = visibleWarningSignatures(False)
             For k As Integer = 1 To iNbFile
 
@@ -229,7 +232,6 @@ Friend NotInheritable Class TestComplete
                     End If
                 Next
             Next
-            If boolSignature Then visibleWarningSignatures(True)
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace("TestComplete", "CloseWorkingFile")
             Throw
@@ -241,6 +243,7 @@ Friend NotInheritable Class TestComplete
             Throw appEx
         Finally
             prsFile = Nothing
+            If boolSignature Then visibleWarningSignatures(True)
         End Try
     End Sub
 
@@ -361,6 +364,7 @@ Friend NotInheritable Class TestComplete
             End Try
         Finally
             box = Nothing
+            If Not key Is Nothing Then key.Close()
         End Try
     End Function
 
@@ -500,9 +504,9 @@ Friend NotInheritable Class TestComplete
         key = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Office\14.0\Common\Signatures", True)
         If key Is Nothing Then
             visibleWarningSignatures = True
-            ' CreateSubKey's result is not used; the key is opened again with write access so the
+            ' CreateSubKey's result is closed at once; the key is opened again with write access so the
             ' value can be set.
-            Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\14.0\Common\Signatures")
+            Registry.CurrentUser.CreateSubKey("SOFTWARE\Microsoft\Office\14.0\Common\Signatures").Close()
             key = Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Office\14.0\Common\Signatures", True)
         End If
 
