@@ -215,11 +215,11 @@ Namespace Tools
             Try
                 For iCpt1 = 1 To oTextRange.Words.Count - 1
                     sTextTest = ""
-                    ' Joins iCountWord words starting at iCpt1, appending only indexes below
+                    ' Joins iCountWord words starting at iCpt1, appending only indexes up to
                     ' Words.Count. With iCountWord 3 and iCpt1 2, words 2, 3 and 4 are joined as
                     ' they stand, and only the ends of the result are trimmed.
                     For icpt = iCpt1 To iCpt1 + iCountWord - 1
-                        If icpt < oTextRange.Words.Count Then
+                        If icpt <= oTextRange.Words.Count Then
                             sTextTest &= oTextRange.Words(icpt).Text
                         End If
                     Next
