@@ -212,9 +212,8 @@ Friend Class AU3x599016
 				sItemsChecked = Convert.ToString(My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", _
 											   "GetVariable", _
 											   New Object() {"ItemsChecked"}))
-				' The checked items go in without HTML encoding, unlike the not-checked list
-				' below.
-				result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), sItemsChecked)
+				' The checked items are HTML-encoded, like the not-checked list below.
+				result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(sItemsChecked))
 			Else
 				' A Nothing value here makes ToString throw, which is reported as the Test
 				' error.
