@@ -300,9 +300,7 @@ Friend Class AU2x599002
                 ' If the variable comes back as Nothing, ToString throws and the exception is
                 ' wrapped as Test_Error.
                 Dim itemsChecked As String = ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsChecked").ToString
-                ' ItemsChecked is passed to CreateMESItems as is, while ItemsNotChecked goes
-                ' through HtmlEncode in the branches below.
-                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), itemsChecked)
+                result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(itemsChecked))
             Else
                 Dim itemsNotChecked As String = ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsNotChecked").ToString
 
