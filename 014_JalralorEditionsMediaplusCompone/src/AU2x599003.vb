@@ -174,7 +174,7 @@ Friend Class AU2x599003
                 ' ItemsChecked is read only on a full score. ItemsNotChecked is read only on a
                 ' failed one.
                 Dim itemsWellChecked As String = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsChecked").ToString
-                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), itemsWellChecked)
+                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(itemsWellChecked))
             Else
                 Dim itemsBadChecked As String = My.Component.ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsNotChecked").ToString
                 ' When the animation's NoCheck variable reads True, response text A is shown.
