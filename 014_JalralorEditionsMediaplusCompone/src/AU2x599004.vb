@@ -252,7 +252,7 @@ Class AU2x599004
                 ' Calling ToString on a Nothing result throws NullReferenceException, which is
                 ' wrapped with the Test error number.
                 Dim sListItems As String = ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsChecked").ToString
-                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), sListItems)
+                result.Message = My.Component.Test.CreateMESItems(Me.Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(sListItems))
             Else
                 Dim sListItems As String = ApplicationManager.HtmlContainer.InvokeMember("flash", "GetVariable", "ItemsNotChecked").ToString
                 ' NoCheck picks which failure template (A or B) frames the unchecked items.
