@@ -263,7 +263,7 @@ Friend Class AU2x599006
                    ' ToString is called on the returned object, so a Nothing result ends up as
                    ' Test_Error instead of an empty list.
                    checkedItems = My.Component.ApplicationManager.HtmlContainer().InvokeMember("flash", "GetVariable", New Object() {"ItemsChecked"}).ToString
-                   result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), checkedItems)
+                   result.Message = My.Component.Test.CreateMESItems(Resources.GetBaseStringValue("Html_WellDone_MES"), My.Component.Test.HtmlEncode(checkedItems))
 
                Else
                    ' On failure only the unchecked items are read. The message lists what was
