@@ -271,6 +271,7 @@ Class AU2x5406 : Inherits AssignedUnitModel
             ' Var_TagName.
             colRS = My.Component.PreTest.ObjectDeletedOrAdded(Resources, colPres, 4, Resources().GetStringValue("Var_TagName"), True, 1, Resources().GetBaseStringValue("Var_ObjectName1"))
             If colRS.ReadyState <> ReadyState.enuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return colRS
             End If
 
