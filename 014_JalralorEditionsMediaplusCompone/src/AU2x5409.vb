@@ -278,6 +278,7 @@ Friend Class AU2x5409
 
             'Résultat
             If readyState.ReadyState <> 1 Then
+                TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
