@@ -266,6 +266,7 @@ Friend Class AU2x5411
             ' sizes are graded.
             udtReadyState = My.Component.PreTest.ObjectDeletedOrAdded(CType(Me.Resources, ResourceManager), myPresentation, 2, CType(Resources, ResourceManager).GetStringValue("Var_TagName"), True, 1, CType(Resources, ResourceManager).GetBaseStringValue("Var_ObjectName2"))
             If udtReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return udtReadyState
             End If
 
