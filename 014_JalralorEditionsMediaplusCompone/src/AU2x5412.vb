@@ -331,6 +331,7 @@ Friend Class AU2x5412
             loReadyState = My.Component.PreTest.ObjectDeletedOrAdded(Resources, loPresentation, 2, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName2"))
             'Si non OK
             If (loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return loReadyState
             End If
 
