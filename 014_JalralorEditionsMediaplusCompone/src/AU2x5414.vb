@@ -261,6 +261,7 @@ Class AU2x5414
             ' GetStringValue.
             ret = My.Component.PreTest.ObjectDeletedOrAdded(Resources, myPresentation, 3, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName3"))
             If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ret
             End If
 
