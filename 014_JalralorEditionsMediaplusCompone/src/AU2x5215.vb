@@ -497,17 +497,15 @@ Friend Class AU2x5215
 
             '2 formes par Slide
             For numPres As Integer = oListPres.Count - 1 To 0 Step -1
-                ' Presentations without two shapes on every slide are removed from the list, so
-                ' after the loop the flag is True if at least one remains. An empty list leaves it False.
-                bFoundWith2Shape = True
                 For numSlide As Integer = 1 To 4
                     If oListPres.Item(numPres).Slides(numSlide).Shapes.Count <> 2 Then
                         oListPres.RemoveAt(numPres)
-                        bFoundWith2Shape = False
                         Exit For
                     End If
                 Next
             Next
+            ' Presentations without two shapes on every slide were removed from the list, so the
+            ' flag is True if at least one remains. An empty list leaves it False.
             bFoundWith2Shape = oListPres.Count > 0
 
             'Les présentations ont le layout attendu
