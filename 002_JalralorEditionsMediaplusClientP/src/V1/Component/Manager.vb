@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 Imports System.IO
 Imports Jalralor.Editions.Common.Runtime
 Imports Assembly = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.Component.XmlConfig.Assembly
-Imports Drive = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.Component.XmlConfig.Folder
+Imports Folder = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.Component.XmlConfig.Folder
 
 Namespace V1.Component
 
@@ -1169,7 +1169,7 @@ Namespace V1.Component
                 If .PersonalFolder.Trim.Length = 0 Then
                     .PersonalFolder = My.Computer.FileSystem.SpecialDirectories.MyDocuments
                 End If
-                .SourceFilePath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Me.GetType.Assembly.Location), Me.Config.GetFolderRelativePath(Drive.EnuType.Sources))
+                .SourceFilePath = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Me.GetType.Assembly.Location), Me.Config.GetFolderRelativePath(Folder.EnuType.Sources))
             End With
 
             ' Add ending separator to base uris - It's useful to have a valide uri

@@ -2,7 +2,7 @@ Imports Jalralor.Editions.Common.Exceptions
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.Parameters
 Imports Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.Controls
 Imports System.Drawing
-Imports MpHandle = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Forms.Parameters.MainFormStates
+Imports MainFormStates = Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Forms.Parameters.MainFormStates
 
 Namespace V1.Forms
 
@@ -148,8 +148,8 @@ Namespace V1.Forms
             xdFrm.SuspendLayout()
 
             With Me.Args
-                .States.IsItem(MpHandle.EnuItemsState.CanStart)
-                .States.IsItem(MpHandle.EnuItemsState.ShowResponse)
+                .States.IsItem(MainFormStates.EnuItemsState.CanStart)
+                .States.IsItem(MainFormStates.EnuItemsState.ShowResponse)
             End With
 
             xdFrm.Response = responseHtml
