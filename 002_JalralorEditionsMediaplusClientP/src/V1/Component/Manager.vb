@@ -1095,7 +1095,7 @@ Namespace V1.Component
             Try
                 ' Deserialize xml file
                 folderPath = System.IO.Path.GetDirectoryName(Me.GetType.Assembly.Location)
-                pioConfig = CType(Serialization.XmlFormatter.Deserialize(Of Interfaces.Component.XmlConfig.Root)(System.IO.Path.Combine(folderPath, Manager._xmlConfigFile)), Interfaces.Component.XmlConfig.Root)
+                pioConfig = Serialization.XmlFormatter.Deserialize(Of Interfaces.Component.XmlConfig.Root)(System.IO.Path.Combine(folderPath, Manager._xmlConfigFile))
 
 
             Catch ex As Common.Exceptions.BaseException
