@@ -1738,14 +1738,14 @@ Namespace V1.Component
 
             Try
 
-                Dim isNewInterface As Boolean = True
+                Dim isOldInterface As Boolean = True
                 If Me.SharedArgs.SiteInformation IsNot Nothing _
                    AndAlso Not String.IsNullOrEmpty(Me.SharedArgs.SiteInformation.Version) _
                    AndAlso Me.SharedArgs.SiteInformation.Version = "6.9.0" Then
-                    isNewInterface = False
+                    isOldInterface = False
                 End If
                 If Me.SharedArgs.AuList.CurrentAU.MainFormStates.IsComportement(Interfaces.V1.Forms.Parameters.MainFormStates.EnuComportementState.ExitDialog) And
-                    isNewInterface Then
+                    isOldInterface Then
                     msgBoxContent = New V1.Forms.MessageBoxContent
 
                     With msgBoxContent
