@@ -1354,16 +1354,16 @@ Namespace V1.Component
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
             Trace.Indent()
 
-            Dim s As String = ""
+            Dim separator As String = ""
             Dim baseUri As New Uri(BasePathUri)
 
             Select Case baseUri.Scheme
                 Case Uri.UriSchemeFile
-                    s = "\"
+                    separator = "\"
                 Case Uri.UriSchemeHttps, Uri.UriSchemeHttp
-                    s = "/"
+                    separator = "/"
             End Select
-            If Not BasePathUri.EndsWith(s) Then BasePathUri = String.Concat(BasePathUri, s)
+            If Not BasePathUri.EndsWith(separator) Then BasePathUri = String.Concat(BasePathUri, separator)
 
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.ToString))
