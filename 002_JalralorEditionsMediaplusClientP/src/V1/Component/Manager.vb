@@ -1136,12 +1136,12 @@ Namespace V1.Component
                 .States = Me.SharedArgs.AuList.CurrentAU.MainFormStates
                 .AuNumber = Me.SharedArgs.AuList.CurrentIndex + 1
                 .AuCount = Me.SharedArgs.AuList.Count
-                .AuCorrectAnswerCount = Me.SharedArgs.AuList.TotalScoreAtLeast(100)
+                .AuCorrectAnswerCount = Me.SharedArgs.AuList.TotalScoreAtLeast(Interfaces.AssignedUnit.Result.eScoreResult.Successful)
                 .Reference = Me.SharedArgs.AuList.CurrentAU.Reference
             End With
 
             ' Check if the AU was entirely success once, set startagain to true if true
-            If Not IsStartAgain And Me.SharedArgs.AuList.CurrentAU.Result.Score = 100 Then
+            If Not IsStartAgain And Me.SharedArgs.AuList.CurrentAU.Result.Score = Interfaces.AssignedUnit.Result.eScoreResult.Successful Then
                 IsStartAgain = True
             End If
 

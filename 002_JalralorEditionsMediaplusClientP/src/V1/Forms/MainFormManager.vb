@@ -155,7 +155,7 @@ Namespace V1.Forms
             xdFrm.Response = responseHtml
 
             'On initialise l'affichage
-            If score = 100 Then
+            If score = Interfaces.AssignedUnit.Result.eScoreResult.Successful Then
                 xdFrm.InitDisplay(Forms.MainForm.enumDisplayStep.ShowResponseValid)
             Else
                 xdFrm.InitDisplay(Forms.MainForm.enumDisplayStep.ShowResponseError)
