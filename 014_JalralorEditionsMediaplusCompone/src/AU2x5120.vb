@@ -173,8 +173,8 @@ Friend Class AU2x5120
             ' Records the full name of every presentation open now. TestComplete passes this list
             ' to CloseNewFilesCreated. The presentation added by Init is recorded before it is
             ' closed below.
-            For Each Titi As Microsoft.Office.Interop.PowerPoint.Presentation In My.Component.ApplicationManager.Application.Presentations
-                oListPresentation.Add(Titi.FullName)
+            For Each oPres As Microsoft.Office.Interop.PowerPoint.Presentation In My.Component.ApplicationManager.Application.Presentations
+                oListPresentation.Add(oPres.FullName)
             Next
 
             If oPresentation IsNot Nothing Then

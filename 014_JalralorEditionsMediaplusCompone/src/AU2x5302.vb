@@ -162,7 +162,7 @@ Friend Class AU2x5302
 
         Dim _SourceFileInfos As Client.Plugin.Base.Component.FileInfos
         Dim _DestinationFolderInfos As Client.Plugin.Base.Component.FolderInfos
-        Dim billeOuverte As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentationOpen As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         'Traces
         TraceHelp.DebutTrace(MyBase.GetType.ToString, "Init")
@@ -187,10 +187,10 @@ Friend Class AU2x5302
             My.Component.ApplicationManager.Application.Activate()
 
             'Ouverture de la billePath
-            billeOuverte = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(_DestinationFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentationOpen = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(_DestinationFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             'Maximiser la fenêtre
-            If billeOuverte IsNot Nothing Then
+            If oPresentationOpen IsNot Nothing Then
                 ' The presentation was opened with a window, so ActiveWindow is its window. It is
                 ' maximized only when Open returned a presentation.
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
@@ -224,7 +224,7 @@ Friend Class AU2x5302
             _SourceFileInfos = Nothing
             ' Setting the local to Nothing drops only this reference; the presentation stays open
             ' in PowerPoint for InitComplete.
-            billeOuverte = Nothing
+            oPresentationOpen = Nothing
         End Try
 
         'Traces
@@ -310,7 +310,7 @@ Friend Class AU2x5302
     ''' <remarks></remarks>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
 
-        Dim billeActive As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim Return2 As AssignedUnit.ReadyState
         Dim oAutoShape As Microsoft.Office.Core.MsoAutoShapeType = Nothing
 
@@ -332,7 +332,7 @@ Friend Class AU2x5302
             My.Component.ApplicationManager.Activate(False)
 
             'Component pour la récupération de la présentation de travail
-            Return2 = My.Component.PreTest.GetPresentation(Resources, billeActive, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            Return2 = My.Component.PreTest.GetPresentation(Resources, oActivePresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The same destination path built in Init is used here, so the learner's saved working
             ' file is the one checked.
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
@@ -342,7 +342,7 @@ Friend Class AU2x5302
             End If
 
             'Component si la présentation de travail est bien active
-            Return2 = My.Component.PreTest.IsPresentationActive(Resources, billeActive)
+            Return2 = My.Component.PreTest.IsPresentationActive(Resources, oActivePresentation)
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
@@ -351,7 +351,7 @@ Friend Class AU2x5302
 
 
             'Component qui verifie les Tags de la présentation
-            Return2 = My.Component.PreTest.TagOk(Resources, billeActive)
+            Return2 = My.Component.PreTest.TagOk(Resources, oActivePresentation)
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
@@ -359,7 +359,7 @@ Friend Class AU2x5302
             End If
 
             'Configuration de la slidebasse
-            Return2 = My.Component.PreTest.SlidesOk(Resources, billeActive, 4)
+            Return2 = My.Component.PreTest.SlidesOk(Resources, oActivePresentation, 4)
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
@@ -374,7 +374,7 @@ Friend Class AU2x5302
             oAutoShape = Microsoft.Office.Core.MsoAutoShapeType.msoShapeIsoscelesTriangle
 
             'Component qui teste si le Shape 1 du Slide 1 existe et si le nom et le type de celui-ci sont cohérent
-            Return2 = My.Component.PreTest.IsFormDeleted(Resources, billeActive, 1, oReturn, oAutoShape)
+            Return2 = My.Component.PreTest.IsFormDeleted(Resources, oActivePresentation, 1, oReturn, oAutoShape)
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
@@ -383,7 +383,7 @@ Friend Class AU2x5302
 
 
             'Component qui determine si l'objet a été groupé
-            Return2 = My.Component.PreTest.IsFormGrouped(Resources, billeActive, 1, oReturn)
+            Return2 = My.Component.PreTest.IsFormGrouped(Resources, oActivePresentation, 1, oReturn)
             ' A triangle that has been grouped stops PreTest here, before Test reads its size and
             ' position.
             If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
@@ -406,7 +406,7 @@ Friend Class AU2x5302
             TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
             Throw oException
         Finally
-            billeActive = Nothing
+            oActivePresentation = Nothing
             oAutoShape = Nothing
 
         End Try
@@ -428,7 +428,7 @@ Friend Class AU2x5302
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
 
-        Dim billeActive As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oActivePresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim Common As Tools.Common = New Tools.Common
 
         Dim shapeIndex As Integer = Nothing
@@ -439,21 +439,21 @@ Friend Class AU2x5302
         ' later step throws.
         result = New Client.Plugin.Interfaces.AssignedUnit.Result
 
-        billeActive = My.Component.ApplicationManager.Application.ActivePresentation
+        oActivePresentation = My.Component.ApplicationManager.Application.ActivePresentation
 
         Try
             'Gestion du format de la variable (Regional French ou English)
-            Dim oTodoHeight As Double, oTodoLeft As Double, oTodoTop As Double, oTodoWidth As Double
+            Dim dHeight As Double, dLeft As Double, dTop As Double, dWidth As Double
             If Globalization.RegionInfo.CurrentRegion.IsMetric = True Then
-                oTodoHeight = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_HeightTriangle")))
-                oTodoWidth = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_WidthTriangle")))
-                oTodoLeft = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTriangle")))
-                oTodoTop = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_TopTriangle")))
+                dHeight = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_HeightTriangle")))
+                dWidth = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_WidthTriangle")))
+                dLeft = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTriangle")))
+                dTop = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_TopTriangle")))
             Else
-                oTodoHeight = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1HeightTriangle")))
-                oTodoWidth = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1WidthTriangle")))
-                oTodoLeft = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1LeftTriangle")))
-                oTodoTop = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1TopTriangle")))
+                dHeight = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1HeightTriangle")))
+                dWidth = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1WidthTriangle")))
+                dLeft = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1LeftTriangle")))
+                dTop = Convert.ToDouble(Common.convertDecimalSeparator(Resources.GetStringValue("Var_1TopTriangle")))
             End If
 
 
@@ -464,7 +464,7 @@ Friend Class AU2x5302
             shapeIndex = oReturn.ShapeIndex
 
             'Verification de la valeur de l'Height et la Width de l'objet Triangle
-            If Math.Round(billeActive.Slides(1).Shapes.Item(shapeIndex).Width, 3) <> oTodoWidth Or Math.Round(billeActive.Slides(1).Shapes.Item(shapeIndex).Height, 3) <> oTodoHeight Then
+            If Math.Round(oActivePresentation.Slides(1).Shapes.Item(shapeIndex).Width, 3) <> dWidth Or Math.Round(oActivePresentation.Slides(1).Shapes.Item(shapeIndex).Height, 3) <> dHeight Then
                 ' Trace
                 result.Score = 0
                 ' Size is checked before left and top. The first mismatch ends Test with score 0
@@ -477,7 +477,7 @@ Friend Class AU2x5302
             End If
 
             'Verification de la valeur de la position gauche de l'objet Triangle 
-            If Math.Round(billeActive.Slides(1).Shapes.Item(shapeIndex).Left, 3) <> oTodoLeft Then
+            If Math.Round(oActivePresentation.Slides(1).Shapes.Item(shapeIndex).Left, 3) <> dLeft Then
 
 
                 ' Trace 
@@ -489,7 +489,7 @@ Friend Class AU2x5302
             End If
 
             'Verification de la valeur de la position haute de l'objet Triangle 
-            If Math.Round(billeActive.Slides(1).Shapes.Item(shapeIndex).Top, 3) <> oTodoTop Then
+            If Math.Round(oActivePresentation.Slides(1).Shapes.Item(shapeIndex).Top, 3) <> dTop Then
 
                 ' Trace 
                 result.Score = 0
@@ -520,7 +520,7 @@ Friend Class AU2x5302
             Throw oException
 
         Finally
-            billeActive = Nothing
+            oActivePresentation = Nothing
             Common = Nothing
 
         End Try

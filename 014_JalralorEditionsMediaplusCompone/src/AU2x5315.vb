@@ -360,7 +360,7 @@ Friend Class AU2x5315
 #Region "Test"
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
-        Dim vnShapes As Integer = 0
+        Dim iShapeIndex As Integer = 0
 
         'Trace Debut
         Call TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
@@ -376,15 +376,15 @@ Friend Class AU2x5315
             ' in PreTest. Test assumes PreTest ran on this instance and that slide 1 has not
             ' been reordered since. If oReturn is Nothing, the read fails and the error is
             ' wrapped with AU2x5315_Test_Error.
-            vnShapes = oReturn.ShapeIndex
+            iShapeIndex = oReturn.ShapeIndex
 
             'On test si les valeurs de rotation de la forme sont différentes de 0
-            If ((oPresentation.Slides(1).Shapes(vnShapes).ThreeD.RotationX() <> 0) Or _
-                 (oPresentation.Slides(1).Shapes(vnShapes).ThreeD.RotationY() <> 0) Or _
-                 (oPresentation.Slides(1).Shapes(vnShapes).ThreeD.RotationZ() <> 0) Or _
-                 (oPresentation.Slides(1).Shapes(vnShapes).TextFrame2.ThreeD.RotationX() <> 0) Or _
-                 (oPresentation.Slides(1).Shapes(vnShapes).TextFrame2.ThreeD.RotationY() <> 0) Or _
-                 (oPresentation.Slides(1).Shapes(vnShapes).TextFrame2.ThreeD.RotationZ() <> 0) _
+            If ((oPresentation.Slides(1).Shapes(iShapeIndex).ThreeD.RotationX() <> 0) Or _
+                 (oPresentation.Slides(1).Shapes(iShapeIndex).ThreeD.RotationY() <> 0) Or _
+                 (oPresentation.Slides(1).Shapes(iShapeIndex).ThreeD.RotationZ() <> 0) Or _
+                 (oPresentation.Slides(1).Shapes(iShapeIndex).TextFrame2.ThreeD.RotationX() <> 0) Or _
+                 (oPresentation.Slides(1).Shapes(iShapeIndex).TextFrame2.ThreeD.RotationY() <> 0) Or _
+                 (oPresentation.Slides(1).Shapes(iShapeIndex).TextFrame2.ThreeD.RotationZ() <> 0) _
                ) Then
 
                 ' Reached when any of the six 3D angles, on the shape or on its text, is
@@ -407,7 +407,7 @@ Friend Class AU2x5315
             ' C, and exactly 15 gives full marks. The comparison is exact on the Single value,
             ' so 15.5 falls into response C.
             Select Case True
-                Case oPresentation.Slides(1).Shapes(vnShapes).Rotation = 0 'L'exercice n'a pas été validée
+                Case oPresentation.Slides(1).Shapes(iShapeIndex).Rotation = 0 'L'exercice n'a pas été validée
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
 
@@ -416,7 +416,7 @@ Friend Class AU2x5315
 
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
-                Case oPresentation.Slides(1).Shapes(vnShapes).Rotation <> 15 'L'exercice n'a pas été validé, mais la forme a bien été pivotée
+                Case oPresentation.Slides(1).Shapes(iShapeIndex).Rotation <> 15 'L'exercice n'a pas été validé, mais la forme a bien été pivotée
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
 

@@ -360,9 +360,9 @@ Friend Class AU2x5317
 
     Public Overrides Function Test(ByRef result As Result) As ReadyState
         Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
-        Dim toBe As Integer = 0
-        Dim isAt As Integer = 0
-        Dim facto As New Tools.Common
+        Dim iTriangleIndex As Integer = 0
+        Dim iTitleIndex As Integer = 0
+        Dim oCommon As New Tools.Common
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
         result = New Result
@@ -372,18 +372,18 @@ Friend Class AU2x5317
             ' Both indexes come from the tag lookups done in PreTest, so Test needs PreTest to
             ' have run on this same instance. The values are positions in Slides(1).Shapes,
             ' not tag values.
-            toBe = oReturn1.ShapeIndex
-            isAt = oReturn2.ShapeIndex
+            iTriangleIndex = oReturn1.ShapeIndex
+            iTitleIndex = oReturn2.ShapeIndex
 
             '-------------------------------------------------------------------------------------
             ' Verif : Test de la position du triangle et de l'entête
             '-------------------------------------------------------------------------------------
 
             'Test de la position et de la forme du triangle
-            If Math.Round(oPresentation.Slides(1).Shapes(toBe).Left, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTriangle"))) Or _
-           Math.Round(oPresentation.Slides(1).Shapes(toBe).Top, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_TopTriangle"))) Or _
-           Math.Round(oPresentation.Slides(1).Shapes(toBe).Width, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_WidthTriangle"))) Or _
-            Math.Round(oPresentation.Slides(1).Shapes(toBe).Height, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_HeightTriangle"))) Then
+            If Math.Round(oPresentation.Slides(1).Shapes(iTriangleIndex).Left, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTriangle"))) Or _
+           Math.Round(oPresentation.Slides(1).Shapes(iTriangleIndex).Top, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_TopTriangle"))) Or _
+           Math.Round(oPresentation.Slides(1).Shapes(iTriangleIndex).Width, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_WidthTriangle"))) Or _
+            Math.Round(oPresentation.Slides(1).Shapes(iTriangleIndex).Height, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_HeightTriangle"))) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -392,15 +392,15 @@ Friend Class AU2x5317
                 Return New ReadyState(ReadyState.EnuReadyState.OK)
 
                 'Test de la position et de la forme de l'entête
-            ElseIf Math.Round(oPresentation.Slides(1).Shapes(isAt).Left, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTitle"))) Or _
-               Math.Round(oPresentation.Slides(1).Shapes(isAt).Top, 2) <> Convert.ToDouble(facto.convertDecimalSeparator(Resources.GetStringValue("Var_TopTitle"))) Then
+            ElseIf Math.Round(oPresentation.Slides(1).Shapes(iTitleIndex).Left, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_LeftTitle"))) Or _
+               Math.Round(oPresentation.Slides(1).Shapes(iTitleIndex).Top, 2) <> Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_TopTitle"))) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.OK)
 
                 'test de la position relative du triangle et de l'entête
-            ElseIf isAt < toBe Then
+            ElseIf iTitleIndex < iTriangleIndex Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
@@ -426,7 +426,7 @@ Friend Class AU2x5317
 
         Finally
             oPresentation = Nothing
-            facto = Nothing
+            oCommon = Nothing
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")

@@ -84,10 +84,10 @@ Friend Class AU2x5416
         ' CommonTasks runs and before the application parameters are saved into
         ' pioUserParameters.
         Try
-            Dim EataState As Base.AssignedUnit.ReadyState
-            EataState = My.Component.PreInit.initAU(Me.Resources)
-            If EataState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                Return EataState
+            Dim oReadyState As Base.AssignedUnit.ReadyState
+            oReadyState = My.Component.PreInit.initAU(Me.Resources)
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                Return oReadyState
             End If
 
             'Test if Powerpoint is istalled 

@@ -22,8 +22,8 @@ Friend Class AU2x5513
     Public Overrides ReadOnly Property Guid() As System.Guid
         Get
 
-            Dim tempQ As New System.Guid
-            Return tempQ
+            Dim oGuid As New System.Guid
+            Return oGuid
             'Ce Guid est identique à celui qui est dans la table AssignedUnit de mediaplus. ATTENTION : à ne pas modifier.
         End Get
     End Property
@@ -141,7 +141,7 @@ Friend Class AU2x5513
     Public Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim sfi As FolderInfos
         Dim fi As FileInfos
-        Dim TheBox As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
@@ -171,10 +171,10 @@ Friend Class AU2x5513
             My.Component.ApplicationManager.Application.Activate()
 
             'Chargement de la première présentation
-            TheBox = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(sfi.DestinationFolder, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(sfi.DestinationFolder, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             'Mise en mode "agrandi" de la fenêtre de l'application
-            If Not TheBox Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
+            If Not oPresentation Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
             'Sauvegarde des paramètres du powerpoint
             My.Component.Init.SaveParamPresentation(pioUserParameters)
@@ -198,7 +198,7 @@ Friend Class AU2x5513
         Finally
             sfi = Nothing
             fi = Nothing
-            TheBox = Nothing
+            oPresentation = Nothing
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -285,7 +285,7 @@ Friend Class AU2x5513
     ''' <remarks>
     ''' </remarks>
     Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim TheBox As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
 
@@ -305,7 +305,7 @@ Friend Class AU2x5513
             My.Component.ApplicationManager.Activate(False)
 
             'Vérification de l'ouverture de la première présentation.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, TheBox, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -313,35 +313,35 @@ Friend Class AU2x5513
 
 
             'Vérification que le powerpoint concerné est bien le document actif
-            oReadyState = My.Component.PreTest.IsPresentationActive(Resources, TheBox)
+            oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérification de la présence et de la validité des tags
-            oReadyState = My.Component.PreTest.TagOk(Resources, TheBox)
+            oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérification du nombre de diapositives
-            oReadyState = My.Component.PreTest.SlidesOk(Resources, TheBox, 8)
+            oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 8)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérification du nombre de masques
-            oReadyState = My.Component.PreTest.NumberDesignsOk(Resources, TheBox, 2)
+            oReadyState = My.Component.PreTest.NumberDesignsOk(Resources, oPresentation, 2)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Vérifier que dans le masque le designné il n'y pas eu ajout d'objet
-            oReadyState = My.Component.PreTest.NewShapeInMask(Resources, 2, TheBox, 8, iShapeCount)
+            oReadyState = My.Component.PreTest.NewShapeInMask(Resources, 2, oPresentation, 8, iShapeCount)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -360,7 +360,7 @@ Friend Class AU2x5513
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw myException
         Finally
-            TheBox = Nothing
+            oPresentation = Nothing
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")

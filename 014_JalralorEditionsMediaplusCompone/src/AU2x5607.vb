@@ -141,7 +141,7 @@ Friend Class AU2x5607
 
         Dim FilesInfoCopyForOpen As FileInfos = Nothing
         Dim FoldDeclarations As FolderInfos = Nothing
-        Dim sentationOpen As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentationOpen As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
 
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
 
@@ -162,10 +162,10 @@ Friend Class AU2x5607
             ' This path must resolve to the same file that PreTest rebuilds from
             ' Paths(Resources) and File_DestinationName_1. The second argument opens the copy
             ' with ReadOnly set to False so it can be edited and saved.
-            sentationOpen = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(FoldDeclarations.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), False)
+            oPresentationOpen = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(FoldDeclarations.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), False)
             ' The window is maximised only when Open returned a presentation. ActiveWindow is
             ' assumed to be the window of the file just opened.
-            If sentationOpen IsNot Nothing Then
+            If oPresentationOpen IsNot Nothing Then
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
 
@@ -189,7 +189,7 @@ Friend Class AU2x5607
             ' for the exercise.
             FoldDeclarations = Nothing
             FilesInfoCopyForOpen = Nothing
-            sentationOpen = Nothing
+            oPresentationOpen = Nothing
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Init")

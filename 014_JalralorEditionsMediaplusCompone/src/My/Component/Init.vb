@@ -100,12 +100,12 @@ Namespace My.Component
                 TraceHelp.FinTrace("Init", "FinalTasks")
                 Throw
             Catch ex As Exception
-				Dim exectionAssignedUnit As Common.Exceptions.WindowsApplicationException
-				exectionAssignedUnit = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de finalisation de l'init de la question", ex)
-				exectionAssignedUnit.ErrorNumber = enuExceptionNumber.Init_FinalTasks_Error
-				Trace.TraceError("Error : " & exectionAssignedUnit.ToString)
+				Dim exceptionAssignedUnit As Common.Exceptions.WindowsApplicationException
+				exceptionAssignedUnit = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de finalisation de l'init de la question", ex)
+				exceptionAssignedUnit.ErrorNumber = enuExceptionNumber.Init_FinalTasks_Error
+				Trace.TraceError("Error : " & exceptionAssignedUnit.ToString)
 				TraceHelp.FinTrace("Init", "FinalTasks")
-				Throw exectionAssignedUnit
+				Throw exceptionAssignedUnit
 			Finally
 				If oRegKey IsNot Nothing Then oRegKey.Close()
 				oRegKey = Nothing

@@ -87,12 +87,12 @@ Namespace My.Component
                 TraceHelp.FinTrace("InitComplete", "FinalTasks")
                 Throw
             Catch ex As Exception
-                Dim exectionAssignedUnit As Common.Exceptions.WindowsApplicationException
-                exectionAssignedUnit = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de finalisation de l'initcomplete de la question", ex)
-                exectionAssignedUnit.ErrorNumber = enuExceptionNumber.InitComplete_FinalTasks_Error
-                Trace.TraceError("Error : " & exectionAssignedUnit.ToString)
+                Dim exceptionAssignedUnit As Common.Exceptions.WindowsApplicationException
+                exceptionAssignedUnit = New Common.Exceptions.WindowsApplicationException("Une erreur est survenue durant l'appel de finalisation de l'initcomplete de la question", ex)
+                exceptionAssignedUnit.ErrorNumber = enuExceptionNumber.InitComplete_FinalTasks_Error
+                Trace.TraceError("Error : " & exceptionAssignedUnit.ToString)
                 TraceHelp.FinTrace("InitComplete", "FinalTasks")
-                Throw exectionAssignedUnit
+                Throw exceptionAssignedUnit
             End Try
 
         End Function
