@@ -347,7 +347,7 @@ Friend Class AU2x5101
             ' response C.
             If ApplicationManager.Application.Presentations.Count = 0 Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New ReadyState(ReadyState.EnuReadyState.Launch)
             End If
@@ -358,7 +358,7 @@ Friend Class AU2x5101
             ' and the window splits are then not checked.
             If oPresentation.FullName.ToLower <> sPresentationName.ToLower Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Launch)
             End If
@@ -370,7 +370,7 @@ Friend Class AU2x5101
             ' InitComplete.
             If Not iStartTag = iEndTag Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Launch)
             End If
@@ -396,7 +396,7 @@ Friend Class AU2x5101
             ' response B.
             If Not bDrop Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Launch)
             End If

@@ -151,7 +151,7 @@ Friend Class AU2x5112
             ' The name under File_DestinationName_1 is the file copied here, the file opened
             ' below, and the path PreTest looks up with the same key. All three must keep
             ' using that one key.
-            tmpFileInfos = New FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            tmpFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             foldersInfos.FileInfosList.Add(tmpFileInfos)
             FileSystem.FileCopy(foldersInfos, False)
             '*************************************************************************************'
@@ -161,7 +161,7 @@ Friend Class AU2x5112
             ' The Open arguments are ReadOnly = false, Untitled = false and WithWindow = true.
             ' The copy is opened editable under its own file name and in a window, which the
             ' maximize step and the later FileSave in InitComplete use.
-            tmpPresentation = My.Component.ApplicationManager.Application.Presentations.Open(Path.GetFullPath(Path.Combine(foldersInfos.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
+            tmpPresentation = My.Component.ApplicationManager.Application.Presentations.Open(Path.GetFullPath(Path.Combine(foldersInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), MsoTriState.msoFalse, MsoTriState.msoFalse, MsoTriState.msoTrue)
             ' Mise en plein ecran
             If Not tmpPresentation Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             '*************************************************************************************'
@@ -311,7 +311,7 @@ Friend Class AU2x5112
             '**********************************************************************************************'
             '                   VERIFICATION DE LA PRESENTATION                                          '
             '**********************************************************************************************'
-            tmp = My.Component.PreTest.GetPresentation(Resources, pioPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            tmp = My.Component.PreTest.GetPresentation(Resources, pioPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If tmp.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tmp
@@ -425,7 +425,7 @@ Friend Class AU2x5112
             ' line holds a single character.
             If oTextFrame.TextRange.Lines(2, 1).Length = 1 Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
@@ -434,23 +434,23 @@ Friend Class AU2x5112
             ' a resource value "Abc" the range text must be "abc" followed by vbCr. ToLower
             ' uses the current culture, so letters whose case mapping depends on locale can
             ' compare differently between machines.
-            If oTextFrame.TextRange.Lines(2, -1).Text.ToLower = CType(Resources, V1.ResourceManager).GetStringValue("Var_TextLine1").ToLower & vbCr Then
+            If oTextFrame.TextRange.Lines(2, -1).Text.ToLower = Resources.GetStringValue("Var_TextLine1").ToLower & vbCr Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             '*******************************************************************************'
             '                 test du contenu de la ligne1                              '
             '*******************************************************************************'
-            If oTextFrame.TextRange.Lines(2, 1).Text.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_TextLine2").ToLower & vbCr Then
+            If oTextFrame.TextRange.Lines(2, 1).Text.ToLower <> Resources.GetStringValue("Var_TextLine2").ToLower & vbCr Then
                 ' This is reached when line two, lowercased, differs from Var_TextLine2
                 ' lowercased with vbCr appended. A last line with no paragraph mark after it
                 ' never equals that value. The "#1" marker in Html_Response_C is replaced by
                 ' the learner's second line with surrounding spaces trimmed, so the message
                 ' quotes what was typed.
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C").Replace("#1", oTextFrame.TextRange.Lines(2, 1).TrimText().Text)
+                result.Message = Resources.GetStringValue("Html_Response_C").Replace("#1", oTextFrame.TextRange.Lines(2, 1).TrimText().Text)
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If

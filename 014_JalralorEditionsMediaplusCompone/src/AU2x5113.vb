@@ -114,7 +114,7 @@ Class AU2x5113
             objFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             objFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
-            Dim objFileInfos As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            Dim objFileInfos As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
 
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(objFolderInfos, False)
@@ -123,7 +123,7 @@ Class AU2x5113
             My.Component.ApplicationManager.Application.Activate()
 
             ' Requis pour windows 8.0
-            objPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(objFolderInfos.DestinationFolder, CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            objPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(objFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             ' ActiveWindow is used only when Open returned a presentation.
             If objPresentation IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             ' Records the presentation settings into pioUserParameters. TestComplete puts them
@@ -214,7 +214,7 @@ Class AU2x5113
 
             My.Component.ApplicationManager.Activate(False)
 
-            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             objReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, objPresentation)
@@ -270,7 +270,7 @@ Class AU2x5113
             ' left on slide 3 fails with response A, whatever the notes contain.
             If CType(CType(objPresentation, Microsoft.Office.Interop.PowerPoint._Presentation).Slides(3), Microsoft.Office.Interop.PowerPoint._Slide).Comments.Count <> 0 Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
             End If
@@ -286,7 +286,7 @@ Class AU2x5113
             Next
             If objShape Is Nothing Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
             End If
@@ -295,7 +295,7 @@ Class AU2x5113
             ' there need at least one character of text.
             If objShape.TextFrame.HasText = Microsoft.Office.Core.MsoTriState.msoFalse Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
             End If
@@ -306,7 +306,7 @@ Class AU2x5113
             If objShape.TextFrame.TextRange.Lines(1, -1).Text.Substring(0, 1) = " " Or objShape.TextFrame.TextRange.Lines(1, -1).Text.Substring(0, 1) = vbTab Or _
                objShape.TextFrame.TextRange.Lines(1, -1).Text.Substring(Len(objShape.TextFrame.TextRange.Lines(1, -1).Text) - 1, 1) = " " Or objShape.TextFrame.TextRange.Lines(1, -1).Text.Substring(Len(objShape.TextFrame.TextRange.Lines(1, -1).Text) - 1, 1) = vbTab Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
             End If

@@ -180,8 +180,8 @@ Friend Class AU2x5202
             oFolderInfos = New FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Me.Paths(Me.Resources)
-            oFileInfos = New FileInfos(CType(Resources, ResourceManager).GetStringValue("File_SourceName_1"),
-                          CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"),
+                          Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
             FileSystem.FileCopy(oFolderInfos, False)
@@ -192,7 +192,7 @@ Friend Class AU2x5202
             ' to it. The window is needed for the ActiveWindow call below. GetFullPath turns a
             ' relative destination folder into an absolute path.
             oPowerPointPresentation = My.Component.ApplicationManager.Application().Presentations().Open((System.IO.Path.GetFullPath(
-              System.IO.Path.Combine(oFolderInfos.DestinationFolder, CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1")))),
+              System.IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1")))),
                                                                                                          Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             If Not oPowerPointPresentation Is Nothing Then My.Component.ApplicationManager.Application().ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
@@ -380,7 +380,7 @@ Friend Class AU2x5202
 
             'Ouverture de la présentation
             oResult = My.Component.PreTest.GetPresentation(Resources, oPowerPointPresentation,
-                                        (System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1")))))
+                                        (System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1")))))
             ' The path is built the same way as in Init, from Paths(Resources) and
             ' "File_DestinationName_1". Changing either part in one place only would make this
             ' lookup miss the copied file.
@@ -446,7 +446,7 @@ Friend Class AU2x5202
             'Teste si le premier mot est toujours présent
             '*************************************************************************************
             oResult = My.Component.PreTest.IsWordOK(Resources, oPowerPointPresentation, 3, 2, 3,
-                                         (CType(Resources, ResourceManager).GetStringValue("Var_FindWord")), iWordPos1)
+                                         (Resources.GetStringValue("Var_FindWord")), iWordPos1)
             ' iWordPos1 is only passed here in this class. Test later reads it as the starting
             ' word in paragraph 3 of the tagged shape. So Test relies on a PreTest that got
             ' past this call, and reordering the checks would change which value Test sees.
@@ -547,9 +547,9 @@ Friend Class AU2x5202
             ' font compared here is the same "Var_FontStartWord" value that CheckLayout
             ' requires in the master. The word must no longer carry the font that the master
             ' has to keep.
-            If oPara.TrimText.Font.Name = CType(Resources, ResourceManager).GetStringValue("Var_FontStartWord") Then
+            If oPara.TrimText.Font.Name = Resources.GetStringValue("Var_FontStartWord") Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 '************************* BEGIN TRACE **************************************
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 '****************************************************************************
@@ -563,7 +563,7 @@ Friend Class AU2x5202
             ' A, even when this check would also fail.
             If oPowerPointPresentation.Slides(3).Shapes(oShapeStateJALRALOR2_3.ShapeIndex).TextFrame.TextRange.Font.Name <> "" Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 '************************* BEGIN TRACE **************************************
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 '****************************************************************************
@@ -584,7 +584,7 @@ Friend Class AU2x5202
 
                 If oPara.TrimText.Characters(iParaIndex, 1).Font.Name <> sTextElement Then
                     result.Score = 0
-                    result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = Resources.GetStringValue("Html_Response_B")
                     '************************* BEGIN TRACE **************************************
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     '****************************************************************************
@@ -771,9 +771,9 @@ Friend Class AU2x5202
             ' shape 2 in the layout, and paragraph 2 of the master's body text style. VB's Or
             ' does not short-circuit, so the master text style is read even when the layout
             ' side already differs. An error on either side therefore throws.
-            If oLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).Font.Name <> CType(Resources, ResourceManager).GetStringValue("Var_FontStartWord") _
+            If oLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).Font.Name <> Resources.GetStringValue("Var_FontStartWord") _
                 Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(2).Font.Name <>
-              CType(Resources, ResourceManager).GetStringValue("Var_FontStartWord") Then
+              Resources.GetStringValue("Var_FontStartWord") Then
 
                 'DEBUT DU BLOC DE TRACE
                 TraceHelp.FinTrace(Me.GetType.ToString, _methodeName, "ShowDialogAndStartAgain")

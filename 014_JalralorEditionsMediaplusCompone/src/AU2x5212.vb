@@ -124,7 +124,7 @@ Friend Class AU2x5212
             oFolderInfos.SourceFolder = Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Paths(Resources)
             ' The same destination name is used by Open below and by PreTest.
-            oFileInfos = New Base.Component.FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
+            oFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
             Base.Component.FileSystem.FileCopy(oFolderInfos, False)
@@ -132,7 +132,7 @@ Friend Class AU2x5212
             ' Opens the copy read-write, under its own file name and with a window, through the
             ' ReadOnly, Untitled and WithWindow arguments. The window is maximized only when Open
             ' returned a presentation.
-            oPresentation = ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, CStr(Resources.GetStringValue("File_DestinationName_1")))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentation = ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             If Not oPresentation Is Nothing Then
                 ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
             End If
@@ -238,7 +238,7 @@ Friend Class AU2x5212
             End If
             ApplicationManager.Activate(False)
             ' Must resolve to the same path that Init copied the practice file to.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), CStr(Resources.GetStringValue("File_DestinationName_1")))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -269,7 +269,7 @@ Friend Class AU2x5212
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
-            oReadyState = My.Component.PreTest.MoreWordsOK(Resources, oPresentation, 2, oShapeStateJALRALOR2.ShapeIndex, CStr(Resources.GetStringValue("Var_GroupWord")), CInt(Resources.GetStringValue("Var_NumberWordInGroup")))
+            oReadyState = My.Component.PreTest.MoreWordsOK(Resources, oPresentation, 2, oShapeStateJALRALOR2.ShapeIndex, Resources.GetStringValue("Var_GroupWord"), CInt(Resources.GetStringValue("Var_NumberWordInGroup")))
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState

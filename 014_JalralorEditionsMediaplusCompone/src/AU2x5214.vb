@@ -158,7 +158,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             oFolderInfosList.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
 
             'Déclaration de l'objet contenant les informations des fichiers à copier
-            oFileInfos = New Base.Component.FileInfos(CType(Resources, Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfosList.FileInfosList.Add(oFileInfos)
 
             'Copie du fichier dans jalralor_work
@@ -169,7 +169,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             My.Component.ApplicationManager.Application.Activate()
             ' Presentations.Open arguments are read-write, not untitled, and with a window. The
             ' copy in the destination folder is opened, never the source file.
-            oPresentationWork = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfosList.DestinationFolder, CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentationWork = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfosList.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
             ' The window is maximized only when the open returned a presentation.
             If Not (oPresentationWork Is Nothing) Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
 
@@ -281,7 +281,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             My.Component.ApplicationManager.Activate(False)
 
             'Récupération de la présentation PowerPoint
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), CType(Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -363,7 +363,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 iWindow = My.Component.ApplicationManager.Application.ActiveWindow
             Catch Err As System.Runtime.InteropServices.COMException
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_F")
+                result.Message = Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 ' A failed check returns Ok with a score of 0. A graded failure is a result, not
                 ' an error.
@@ -383,7 +383,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             'le paramètre ViewType vaut la valeur 0 (la valeur par défaut étant 1) et il n'y a pas de vues imbriquées dans la vue supérieure (mode normal)
             If iPane Is Nothing Or iWindow.SplitHorizontal = 0 Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_F")
+                result.Message = Resources.GetStringValue("Html_Response_F")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -393,21 +393,21 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 ' any Item call.
                 If (iPresentation.Slides(i).Shapes.Count < 2) Then
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                    result.Message = Resources.GetStringValue("Html_Response_A")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     'le tag des zones de textes n'est pas modifié
                     If ((iTag.CheckTag(iPresentation.Slides(i).Shapes.Item(1), "JALRALOR1") = Nothing) Or (iTag.CheckTag(iPresentation.Slides(i).Shapes.Item(2), "JALRALOR2") = Nothing)) Then
                         result.Score = 0
-                        result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                        result.Message = Resources.GetStringValue("Html_Response_A")
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                     'le texte des zones de textes n'est pas effacé
                     If iPresentation.Slides(i).Shapes.Item(1).TextFrame.HasText = 0 Or iPresentation.Slides(i).Shapes.Item(2).TextFrame.HasText = 0 Then
                         result.Score = 0
-                        result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                        result.Message = Resources.GetStringValue("Html_Response_A")
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
@@ -435,7 +435,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             If Not CheckParagraphs(iSlide) Then
                 ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
@@ -449,7 +449,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 If Not HasExpandTitle2(oSlide:=iSlide, sTitle:=iTitle, oTextRange:=iTextRange) Then
                     ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_G")
+                    result.Message = Resources.GetStringValue("Html_Response_G")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -458,7 +458,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 If Not HasCollapseTitleOther2(oPresentation:=iPresentation, sTitle:=iTitle, oTextRange:=iTextRange) Then
                     ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_H")
+                    result.Message = Resources.GetStringValue("Html_Response_H")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -470,21 +470,21 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 If iParagraphCount.IndexParagraph4 = 4 Then
                     ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_E")
+                    result.Message = Resources.GetStringValue("Html_Response_E")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     '4ème paragraphe mal déplacé
                 ElseIf iParagraphCount.IndexParagraph4 <> 2 Then
                     ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                    result.Message = Resources.GetStringValue("Html_Response_D")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     'Mauvais ordre des paragraphes
                 ElseIf iParagraphCount.IndexParagraph1 <> 1 Or iParagraphCount.IndexParagraph2 <> 3 Or iParagraphCount.IndexParagraph3 <> 4 Then
                     ReInitView(iNumSlide, ActivePaneModified, iViewTypeON)
                     result.Score = 0
-                    result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
@@ -605,20 +605,20 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                 ' Every paragraph of shape 2 must match one of the four texts. Texts 1, 2 and 4
                 ' must match whole once carriage returns are removed, and text 3 only needs to be
                 ' contained in the paragraph. A paragraph matching none fails at once.
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_1").Replace(Chr(13), "") And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_2").Replace(Chr(13), "") And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_3").Replace(Chr(13), "")) = -1 And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> Resources.GetStringValue("Var_StartText_1").Replace(Chr(13), "") And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> Resources.GetStringValue("Var_StartText_2").Replace(Chr(13), "") And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(Resources.GetStringValue("Var_StartText_3").Replace(Chr(13), "")) = -1 And oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") <> Resources.GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "CheckParagraphs", "False")
                     Return False
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_1").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_1").Replace(Chr(13), "") Then
                     Item.IndexParagraph1 += 1
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_2").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_2").Replace(Chr(13), "") Then
                     Item.IndexParagraph2 += 1
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_3").Replace(Chr(13), "")) <> -1 Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(Resources.GetStringValue("Var_StartText_3").Replace(Chr(13), "")) <> -1 Then
                     Item.IndexParagraph3 += 1
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
                     Item.IndexParagraph4 += 1
                 End If
             Next i
@@ -653,16 +653,16 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
             ' If a text matched several paragraphs, the last position found would be kept.
             ' CheckParagraphs runs first and rules that out.
             For i As Integer = 1 To oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(-1, -1).Count
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_1").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_1").Replace(Chr(13), "") Then
                     iIndexParagraph.IndexParagraph1 = i
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_2").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_2").Replace(Chr(13), "") Then
                     iIndexParagraph.IndexParagraph2 = i
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_3").Replace(Chr(13), "")) <> -1 Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "").IndexOf(Resources.GetStringValue("Var_StartText_3").Replace(Chr(13), "")) <> -1 Then
                     iIndexParagraph.IndexParagraph3 = i
                 End If
-                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
+                If oSlide.Shapes(2).TextFrame.TextRange.Paragraphs(i).Text.Replace(Chr(13), "") = Resources.GetStringValue("Var_StartText_4").Replace(Chr(13), "") Then
                     iIndexParagraph.IndexParagraph4 = i
                 End If
             Next i

@@ -166,7 +166,7 @@ Friend Class AU2x5316
             oFolder.DestinationFolder = Me.Paths.FullPersonalPath(Resources)
             ' The destination name must stay the same key as the one used to open the file
             ' below and in PreTest. Otherwise the copied file and the graded file differ.
-            oFile = New BaseComponent.FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFile = New BaseComponent.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolder.FileInfosList.Add(oFile)
             '
             ' Fichier exercice + Fichier solution.
@@ -178,7 +178,7 @@ Friend Class AU2x5316
             ' file name. Saves go back to the destination file that PreTest reopens through
             ' the same path and File_DestinationName_1 key.
             ppPres = My.Component.ApplicationManager.Application.Presentations.Open(Path.GetFullPath(Path.Combine(oFolder.DestinationFolder, _
-            CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), MsoCore.MsoTriState.msoFalse, MsoCore.MsoTriState.msoFalse)
+            Resources.GetStringValue("File_DestinationName_1"))), MsoCore.MsoTriState.msoFalse, MsoCore.MsoTriState.msoFalse)
 
             If ppPres IsNot Nothing Then
                 ' ActiveWindow is taken to be the window of the presentation just opened. It
@@ -251,9 +251,9 @@ Friend Class AU2x5316
             My.Component.InitComplete.TagShapes(My.Component.ApplicationManager.Application.ActivePresentation, 1, False)
             '
             'Tag the Squares for the user
-            oReturn1 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare1"), True)
-            oReturn2 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare2"), True)
-            oReturn3 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare3"), True)
+            oReturn1 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare1"), True)
+            oReturn2 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare2"), True)
+            oReturn3 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare3"), True)
             ' These Left values and square 2's Top are the baseline that Test compares
             ' against. They are read after tagging and before the learner works, so they must
             ' stay in this phase. Reading them later would compare the learner's result with
@@ -356,9 +356,9 @@ Friend Class AU2x5316
 
             ' The squares are looked up again by tag, replacing the ShapeState found in
             ' InitComplete. Test uses these indexes.
-            oReturn1 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare1"), True)
-            oReturn2 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare2"), True)
-            oReturn3 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, CType(Resources, V1.ResourceManager).GetStringValue("Var_TagSquare3"), True)
+            oReturn1 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare1"), True)
+            oReturn2 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare2"), True)
+            oReturn3 = oTag.CheckPresentationShape(My.Component.ApplicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagSquare3"), True)
             slShapeListTest.Add(oReturn1)
             slShapeListTest.Add(oReturn2)
             slShapeListTest.Add(oReturn3)
@@ -437,7 +437,7 @@ Friend Class AU2x5316
             ' having run on this same instance.
             If Not (SquareOK(oPres.Slides(1).Shapes(oReturn1.ShapeIndex))) Or Not (SquareOK(oPres.Slides(1).Shapes(oReturn2.ShapeIndex))) Or Not (SquareOK(oPres.Slides(1).Shapes(oReturn3.ShapeIndex))) Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A failed rule sets Score to 0 but the phase still returns Ok. The outcome
                 ' travels only in result, never in the ReadyState.
@@ -450,7 +450,7 @@ Friend Class AU2x5316
             ' while 120.0006 rounds to 120.001 and gives response C.
             If System.Math.Round(oPres.Slides(1).Shapes(oReturn2.ShapeIndex).Top, 3) <> System.Math.Round(fTop2, 3) Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
@@ -460,7 +460,7 @@ Friend Class AU2x5316
             ' even 0.001 point gives response B.
             If oPres.Slides(1).Shapes(oReturn2.ShapeIndex).Top <> oPres.Slides(1).Shapes(oReturn1.ShapeIndex).Top Or oPres.Slides(1).Shapes(oReturn2.ShapeIndex).Top <> oPres.Slides(1).Shapes(oReturn3.ShapeIndex).Top Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
@@ -470,7 +470,7 @@ Friend Class AU2x5316
             ' small, gives response D.
             If oPres.Slides(1).Shapes(oReturn1.ShapeIndex).Left <> fLeft1 Or oPres.Slides(1).Shapes(oReturn2.ShapeIndex).Left <> fLeft2 Or oPres.Slides(1).Shapes(oReturn3.ShapeIndex).Left <> fLeft3 Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Resources.GetStringValue("Html_Response_D")
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Powerpoint.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
@@ -630,7 +630,7 @@ Friend Class AU2x5316
             End If
 
             'Vérifie que le petit carré a bien la bonne taille. 
-            If System.Math.Round(oShape.Height, 3) <> System.Convert.ToDouble(oCommon.convertDecimalSeparator(CType(Resources, V1.ResourceManager).GetStringValue("Var_SideSquare"))) Then
+            If System.Math.Round(oShape.Height, 3) <> System.Convert.ToDouble(oCommon.convertDecimalSeparator(Resources.GetStringValue("Var_SideSquare"))) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "SquareOK", "False")
                 Return False
             End If

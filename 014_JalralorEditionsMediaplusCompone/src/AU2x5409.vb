@@ -328,11 +328,11 @@ Friend Class AU2x5409
 
             ' Finds the tagged shape on slide 2. Its ShapeIndex picks the shape whose table is
             ' graded.
-            sst = tgc.CheckPresentationShape(ActivePresentation, CType(2, Integer), Resources.GetStringValue("Var_TagName"), True)
+            sst = tgc.CheckPresentationShape(ActivePresentation, 2, Resources.GetStringValue("Var_TagName"), True)
 
             ' If that shape holds no table, this access fails and ends up as
             ' AU2x5409_Test_Error.
-            table = ActivePresentation.Slides(CType(2, Integer)).Shapes(sst.ShapeIndex).Table
+            table = ActivePresentation.Slides(2).Shapes(sst.ShapeIndex).Table
 
             ' Grading is all or nothing: a style name that differs from Var_StyleName scores
             ' 0, a matching one scores 100.

@@ -133,14 +133,14 @@ Friend Class AU2x5411
             objFolderInfos = New FolderInfos
             objFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             objFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(CType(Resources, ResourceManager))
-            objFileInfos = New FileInfos(CType(Resources, ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            objFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
             FileSystem.FileCopy(objFolderInfos, False)
             My.Component.ApplicationManager.Application.Activate()
             ' The presentation is opened editable, under its own file name and with a window. The
             ' path is built the same way in PreTest, so both must keep using
             ' File_DestinationName_1.
-            myPresentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(objFolderInfos.DestinationFolder, CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            myPresentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(objFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             ' The window is maximised only when the open returned a presentation.
             If Not myPresentation Is Nothing Then
@@ -235,7 +235,7 @@ Friend Class AU2x5411
             End If
             ' The application is brought forward before the learner's file is fetched and checked.
             My.Component.ApplicationManager.Activate(False)
-            udtReadyState = My.Component.PreTest.GetPresentation(CType(Resources, ResourceManager), myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            udtReadyState = My.Component.PreTest.GetPresentation(CType(Resources, ResourceManager), myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(CType(Resources, ResourceManager)), Resources.GetStringValue("File_DestinationName_1"))))
             If udtReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return udtReadyState
@@ -264,7 +264,7 @@ Friend Class AU2x5411
 
             ' This checks slide 2 for tagged objects that were deleted or added before the table
             ' sizes are graded.
-            udtReadyState = My.Component.PreTest.ObjectDeletedOrAdded(CType(Me.Resources, ResourceManager), myPresentation, 2, CType(Resources, ResourceManager).GetStringValue("Var_TagName"), True, 1, CType(Resources, ResourceManager).GetBaseStringValue("Var_ObjectName2"))
+            udtReadyState = My.Component.PreTest.ObjectDeletedOrAdded(CType(Me.Resources, ResourceManager), myPresentation, 2, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName2"))
             If udtReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return udtReadyState
@@ -320,20 +320,20 @@ Friend Class AU2x5411
                 ' The decimal separator is normalised first because CType from String to Single
                 ' parses with the current culture. A value like "1.5" could otherwise be misread
                 ' where the comma is the separator.
-                intHeightStartLine = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_HeightStart_Cm")), Single)
-                intHeightEndLine = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_HeightEnd_Cm")), Single)
-                intWidthStartColulmn = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_WidthStart_Cm")), Single)
-                intWidthEndColulmn = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_WidthEnd_Cm")), Single)
+                intHeightStartLine = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_HeightStart_Cm")), Single)
+                intHeightEndLine = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_HeightEnd_Cm")), Single)
+                intWidthStartColulmn = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_WidthStart_Cm")), Single)
+                intWidthEndColulmn = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_WidthEnd_Cm")), Single)
             Else 'si on est dans un pays Anglosaxon
-                intHeightStartLine = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_HeightStart_Pouce")), Single)
-                intHeightEndLine = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_HeightEnd_Pouce")), Single)
-                intWidthStartColulmn = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_WidthStart_Pouce")), Single)
-                intWidthEndColulmn = CType(objCommon.convertDecimalSeparator(CType(Resources, ResourceManager).GetStringValue("Var_WidthEnd_Pouce")), Single)
+                intHeightStartLine = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_HeightStart_Pouce")), Single)
+                intHeightEndLine = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_HeightEnd_Pouce")), Single)
+                intWidthStartColulmn = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_WidthStart_Pouce")), Single)
+                intWidthEndColulmn = CType(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_WidthEnd_Pouce")), Single)
             End If
             ' This locates the shape tagged during InitComplete on slide 2. Its ShapeIndex is then
             ' used to reach the table, so the slide number and tag name must match the ones used
             ' when tagging.
-            oShapeState = objTag.CheckPresentationShape(myPresentation, 2, CType(Resources, ResourceManager).GetStringValue("Var_TagName"), True)
+            oShapeState = objTag.CheckPresentationShape(myPresentation, 2, Resources.GetStringValue("Var_TagName"), True)
             ' If the tagged shape holds no table, reading Table raises a COM error, which is
             ' wrapped below as a Test_Error.
             oTable = myPresentation.Slides(2).Shapes(oShapeState.ShapeIndex).Table
@@ -352,7 +352,7 @@ Friend Class AU2x5411
                     ' because it is a result, not an error.
                     If CType(Math.Round(oTable.Rows(nLine).Height, 2), Single) <> intHeightEndLine Then
                         result.Score = 0
-                        result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_B")
+                        result.Message = Resources.GetStringValue("Html_Response_B")
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                         Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
@@ -361,7 +361,7 @@ Friend Class AU2x5411
                 ' value exactly.
                 If oTable.Rows(1).Height <> intHeightStartLine Then
                     result.Score = 0
-                    result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = Resources.GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                     Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 Else
@@ -370,7 +370,7 @@ Friend Class AU2x5411
                     For nCol As Integer = 2 To 3
                         If CType(Math.Round(oTable.Columns(nCol).Width, 2), Single) <> intWidthEndColulmn Then
                             result.Score = 0
-                            result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_D")
+                            result.Message = Resources.GetStringValue("Html_Response_D")
                             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                             Return New ReadyState(ReadyState.EnuReadyState.Ok)
                         End If
@@ -380,7 +380,7 @@ Friend Class AU2x5411
                     ' start value exactly.
                     If oTable.Columns(1).Width <> intWidthStartColulmn Then
                         result.Score = 0
-                        result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_E")
+                        result.Message = Resources.GetStringValue("Html_Response_E")
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                         Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
@@ -390,7 +390,7 @@ Friend Class AU2x5411
 
             Else
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If

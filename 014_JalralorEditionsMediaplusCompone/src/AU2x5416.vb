@@ -159,7 +159,7 @@ Friend Class AU2x5416
             infos.DestinationFolder = Me.Paths(Me.Resources)
 
             'Duplication of the file. (with the assigned name) 
-            fileinfo = New Base.Component.FileInfos(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            fileinfo = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             infos.FileInfosList.Add(fileinfo)
             ' The learner works on this copy, never on the source file.
             Base.Component.FileSystem.FileCopy(infos, False)
@@ -169,7 +169,7 @@ Friend Class AU2x5416
             ' The file is opened not read-only, not untitled and with a window. The window is
             ' what ActiveWindow maximizes next. GetFullPath turns a relative destination
             ' folder into an absolute path.
-            Presentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(infos.DestinationFolder, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            Presentation = My.Component.ApplicationManager.Application.Presentations.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(infos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             'Method is called to maximize the window  
             If Not Presentation Is Nothing Then
@@ -289,7 +289,7 @@ Friend Class AU2x5416
             My.Component.ApplicationManager.Activate(False)
 
             'Test if the presentation on the client side is the right one
-            State = My.Component.PreTest.GetPresentation(Me.Resources, myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            State = My.Component.PreTest.GetPresentation(Me.Resources, myPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' myPresentation goes in as Nothing and is used by every check below. The path is
             ' built the same way as the destination in Init.
             If State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -320,7 +320,7 @@ Friend Class AU2x5416
             End If
 
             'Check whether the shape in slide 1 is tagged and has the right name
-            State = My.Component.PreTest.TagShapeOk(Me.Resources, myPresentation, 1, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TagNameSlide1"), oReturn, False)
+            State = My.Component.PreTest.TagShapeOk(Me.Resources, myPresentation, 1, Me.Resources.GetStringValue("Var_TagNameSlide1"), oReturn, False)
             ' The tag name Var_TagNameSlide1 is the same one Test uses, so a shape that passes
             ' here is the one that gets graded.
             If State.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -381,7 +381,7 @@ Friend Class AU2x5416
             ' FIRST CHECK : THE ONE ON THE HYPERLINK DEPENDING OF THE APPLICATION MECHANISM
             ' Check whether the shape in slide 1 is tagged and has the right name
             myShapeProperties = tagObj.CheckPresentationShape( _
-                        myPresentation, 1, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TagNameSlide1"), True)
+                        myPresentation, 1, Me.Resources.GetStringValue("Var_TagNameSlide1"), True)
             ' ShapeIndex comes from the tag lookup above, not from a fixed position on the
             ' slide.
             myShape = myPresentation.Slides(1).Shapes(myShapeProperties.ShapeIndex)
@@ -390,17 +390,17 @@ Friend Class AU2x5416
             ' attempt fails before any hyperlink is read.
             If Not myShape.Type = Microsoft.Office.Core.MsoShapeType.msoPlaceholder Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' SECOND CHECK : THE ONE ON THE HYPERLINK DEPENDING OF THE TEXT DISPLAYED
-            If myShape.TextFrame.TextRange.Text <> CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextLinkSlide1") Then
+            If myShape.TextFrame.TextRange.Text <> Me.Resources.GetStringValue("Var_TextLinkSlide1") Then
                 ' The whole text of the placeholder must equal Var_TextLinkSlide1. Extra text
                 ' around the link fails with the same message as a wrong shape type.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -411,19 +411,19 @@ Friend Class AU2x5416
                 ' This runs after the shape text check. A placeholder with the right text but
                 ' no link therefore gets Html_Response_D rather than B.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' FOURTH CHECK : TYPE AND TEXT DISPLAYED OF THE HYPERLINK
             If myPresentation.Slides(1).Hyperlinks(1).Type <> Microsoft.Office.Core.MsoHyperlinkType.msoHyperlinkRange _
-            OrElse myPresentation.Slides(1).Hyperlinks(1).TextToDisplay.ToLower() <> CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextLinkSlide1").ToLower Then
+            OrElse myPresentation.Slides(1).Hyperlinks(1).TextToDisplay.ToLower() <> Me.Resources.GetStringValue("Var_TextLinkSlide1").ToLower Then
                 ' Only the first hyperlink of slide 1 is graded, and any others are ignored.
                 ' Both sides are lowered before comparing, so a difference in case alone does
                 ' not fail this check.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -433,7 +433,7 @@ Friend Class AU2x5416
                 ' Only Nothing is caught here. An empty SubAddress passes this check and is
                 ' rejected by the part count below, with the same message.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -446,7 +446,7 @@ Friend Class AU2x5416
             ' containing a comma gives more than three. Both end here with Html_Response_C.
             If linkParts.Length <> 3 Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -455,7 +455,7 @@ Friend Class AU2x5416
             If Not ((linkParts(0) = "-1" And linkParts(1) = "-1" And linkParts(2) = "LAST") _
             Or (linkParts(0) = myPresentation.Slides(5).SlideID.ToString() _
             Or linkParts(1) = "5" _
-            Or linkParts(2) = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextSlide5"))) Then
+            Or linkParts(2) = Me.Resources.GetStringValue("Var_TextSlide5"))) Then
                 ' Reached when no accepted target matches. Two forms are accepted. One is the
                 ' exact triple "-1", "-1", "LAST". The other is any single match: the first
                 ' part equals the SlideID of slide 5, or the second part is "5", or the third
@@ -464,7 +464,7 @@ Friend Class AU2x5416
                 ' in Visual Basic, so Slides(5) is always read. With fewer than five slides
                 ' this throws and surfaces as AU2x5416_Test_Error instead of a score.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

@@ -154,13 +154,13 @@ Friend Class AU2x5513
             'Record de source et destination dans l'objet qui gère le
             'record des sources et destinations
             fi = New FileInfos( _
-                            DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), _
-                            DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+                            Resources.GetStringValue("File_SourceName_1"), _
+                            Resources.GetStringValue("File_DestinationName_1"))
             sfi.FileInfosList.Add(fi)
 
             fi = New FileInfos( _
-                               DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_2"), _
-                               DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_2"))
+                               Resources.GetStringValue("File_SourceName_2"), _
+                               Resources.GetStringValue("File_DestinationName_2"))
             sfi.FileInfosList.Add(fi)
 
             'Copie des fichiers
@@ -171,7 +171,7 @@ Friend Class AU2x5513
             My.Component.ApplicationManager.Application.Activate()
 
             'Chargement de la première présentation
-            oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(sfi.DestinationFolder, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
+            oPresentation = My.Component.ApplicationManager.Application.Presentations.Open(IO.Path.GetFullPath(IO.Path.Combine(sfi.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoFalse, Microsoft.Office.Core.MsoTriState.msoTrue)
 
             'Mise en mode "agrandi" de la fenêtre de l'application
             If Not oPresentation Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMaximized
@@ -305,7 +305,7 @@ Friend Class AU2x5513
             My.Component.ApplicationManager.Activate(False)
 
             'Vérification de l'ouverture de la première présentation.
-            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -395,7 +395,7 @@ Friend Class AU2x5513
             ' scored 0, not an error.
             If intIdShapesDesign = 0 Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -403,7 +403,7 @@ Friend Class AU2x5513
 
             If intIdShapesDesign > 1 Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -411,7 +411,7 @@ Friend Class AU2x5513
             'Vérifier qu'il s'agit bien du bon type d'objets
             If oMonObjet.Type = Microsoft.Office.Core.MsoShapeType.msoEmbeddedOLEObject Or oMonObjet.Type = Microsoft.Office.Core.MsoShapeType.msoOLEControlObject Or oMonObjet.Type = Microsoft.Office.Core.MsoShapeType.msoLinkedOLEObject Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
+                result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -421,7 +421,7 @@ Friend Class AU2x5513
                 ' that it gets message D.
                 If oMonObjet.AutoShapeType = Microsoft.Office.Core.MsoAutoShapeType.msoShapeActionButtonMovie Then
                     result.Score = 0
-                    result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
+                    result.Message = Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -430,15 +430,15 @@ Friend Class AU2x5513
             'Vérifier qu'il s'agit bien d'un objets vidéo
             If ObjectVideo(oMonObjet) = False Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifier que le nom du clip video est conforme
-            If oMonObjet.Name <> DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_2") Then
+            If oMonObjet.Name <> Resources.GetStringValue("File_DestinationName_2") Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -446,7 +446,7 @@ Friend Class AU2x5513
             'Vérifier que le clip est lancé automatiquement
             If oMonObjet.AnimationSettings.PlaySettings.PlayOnEntry <> Microsoft.Office.Core.MsoTriState.msoTrue OrElse oMonObjet.AnimationSettings.PlaySettings.StopAfterSlides <> 0 Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_F")
+                result.Message = Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

@@ -278,7 +278,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
                 ' slides" is rejected before the start and end slides are read, and the
                 ' hidden-slide loop runs only once the range is exactly 1 to 4.
                 If .SlideShowSettings.RangeType = PpSlideShowRangeType.ppShowNamedSlideShow Then
-                    result.Score = CInt(0)
+                    result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
 
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
@@ -286,7 +286,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
                     ' the phase still reports Ok.
                     Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 ElseIf .SlideShowSettings.RangeType = PpSlideShowRangeType.ppShowAll Then
-                    result.Score = CInt(0)
+                    result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
 
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
@@ -294,7 +294,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
                 ' Or evaluates both sides. Any range that does not both start at 1 and end at
                 ' 4 gets feedback B, for example 2 to 4 or 1 to 5.
                 ElseIf .SlideShowSettings.EndingSlide <> 4 Or .SlideShowSettings.StartingSlide <> 1 Then
-                    result.Score = CInt(0)
+                    result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
 
                     Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
@@ -306,7 +306,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
                         ' The first hidden slide found ends the test with feedback D, and the
                         ' remaining slides are not checked.
                         If .Slides(i).SlideShowTransition.Hidden = Microsoft.Office.Core.MsoTriState.msoTrue Then
-                            result.Score = CInt(0)
+                            result.Score = 0
                             result.Message = Resources.GetStringValue("Html_Response_D")
 
                             Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")

@@ -82,8 +82,8 @@ Friend Class AU2x588011
                 ' animated base URI, the reference and the container file name, so a change to
                 ' one must be made in the other.
                 strPath = lclsCommun.CombineUrl(Paths.BaseAnimatedAusUri, _
-                                                     CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_AnimComp_Reference"), _
-                                                     CType(Resources, Base.V1.ResourceManager).GetStringValue("HtmlContainer_FileName"))
+                                                     Resources.GetStringValue("Var_AnimComp_Reference"), _
+                                                     Resources.GetStringValue("HtmlContainer_FileName"))
 
 
                 ' When the exercise file is not found, its state is returned at once and the
@@ -136,8 +136,8 @@ Friend Class AU2x588011
         Try
             Try
                 ApplicationManager.HtmlContainer.SetContentPath(lclsCommun.CombineUrl(Paths.BaseAnimatedAusUri, _
-                                                        CType(Resources, Base.V1.ResourceManager).GetStringValue("Var_AnimComp_Reference"), _
-                                                        CType(Resources, Base.V1.ResourceManager).GetStringValue("HtmlContainer_FileName")))
+                                                        Resources.GetStringValue("Var_AnimComp_Reference"), _
+                                                        Resources.GetStringValue("HtmlContainer_FileName")))
 
             Catch exApp As WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "Init")
@@ -243,9 +243,9 @@ Friend Class AU2x588011
             ' score of 0 gets the response message and a score of 100 gets the well-done
             ' message.
             If result.Score = 0 Then
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetBaseStringValue("Html_Response_A_AnimComp")
+                result.Message = Resources.GetBaseStringValue("Html_Response_A_AnimComp")
             Else
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetBaseStringValue("Html_WellDone_AnimComp")
+                result.Message = Resources.GetBaseStringValue("Html_WellDone_AnimComp")
             End If
 
         Catch exApp As WindowsApplicationException

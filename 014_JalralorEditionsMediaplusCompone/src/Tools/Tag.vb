@@ -467,7 +467,7 @@ Namespace Tools
                 ' A tagged shape that has left its position raises iTAg but not ValidSlide.
                 ' Example: with 3 tagged shapes and shapes 1 and 2 swapped, iTAg = 3 and
                 ' ValidSlide = 1.
-                If CInt(oReturn.ValidSlide) < iTAg Then
+                If oReturn.ValidSlide < iTAg Then
                     oReturn.UnorderedShape = True
                     Trace.TraceInformation("Retour UnorderedShape : True")
                     oReturn.SlideMasterOk = False
@@ -540,7 +540,7 @@ Namespace Tools
                     End If
                 End If
 
-                If CInt(oReturn.ValidSlide) < iTAg Then
+                If oReturn.ValidSlide < iTAg Then
                     oReturn.UnorderedShape = True
                     Trace.TraceInformation("Retour UnorderedShape : True")
                     oReturn.SlideMasterOk = False

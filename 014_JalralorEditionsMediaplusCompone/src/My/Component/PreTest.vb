@@ -533,7 +533,7 @@ Namespace My.Component
                     oTextFrame = oPresentation.Slides(iSlide).Shapes(oReturn.ShapeIndex).TextFrame
                     ' With bTextVide True, a shape whose text is empty or only white space fails.
                     ' With the default False the text is not checked at all.
-                    If (bTextVide = True AndAlso oTextFrame.TextRange.Text.ToString.Trim() = "") Then
+                    If (bTextVide = True AndAlso oTextFrame.TextRange.Text.Trim() = "") Then
                         TraceHelp.FinTrace("PreTest", "TagShapeOk", "ShowDialogAndStartAgain")
                         Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, oMessageContent)
                     End If
