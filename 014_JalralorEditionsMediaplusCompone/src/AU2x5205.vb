@@ -370,21 +370,21 @@ Friend Class AU2x5205
             ' Alignment 3 is ppAlignRight and 1 is ppAlignLeft in PpParagraphAlignment. Paragraph
             ' 8 is checked first, then 9, then 1 to 7, and the first one that fails picks response
             ' A, B or C. Paragraphs after 9 are never looked at.
-            If Not (oTextFrame.TextRange.Paragraphs(8).ParagraphFormat.Alignment = 3) Then
+            If Not (oTextFrame.TextRange.Paragraphs(8).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignRight) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready is returned even with a score of 0. A wrong answer is a result of the
                 ' step, not a failure of it, so only Score and Message tell a pass from a fail.
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
-            ElseIf Not (oTextFrame.TextRange.Paragraphs(9).ParagraphFormat.Alignment = 3) Then
+            ElseIf Not (oTextFrame.TextRange.Paragraphs(9).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignRight) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             Else
                 For ixparagraph = 1 To 7
-                    If oTextFrame.TextRange.Paragraphs(ixparagraph).ParagraphFormat.Alignment = 1 Then
+                    If oTextFrame.TextRange.Paragraphs(ixparagraph).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft Then
                     Else
                         Exit For
                     End If
@@ -540,10 +540,10 @@ Friend Class AU2x5205
             ' them changed, the warning General_Message_N is shown and the step starts again
             ' instead of being scored. Or (not OrElse) evaluates all four tests, so an exception
             ' in any of them ends in the catch below.
-            If Not (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Alignment = 1) Or _
-                   Not (oPresentation.SlideMaster.TextStyles(Ppt.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Alignment = 1) Or _
-                   Not (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).ParagraphFormat.Alignment = 1) Or _
-                   Not (oPresentation.SlideMaster.TextStyles(Ppt.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(2).ParagraphFormat.Alignment = 1) Then
+            If Not (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft) Or _
+                   Not (oPresentation.SlideMaster.TextStyles(Ppt.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft) Or _
+                   Not (oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(2).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft) Or _
+                   Not (oPresentation.SlideMaster.TextStyles(Ppt.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(2).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft) Then
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
                 rdState = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, messageBoxContent)
                 Return rdState

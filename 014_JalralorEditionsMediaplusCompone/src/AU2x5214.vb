@@ -405,7 +405,7 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
                         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                     'le texte des zones de textes n'est pas effacé
-                    If iPresentation.Slides(i).Shapes.Item(1).TextFrame.HasText = 0 Or iPresentation.Slides(i).Shapes.Item(2).TextFrame.HasText = 0 Then
+                    If iPresentation.Slides(i).Shapes.Item(1).TextFrame.HasText = Microsoft.Office.Core.MsoTriState.msoFalse Or iPresentation.Slides(i).Shapes.Item(2).TextFrame.HasText = Microsoft.Office.Core.MsoTriState.msoFalse Then
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -530,11 +530,11 @@ Friend Class AU2x5214 : Inherits AssignedUnitModel
 
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (oReadyState.ReadyState <> 1) Then
-                If (oReadyState.ReadyState = 0) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
+                If (oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim o2ReadyState As AssignedUnit.ReadyState
                     o2ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (o2ReadyState.ReadyState <> 1) Then
+                    If (o2ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return (o2ReadyState)
                     End If

@@ -88,14 +88,14 @@ Friend Class AU2x5407
 
             'Vérifie si PowerPoint est installé
             oAUReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If Not oAUReadyState.ReadyState = 1 Then
+            If Not oAUReadyState.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oAUReadyState
             End If
 
             'Verifie si la fenetre d'avertissement de l'AU précédente est fermée
             oAUReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oAUReadyState.ReadyState = 1 Then
+            If Not oAUReadyState.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oAUReadyState
             End If

@@ -71,11 +71,11 @@ Friend Class AU2x5409
             ' Each check below runs only if the one before it returned 1, so the later checks
             ' can assume the earlier ones passed.
             Dim result As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
-            If (result.ReadyState <> 1) Then Return result
+            If (result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             'Vérifie qu'Office Powerpoint est bien présent sur le poste
             result = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If Not (result.ReadyState = 1) Then
+            If Not (result.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return result
             End If
@@ -83,7 +83,7 @@ Friend Class AU2x5409
 
             'Vérifie si la boite d'erreur windows est fermée.
             result = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If (result.ReadyState <> 1) Then
+            If (result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return result
             End If
@@ -200,7 +200,7 @@ Friend Class AU2x5409
 
                 'Tache commune à tous les AU
                 readyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-                If (readyState.ReadyState <> 1) Then
+                If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                     TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
                     Return readyState
                 End If
@@ -233,7 +233,7 @@ Friend Class AU2x5409
         Try
             'Tache commune à tous les AU
             Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -244,7 +244,7 @@ Friend Class AU2x5409
 
             'Récuperation de l'objet Presentation d'Office Powerpoint
             readyState = My.Component.PreTest.GetPresentation(Me.Resources, ActivePresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -252,14 +252,14 @@ Friend Class AU2x5409
 
             'Vérifie si la présentation sur laquelle travaille l'AU est active
             readyState = My.Component.PreTest.IsPresentationActive(Me.Resources, ActivePresentation)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'Verification que les tags ne sont pas écrit en dur
             readyState = My.Component.PreTest.TagOk(Me.Resources, ActivePresentation)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -267,7 +267,7 @@ Friend Class AU2x5409
 
             'Vérifie que le document n'est pas corrompu
             readyState = My.Component.PreTest.SlidesOk(Me.Resources, ActivePresentation, 5)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU2x5409
             readyState = My.Component.PreTest.ObjectDeletedOrAdded(Me.Resources, ActivePresentation, 2, Resources.GetStringValue("Var_TagName"), True, 1, Resources.GetBaseStringValue("Var_ObjectName2"))
 
             'Résultat
-            If readyState.ReadyState <> 1 Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -287,7 +287,7 @@ Friend Class AU2x5409
             readyState = My.Component.PreTest.isTableOk(Me.Resources, ActivePresentation, 2, 1, 3, 4)
 
             'Résultat
-            If readyState.ReadyState <> 1 Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -378,17 +378,17 @@ Friend Class AU2x5409
             'Tache commune à tous les AU
             Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' State 0 still cleans the unit's folders so the candidate can start a new
                 ' test. The original state is then returned, unless the cleanup itself fails.
                 ' Other failing states return with no cleanup.
-                If (readyState.ReadyState = 0) Then
+                If (readyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     'L'utilisateur s'est trompé de 'poste/presentation' 
                     'on lui permet de'nettoyer' et de relancer un test. 
                     Dim readyState1 As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources),
                                                                                                                   Paths.FullTemplatePath(Resources),
                                                                                                                   Resources)
-                    If (readyState1.ReadyState <> 1) Then
+                    If (readyState1.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return readyState1
                     End If
@@ -406,7 +406,7 @@ Friend Class AU2x5409
             'Fermeture des autres fichiers d'autres modules
 
             readyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return readyState
             End If
@@ -418,14 +418,14 @@ Friend Class AU2x5409
             readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources),
                                                                           Paths.FullTemplatePath(Resources),
                                                                           Resources)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return readyState
             End If
 
             'Tache commune à tous les AU
             readyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
-            If (readyState.ReadyState <> 1) Then
+            If (readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return readyState
             End If

@@ -293,7 +293,7 @@ Friend Class AU2x5501
             ' the RGB integer, so Var_InitialColor and Var_EndColor must be stored in that
             ' same form. When slide 1 is solid and already Var_EndColor, neither branch
             ' returns and grading moves on to the checks below.
-            If moPresentation.Slides(1).Background.Fill.Type = 1 Then
+            If moPresentation.Slides(1).Background.Fill.Type = Microsoft.Office.Core.MsoFillType.msoFillSolid Then
                 If moPresentation.Slides(1).Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_InitialColor") Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_D")
@@ -310,7 +310,7 @@ Friend Class AU2x5501
             ' Only a non-solid fill reaches this check, because every solid fill on slide 1
             ' has either returned above or matched Var_EndColor. A gradient, picture or
             ' pattern background therefore gets response B.
-            If moPresentation.Slides(1).Background.Fill.Type <> 1 Then
+            If moPresentation.Slides(1).Background.Fill.Type <> Microsoft.Office.Core.MsoFillType.msoFillSolid Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Html_Response_B")
@@ -321,7 +321,7 @@ Friend Class AU2x5501
             ' applied beyond the first slide. If there is only one slide this loop does
             ' nothing and the score is 100.
             For i = 2 To moPresentation.Slides.Count
-                If moPresentation.Slides(i).Background.Fill.Type <> 1 Then
+                If moPresentation.Slides(i).Background.Fill.Type <> Microsoft.Office.Core.MsoFillType.msoFillSolid Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Html_Response_A")
@@ -444,8 +444,8 @@ Friend Class AU2x5501
             End With
 
             'Si la couleur du fond du masque a été modifiée, on redemande à l'utilisateur de re-essayer
-            If (oPresentation.SlideMaster.Background.Fill.Type = 1 AndAlso oPresentation.SlideMaster.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Or _
-                (oCustomLayout.Background.Fill.Type = 1 AndAlso oCustomLayout.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Then
+            If (oPresentation.SlideMaster.Background.Fill.Type = Microsoft.Office.Core.MsoFillType.msoFillSolid AndAlso oPresentation.SlideMaster.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Or _
+                (oCustomLayout.Background.Fill.Type = Microsoft.Office.Core.MsoFillType.msoFillSolid AndAlso oCustomLayout.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Then
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "CheckMask", "ShowDialogAndStartAgain")
                 Return New ReadyState(ReadyState.EnuReadyState.Exclam_ShowDialogAndStartAgain, moMessageBoxContent)
             Else

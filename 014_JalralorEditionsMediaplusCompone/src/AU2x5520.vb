@@ -293,7 +293,7 @@ Friend Class AU2x5520
 
             ' The sound checks are reached only once the entry effect of the whole range equals
             ' 3846. This value gets message F, the same message as a per-slide name mismatch.
-            If appPowerPoint.Slides.Range.SlideShowTransition.SoundEffect.Type = -2 Then
+            If appPowerPoint.Slides.Range.SlideShowTransition.SoundEffect.Type = Microsoft.Office.Interop.PowerPoint.PpSoundEffectType.ppSoundEffectsMixed Then
                 'Red.Diapos(7.B)
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_F")
