@@ -213,7 +213,7 @@ Friend Class AU2x5513
     ''' <remarks>
     ''' </remarks>
     Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim myDemarche As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oStag As New AssignedUnits.Tools.Tag
         Dim oReadyState As AssignedUnit.ReadyState
         Dim oCommon As New Tools.Common
@@ -221,25 +221,25 @@ Friend Class AU2x5513
 
         Try
             ' This relies on the presentation opened in Init still being the active one.
-            myDemarche = My.Component.ApplicationManager.Application.ActivePresentation()
+            oPresentation = My.Component.ApplicationManager.Application.ActivePresentation()
 
-            My.Component.InitComplete.CommonTasks(myDemarche)
+            My.Component.InitComplete.CommonTasks(oPresentation)
 
             My.Component.InitComplete.ActiveSlide(Microsoft.Office.Interop.PowerPoint.PpViewType.ppViewNormal, 1, True)
             ' Slide 8 is the slide used by SlidesOk and NewShapeInMask in PreTest and by
             ' CountTagShape in Test. Any change to the slide number must be made in all of these
             ' places.
-            My.Component.InitComplete.TagShapes(myDemarche, 8, False)
+            My.Component.InitComplete.TagShapes(oPresentation, 8, False)
 
             ' iShapeCount is the baseline that PreTest hands to NewShapeInMask. It lives only on
             ' this instance, so PreTest must run on the same object after InitComplete. Otherwise
             ' the baseline stays at 0.
-            iShapeCount = oStag.TagDesignSM(myDemarche, 0)
+            iShapeCount = oStag.TagDesignSM(oPresentation, 0)
 
             ' Slides(8) fails if the presentation has fewer than 8 slides. That error is wrapped
             ' as InitComplete_Error. The 2 matches the design count checked by NumberDesignsOk and
             ' NewShapeInMask.
-            oStag.TagSlideMasterLayout(oCommon.GetMasterCustomLayout(myDemarche.Slides(8).CustomLayout.Name, myDemarche, 2))
+            oStag.TagSlideMasterLayout(oCommon.GetMasterCustomLayout(oPresentation.Slides(8).CustomLayout.Name, oPresentation, 2))
 
             'Enregistrer du document
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
@@ -265,7 +265,7 @@ Friend Class AU2x5513
             Throw myException
 
         Finally
-            myDemarche = Nothing
+            oPresentation = Nothing
             oStag = Nothing
             oCommon = Nothing
 
@@ -375,7 +375,7 @@ Friend Class AU2x5513
     ''' <param name="result">Résultat du test</param>
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim myDemarche As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
+        Dim oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Dim oStag As New AssignedUnits.Tools.Tag
         Dim intIdShapesDesign As Integer = 0
         Dim oMonObjet As Microsoft.Office.Interop.PowerPoint.Shape = Nothing
@@ -384,12 +384,12 @@ Friend Class AU2x5513
         ' A new Result is created before any check. Every return below sets both Score and Message
         ' on this object.
         result = New Client.Plugin.Interfaces.AssignedUnit.Result()
-        myDemarche = My.Component.ApplicationManager.Application.ActivePresentation
+        oPresentation = My.Component.ApplicationManager.Application.ActivePresentation
 
         Try
 
             'Vérifier qu'un objets est bien posé dans le masque du designé
-            intIdShapesDesign = oStag.CountTagShape(myDemarche, 8, "", oMonObjet)
+            intIdShapesDesign = oStag.CountTagShape(oPresentation, 8, "", oMonObjet)
 
             ' Each wrong answer still returns an Ok ready state. A wrong answer is a graded result
             ' scored 0, not an error.
@@ -471,7 +471,7 @@ Friend Class AU2x5513
             Throw myException
 
         Finally
-            myDemarche = Nothing
+            oPresentation = Nothing
             oStag = Nothing
             oMonObjet = Nothing
 
