@@ -310,7 +310,7 @@ Public Class Main
 
         ' CStr formats 0.5 with the current culture, giving "0.5" or "0,5", so the second
         ' character is the decimal mark.
-        soReturn = Mid(CStr(0.5), 2, 1).ToString
+        soReturn = Mid(CStr(0.5), 2, 1)
 
         Return 1
 

@@ -220,14 +220,14 @@ Namespace Devices
                 ' is not ready, such as an empty removable drive. Those fields are only read here.
                 ' Otherwise only name, root and type are kept, and IsReady stays False.
                 If .IsReady Then
-                    Me.pilAvailableFreeSpace = CLng(.AvailableFreeSpace)
+                    Me.pilAvailableFreeSpace = .AvailableFreeSpace
                     Me.pisDriveFormat = .DriveFormat
                     Me.pieDriveType = .DriveType
-                    Me.pibIsReady = CBool(.IsReady)
+                    Me.pibIsReady = .IsReady
                     Me.pisName = .Name
-                    Me.pisRootDirectory = CStr(.RootDirectory.FullName)
-                    Me.pilTotalFreeSpace = CLng(.TotalFreeSpace)
-                    Me.pilTotalSize = CLng(.TotalSize)
+                    Me.pisRootDirectory = .RootDirectory.FullName
+                    Me.pilTotalFreeSpace = .TotalFreeSpace
+                    Me.pilTotalSize = .TotalSize
                     Me.pisVolumeLabel = .VolumeLabel
                 Else
                     'Dans le cas d'un drive non prêt (options possibles en attente de l'utilisateur sans quoi on a une exception)

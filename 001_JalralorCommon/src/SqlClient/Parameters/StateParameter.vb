@@ -39,10 +39,10 @@ Namespace SqlClient.Parameters
 			' Appends one entry per call, separated by commas. Each entry is the query type's
 			' string value followed by the state's number.
 			If IsNothing(Me._value) OrElse Me._value.Length = 0 Then
-				Me._value = eQueryType.GetStringValue().ToString() & Convert.ToInt32(value).ToString()
+				Me._value = eQueryType.GetStringValue() & Convert.ToInt32(value).ToString()
 				Me._hasValue = True
 			Else
-				Me._value = Me._value & "," & eQueryType.GetStringValue().ToString() & Convert.ToInt32(value).ToString()
+				Me._value = Me._value & "," & eQueryType.GetStringValue() & Convert.ToInt32(value).ToString()
 				Me._hasValue = True
 			End If
 		End Sub

@@ -46,7 +46,7 @@ Namespace Diagnostics.TraceListeners
 		Public Overrides Sub WriteLine(ByVal message As String)
 
             'Indentation
-            message = New String(CChar(Chr(32)), Trace.IndentLevel * Trace.IndentSize) & message
+            message = New String(Chr(32), Trace.IndentLevel * Trace.IndentSize) & message
 
             Dim eventCache As New TraceEventCache()
 
@@ -60,7 +60,7 @@ Namespace Diagnostics.TraceListeners
 		Public Overrides Sub WriteLine(ByVal o As Object)
 
             Dim eventCache As New TraceEventCache()
-            Dim message As String = New String(CChar(Chr(32)), Trace.IndentLevel * Trace.IndentSize) & o.ToString
+            Dim message As String = New String(Chr(32), Trace.IndentLevel * Trace.IndentSize) & o.ToString
 
             Me.TraceBrowser.AppendMessage( _
              Jalralor.Editions.Common.Diagnostics.TraceListeners.TraceBrowser.MessageType.WriteLine, _
@@ -81,7 +81,7 @@ Namespace Diagnostics.TraceListeners
 		''' </summary>
 		Public Overrides Sub TraceEvent(ByVal eventCache As TraceEventCache, ByVal source As String, ByVal eventType As System.Diagnostics.TraceEventType, ByVal id As Integer, ByVal message As String)
             'Indentation
-            message = New String(CChar(Chr(32)), Trace.IndentLevel * Trace.IndentSize) & message
+            message = New String(Chr(32), Trace.IndentLevel * Trace.IndentSize) & message
             Me.TraceBrowser.AppendMessage( _
              EventTypeToMessageType(eventType), _
              message, eventCache.DateTime, source, _
@@ -94,7 +94,7 @@ Namespace Diagnostics.TraceListeners
             ' A format string whose placeholders do not match args throws FormatException here.
             message = String.Format(format, args)
             'Indentation
-            message = New String(CChar(Chr(32)), Trace.IndentLevel * Trace.IndentSize) & message
+            message = New String(Chr(32), Trace.IndentLevel * Trace.IndentSize) & message
             TraceEvent(eventCache, source, eventType, id, message)
 
         End Sub

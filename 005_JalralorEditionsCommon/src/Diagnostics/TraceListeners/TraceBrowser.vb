@@ -413,7 +413,7 @@ Namespace Diagnostics.TraceListeners
                   lastDiv.GetAttribute("className") = MessageType.WriteLine.ToString _
                   And _
                   (Me.GetMessageSpan(lastDiv, SpanType.ThreadId) Is Nothing _
-                  OrElse Me.GetMessageSpan(lastDiv, SpanType.ThreadId).InnerText = threadId.ToString)
+                  OrElse Me.GetMessageSpan(lastDiv, SpanType.ThreadId).InnerText = threadId)
             End If
 
             If sameType Then
