@@ -337,8 +337,7 @@ Namespace Runtime.Serialization
 				Dim oDeserializedObject As Object
 				oBinaryFormatter.AssemblyFormat = FormatterAssemblyStyle.Simple
 
-				Dim cc As New WeakToStrongNameBinder
-				oBinaryFormatter.Binder = cc
+				oBinaryFormatter.Binder = New WeakToStrongNameBinder
 
 				oDeserializedObject = oBinaryFormatter.Deserialize(serializedObject)
 
