@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Reflection
+Imports Jalralor.Common.Enums
 Imports Jalralor.Common.Exceptions
 
 Namespace SqlClient
@@ -119,7 +120,7 @@ Namespace SqlClient
             End Try
 
             ' Preset so that a procedure without @loReturnStatus counts as successful.
-            _status.Number = 1
+            _status.Number = enuReturnState.Ok
 
             Try
 
@@ -154,7 +155,7 @@ Namespace SqlClient
                                 Me._status.Description = .Parameters("@soReturnStatus").Value.ToString
 
                                 ' Si sortie sur erreur, on retourne le jeu de résultat
-                                If Me._status.Number <> 1 Then
+                                If Me._status.Number <> enuReturnState.Ok Then
 
                                     ' Returns before any reader is opened. dataReader keeps the
                                     ' value the caller passed in.
@@ -212,7 +213,7 @@ Namespace SqlClient
                             Me._status.Description = .Parameters("@soReturnStatus").Value.ToString
 
                             ' Si sortie sur erreur, on retourne le jeu de résultat
-                            If Me._status.Number <> 1 Then
+                            If Me._status.Number <> enuReturnState.Ok Then
 
                                 ' The open reader is still returned, and the caller must close it.
                                 Trace.Unindent()
@@ -318,7 +319,7 @@ Namespace SqlClient
 
                 End If
 
-                If Not Status.Number = 1 Then
+                If Not Status.Number = enuReturnState.Ok Then
 
                     Trace.Unindent()
                     Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, MethodBase.GetCurrentMethod.ToString))

@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports System.Reflection
+Imports Jalralor.Common.Enums
 Imports Jalralor.Common.Exceptions
 
 Namespace SqlClient
@@ -120,7 +121,7 @@ Namespace SqlClient
                             Me._status.Description = .Parameters("@soReturnStatus").Value.ToString
 
                             ' Si sortie sur erreur, on s'arrête
-                            If Me._status.Number <> 1 Then
+                            If Me._status.Number <> enuReturnState.Ok Then
 
                                 ' GetOutputParameters is skipped, and nothing is rolled back here.
                                 ' The caller decides what to do with an open transaction.
