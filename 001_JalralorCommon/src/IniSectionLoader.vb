@@ -53,12 +53,12 @@ Public NotInheritable Class IniSectionLoader
         Dim sSection As String = System.Text.Encoding.ASCII.GetString(baBuffer)
         Dim as_sSection() As String = sSection.Trim(New Char() {Chr(0)}).Split(Chr(0))
 
-        Dim colEtatsGen As New Collection
+        Dim colSections As New Collection
         For i = 0 To as_sSection.Length - 1
-            colEtatsGen.Add(as_sSection(i))
+            colSections.Add(as_sSection(i))
         Next
 
-        Return colEtatsGen
+        Return colSections
     End Function
 #End Region
 

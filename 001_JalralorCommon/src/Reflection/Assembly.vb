@@ -18,13 +18,13 @@ Namespace Reflection
         Public Shared Function AssemblyResolve(ByVal sender As Object, ByVal args As ResolveEventArgs) As System.Reflection.Assembly
             Dim result As System.Reflection.Assembly = Nothing
             Dim assemblies() As System.Reflection.Assembly
-            Dim assStrongName As String
-            Dim assVersion As String
+            Dim assShortName As String
+            Dim assPublicKeyToken As String
 
             Dim nameParts() As String = args.Name.Split(New Char() {","c})
             If nameParts.Length < 4 Then Return Nothing
-            assStrongName = nameParts(0)
-            assVersion = nameParts(3)
+            assShortName = nameParts(0)
+            assPublicKeyToken = nameParts(3)
 
             Trace.WriteLine(String.Format("BEGIN : {0} : {1}", GetType(Assembly).ToString(), System.Reflection.MethodBase.GetCurrentMethod.ToString))
             Trace.Indent()
@@ -35,8 +35,8 @@ Namespace Reflection
 
             Try
                 For Each tmpAssembly As System.Reflection.Assembly In assemblies
-                    If assStrongName = tmpAssembly.FullName.Split(New Char() {","c})(0) AndAlso _
-                     assVersion = tmpAssembly.FullName.Split(New Char() {","c})(3) Then
+                    If assShortName = tmpAssembly.FullName.Split(New Char() {","c})(0) AndAlso _
+                     assPublicKeyToken = tmpAssembly.FullName.Split(New Char() {","c})(3) Then
 
                         result = tmpAssembly
                         Exit For

@@ -154,27 +154,27 @@ Namespace SqlClient
             Catch ex3 As System.Data.SqlClient.SqlException
 
                 ' Une exception Sql intercepté est levée
-                Dim readStoredProcedureException As New Exceptions.SqlException("Une exception a été générée durant l'exécution d'une procédure stockée", ex3)
-                readStoredProcedureException.ErrorNumber = enuExceptionNumber.Execute_Error
+                Dim writeStoredProcedureException As New Exceptions.SqlException("Une exception a été générée durant l'exécution d'une procédure stockée", ex3)
+                writeStoredProcedureException.ErrorNumber = enuExceptionNumber.Execute_Error
                 ' GetConnectionString without an argument returns the masked form.
-                readStoredProcedureException.SetInformations(sqlCnxManager.GetConnectionString, _sqlCommand.CommandText, _listParamsValue)
-                Trace.TraceError("Error : " & readStoredProcedureException.ToString)
+                writeStoredProcedureException.SetInformations(sqlCnxManager.GetConnectionString, _sqlCommand.CommandText, _listParamsValue)
+                Trace.TraceError("Error : " & writeStoredProcedureException.ToString)
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, MethodBase.GetCurrentMethod.ToString))
 
-                Throw readStoredProcedureException
+                Throw writeStoredProcedureException
 
             Catch ex4 As Exception
 
                 ' Une exception intercepté est levée
-                Dim readStoredProcedureException As New Exceptions.SqlException("Une exception a été générée durant l'exécution d'une procédure stockée", ex4)
-                readStoredProcedureException.ErrorNumber = enuExceptionNumber.Execute_Error
-                readStoredProcedureException.SetInformations(sqlCnxManager.GetConnectionString, _sqlCommand.CommandText, _listParamsValue)
-                Trace.TraceError("Error : " & readStoredProcedureException.ToString)
+                Dim writeStoredProcedureException As New Exceptions.SqlException("Une exception a été générée durant l'exécution d'une procédure stockée", ex4)
+                writeStoredProcedureException.ErrorNumber = enuExceptionNumber.Execute_Error
+                writeStoredProcedureException.SetInformations(sqlCnxManager.GetConnectionString, _sqlCommand.CommandText, _listParamsValue)
+                Trace.TraceError("Error : " & writeStoredProcedureException.ToString)
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, MethodBase.GetCurrentMethod.ToString))
 
-                Throw readStoredProcedureException
+                Throw writeStoredProcedureException
 
             End Try
 

@@ -124,15 +124,15 @@ Namespace Runtime.Compression
 			' 
 			' Read the incoming stream 
 			'
-			Dim stream As Byte() = Nothing
+			Dim outDataBytes As Byte() = Nothing
 			inStream.Position = 0
 
 			Dim zipstream As New GZipStream(inStream, CompressionMode.Decompress)
 
-			ReadAllBytesFromStream(zipstream, stream)
+			ReadAllBytesFromStream(zipstream, outDataBytes)
 
 			zipstream.Close()
-			outStream = New MemoryStream(stream)
+			outStream = New MemoryStream(outDataBytes)
 		End Sub
 
 		'''  <summary> 
