@@ -138,7 +138,7 @@ Public Class Main
 
         ' Returns a 1-based VB Collection of section names in file order.
         Dim nCount As Integer
-        Dim olSubDir As Collection
+        Dim olSections As Collection
         Dim oabys(MAX_ENTRY) As Byte
         Dim sectionInfos As String
         Dim sectionNames() As String
@@ -153,14 +153,14 @@ Public Class Main
         ' rather than none.
         sectionNames = sectionInfos.Trim(vbNullChar).Split(vbNullChar)
 
-        olSubDir = New Collection
+        olSections = New Collection
         For nCount = 0 To sectionNames.Length - 1
 
-            olSubDir.Add(sectionNames(nCount))
+            olSections.Add(sectionNames(nCount))
 
         Next nCount
 
-        Return olSubDir
+        Return olSections
 
     End Function
 

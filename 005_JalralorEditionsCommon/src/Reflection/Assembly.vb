@@ -27,12 +27,12 @@ Namespace Reflection
             Dim ocolBind As System.Reflection.Assembly()                        ' Collection des assemblys liés à notre espace mémoire
             Dim oiAss As System.Reflection.Assembly                             ' Objet assembly utilisé par le traitement on loop
             Dim siAssemblyFullDefinition As String                              ' Partie réfénce complété
-            Dim siAssemblyFullName As String                                    ' Partie identification de l'espace mémoire (sans la partie version)
+            Dim siAssemblyShortName As String                                   ' Partie identification de l'espace mémoire (sans la partie version)
             Dim osLDBDException As BaseException                                    ' Objet de gestion de message d'exception pour le comportement courant
 
             ' Obtention de la partie identifiante de l'assembly courant
             If args.Name.Split(CChar(",")).Length < 4 Then Return Nothing
-            siAssemblyFullName = args.Name.Split(CChar(","))(0)
+            siAssemblyShortName = args.Name.Split(CChar(","))(0)
             ' Obtention de la partie de spécification de la version
             siAssemblyFullDefinition = args.Name.Split(CChar(","))(3)
 
@@ -48,7 +48,7 @@ Namespace Reflection
                 ' Recherche parmi les bibliothèques externes une correspondance avec celle recherchée
                 For Each oiAss In ocolBind
                     ' Si une correspondance est trouvé, le paramétre le retourne.
-                    If siAssemblyFullName = oiAss.FullName.Split(CChar(","))(0) Then
+                    If siAssemblyShortName = oiAss.FullName.Split(CChar(","))(0) Then
                         If siAssemblyFullDefinition = oiAss.FullName.Split(CChar(","))(3) Then
                             oiReturn = oiAss
                             Exit For

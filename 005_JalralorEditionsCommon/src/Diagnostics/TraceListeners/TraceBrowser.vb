@@ -400,7 +400,7 @@ Namespace Diagnostics.TraceListeners
             If Not Me.Initialized Then Exit Sub
 
             Dim sameType As Boolean = False
-            Dim lastDiv As HtmlElement = Nothing
+            Dim lastRow As HtmlElement = Nothing
 
             ' Text is only added to an existing row when the table's last row is of class
             ' WriteLine from the same thread, or one with no thread cell. Otherwise a new row is
@@ -408,12 +408,12 @@ Namespace Diagnostics.TraceListeners
             Dim table As HtmlElement = GetTableBody()
             If table IsNot Nothing AndAlso 0 < table.Children.Count AndAlso _
               table.Children(table.Children.Count - 1).TagName = "TR" Then
-                lastDiv = table.Children(table.Children.Count - 1)
+                lastRow = table.Children(table.Children.Count - 1)
                 sameType = _
-                  lastDiv.GetAttribute("className") = MessageType.WriteLine.ToString _
+                  lastRow.GetAttribute("className") = MessageType.WriteLine.ToString _
                   And _
-                  (Me.GetMessageSpan(lastDiv, SpanType.ThreadId) Is Nothing _
-                  OrElse Me.GetMessageSpan(lastDiv, SpanType.ThreadId).InnerText = threadId)
+                  (Me.GetMessageSpan(lastRow, SpanType.ThreadId) Is Nothing _
+                  OrElse Me.GetMessageSpan(lastRow, SpanType.ThreadId).InnerText = threadId)
             End If
 
             If sameType Then
@@ -422,10 +422,10 @@ Namespace Diagnostics.TraceListeners
                 ' actually use the InnerText property to append text to an already existing
                 ' span.
                 Dim parentSpan As HtmlElement
-                parentSpan = Me.GetMessageSpan(lastDiv, SpanType.MessageText)
+                parentSpan = Me.GetMessageSpan(lastRow, SpanType.MessageText)
                 ' InnerText keeps the text literal; markup in message is not parsed.
                 parentSpan.InnerText &= message
-                lastDiv.ScrollIntoView(False)
+                lastRow.ScrollIntoView(False)
                 Me.ResumeLayout()
             Else
                 ' If we cannot append text, then just append the regular message.

@@ -6,8 +6,8 @@ Friend Class WeakToStrongNameBinder
 
     Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As System.Type
         Try
-            Dim sAssemblyQualifiedName As String = assemblyName.Split(","c)(0)
-            Dim oAssembly As System.Reflection.Assembly = System.Reflection.Assembly.Load(sAssemblyQualifiedName)
+            Dim sAssemblyShortName As String = assemblyName.Split(","c)(0)
+            Dim oAssembly As System.Reflection.Assembly = System.Reflection.Assembly.Load(sAssemblyShortName)
             Dim oType As Type = oAssembly.GetType(typeName, True, True)
             Return oType
         Catch ex As Exception 'Ne pas lever d'erreur

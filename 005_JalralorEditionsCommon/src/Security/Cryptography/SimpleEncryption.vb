@@ -66,7 +66,7 @@ Namespace Security.Cryptography
         Dim eRetour As enuFunctionReturnState
         Dim ioDataEncrypted As Data
         Dim oSymmetric As New Symmetric
-        Dim ioDataToDecrypt As Data = Nothing
+        Dim ioDecryptedData As Data = Nothing
 
         ' Creation et alimentation de la variable encryptée
         Try
@@ -79,14 +79,14 @@ Namespace Security.Cryptography
         End Try
 
         ' Décryptage !!
-        eRetour = oSymmetric.Decrypt(ioDataEncrypted, ioDataToDecrypt)
+        eRetour = oSymmetric.Decrypt(ioDataEncrypted, ioDecryptedData)
         If eRetour <> enuFunctionReturnState._General_Traitement_OK Then
             pioJALRALORException = oSymmetric.Exception
             Return eRetour
         End If
 
         ' La variable de sortie de la fonction est égale à la valeur texte de la variable décryptée.
-        soValue = ioDataToDecrypt.ToString
+        soValue = ioDecryptedData.ToString
         Return enuFunctionReturnState._General_Traitement_OK
     End Function
 
