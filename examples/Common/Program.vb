@@ -1,4 +1,4 @@
-' Example for the README: each job of Jalralor.Editions.Common (005) and Jalralor.Common (001)
+' Example for the README: what Jalralor.Editions.Common and Jalralor.Common do,
 ' on input made here. Run: xvfb-run -a mono examples/Common/bin/Debug/CommonExample.exe
 Imports System.IO
 Imports Ed = Jalralor.Editions.Common
@@ -8,7 +8,7 @@ Imports Jalralor.Common.Extensions
 Module Program
 
     Sub Main()
-        ' 005: an exception with its Data and number, serialized to a string and back.
+        ' Jalralor.Editions.Common: an exception with its Data and number, serialized to a string and back.
         Dim ex As New Ed.Exceptions.WindowsApplicationException("demo failure")
         ex.ErrorNumber = 2017720
         ex.AddDataValues("Office2010\Excel", "component")
@@ -18,7 +18,7 @@ Module Program
         Ed.Runtime.Serialization.BinaryFormatter.Deserialize(back, text)
         Console.WriteLine("005 exception: {0} #{1} component={2} machine={3}", back.Message, back.ErrorNumber, back.Data("component"), back.Computer.Name)
 
-        ' 005: GZip and encryption round trips.
+        ' Jalralor.Editions.Common: GZip and encryption round trips.
         Dim packed As String = Nothing, unpacked As String = Nothing
         Ed.Runtime.Compression.GZip.Compress(New String("a"c, 1000), packed)
         Ed.Runtime.Compression.GZip.Decompress(packed, unpacked)
@@ -30,7 +30,7 @@ Module Program
         crypto.Decrypt(secret)
         Console.WriteLine("-> {0}", secret)
 
-        ' 005: RSS feed.
+        ' Jalralor.Editions.Common: RSS feed.
         Dim feed As New Ed.RSS.Writer()
         feed.Prologue = New Ed.RSS.Writer.RSSPrologue With {.Title = "Mediaplus", .Link = "http://localhost/"}
         feed.AddItem(New Ed.RSS.Writer.RSSItem With {.Title = "New exercises", .PubDate = DBNull.Value})
@@ -38,21 +38,21 @@ Module Program
         feed.WriteRSSFeed(New Xml.XmlTextWriter(sw))
         Console.WriteLine("005 rss: " & sw.ToString())
 
-        ' 005: HTML trace listener, read back as HTML.
+        ' Jalralor.Editions.Common: HTML trace listener, read back as HTML.
         Dim listener As New Ed.Diagnostics.TraceListeners.HtmlTraceListener()
         Trace.Listeners.Add(listener)
         Trace.TraceWarning("traced warning")
         Trace.Listeners.Remove(listener)
         Console.WriteLine("005 trace has the warning: {0}", listener.TraceBrowser.GetHtml().Contains("traced warning"))
 
-        ' 005: INI/Langue (kernel32 INI calls, answered by the native stand-in in stubs/native).
+        ' Jalralor.Editions.Common: INI/Langue (kernel32 INI calls, answered by the native stand-in in stubs/native).
         Dim folder As String = Path.Combine(Path.GetTempPath(), "langue-example")
         Directory.CreateDirectory(folder)
         File.WriteAllText(Path.Combine(folder, "langue.ini"), "[Langue_1]" & vbCrLf & "System_Globalization_CultureInfo_Code=fr-FR" & vbCrLf & "Titre=Bonjour" & vbCrLf)
         Dim langue As New Ed.Langue(folder, "langue.ini", 1)
         Console.WriteLine("005 langue: {0} {1}", langue.GlobalizationCultureInfoCode, langue.GetLNGValue("Titre"))
 
-        ' 001: connection-string providers from a configuration file.
+        ' Jalralor.Common: connection-string providers from a configuration file.
         Dim config As String = Path.Combine(folder, "providers.config")
         File.WriteAllText(config, "<configuration><configSections><section name=""Jalralor.Common.SqlClient.ConnectionString.Providers"" type=""Jalralor.Common.SqlClient.ConnectionString.ProviderBase.SqlConnectionStringProviderConfiguration, Jalralor.Common"" /></configSections>" &
             "<Jalralor.Common.SqlClient.ConnectionString.Providers default=""direct""><providers><add name=""direct"" type=""Jalralor.Common.SqlClient.ConnectionString.Providers.DirectProvider, Jalralor.Common"" connectionString=""Data Source=localhost,1;Initial Catalog=Mediaplus;User ID=mplus;Password=s3cret;Connect Timeout=2"" /></providers></Jalralor.Common.SqlClient.ConnectionString.Providers></configuration>")
@@ -67,7 +67,7 @@ Module Program
             End Try
         End Using
 
-        ' 001: enum StringValue extension, as the stored-procedure parameters use it.
+        ' Jalralor.Common: enum StringValue extension, as the stored-procedure parameters use it.
         Dim orderBy As New Jc.SqlClient.Parameters.OrderByClauseList(Of Jc.SqlClient.Enums.enuComparer)
         orderBy.Add(Jc.SqlClient.Enums.enuComparer.HigherThan, Jc.SqlClient.Enums.enuOrder.Descending)
         Console.WriteLine("001 string values: {0} / order by {1}", Jc.SqlClient.Enums.enuComparer.LowerOrEquals.GetStringValue(), orderBy.GetParametersValue())
