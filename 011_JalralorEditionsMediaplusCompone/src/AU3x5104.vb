@@ -178,7 +178,7 @@ Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Ba
 
             ' The destination name is read again when opening the file and in PreTest to find
             ' the working copy, so all readings must give the same file name.
-            FileInfosInfosLocal = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            FileInfosInfosLocal = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             FolderInfosLocal.FileInfosList.Add(FileInfosInfosLocal)
 
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(FolderInfosLocal)
@@ -187,7 +187,7 @@ Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Ba
             With My.Component.ApplicationManager.Application
                 ' The working copy is opened from the destination folder under its destination
                 ' name, the target of the FileCopy just above.
-                docCurrent = .Documents.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(FolderInfosLocal.DestinationFolder, CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+                docCurrent = .Documents.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(FolderInfosLocal.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
                 docCurrent.Activate()
                 If Not docCurrent Is Nothing Then .ActiveWindow.WindowState = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMaximize
             End With
@@ -322,7 +322,7 @@ Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin
             ' checked for being active.
             My.Component.ApplicationManager.Activate()
 
-            eReadyState = My.Component.PreTest.GetDocument(Me.Resources, docCurrent, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            eReadyState = My.Component.PreTest.GetDocument(Me.Resources, docCurrent, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eReadyState
@@ -412,7 +412,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
         If docCurrent.ActiveWindow.View.ShowAll = False And (docCurrent.ActiveWindow.View.ShowTabs = False Or docCurrent.ActiveWindow.View.ShowSpaces = False Or docCurrent.ActiveWindow.View.ShowParagraphs = False Or docCurrent.ActiveWindow.View.ShowHyphens = False Or docCurrent.ActiveWindow.View.ShowHiddenText = False Or docCurrent.ActiveWindow.View.ShowObjectAnchors = False) Then
 
             result.Score = 0
-            result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+            result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
             FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
 

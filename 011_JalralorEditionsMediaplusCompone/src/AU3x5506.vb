@@ -122,7 +122,7 @@ Friend Class AU3x5506
             Folders.SourceFolder = Paths.SourceFilePath
             Folders.DestinationFolder = Paths(Resources)
 
-            TemplateFile = New PluginComponent.FileInfos(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            TemplateFile = New PluginComponent.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             Folders.FileInfosList.Add(TemplateFile)
 
             ' The source file is copied into the working folder and only the copy is opened,
@@ -131,7 +131,7 @@ Friend Class AU3x5506
 
             'Copie et ouverture du fichier dans le dossier de travail
 
-            rd = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Folders.DestinationFolder, CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            rd = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Folders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             rd.Activate()
             'Agrandissement de la fenetre pour l'utilisateur   
             If Not rd Is Nothing Then
@@ -219,7 +219,7 @@ Friend Class AU3x5506
             My.Component.ApplicationManager.Activate()   'Force l'application activee
 
             'Recuperation du document
-            ro = My.Component.PreTest.GetDocument(Resources, rd, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            ro = My.Component.PreTest.GetDocument(Resources, rd, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
@@ -310,7 +310,7 @@ Friend Class AU3x5506
             'Verification si bordure du bas NOK
             If Not BottomBorder(oRow) Then
                 result.Score = 0
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' A wrong answer is a normal grading result, not an error, so the state is
                 ' still Ok with score 0 and the matching message.
@@ -320,7 +320,7 @@ Friend Class AU3x5506
             'Verification si autres bordures NOK
             If OtherBorder(oRow) Then
                 result.Score = 0
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
                 Return New PluginBase.AssignedUnit.ReadyState(PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -328,7 +328,7 @@ Friend Class AU3x5506
             'Verification des reglages couleurs OK
             If Not ColorsOK(oRow) Then
                 result.Score = 0
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
                 Return New PluginBase.AssignedUnit.ReadyState(PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

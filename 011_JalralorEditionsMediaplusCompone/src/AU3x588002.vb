@@ -65,8 +65,8 @@ Friend Class AU3x588002
             ' This path must stay identical to the one loaded in Init, or the checked file differs
             ' from the displayed one.
             Dim usHtmlFileFullPath As String = oCommonTools.CombineUrl(Paths.BaseAnimatedAusUri, _
-                                                                        CStr(Me.Resources.GetStringValue("Var_AnimComp_Reference")), _
-                                                                        CStr(Me.Resources.GetStringValue("HtmlContainer_FileName")))
+                                                                        Me.Resources.GetStringValue("Var_AnimComp_Reference"), _
+                                                                        Me.Resources.GetStringValue("HtmlContainer_FileName"))
 
 
             Dim oRes As AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(usHtmlFileFullPath, Me.Resources)
@@ -103,8 +103,8 @@ Friend Class AU3x588002
                 ' Same path as checked in PreInit; the window was already opened there, and this
                 ' only loads its content.
                 My.Component.ApplicationManager.HtmlContainer.SetContentPath(oCommonTools.CombineUrl(Paths.BaseAnimatedAusUri, _
-                                                                                    CStr(Me.Resources.GetStringValue("Var_AnimComp_Reference")), _
-                                                                                    CStr(Me.Resources.GetStringValue("HtmlContainer_FileName"))))
+                                                                                    Me.Resources.GetStringValue("Var_AnimComp_Reference"), _
+                                                                                    Me.Resources.GetStringValue("HtmlContainer_FileName")))
             Catch ex As WindowsApplicationException
                 TraceHelp.FinTrace(Me.GetType.ToString, "Init")
                 Throw

@@ -158,7 +158,7 @@ Friend Class AU4x5109
             ' The source and destination file names both come from resources.
             ' File_DestinationName_1 is also used to open the copy here and to find it again
             ' in PreTest.
-            oDestinationFile = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(MyBase.Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(MyBase.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oDestinationFile = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(MyBase.Resources.GetStringValue("File_SourceName_1"), MyBase.Resources.GetStringValue("File_DestinationName_1"))
             oInfosList.FileInfosList.Add(oDestinationFile)
 
             ' Copie du fichier Excel de Résolution au bon emplacement  
@@ -166,7 +166,7 @@ Friend Class AU4x5109
 
             ' Ouverture du fichier Excel
             oWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open( _
-                IO.Path.GetFullPath(IO.Path.Combine(oInfosList.DestinationFolder, CType(MyBase.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+                IO.Path.GetFullPath(IO.Path.Combine(oInfosList.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             CType(oWorkbook, ExcelInterop._Workbook).Activate()
             If Not (oWorkbook Is Nothing) Then
                 ' Taille de la feuille de calculs
@@ -291,13 +291,13 @@ Friend Class AU4x5109
                 Return lReadyState
             End If
             ' recupération workbook
-            lReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(MyBase.Resources), CType(MyBase.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            lReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
             ' Le fichier ne doit pas être en cache
-            lReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, CType(MyBase.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            lReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return lReadyState
@@ -543,7 +543,7 @@ Friend Class AU4x5109
             ' wrong value goes to message B below.
             If oRange.Value Is Nothing Then
                 result.Score = 0
-                result.Message = CType(MyBase.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "CheckA13Content", "Html_Response_A-False")
                 Return False
             End If
@@ -552,12 +552,12 @@ Friend Class AU4x5109
             ' be stored in lower case to ever match. Exactly one trailing space is also
             ' accepted; a leading space, two trailing spaces or other whitespace fail. Both
             ' comparisons run, because And does not short-circuit.
-            If oRange.Value.ToString.ToLower <> CType(MyBase.Resources, V1.ResourceManager).GetStringValue("Var_ValueA13") _
-               And oRange.Value.ToString.ToLower <> CType(MyBase.Resources, V1.ResourceManager).GetStringValue("Var_ValueA13") & " " Then
+            If oRange.Value.ToString.ToLower <> MyBase.Resources.GetStringValue("Var_ValueA13") _
+               And oRange.Value.ToString.ToLower <> MyBase.Resources.GetStringValue("Var_ValueA13") & " " Then
                 result.Score = 0
                 ' "#1" in the resource text is replaced by the learner's own A13 text. For a
                 ' number, that is its ToString form.
-                result.Message = CType(MyBase.Resources, V1.ResourceManager).GetStringValue("Html_Response_B").Replace("#1", oRange.Value.ToString)
+                result.Message = MyBase.Resources.GetStringValue("Html_Response_B").Replace("#1", oRange.Value.ToString)
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "CheckA13Content", "Html_Response_B-False")
                 Return False
             End If

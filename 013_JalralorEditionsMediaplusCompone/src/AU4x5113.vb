@@ -167,14 +167,14 @@ Friend Class AU4x5113
             ' The copy is renamed to File_DestinationName_1. Init, PreTest (GetWorkBook and
             ' IsWorkBookHide) all build the workbook path from that same key, so they must stay in
             ' step.
-            oSourceFilePath = New FileInfos(DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oSourceFilePath = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFoldersInfos.FileInfosList.Add(oSourceFilePath)
             ' The copy must finish before Workbooks.Open, which opens the file in the destination
             ' folder, not the source.
             FileSystem.FileCopy(oFoldersInfos)
 
             'ouverture du fichier Excel en lecture/écriture
-            oWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open(IO.Path.GetFullPath(IO.Path.Combine(oFoldersInfos.DestinationFolder, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open(IO.Path.GetFullPath(IO.Path.Combine(oFoldersInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
             'affichage de l'appli selon la casse
             oWorkbook.Activate()
@@ -273,14 +273,14 @@ Friend Class AU4x5113
             End If
 
             'verification de la présence du classeur de travail et récupèration dans un objet
-            oState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             'Verification que le classeur n'est pas caché.
-            oState = My.Component.PreTest.IsWorkBookHide(Resources, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
@@ -412,7 +412,7 @@ Friend Class AU4x5113
             If BoolLigneOk = False Or BoolColonneOk = False Then
                 result.Score = 0
                 'Veuillez remplir les cellules vides par copie de la plage de données de la ligne 5 vers la ligne 10.
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
@@ -426,7 +426,7 @@ Friend Class AU4x5113
             If (oRange.HasFormula.Equals(True)) Or (oRangeRelated.HasFormula.Equals(True)) Then
                 result.Score = 0
                 'Veuillez vider les cellules D11 et E11.
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If

@@ -252,7 +252,7 @@ Friend Class AU4x5124
                 ' A closed help window is a normal outcome, not an error. The score is 0, the
                 ' message comes from the Html_Response_A resource, and the state is still
                 ' True. Finally still runs on this early return.
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.True)
             End If
@@ -368,7 +368,7 @@ Friend Class AU4x5124
             ' An empty process list skips the loop and returns False.
             For i = 0 To oProcess.Length - 1
                 ' on compare le nom et le titre de la fenêtre du process
-                If oProcess(i).ProcessName = "CLVIEW" AndAlso oProcess(i).MainWindowTitle = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_FenAide") Then ' Fenêtre Aide
+                If oProcess(i).ProcessName = "CLVIEW" AndAlso oProcess(i).MainWindowTitle = Me.Resources.GetStringValue("Var_FenAide") Then ' Fenêtre Aide
                     ' Only the first matching process is kept. The reference reaches the
                     ' caller only when a third argument is passed: InitComplete passes
                     ' Me.oProcessHelp, Test passes none.

@@ -155,7 +155,7 @@ Friend Class AU4x5202
             ofoAUFolderInfos.SourceFolder = Paths.SourceFilePath
             ofoAUFolderInfos.DestinationFolder = Paths.Item(Resources)
 
-            ofiAUFileInfos = New FileInfos(DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("File_DestinationName_1"))
+            ofiAUFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             ofoAUFolderInfos.FileInfosList.Add(ofiAUFileInfos)
             ' The source workbook is copied to the destination folder first. The Open below
             ' reads that copy by File_DestinationName_1, the same key used as the copy's
@@ -164,7 +164,7 @@ Friend Class AU4x5202
 
             'Ouverture du ou des fichiers de travail
             'AU1x1301 - Ouvrir Excel (feuille vide)
-            owkAUWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(IO.Path.Combine(ofoAUFolderInfos.DestinationFolder, DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            owkAUWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(IO.Path.Combine(ofoAUFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             owkAUWorkBook.Activate()
             If Not owkAUWorkBook Is Nothing Then
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
@@ -281,14 +281,14 @@ Friend Class AU4x5202
             '_AU4x3301
 
             '_AU4x3001 - Tester le dossier de travail   
-            iostReadState = My.Component.PreTest.GetWorkBook(Resources, oAUWokBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            iostReadState = My.Component.PreTest.GetWorkBook(Resources, oAUWokBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostReadState
             End If
             '_AU4x3001
             '_AU4x3101
-            iostReadState = My.Component.PreTest.IsWorkBookHide(Resources, DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("File_DestinationName_1"))
+            iostReadState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If Not iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iostReadState
@@ -400,7 +400,7 @@ Friend Class AU4x5202
             oExcelSheet1 = CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet)
             oActiveSheet = CType(oWorkBook.ActiveSheet, Microsoft.Office.Interop.Excel.Worksheet)
 
-            iHwndListBeforeClick = oDialogBox.getHwndWindowList(DirectCast(pioResources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_BddFindReplace"))
+            iHwndListBeforeClick = oDialogBox.getHwndWindowList(pioResources.GetStringValue("Var_BddFindReplace"))
 
             ' Records whether the Find and Replace dialog was already open before this check.
             ' Only a dialog opened by the check itself is closed again, so a dialog the
@@ -424,7 +424,7 @@ Friend Class AU4x5202
             Try
                 oExcelSheet1.Activate()
                 'On lance la recherche avec le texte à rechercher
-                oExcelSheet1.Range("A1:Z100").Find(DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("Var_FindText"), My.Component.ApplicationManager.Application.ActiveCell, Microsoft.Office.Interop.Excel.XlFindLookIn.xlFormulas, Microsoft.Office.Interop.Excel.XlLookAt.xlPart, Microsoft.Office.Interop.Excel.XlSearchOrder.xlByRows, Microsoft.Office.Interop.Excel.XlSearchDirection.xlNext, False, , False).Activate()
+                oExcelSheet1.Range("A1:Z100").Find(Resources.GetStringValue("Var_FindText"), My.Component.ApplicationManager.Application.ActiveCell, Microsoft.Office.Interop.Excel.XlFindLookIn.xlFormulas, Microsoft.Office.Interop.Excel.XlLookAt.xlPart, Microsoft.Office.Interop.Excel.XlSearchOrder.xlByRows, Microsoft.Office.Interop.Excel.XlSearchDirection.xlNext, False, , False).Activate()
                 ' Returns the trainee to the sheet that was active before sheet 1 was
                 ' activated for the search.
                 oActiveSheet.Activate()
@@ -438,7 +438,7 @@ Friend Class AU4x5202
                 ' A cell in A1:Z100 of sheet 1 that still contains the search text means the
                 ' replace-all was incomplete, so the score is 0.
                 result.Score = 0
-                result.Message = DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Catch ex As Exception
@@ -452,7 +452,7 @@ Friend Class AU4x5202
                     oActiveSheet.Activate()
                     'Incrémentation du Score à 0 ' Incrémentation du Score à 0 ' Affichage d'un message d'erreur certaines cellules contiennent des erreurs '
                     result.Score = 0
-                    result.Message = DirectCast(Resources, Client.Plugin.Base.V1.AssignedUnit.ResourceManager).GetStringValue("Html_Response_A")
+                    result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                     If bWindowInit = False Then
                         oDialogBox.closeWindow(iHwndListDialogBox)

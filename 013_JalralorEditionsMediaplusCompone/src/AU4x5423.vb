@@ -125,8 +125,8 @@ Friend Class AU4x5423
 
             ' File_DestinationName_1 is read again in the open call below and in PreTest; all must
             ' resolve to the same name.
-            sioFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(DirectCast(Resources, ResourceManager).GetStringValue("File_SourceName_1"),
-                                                   DirectCast(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            sioFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"),
+                                                   Resources.GetStringValue("File_DestinationName_1"))
             sioFolderInfos.FileInfosList.Add(sioFileInfos)
 
             'Copie des fichiers
@@ -135,7 +135,7 @@ Friend Class AU4x5423
             'Ouverture des fichiers
             ClientWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open(
                 System.IO.Path.GetFullPath(Path.Combine(sioFolderInfos.DestinationFolder,
-                                                        DirectCast(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+                                                        Resources.GetStringValue("File_DestinationName_1"))))
             ' ActiveWindow below refers to the active workbook, so the activation must come before
             ' maximizing.
             ClientWorkbook.Activate()
@@ -253,13 +253,13 @@ Friend Class AU4x5423
             ' The path is built from the same folder and File_DestinationName_1 key used in Init,
             ' so it names the copy Init opened.
             ClientApplicationState = My.Component.PreTest.GetWorkBook(Resources, ClientWorkbook,
-            Path.GetFullPath(Path.Combine(Paths(Resources), DirectCast(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ClientApplicationState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ClientApplicationState
             End If
 
-            ClientApplicationState = My.Component.PreTest.IsWorkBookHide(Resources, DirectCast(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            ClientApplicationState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If ClientApplicationState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ClientApplicationState
@@ -351,13 +351,13 @@ Friend Class AU4x5423
 
             ' If sheet 1 has no shape named by Var_PictureName, Item throws and the error surfaces
             ' as AU4x5423_Test_Error, not as a zero score.
-            ClientShape = ClientWorksheet.Shapes.Item(DirectCast(Resources, ResourceManager).GetStringValue("Var_PictureName"))
+            ClientShape = ClientWorksheet.Shapes.Item(Resources.GetStringValue("Var_PictureName"))
 
 
             'Test sur le type de l'image - Le but de cet exercice n'est pas de recadrer l'image
             If ClientShape.PictureFormat.ColorType <> Microsoft.Office.Core.MsoPictureColorType.msoPictureGrayscale Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

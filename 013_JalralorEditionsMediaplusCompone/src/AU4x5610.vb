@@ -190,14 +190,14 @@ Friend Class AU4x5610
 
             ' Only one file is copied. The same File_DestinationName_1 resource builds the
             ' path opened here and the path checked in PreTest.
-            moFileInfos = New FileInfos(CStr(Resources.GetStringValue("File_SourceName_1")), CStr(Resources.GetStringValue("File_DestinationName_1")))
+            moFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             moFolderInfos.FileInfosList.Add(moFileInfos)
 
             'Lance la copie de fichiers
             FileSystem.FileCopy(moFolderInfos)
 
             'Ouverture du Workbook dans Excel
-            moWb = My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(moFolderInfos.DestinationFolder, CStr(Resources.GetStringValue("File_DestinationName_1")))))
+            moWb = My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(moFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             ' Activating makes this workbook the ActiveWindow minimised below and the
             ' ActiveWorkbook used by InitComplete.
             moWb.Activate()
@@ -344,7 +344,7 @@ Friend Class AU4x5610
             moReadyState = My.Component.PreTest.GetWorkBook( _
                 Me.Resources, _
                 moWorkBook, _
-                Path.GetFullPath(Path.Combine(Me.Paths(Resources), CStr(Me.Resources.GetStringValue("File_DestinationName_1")))))
+                Path.GetFullPath(Path.Combine(Me.Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             'Test la réussite de l'action et agit en fonction du résultat
             If moReadyState.ReadyState <> EnuReadyState.Ready Then
                 'Trace
@@ -353,7 +353,7 @@ Friend Class AU4x5610
             End If
 
             'Vérifie que le fichier est masqué (il peut avoir été démasqué en mode debug)
-            moReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, CStr(Me.Resources.GetStringValue("File_DestinationName_1")))
+            moReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             If moReadyState.ReadyState <> EnuReadyState.Ready Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -464,32 +464,32 @@ Friend Class AU4x5610
             If msSum = "" Then
 
                 result.Score = 0
-                result.Message = CStr(Me.Resources.GetStringValue("Html_Response_A"))
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Trace
-                TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_A")))
+                TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_A"))
                 Return New ReadyState(EnuReadyState.Ready)
 
             Else
 
                 ' The token is searched anywhere in the formula, but only its length is kept
                 ' for the offsets used further down.
-                If msSum.IndexOf(CStr(Me.Resources.GetStringValue("Var_Function"))) <> -1 Then
-                    mnIndice = CStr(Me.Resources.GetStringValue("Var_Function")).Length
+                If msSum.IndexOf(Me.Resources.GetStringValue("Var_Function")) <> -1 Then
+                    mnIndice = Me.Resources.GetStringValue("Var_Function").Length
                 End If
 
                 ' When both tokens are present, this check runs last, so Var_Function1's
                 ' length is the one used.
-                If msSum.IndexOf(CStr(Me.Resources.GetStringValue("Var_Function1"))) <> -1 Then
-                    mnIndice = CStr(Me.Resources.GetStringValue("Var_Function1")).Length
+                If msSum.IndexOf(Me.Resources.GetStringValue("Var_Function1")) <> -1 Then
+                    mnIndice = Me.Resources.GetStringValue("Var_Function1").Length
                 End If
 
                 ' Zero means neither function token was found.
                 If mnIndice = 0 Then
 
                     result.Score = 0
-                    result.Message = CStr(Me.Resources.GetStringValue("Html_Response_B"))
+                    result.Message = Me.Resources.GetStringValue("Html_Response_B")
                     'Trace
-                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_B")))
+                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_B"))
                     Return New ReadyState(EnuReadyState.Ready)
 
                 Else
@@ -499,9 +499,9 @@ Friend Class AU4x5610
                     If moComon.isErrorFormula(moRange, Me.Resources) = True Then
 
                         result.Score = 0
-                        result.Message = CStr(Me.Resources.GetStringValue("Html_Response_B"))
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
                         'Trace
-                        TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_B")))
+                        TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_B"))
                         Return New ReadyState(EnuReadyState.Ready)
 
                     Else
@@ -514,9 +514,9 @@ Friend Class AU4x5610
                         If Mid(msSum, mnIndice + 2, 6) <> "A4:F20" And Mid(msSum, mnIndice + 2, 6) <> "A4:F19" Then
 
                             result.Score = 0
-                            result.Message = CStr(Me.Resources.GetStringValue("Html_Response_C"))
+                            result.Message = Me.Resources.GetStringValue("Html_Response_C")
                             'Trace
-                            TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_C")))
+                            TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_C"))
                             Return New ReadyState(EnuReadyState.Ready)
 
                         Else
@@ -527,14 +527,14 @@ Friend Class AU4x5610
                             If Right(msSum, 9) <> "Criteria)" And Right(msSum, 6) <> "H1:I3)" Then
 
                                 result.Score = 0
-                                result.Message = CStr(Me.Resources.GetStringValue("Html_Response_D"))
+                                result.Message = Me.Resources.GetStringValue("Html_Response_D")
                                 'Trace
-                                TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_D")))
+                                TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_D"))
                                 Return New ReadyState(EnuReadyState.Ready)
 
                             Else
 
-                                i = CStr(Me.Resources.GetStringValue("Var_Total")).Length
+                                i = Me.Resources.GetStringValue("Var_Total").Length
 
                                 ' Shortens i so that the Var_Total comparison does not read
                                 ' past the end of the formula. For example, with mnIndice = 4,
@@ -552,12 +552,12 @@ Friend Class AU4x5610
                                 ' throws.
                                 If msSum.Substring((mnIndice + 7), 2) <> ",," And msSum.Substring((mnIndice + 7), 4) <> ",F4," _
                                 And msSum.Substring((mnIndice + 7), 4) <> ",I1," And msSum.Substring((mnIndice + 7), 3) <> ",6," _
-                                And msSum.Substring((mnIndice + 9), i).ToLower <> CStr(Me.Resources.GetStringValue("Var_Total")).ToLower Then
+                                And msSum.Substring((mnIndice + 9), i).ToLower <> Me.Resources.GetStringValue("Var_Total").ToLower Then
 
                                     result.Score = 0
-                                    result.Message = CStr(Me.Resources.GetStringValue("Html_Response_D"))
+                                    result.Message = Me.Resources.GetStringValue("Html_Response_D")
                                     'Trace
-                                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", CStr(Me.Resources.GetStringValue("Html_Response_D")))
+                                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_D"))
                                     Return New ReadyState(EnuReadyState.Ready)
 
                                 End If

@@ -13,7 +13,6 @@ Imports System.Runtime.InteropServices.Marshal
 Imports Microsoft.Office.Interop
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.Utils.FileUtils
 Imports Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.ExcelCommon
-Imports ResourceManager = Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager
 
 
 ''' <summary>
@@ -174,7 +173,7 @@ Friend Class AU4x5615
 
             ' File_DestinationName_1 names the copied file. It is looked up again when opening
             ' it, and in PreTest to find and check it, so it must stay a single shared key.
-            oSourceFileList = New FileInfos(CType(Me.Resources, ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            oSourceFileList = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 
             oFolderDestination.FileInfosList.Add(oSourceFileList)
 
@@ -184,7 +183,7 @@ Friend Class AU4x5615
 
             '' Ouvrir le fichier :
             '' - PathNames : Nom du fichier à ouvrir (string)
-            oWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderDestination.DestinationFolder, CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oWorkBook = My.Component.ApplicationManager.Application.Workbooks.Open(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderDestination.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             'Set the focus in the file
             CType(oWorkBook, Microsoft.Office.Interop.Excel._Workbook).Activate()
@@ -352,7 +351,7 @@ Friend Class AU4x5615
             End If
 
             ' Récupération de l'objet WorkBook du fichier attendu
-            Dim GetWorkBookStatus As AssignedUnit.ReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(CType(Me.Paths, Component.Paths).Item(Me.Resources), CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))))
+            Dim GetWorkBookStatus As AssignedUnit.ReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(CType(Me.Paths, Component.Paths).Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             ' Si le status de l'objet WorkBook n'est pas correct, on ne continue pas
             If GetWorkBookStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
@@ -364,7 +363,7 @@ Friend Class AU4x5615
             End If
 
             ' Le workbook "Statistiques N-1 N" est visible (et n'est pas masqué)
-            Dim IsFileHideStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, CType(Me.Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            Dim IsFileHideStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             If IsFileHideStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
                 ' Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -489,7 +488,7 @@ Friend Class AU4x5615
             ' Vérifier que les 2 filtres sont création d'un tableau croisé dynamique (TCD)
             If oPt.Slicers.Count = 0 Then
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
             Else
@@ -497,7 +496,7 @@ Friend Class AU4x5615
                     result.Score = 0
                     ' Html_Response_B carries the "#1" placeholder, which is replaced by the
                     ' actual slicer count. For example, 3 slicers give "3".
-                    result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_B").Replace("#1", oPt.Slicers.Count.ToString)
+                    result.Message = Resources.GetStringValue("Html_Response_B").Replace("#1", oPt.Slicers.Count.ToString)
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
                 End If
@@ -511,16 +510,16 @@ Friend Class AU4x5615
                 ' Each of the two slicers must have a cache named after either Var_SourceTowns
                 ' or Var_SourceMonths. Their order on the pivot table is free, so either one
                 ' may come first.
-                If oPt.Slicers(index).SlicerCache.Name <> CType(Resources, ResourceManager).GetStringValue("Var_SourceTowns") And oPt.Slicers(index).SlicerCache.Name <> CType(Resources, ResourceManager).GetStringValue("Var_SourceMonths") Then
+                If oPt.Slicers(index).SlicerCache.Name <> Resources.GetStringValue("Var_SourceTowns") And oPt.Slicers(index).SlicerCache.Name <> Resources.GetStringValue("Var_SourceMonths") Then
                     result.Score = 0
-                    result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = Resources.GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
                 End If
             Next
 
             ' Je sais qu'un des 2 filtres sera Communes ou Mois
-            If oPt.Slicers(1).SlicerCache.Name = CType(Resources, ResourceManager).GetStringValue("Var_SourceMonths") Then
+            If oPt.Slicers(1).SlicerCache.Name = Resources.GetStringValue("Var_SourceMonths") Then
                 ' The loop above guarantees that both caches carry one of the two expected
                 ' names. So if slicer 1 is not the months slicer, it is taken as the towns
                 ' slicer.
@@ -532,23 +531,23 @@ Friend Class AU4x5615
             End If
 
             ' Vérifier que les villes cochées du filtre <Communes> sont bien celles attendues
-            If Not isSliceCorrect(oFilterTowns, 6, CType(Resources, ResourceManager).GetStringValue("Var_SelectTowns").Split(";"c)) Then
+            If Not isSliceCorrect(oFilterTowns, 6, Resources.GetStringValue("Var_SelectTowns").Split(";"c)) Then
                 ' Reached when the towns slicer's cache does not hold exactly 6 items, or when
                 ' its selected item names differ from the ';'-separated Var_SelectTowns list.
                 ' For example, "X;Y" requires exactly X and Y to be selected.
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
             End If
 
             ' Vérifier que le mois coché du filtre <Mois> est bien celui attendu
-            If Not isSliceCorrect(oFilterMonths, 3, {CType(Resources, ResourceManager).GetStringValue("Var_SelectMonths")}) Then
+            If Not isSliceCorrect(oFilterMonths, 3, {Resources.GetStringValue("Var_SelectMonths")}) Then
                 ' The months cache must hold exactly 3 items, and exactly one of them, equal
                 ' to Var_SelectMonths, may be selected. The value is wrapped in a one-element
                 ' array, so it is never split.
                 result.Score = 0
-                result.Message = CType(Resources, ResourceManager).GetStringValue("Html_Response_E")
+                result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
             End If

@@ -126,7 +126,7 @@ Friend Class AU4x5703
             oFolders.SourceFolder = Paths.SourceFilePath
             oFolders.DestinationFolder = Paths(Resources)
 
-            oFiles = New FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFiles = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolders.FileInfosList.Add(oFiles)
 
             ' The practice file is copied into the destination folder first. Open below reads
@@ -135,7 +135,7 @@ Friend Class AU4x5703
 
             ' Ouverture du fichier
             ' ********************
-            wkbBook = My.Component.ApplicationManager.Application.Workbooks.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolders.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            wkbBook = My.Component.ApplicationManager.Application.Workbooks.Open(IO.Path.GetFullPath(IO.Path.Combine(oFolders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
             wkbBook.Activate()
 
             ' Affiche le classeur en plein écran pour l'utilisateur
@@ -270,7 +270,7 @@ Friend Class AU4x5703
 
 
             ' Variable d'instance : wkbBook
-            oReadyState = My.Component.PreTest.GetWorkBook(Resources, wkbBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oReadyState = My.Component.PreTest.GetWorkBook(Resources, wkbBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -278,7 +278,7 @@ Friend Class AU4x5703
             End If
 
             ' Vérifie que le document soit en affichage normal
-            oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -390,7 +390,7 @@ Friend Class AU4x5703
             oRangeCell = wksSheet.Range("B2")
             If oRangeCell.Value Is Nothing Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 ' Ready means only that grading finished. The grade itself is carried by
@@ -399,27 +399,27 @@ Friend Class AU4x5703
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             ElseIf oRangeCell.Value.ToString = "" Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             ElseIf Convert.ToBoolean(oRangeCell.HasFormula) = False Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             ElseIf TypeOf oRangeCell.Value Is DateTime = False Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
-            ElseIf DateAndTime.Year(Convert.ToDateTime(oRangeCell.Value)).ToString <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Year") _
-                    Or DateAndTime.Month(Convert.ToDateTime(oRangeCell.Value)).ToString <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Month") _
-                    Or DateAndTime.Day(Convert.ToDateTime(oRangeCell.Value)).ToString <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Day") Then
+            ElseIf DateAndTime.Year(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Year") _
+                    Or DateAndTime.Month(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Month") _
+                    Or DateAndTime.Day(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Day") Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)

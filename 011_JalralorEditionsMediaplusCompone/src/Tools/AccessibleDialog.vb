@@ -70,7 +70,7 @@ Namespace Tools
 						Return child
 					End If
 
-					If roleIndex = CInt(child.RoleIndex) Then
+					If roleIndex = child.RoleIndex Then
 						TraceHelp.FinTrace(Me.GetType().ToString(), "FindAccessibleItem")
 						Return child
 					End If
