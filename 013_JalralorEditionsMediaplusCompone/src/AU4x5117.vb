@@ -123,18 +123,18 @@ Friend Class AU4x5117
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Dim ooWorkBook As ExcelInterop.Workbook = Nothing
-        Dim ovR1 As Object(,)
-        Dim ovR02 As Object(,)
+        Dim ovActiveCells As Object(,)
+        Dim ovCommentCells As Object(,)
         Try
             ooWorkBook = My.Component.ApplicationManager.Application.ActiveWorkbook
             ' Each row pairs a number with a cell address. These are the same pairs PreTest
             ' later checks with IsCommentOK (1, D11) and (2, D11).
-            ovR02 = New Object(1, 1) {{1, "D11"}, {2, "D11"}}
-            My.Component.InitComplete.CreateComment(Resources, ooWorkBook, ovR02)
+            ovCommentCells = New Object(1, 1) {{1, "D11"}, {2, "D11"}}
+            My.Component.InitComplete.CreateComment(Resources, ooWorkBook, ovCommentCells)
             ' Same layout. Sheet 1 is listed last; PreTest later requires Sheets(1) to be the
             ' active sheet.
-            ovR1 = New Object(1, 1) {{2, "A1"}, {1, "A1"}}
-            My.Component.InitComplete.ActiveCell(Resources, ooWorkBook, ovR1)
+            ovActiveCells = New Object(1, 1) {{2, "A1"}, {1, "A1"}}
+            My.Component.InitComplete.ActiveCell(Resources, ooWorkBook, ovActiveCells)
             My.Component.ApplicationManager.Application.ActiveWorkbook.Save()
         Catch ioEx As Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")

@@ -431,21 +431,21 @@ Friend Class AU4x5504
     Private Function hasNoOutline(ByVal oSheet As OFF.Excel.Worksheet) As Boolean
         TraceHelp.DebutTrace(Me.GetType.ToString, "hasNoOutline")
 
-        Dim temp As String = ""
-        Dim totoemp As String = ""
+        Dim sRowLevel As String = ""
+        Dim sColumnLevel As String = ""
         Try
             For j As Integer = 3 To 22
-                temp = CType(CType(oSheet.Rows(j, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
+                sRowLevel = CType(CType(oSheet.Rows(j, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
 
-                If Not (temp = "1") Then
+                If Not (sRowLevel = "1") Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "hasNoOutline", "False")
                     Return False
                 End If
                 ' Column index is j - 2, so the loop covers columns 1 to 20 (A to T) at the same
                 ' time as rows 3 to 22. For example, j = 3 checks column 1 and j = 22 checks
                 ' column 20.
-                totoemp = CType(CType(oSheet.Columns(j - 2, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
-                If Not (totoemp = "1") Then
+                sColumnLevel = CType(CType(oSheet.Columns(j - 2, System.Type.Missing), OFF.Excel.Range).OutlineLevel, String)
+                If Not (sColumnLevel = "1") Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "hasNoOutline", "False")
                     Return False
                 End If

@@ -258,9 +258,9 @@ End Property
         Try
 
             workbook = ApplicationManager.Application.ActiveWorkbook
-            Dim wbc As Object(,) = {{5, "A1"}, {4, "A1"}, {3, "A1"}, {2, "A1"}, {1, "A1"}}
+            Dim activeCells As Object(,) = {{5, "A1"}, {4, "A1"}, {3, "A1"}, {2, "A1"}, {1, "A1"}}
 
-            My.Component.InitComplete.ActiveCell(Me.Resources, workbook, wbc)
+            My.Component.InitComplete.ActiveCell(Me.Resources, workbook, activeCells)
 
             '----- On enregistre le fichier
             ApplicationManager.Application.ActiveWorkbook.Save()

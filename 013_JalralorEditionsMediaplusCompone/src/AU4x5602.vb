@@ -114,7 +114,7 @@ Friend Class AU4x5602
 
 	Public Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
 
-		Dim wor As Microsoft.Office.Interop.Excel.Workbook = Nothing
+		Dim oWorkbook As Microsoft.Office.Interop.Excel.Workbook = Nothing
 		Dim oFileInfos As FileInfos = Nothing
 		Dim oFolderInfos As FolderInfos = Nothing
 
@@ -136,12 +136,12 @@ Friend Class AU4x5602
 			Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
 
 			' Ouverture du classeur 
-			wor = My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+			oWorkbook = My.Component.ApplicationManager.Application.Workbooks.Open(Path.GetFullPath(Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 			' Focus sur le classeur ouvert
-			CType(wor, Microsoft.Office.Interop.Excel._Workbook).Activate()
+			CType(oWorkbook, Microsoft.Office.Interop.Excel._Workbook).Activate()
 
 			' Maximise la fenêtre
-			If wor IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
+			If oWorkbook IsNot Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = Microsoft.Office.Interop.Excel.XlWindowState.xlMaximized
 
 			' On exécute la méthode FinalTask()
 			My.Component.Init.FinalTasks(Resources, Me.Paths.SourceFilePath, System.IO.Path.GetFullPath(Path.Combine(Me.Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
@@ -166,7 +166,7 @@ Friend Class AU4x5602
 
 		Finally
 
-			wor = Nothing
+			oWorkbook = Nothing
 			oFileInfos = Nothing
 			oFolderInfos = Nothing
 		End Try
@@ -236,7 +236,7 @@ Friend Class AU4x5602
 	Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyState
 
 		Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
-		Dim wor As Microsoft.Office.Interop.Excel.Workbook = Nothing
+		Dim oWorkbook As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
 		' Trace de debut d'execution
 		TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -267,7 +267,7 @@ Friend Class AU4x5602
 			End If
 
 			' Recherche le classeur cible dans la classe fille Excel
-			oReadyState = My.Component.PreTest.GetWorkBook(Resources, wor, Path.GetFullPath(Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+			oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, Path.GetFullPath(Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
 			' Controles du résultat de la méthode GetWorkBook()
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -289,7 +289,7 @@ Friend Class AU4x5602
 			End If
 
 			' Vérifie si le classeur passé en paramètre est actif
-			oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, wor)
+			oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
 
 			' Controles du résultat de la méthode IsWorkBookActive()
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -298,7 +298,7 @@ Friend Class AU4x5602
 			End If
 
 			' Methode qui teste le nombre de feuille
-			oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, wor)
+			oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
 
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -306,7 +306,7 @@ Friend Class AU4x5602
 			End If
 
 			' Methode qui teste le nom de la feuille de calcul
-			oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, wor)
+			oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook)
 
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -314,7 +314,7 @@ Friend Class AU4x5602
 			End If
 
 			' Méthode qui verifie le contenu du commentaire de la cellule
-			oReadyState = My.Component.PreTest.IsCommentOK(Resources, wor, 1, "E91")
+			oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "E91")
 
 			' Controles du résultat de la méthode IsCommentOK
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -342,7 +342,7 @@ Friend Class AU4x5602
 
 		Finally
 			' Nettoyage des objets Excel utilisés
-			wor = Nothing
+			oWorkbook = Nothing
 		End Try
 
 		' Trace de fin de la prise du test

@@ -246,24 +246,24 @@ Friend Class AU4x5615
         ' copy on disk.
         Dim oWorkBook As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim oData As Object(,)
-        Dim pasdecommentaire As Object(,)
+        Dim oCommentCells As Object(,)
 
         Try
             ' Objet WorkBook pour faire appel à l'application wordbook
             oWorkBook = My.Component.ApplicationManager.Application.ActiveWorkbook
 
             'Creation d'un tableau
-            pasdecommentaire = New Object(1, 1) {}
+            oCommentCells = New Object(1, 1) {}
             ' Each row is a sheet number followed by a cell address. PreTest checks the same
             ' two pairs through IsCommentOK, so any change must be made in both places.
-            pasdecommentaire(0, 0) = 1
-            pasdecommentaire(0, 1) = "K79"
+            oCommentCells(0, 0) = 1
+            oCommentCells(0, 1) = "K79"
 
-            pasdecommentaire(1, 0) = 2
-            pasdecommentaire(1, 1) = "K13"
+            oCommentCells(1, 0) = 2
+            oCommentCells(1, 1) = "K13"
 
             'Création des commentaires
-            My.Component.InitComplete.CreateComment(Me.Resources, oWorkBook, pasdecommentaire)
+            My.Component.InitComplete.CreateComment(Me.Resources, oWorkBook, oCommentCells)
 
             'Creation d'un tableau où nous allons inscrire les Comptes cliqués
             oData = New Object(1, 1) {}

@@ -202,41 +202,41 @@ Friend Class AU4x5708
             oWorkbook = My.Component.ApplicationManager.Application.ActiveWorkbook
 
             ' Creation des commentaires
-            Dim omyObject As Object(,) = New Object(3, 1) {}
+            Dim oCommentCells As Object(,) = New Object(3, 1) {}
             ' The array is 4 rows by 2 columns, since the bounds are upper limits. Each row
             ' pairs a number with a cell address. The four pairs must stay identical to the
             ' IsCommentOK calls in PreTest, which check 1/D8, 2/K84, 3/G21 and 4/D7.
-            omyObject(0, 0) = 1
-            omyObject(0, 1) = "D8"
+            oCommentCells(0, 0) = 1
+            oCommentCells(0, 1) = "D8"
 
-            omyObject(1, 0) = 2
-            omyObject(1, 1) = "K84"
+            oCommentCells(1, 0) = 2
+            oCommentCells(1, 1) = "K84"
 
-            omyObject(2, 0) = 3
-            omyObject(2, 1) = "G21"
+            oCommentCells(2, 0) = 3
+            oCommentCells(2, 1) = "G21"
 
-            omyObject(3, 0) = 4
-            omyObject(3, 1) = "D7"
+            oCommentCells(3, 0) = 4
+            oCommentCells(3, 1) = "D7"
 
-            My.Component.InitComplete.CreateComment(Resources, oWorkbook, omyObject)
+            My.Component.InitComplete.CreateComment(Resources, oWorkbook, oCommentCells)
 
             ' Determination des cellules
-            Dim omyObject1 As Object(,) = New Object(3, 1) {}
+            Dim oActiveCells As Object(,) = New Object(3, 1) {}
             ' Same 4 by 2 layout as the comment table, passed to ActiveCell instead. Rows 3
             ' and 4 both name A1.
-            omyObject1(0, 0) = 1
-            omyObject1(0, 1) = "B3"
+            oActiveCells(0, 0) = 1
+            oActiveCells(0, 1) = "B3"
 
-            omyObject1(1, 0) = 2
-            omyObject1(1, 1) = "B83"
+            oActiveCells(1, 0) = 2
+            oActiveCells(1, 1) = "B83"
 
-            omyObject1(2, 0) = 3
-            omyObject1(2, 1) = "A1"
+            oActiveCells(2, 0) = 3
+            oActiveCells(2, 1) = "A1"
 
-            omyObject1(3, 0) = 4
-            omyObject1(3, 1) = "A1"
+            oActiveCells(3, 0) = 4
+            oActiveCells(3, 1) = "A1"
 
-            My.Component.InitComplete.ActiveCell(Resources, oWorkbook, omyObject1)
+            My.Component.InitComplete.ActiveCell(Resources, oWorkbook, oActiveCells)
 
             ' Saving writes the comments and cell choices into the copied file, the one
             ' PreTest loads by the same name.

@@ -370,7 +370,7 @@ Friend Class AU4x5709
 
         Dim oCurWorkBk As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim oCurWorkSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
-        Dim oTMP As Object = Nothing
+        Dim oConsoSources As Object = Nothing
 
 
         result = New Result
@@ -383,10 +383,10 @@ Friend Class AU4x5709
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
         Try
             'Check de la source de la fusion dans l'onglet Synthèse
-            oTMP = oCurWorkSheet.ConsolidationSources
+            oConsoSources = oCurWorkSheet.ConsolidationSources
             ' Nothing means no consolidation has been set on this sheet. It is graded as missing
             ' sources, message B.
-            If oTMP Is Nothing Then
+            If oConsoSources Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
@@ -395,8 +395,8 @@ Friend Class AU4x5709
             ' The checks run in a fixed order, and the first failure sets score 0 and its message:
             ' B for missing sources, C for a wrong source, D for the function, E for the options.
             ' Every graded outcome returns ReadyState Ok, so the grade lives only in result.
-            If TypeOf oTMP Is Array Then
-                Dim oCurConso As Array = CType(oTMP, Array)
+            If TypeOf oConsoSources Is Array Then
+                Dim oCurConso As Array = CType(oConsoSources, Array)
                 ' The code reads indexes 1 and 2, matching the 1-based arrays Excel returns. A
                 ' source fails only when it equals neither resource string. This means the two
                 ' expected sources may appear in either order.
@@ -471,7 +471,7 @@ Friend Class AU4x5709
         Finally
             oCurWorkBk = Nothing
             oCurWorkSheet = Nothing
-            oTMP = Nothing
+            oConsoSources = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         Return New ReadyState(ReadyState.EnuReadyState.Ok)

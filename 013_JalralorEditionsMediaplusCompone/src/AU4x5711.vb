@@ -597,12 +597,12 @@ Friend Class AU4x5711
                 ' returned in place of the original one. Any other non-ready state returns
                 ' without closing anything.
                 If olReadyState.ReadyState = ReadyState.EnuReadyState.NotReadyToLeaveThisPoint Then 'si c'est une erreur bloquante
-                    Dim olRealyState As Client.Plugin.Base.AssignedUnit.ReadyState
-                    olRealyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
+                    Dim olCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
+                    olCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
 
-                    If olRealyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If olCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-                        Return olRealyState
+                        Return olCloseReadyState
                     End If
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

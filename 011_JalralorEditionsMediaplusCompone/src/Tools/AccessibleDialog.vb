@@ -223,15 +223,15 @@ Namespace Tools
 			Dim lpdwCount As Integer
 			' Sized to accChildCount; a count of 0 gives an empty array. Entries the call does not
 			' fill stay Nothing.
-			Dim print As Object() = New Object(oAccContainer.accChildCount - 1) {}
+			Dim oChildren As Object() = New Object(oAccContainer.accChildCount - 1) {}
 			Dim rtn As UInteger
 			lpdwCount = 0
 			TraceHelp.DebutTrace(Me.GetType().ToString(), "getAccessibleChildrenList")
 			' lpdwCount is 0 on entry and serves as the start index, then receives the number
 			' obtained, which is not checked against the array size.
-			rtn = AccessibleChildren(oAccContainer, lpdwCount, oAccContainer.accChildCount, print, lpdwCount)
+			rtn = AccessibleChildren(oAccContainer, lpdwCount, oAccContainer.accChildCount, oChildren, lpdwCount)
 			TraceHelp.FinTrace(Me.GetType().ToString(), "getAccessibleChildrenList")
-			Return print
+			Return oChildren
 		End Function
 
 	End Class

@@ -290,7 +290,7 @@ Public Class AccessibleDialog
       Dim oState1 As New StringBuilder(nLen)
       Dim oState4 As New StringBuilder(nLen)
       'Chaines interprétées par MSAA
-      Dim Inter32769 As New StringBuilder(nLen)
+      Dim Inter32768 As New StringBuilder(nLen)
       Dim Inter1 As New StringBuilder(nLen)
       Dim oState30 As New StringBuilder(nLen)
       'Chaîne retournée par défaut
@@ -306,8 +306,8 @@ Public Class AccessibleDialog
          Return oState0.ToString + "," + oState1.ToString + "," + oState4.ToString
       ElseIf lState = 1081344 Then ' &H108000 
          GetStateText(1048576, oState0, nLen)
-         GetStateText(32768, Inter32769, nLen)
-         Return oState0.ToString + "," + Inter32769.ToString
+         GetStateText(32768, Inter32768, nLen)
+         Return oState0.ToString + "," + Inter32768.ToString
       ElseIf lState = 1048577 Then ' &H100001 
          GetStateText(1048576, oState0, nLen)
          GetStateText(1, Inter1, nLen)

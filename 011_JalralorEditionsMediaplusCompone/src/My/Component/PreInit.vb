@@ -297,24 +297,24 @@ Namespace My.Component
 			' An invalid sUrlPath throws from the Uri constructor here, outside the Try, and
 			' reaches the caller.
 			Dim uriOfHtmlFile As New Uri(sUrlPath)
-			Dim resp As System.Net.HttpWebRequest = DirectCast(System.Net.HttpWebRequest.Create(uriOfHtmlFile), HttpWebRequest)
-			Dim respponse As WebResponse
+			Dim request As System.Net.HttpWebRequest = DirectCast(System.Net.HttpWebRequest.Create(uriOfHtmlFile), HttpWebRequest)
+			Dim response As WebResponse
 			TraceHelp.DebutTrace("PreInit", "urlExist")
 			Try
 				'permet de W2008 (contrainte de l'authetification pour le fichier Htm)
-				resp.UseDefaultCredentials = True
-				resp.Timeout = 10000
+				request.UseDefaultCredentials = True
+				request.Timeout = 10000
 				' Any failure, including a timeout after 10 seconds, an HTTP error status or
 				' refused authentication, makes the function return False.
-				respponse = resp.GetResponse()
+				response = request.GetResponse()
 
 			Catch ex As Exception
 				TraceHelp.FinTrace("PreInit", "urlExist")
 				Return False
 			Finally
 				uriOfHtmlFile = Nothing
-				resp = Nothing
-				respponse = Nothing
+				request = Nothing
+				response = Nothing
 			End Try
 
 			TraceHelp.FinTrace("PreInit", "urlExist")
