@@ -79,9 +79,9 @@ Friend Class AU3x588001
             ' differ, PreInit checks one file while Init loads another.
             Dim fileName As String = commun.CombineUrl(Me.Paths.BaseAnimatedAusUri, New String() {Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName")})
             etat = My.Component.PreInit.IsHtmlFileExist(fileName, Me.Resources)
-            ' Any state other than 1 is handed back unchanged. That skips InitHtmlContainer
+            ' Any state other than Ok is handed back unchanged. That skips InitHtmlContainer
             ' and MyBase.PreInit, so the viewer is never created for a missing page.
-            If etat.ReadyState <> 1 Then Call TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return etat
+            If etat.ReadyState <> ReadyState.EnuReadyState.Ok Then Call TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return etat
             ' The container is created here and only here. Init uses HtmlContainer and
             ' TestComplete closes it, so both depend on PreInit having reached this line.
             Call My.Component.ApplicationManager.InitHtmlContainer(Me.Resources.Title)

@@ -79,12 +79,12 @@ Friend Class AU4x5810
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.DebutTrace(Me.GetType().ToString, "PreInit")
 
         Try
-            ' Any state other than 1 is returned unchanged. CommonTasks and SaveParamUser are
+            ' Any state other than Ok is returned unchanged. CommonTasks and SaveParamUser are
             ' then skipped, so there are no user parameters to restore later.
             Dim rState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             'The component has a problem with Excel
-            If rState.ReadyState <> 1 Then
+            If rState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return rState
