@@ -162,7 +162,7 @@ Friend Class AU4x5416
             'Taches finales
             My.Component.Init.FinalTasks(Resources, _
                                          Paths.SourceFilePath, _
-                                         System.IO.Path.GetFullPath(System.IO.Path.Combine(DirectCast(Me.Paths, Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, Resources.JalralorExerciseFolder)))
+                                         System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
             '--fincode--
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")

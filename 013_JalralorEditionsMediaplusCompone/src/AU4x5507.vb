@@ -130,7 +130,7 @@ Friend Class AU4x5507
             'FinalTasks permet de gérer la mise à jour de la barre de progression de la fenêtre
             'd'initialisation.
             My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, _
-                                      System.IO.Path.GetFullPath((System.IO.Path.Combine(CType(Paths, Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, _
+                                      System.IO.Path.GetFullPath((System.IO.Path.Combine(Paths.PersonalFolder, _
                                                                                                        Resources.JalralorExerciseFolder))))
 
         Catch objExcept As WindowsApplicationException

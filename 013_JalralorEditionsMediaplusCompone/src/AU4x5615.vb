@@ -351,7 +351,7 @@ Friend Class AU4x5615
             End If
 
             ' Récupération de l'objet WorkBook du fichier attendu
-            Dim GetWorkBookStatus As AssignedUnit.ReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(CType(Me.Paths, Component.Paths).Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
+            Dim GetWorkBookStatus As AssignedUnit.ReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             ' Si le status de l'objet WorkBook n'est pas correct, on ne continue pas
             If GetWorkBookStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then

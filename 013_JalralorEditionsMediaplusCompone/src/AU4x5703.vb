@@ -149,7 +149,7 @@ Friend Class AU4x5703
             ' Tâches communes de fin d'initialisation
             My.Component.Init.FinalTasks(Resources, _
                                   Paths.SourceFilePath, _
-                                  IO.Path.GetFullPath(IO.Path.Combine(CType(Paths, Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, Resources.JalralorExerciseFolder)))
+                                  IO.Path.GetFullPath(IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")

@@ -159,7 +159,7 @@ Friend Class AU4x5806
             If Not oWorkbook Is Nothing Then My.Component.ApplicationManager.Application.ActiveWindow.WindowState = XlWindowState.xlMaximized
 
             ' ** Réalise un certains nombre de tâches communes finales inhérentes à cette séquence (ex : nettoyer les dossiers de travail).
-            My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, IO.Path.GetFullPath(IO.Path.Combine(CType(Paths, Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, Resources.JalralorExerciseFolder)))
+            My.Component.Init.FinalTasks(Resources, Paths.SourceFilePath, IO.Path.GetFullPath(IO.Path.Combine(Paths.PersonalFolder, Resources.JalralorExerciseFolder)))
 
         Catch utilisée As WindowsApplicationException
             ' Rejet de l'exception
@@ -424,7 +424,7 @@ Friend Class AU4x5806
                 ' ** Nettoyer les dossiers de travail
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Error Then
                     ' ** Ferme les fichiers ESEC-AE
-                    Dim oTempsReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), CType(Paths, Component.Paths).TemplateFolder(Resources), Resources)
+                    Dim oTempsReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     ' This point is reached only when the common tasks report Error. If
                     ' closing the files also fails, its own state is returned in place of the
@@ -464,7 +464,7 @@ Friend Class AU4x5806
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             ' ** Ferme les fichiers ESEC-AE
-            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), CType(Paths, Component.Paths).TemplateFolder(Resources), Resources)
+            oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             ' This final close runs only after the user parameters have been restored.
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

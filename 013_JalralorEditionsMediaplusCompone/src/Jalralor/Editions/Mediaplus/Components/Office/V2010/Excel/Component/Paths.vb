@@ -32,7 +32,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.Compo
             Get
                 ' If the resource value is a rooted path, Path.Combine returns it alone and
                 ' PersonalFolder is ignored.
-                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(CType(Me, Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, oresource.GetStringValue("JalralorExercise_Folder")))
+                Return System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.PersonalFolder, oresource.GetStringValue("JalralorExercise_Folder")))
             End Get
         End Property
 
