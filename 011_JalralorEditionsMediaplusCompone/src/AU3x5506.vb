@@ -112,7 +112,7 @@ Friend Class AU3x5506
 
 
     Public Overrides Function Init() As PluginBase.AssignedUnit.ReadyState
-        Dim rd As WordInterop.Document = Nothing
+        Dim oDocument As WordInterop.Document = Nothing
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
         Dim Folders As PluginComponent.FolderInfos
         Dim TemplateFile As PluginComponent.FileInfos
@@ -131,10 +131,10 @@ Friend Class AU3x5506
 
             'Copie et ouverture du fichier dans le dossier de travail
 
-            rd = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Folders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
-            rd.Activate()
+            oDocument = My.Component.ApplicationManager.Application.Documents.Open(FileName:=System.IO.Path.GetFullPath(System.IO.Path.Combine(Folders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+            oDocument.Activate()
             'Agrandissement de la fenetre pour l'utilisateur   
-            If Not rd Is Nothing Then
+            If Not oDocument Is Nothing Then
                 My.Component.ApplicationManager.Application.ActiveWindow.WindowState = WordInterop.WdWindowState.wdWindowStateMaximize
             End If
 
@@ -162,7 +162,7 @@ Friend Class AU3x5506
             ' learner.
             Folders = Nothing
             TemplateFile = Nothing
-            rd = Nothing
+            oDocument = Nothing
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
@@ -202,7 +202,7 @@ Friend Class AU3x5506
 
 
     Public Overrides Function PreTest() As PluginBase.AssignedUnit.ReadyState
-        Dim rd As WordInterop.Document = Nothing
+        Dim oDocument As WordInterop.Document = Nothing
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
 
@@ -219,28 +219,28 @@ Friend Class AU3x5506
             My.Component.ApplicationManager.Activate()   'Force l'application activee
 
             'Recuperation du document
-            ro = My.Component.PreTest.GetDocument(Resources, rd, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
+            ro = My.Component.PreTest.GetDocument(Resources, oDocument, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
             End If
 
             'Verification que le document est actif
-            ro = My.Component.PreTest.IsDocumentActive(Resources, rd)
+            ro = My.Component.PreTest.IsDocumentActive(Resources, oDocument)
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
             End If
 
             'Verification si tableau 1 divisé en 3 colonnes et 3 lignes
-            ro = My.Component.PreTest.isTableOk(Resources, rd, 1, 1, 3, 3, 9)
+            ro = My.Component.PreTest.isTableOk(Resources, oDocument, 1, 1, 3, 3, 9)
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
             End If
 
             'Verification si la numérotation automatique est ok
-            ro = My.Component.PreTest.IsNumberparagraphOK(Resources, rd, pioUserParameters)
+            ro = My.Component.PreTest.IsNumberparagraphOK(Resources, oDocument, pioUserParameters)
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
@@ -249,14 +249,14 @@ Friend Class AU3x5506
             'Verification du signet e01
             Dim arBookmarkName As String() = {"e01"}
             ' The bookmark name must match the one in the exercise file exactly.
-            ro = My.Component.PreTest.IsBookmarkOK(Resources, rd, arBookmarkName)
+            ro = My.Component.PreTest.IsBookmarkOK(Resources, oDocument, arBookmarkName)
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
             End If
 
             'Verification du theme 
-            ro = My.Component.PreTest.isOfficeTheme(Resources, rd.DocumentTheme)
+            ro = My.Component.PreTest.isOfficeTheme(Resources, oDocument.DocumentTheme)
             If ro.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ro
@@ -280,7 +280,7 @@ Friend Class AU3x5506
         Finally
             ' Only the local reference is cleared. The document is left open for Test, which
             ' takes it again through ActiveDocument.
-            rd = Nothing
+            oDocument = Nothing
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -291,13 +291,13 @@ Friend Class AU3x5506
 
 
     Public Overrides Function Test(ByRef result As PluginInterfaces.AssignedUnit.Result) As PluginBase.AssignedUnit.ReadyState
-        Dim rd As WordInterop.Document = Nothing
+        Dim oDocument As WordInterop.Document = Nothing
         Dim oRow As WordInterop.Row = Nothing
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
 
         result = New PluginInterfaces.AssignedUnit.Result
 
-        rd = My.Component.ApplicationManager.Application.ActiveDocument
+        oDocument = My.Component.ApplicationManager.Application.ActiveDocument
 
         'Verification des attributs des cellules 
         Try
@@ -305,7 +305,7 @@ Friend Class AU3x5506
             ' relies on PreTest having confirmed that this file is active and that table 1 has
             ' the expected layout. Without that, the indexer throws and the error is wrapped
             ' as Test_Error.
-            oRow = rd.Tables(1).Rows(1)
+            oRow = oDocument.Tables(1).Rows(1)
 
             'Verification si bordure du bas NOK
             If Not BottomBorder(oRow) Then
@@ -351,7 +351,7 @@ Friend Class AU3x5506
         Finally
             ' Only the local reference is cleared. The document is closed later in
             ' TestComplete.
-            rd = Nothing
+            oDocument = Nothing
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")

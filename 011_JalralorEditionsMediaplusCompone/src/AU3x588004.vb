@@ -71,13 +71,13 @@ Friend Class AU3x588004
 
         Dim PreInitReadyState As ReadyState
         Dim WrkPath As String
-        Dim iocTraceHelp As New Tools.Common
+        Dim iocCommon As New Tools.Common
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
 
         Try
             ' On vérifie si le fichier HTML existe
-            WrkPath = iocTraceHelp.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName"))
+            WrkPath = iocCommon.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName"))
             ' When the HTML file check is not Ok, its ReadyState is returned as is. The viewer
             ' is then not created and MyBase.PreInit() does not run.
             PreInitReadyState = My.Component.PreInit.IsHtmlFileExist(WrkPath, Resources)
@@ -111,7 +111,7 @@ Friend Class AU3x588004
 
     Public Overrides Function Init() As ReadyState
 
-        Dim iocTraceHelp As New Tools.Common
+        Dim iocCommon As New Tools.Common
 
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "Init")
 
@@ -121,7 +121,7 @@ Friend Class AU3x588004
                 ' This path is built exactly like the one checked in PreInit. If one changes
                 ' without the other, the file that was checked differs from the file that is
                 ' loaded.
-                My.Component.ApplicationManager.HtmlContainer.SetContentPath(iocTraceHelp.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName")))
+                My.Component.ApplicationManager.HtmlContainer.SetContentPath(iocCommon.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName")))
             Catch myex As WindowsApplicationException
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Init")
                 Throw
@@ -136,7 +136,7 @@ Friend Class AU3x588004
 
         Finally
 
-            iocTraceHelp = Nothing
+            iocCommon = Nothing
 
         End Try
 
