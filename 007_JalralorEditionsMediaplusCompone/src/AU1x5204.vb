@@ -107,14 +107,14 @@ Friend Class AU1x5204
 
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_PreInit_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_PreInit_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
 
-            Throw vdluE
+            Throw newException
 
         End Try
 
@@ -166,15 +166,15 @@ Friend Class AU1x5204
 
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_Init_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_Init_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "Init")
 
 
-            Throw vdluE
+            Throw newException
 
         Finally
 
@@ -225,14 +225,14 @@ Friend Class AU1x5204
 
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_InitComplete_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_InitComplete_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
 
-            Throw vdluE
+            Throw newException
 
         End Try
 
@@ -336,13 +336,13 @@ Friend Class AU1x5204
             Throw
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_PreTest_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_PreTest_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
-            Throw vdluE
+            Throw newException
 
         End Try
 
@@ -474,14 +474,14 @@ Friend Class AU1x5204
             Throw
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_Test_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_Test_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "Test")
 
-            Throw vdluE
+            Throw newException
 
         Finally
 
@@ -540,14 +540,14 @@ Friend Class AU1x5204
 
         Catch ex As Exception
 
-            Dim vdluE As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString(), ex)
-            vdluE.ErrorNumber = enuExceptionNumber.AU1x5204_TestComplete_Error
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString(), ex)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5204_TestComplete_Error
 
-            Trace.TraceError("Error : " & vdluE.ToString())
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
-            Throw vdluE
+            Throw newException
 
         End Try
 

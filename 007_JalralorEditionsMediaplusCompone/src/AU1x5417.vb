@@ -124,15 +124,15 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' Nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString(), exp)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString(), exp)
             ' Only exceptions that are not already WindowsApplicationException reach this
             ' point, so an exception is never wrapped twice.
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_PreInit_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_PreInit_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin trace
             TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
             ' Envoi l'exception à l'appelant
-            Throw npexcp
+            Throw newException
         End Try
 
         ' Fin trace
@@ -191,13 +191,13 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' Nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), exp)
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_Init_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), exp)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_Init_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin trace
             TraceHelp.FinTrace(Me.GetType.ToString(), "Init")
             ' Envoi l'exception à l'appelant
-            Throw npexcp
+            Throw newException
         Finally
             ' This clears the references on every path, including when an exception is thrown.
             AddedFile = Nothing
@@ -258,13 +258,13 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' Nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), exp)
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_InitComplete_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString(), exp)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_InitComplete_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin trace
             TraceHelp.FinTrace(Me.GetType.ToString(), "InitComplete")
             ' Envoi l'exception à l'appelant
-            Throw npexcp
+            Throw newException
         Finally
             myDB = Nothing
         End Try
@@ -404,13 +404,13 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' Nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString(), exp)
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_PreTest_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString(), exp)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_PreTest_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin trace
             TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
             ' Envoi l'exception à l'appelant
-            Throw npexcp
+            Throw newException
         End Try
         ' Fin trace
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
@@ -493,13 +493,13 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' Nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString(), exp)
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_Test_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString(), exp)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_Test_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin trace
             TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
             ' Envoi de l'exception à l'appelant
-            Throw npexcp
+            Throw newException
         Finally
             ' Libération des variables objet
             myReport = Nothing
@@ -565,13 +565,13 @@ Friend Class AU1x5417
             Throw
         Catch exp As Exception
             ' nouvelle exception
-            Dim npexcp As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString(), exp)
-            npexcp.ErrorNumber = enuExceptionNumber.AU1x5417_TestComplete_Error
-            Trace.TraceError("Error : " & npexcp.ToString())
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString(), exp)
+            newException.ErrorNumber = enuExceptionNumber.AU1x5417_TestComplete_Error
+            Trace.TraceError("Error : " & newException.ToString())
             ' Fin de trace
             TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
             ' Envoi l'exception à l'appelant
-            Throw npexcp
+            Throw newException
 
         End Try
 

@@ -287,9 +287,9 @@ Friend Class AU1x5601
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            Dim foo As List(Of String) = pioQuery.getTables(pioDAO)
+            Dim tablesRequete As List(Of String) = pioQuery.getTables(pioDAO)
             ' No source table gets Html_Response_B.
-            If foo.Count() = 0 Then
+            If tablesRequete.Count() = 0 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
@@ -297,7 +297,7 @@ Friend Class AU1x5601
             ' Exactly one table is allowed, and its name is compared case-insensitively. For
             ' example, "CLIENTS" against a resource of "Clients" passes, while that table
             ' joined to a second one gets Html_Response_C.
-            If Not ((foo.Count() = 1) AndAlso (foo(0).ToLower() = Resources.GetStringValue("var_tableClients_Name").ToLower())) Then
+            If Not ((tablesRequete.Count() = 1) AndAlso (tablesRequete(0).ToLower() = Resources.GetStringValue("var_tableClients_Name").ToLower())) Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
@@ -324,10 +324,10 @@ Friend Class AU1x5601
 
             ' An empty result means the lists match. Any other text is placed at the #1
             ' placeholder of Html_Response_E.
-            Dim foo2 As String = pioQuery.compareFieldsList(compteContact, champsAttendus)
+            Dim champManquant As String = pioQuery.compareFieldsList(compteContact, champsAttendus)
 
-            If foo2 <> "" Then
-                result.Message = Resources.GetStringValue("Html_Response_E").Replace("#1", foo2)
+            If champManquant <> "" Then
+                result.Message = Resources.GetStringValue("Html_Response_E").Replace("#1", champManquant)
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

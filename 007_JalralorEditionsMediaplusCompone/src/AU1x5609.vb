@@ -110,13 +110,13 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "PreInit")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_PreInit_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_PreInit_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "PreInit")
-			Throw FVbeException
+			Throw newException
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "PreInit")
@@ -135,24 +135,24 @@ Friend Class AU1x5609
 	Public Overrides Function Init() As ReadyState
 		TraceHelp.DebutTrace([GetType].ToString, "Init")
 
-		Dim FVbeFiles As FileInfos
-		Dim VvDestinationFiles As FolderInfos
+		Dim oFileInfos As FileInfos
+		Dim oFolderInfos As FolderInfos
 
 		Try
-			VvDestinationFiles = New FolderInfos
-			VvDestinationFiles.SourceFolder = Paths.SourceFilePath
-			VvDestinationFiles.DestinationFolder = Paths.FullPersonalPath(Resources)
+			oFolderInfos = New FolderInfos
+			oFolderInfos.SourceFolder = Paths.SourceFilePath
+			oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
 			' Only the copy in the personal folder is opened, so the database in
 			' SourceFilePath is not the file being edited.
-			FVbeFiles = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
-			VvDestinationFiles.FileInfosList.Add(FVbeFiles)
+			oFileInfos = New FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
+			oFolderInfos.FileInfosList.Add(oFileInfos)
 
 			'Copy of the original database 
-			FileSystem.FileCopy(VvDestinationFiles)
+			FileSystem.FileCopy(oFolderInfos)
 
 			'Open the working file 
-			My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(VvDestinationFiles.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
+			My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(oFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
 			'Call the individual Init Tasks                  
 			My.Component.Init.FinalTasks(Resources)
@@ -161,17 +161,17 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "Init")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_Init_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_Init_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "Init")
-			Throw FVbeException
+			Throw newException
 		Finally
 			' Runs on both success and failure.
-			FVbeFiles = Nothing
-			VvDestinationFiles = Nothing
+			oFileInfos = Nothing
+			oFolderInfos = Nothing
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "Init")
@@ -209,13 +209,13 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "InitComplete")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_InitComplete_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_InitComplete_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "InitComplete")
-			Throw FVbeException
+			Throw newException
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "InitComplete")
@@ -332,13 +332,13 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "PreTest")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_PreTest_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_PreTest_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "PreTest")
-			Throw FVbeException
+			Throw newException
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "PreTest")
@@ -486,13 +486,13 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "Test")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_Test_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_Test_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "Test")
-			Throw FVbeException
+			Throw newException
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "Test", "Ok")
@@ -534,13 +534,13 @@ Friend Class AU1x5609
 			TraceHelp.FinTrace([GetType].ToString, "TestComplete")
 			Throw
 		Catch ex As Exception
-			Dim FVbeException As WindowsApplicationException = _
+			Dim newException As WindowsApplicationException = _
 				New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & [GetType].ToString, ex)
 
-			FVbeException.ErrorNumber = enuExceptionNumber.AU1x5609_TestComplete_Error
-			Trace.TraceError("Error : " & FVbeException.ToString)
+			newException.ErrorNumber = enuExceptionNumber.AU1x5609_TestComplete_Error
+			Trace.TraceError("Error : " & newException.ToString)
 			TraceHelp.FinTrace([GetType].ToString, "TestComplete")
-			Throw FVbeException
+			Throw newException
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "TestComplete")

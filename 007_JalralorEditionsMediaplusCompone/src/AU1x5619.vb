@@ -139,13 +139,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_PreInit_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_PreInit_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
-            Throw cplus
+            Throw newException
 
         End Try
 
@@ -196,13 +196,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_Init_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_Init_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "Init")
-            Throw cplus
+            Throw newException
 
         Finally
             pioFileInfos = Nothing
@@ -264,13 +264,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_InitComplete_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_InitComplete_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
-            Throw cplus
+            Throw newException
 
         End Try
 
@@ -471,13 +471,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_PreTest_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_PreTest_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
-            Throw cplus
+            Throw newException
 
         End Try
 
@@ -574,13 +574,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_Test_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_Test_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "Test")
-            Throw cplus
+            Throw newException
 
         Finally
             pio_TableDef = Nothing
@@ -633,13 +633,13 @@ Friend Class AU1x5619
             Throw
 
         Catch e As Exception
-            Dim cplus As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString, e)
+            Dim newException As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType().ToString, e)
 
-            cplus.ErrorNumber = CType(enuExceptionNumber.AU1x5619_TestComplete_Error, Int32)
-            Trace.TraceError("Error : " & cplus.ToString())
+            newException.ErrorNumber = CType(enuExceptionNumber.AU1x5619_TestComplete_Error, Int32)
+            Trace.TraceError("Error : " & newException.ToString())
 
             TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
-            Throw cplus
+            Throw newException
 
         End Try
 

@@ -310,11 +310,11 @@ Namespace My.Component
                 TraceHelp.FinTrace("ApplicationManager", "IsPrinterExist", "Ok")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Catch ex As System.Exception
-                Dim mle As New WindowsApplicationException("Une erreur est survenue durant l'appel de la méthode de vérification sur l'existence d'une imprimante", ex)
-                mle.ErrorNumber = enuExceptionNumber.ApplicationManager_IsPrinterExist_Error
-                Trace.TraceError("Error : " & mle.ToString())
+                Dim newException As New WindowsApplicationException("Une erreur est survenue durant l'appel de la méthode de vérification sur l'existence d'une imprimante", ex)
+                newException.ErrorNumber = enuExceptionNumber.ApplicationManager_IsPrinterExist_Error
+                Trace.TraceError("Error : " & newException.ToString())
                 TraceHelp.FinTrace("ApplicationManager", "IsPrinterExist")
-                Throw mle
+                Throw newException
             End Try
         End Function
 
