@@ -307,11 +307,10 @@ Friend Class AU1x5207
                 listOfIndex.Add(index)
             Next
 
-            ' Collects every index whose Primary flag is set. The list name says secondary,
-            ' but only primary indexes get in. Any count other than one (no primary key at
+            ' Collects every index whose Primary flag is set. Any count other than one (no primary key at
             ' all, for instance) returns Html_Response_A without touching Score.
-            Dim ListOfSecondaryIndex As List(Of Dao.Index) = listOfIndex.FindAll(AddressOf findPrimaryIndex)
-            If ListOfSecondaryIndex.Count <> 1 Then
+            Dim ListOfPrimaryIndex As List(Of Dao.Index) = listOfIndex.FindAll(AddressOf findPrimaryIndex)
+            If ListOfPrimaryIndex.Count <> 1 Then
                 result.Message = resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 '---------------------------------------
@@ -323,7 +322,7 @@ Friend Class AU1x5207
             ' With exactly one index left, both predicates look at that one index. Or
             ' evaluates both sides, so both field scans always run. A missing category code or
             ' a missing article code field gives Html_Response_A.
-            If ListOfSecondaryIndex.Exists(AddressOf findCodeCatInIndex) = False Or ListOfSecondaryIndex.Exists(AddressOf findCodeArtInIndex) = False Then
+            If ListOfPrimaryIndex.Exists(AddressOf findCodeCatInIndex) = False Or ListOfPrimaryIndex.Exists(AddressOf findCodeArtInIndex) = False Then
                 result.Message = resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 '---------------------------------------
@@ -335,7 +334,7 @@ Friend Class AU1x5207
             ' Both key fields are known to be present at this point, so the index has at least
             ' 2 fields. Exactly 2 passes. An index on category code, article code and one more
             ' field has 3 and gets Html_Response_B.
-            If CType(CType(ListOfSecondaryIndex(0), Dao.Index).Fields, Dao.IndexFields).Count > 2 Then
+            If CType(CType(ListOfPrimaryIndex(0), Dao.Index).Fields, Dao.IndexFields).Count > 2 Then
                 result.Message = resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
                 '---------------------------------------

@@ -295,7 +295,7 @@ Friend Class AU1x5419
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
 
         Dim report As Microsoft.Office.Interop.Access.Report = Nothing
-        Dim detailSection As Microsoft.Office.Interop.Access.Section = Nothing
+        Dim groupHeaderSection As Microsoft.Office.Interop.Access.Section = Nothing
         Dim textBox As Microsoft.Office.Interop.Access.TextBox = Nothing
         Dim label As Microsoft.Office.Interop.Access.Label = Nothing
 
@@ -305,12 +305,11 @@ Friend Class AU1x5419
 
 
             report = My.Component.ApplicationManager.Application.Reports(Me.Resources.GetStringValue("Var_Report"))
-            ' This is the group level 1 header, not the detail section, whatever the variable
-            ' name says. PreTest checks this same section and both controls first. If one is
+            ' This is the group level 1 header. PreTest checks this same section and both controls first. If one is
             ' removed afterwards, the lookup throws and is reported as Test_Error.
-            detailSection = report.Section(Microsoft.Office.Interop.Access.AcSection.acGroupLevel1Header)
-            textBox = detailSection.Controls(Me.Resources.GetStringValue("Var_FieldName"))
-            label = detailSection.Controls(Me.Resources.GetStringValue("Var_ControlName"))
+            groupHeaderSection = report.Section(Microsoft.Office.Interop.Access.AcSection.acGroupLevel1Header)
+            textBox = groupHeaderSection.Controls(Me.Resources.GetStringValue("Var_FieldName"))
+            label = groupHeaderSection.Controls(Me.Resources.GetStringValue("Var_ControlName"))
 
             ' Either difference fails the exercise. For example, if both font sizes are 11 but
             ' the alignments are 1 and 2, the learner gets Html_Response_A. Both sides are
@@ -342,8 +341,8 @@ Friend Class AU1x5419
             If report IsNot Nothing Then
                 report = Nothing
             End If
-            If detailSection IsNot Nothing Then
-                detailSection = Nothing
+            If groupHeaderSection IsNot Nothing Then
+                groupHeaderSection = Nothing
             End If
             If textBox IsNot Nothing Then
                 textBox = Nothing

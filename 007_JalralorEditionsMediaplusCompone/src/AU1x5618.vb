@@ -394,8 +394,8 @@ Friend Class AU1x5618
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim tAllSQLQueries As New List(Of Microsoft.Office.Interop.Access.Dao.QueryDef)
-        Dim tAllSelectQueries As New List(Of Microsoft.Office.Interop.Access.Dao.QueryDef)
-        Dim tAllQueriesGroupedBy17500 As New List(Of Microsoft.Office.Interop.Access.Dao.QueryDef)
+        Dim tAllCrosstabQueries As New List(Of Microsoft.Office.Interop.Access.Dao.QueryDef)
+        Dim tAllCommandesQueries As New List(Of Microsoft.Office.Interop.Access.Dao.QueryDef)
 
         ' The caller's result object is replaced on entry. Every exit, including a thrown
         ' exception, leaves the caller holding this new object.
@@ -408,15 +408,15 @@ Friend Class AU1x5618
 
             ' Récupérer toutes les requêtes Analyse croisée
             For Each oQuery As Microsoft.Office.Interop.Access.Dao.QueryDef In My.Component.ApplicationManager.Application.CurrentDb.QueryDefs
-                ' Only dbQCrosstab queries enter this list, despite its name. Select, action and
+                ' Only dbQCrosstab queries enter this list. Select, action and
                 ' other query types are ignored from here on.
                 If oQuery.Type = Microsoft.Office.Interop.Access.Dao.QueryDefTypeEnum.dbQCrosstab Then
-                    tAllSelectQueries.Add(oQuery)
+                    tAllCrosstabQueries.Add(oQuery)
                 End If
             Next
 
             ' Est-ce que l'utilisateur a des requêtes Analyse croisée ?
-            If tAllSelectQueries.Count = 0 Then
+            If tAllCrosstabQueries.Count = 0 Then
 
                 ' Message (HTML)
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -430,18 +430,18 @@ Friend Class AU1x5618
 
             ' Récupérer toutes les requêtes qui font référence seulement à la
             ' table Commandes (référence simple)
-            For Each oQuery As Microsoft.Office.Interop.Access.Dao.QueryDef In tAllSelectQueries
+            For Each oQuery As Microsoft.Office.Interop.Access.Dao.QueryDef In tAllCrosstabQueries
                 ' Only crosstab queries that read from exactly one source are kept. A crosstab
                 ' that joins Commandes with Contacts is dropped here.
                 If pioQuery.getTables(oQuery).Count = 1 Then
                     If pioQuery.getTables(oQuery).Item(0).ToLower = Resources.GetStringValue("var_queryCommandes_Name").ToLower Then
-                        tAllQueriesGroupedBy17500.Add(oQuery)
+                        tAllCommandesQueries.Add(oQuery)
                     End If
                 End If
             Next
 
             ' Est-ce que l'utilisateur a utilisé la table Commandes pour les requêtes ?
-            If tAllQueriesGroupedBy17500.Count = 0 Then
+            If tAllCommandesQueries.Count = 0 Then
 
                 ' Message (HTML)
                 result.Message = Resources.GetStringValue("Html_Response_B")
@@ -454,7 +454,7 @@ Friend Class AU1x5618
             End If
 
             ' Récupérer toutes les requêtes groupées par vendeur
-            For Each oQuery As Microsoft.Office.Interop.Access.Dao.QueryDef In tAllQueriesGroupedBy17500
+            For Each oQuery As Microsoft.Office.Interop.Access.Dao.QueryDef In tAllCommandesQueries
                 ' A query qualifies only if it has exactly one group-by column, and that column is
                 ' the seller field written either bare or qualified with the source name
                 ' ("source.field"). The comparison is case-insensitive because both sides are
