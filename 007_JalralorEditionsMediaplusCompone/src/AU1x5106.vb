@@ -193,19 +193,19 @@ Class AU1x5106
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Dim cMyDb As Microsoft.Office.Interop.Access.Dao.Database
         Try
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acTable, CStr(Resources.GetStringValue("Var_Table")), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources.GetStringValue("Var_Table"), True)
             ' Opening in datasheet view matters because PreTest requires acCurViewDatasheet
             ' and Test reads Screen.ActiveDatasheet.
-            My.Component.ApplicationManager.Application.DoCmd.OpenTable(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcView.acViewNormal, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
+            My.Component.ApplicationManager.Application.DoCmd.OpenTable(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcView.acViewNormal, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
             cMyDb = My.Component.ApplicationManager.Application.CurrentDb
             ' If Var_Table does not name a table, this lookup throws and the error is reported
             ' as InitComplete_Error.
-            For i As Integer = 0 To cMyDb.TableDefs(CStr(Resources.GetStringValue("Var_Table"))).Fields.Count - 1
-                tInitFieldTable.Add(cMyDb.TableDefs(CStr(Resources.GetStringValue("Var_Table"))).Fields(i).Name)
+            For i As Integer = 0 To cMyDb.TableDefs(Resources.GetStringValue("Var_Table")).Fields.Count - 1
+                tInitFieldTable.Add(cMyDb.TableDefs(Resources.GetStringValue("Var_Table")).Fields(i).Name)
             Next
             ' Taken after the fields, from the freshly copied file, so it reflects the
             ' starting data before any learner edits.
-            iCountRecord = cMyDb.TableDefs(CStr(Resources.GetStringValue("Var_Table"))).RecordCount
+            iCountRecord = cMyDb.TableDefs(Resources.GetStringValue("Var_Table")).RecordCount
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
@@ -249,20 +249,20 @@ Class AU1x5106
             My.Component.ApplicationManager.Activate()
 
             'Verifier qu'aucune db autre que la db de travail n'est ouverte
-            Etat = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), CStr(Resources.GetStringValue("File_DestinationName_1")))))
+            Etat = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
             End If
 
             'Test si l'objet existe
-            Etat = My.Component.PreTest.isObjectExist(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            Etat = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
             End If
 
-            Etat = My.Component.PreTest.isObjectOpened(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            Etat = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
@@ -270,7 +270,7 @@ Class AU1x5106
 
             ' Test reads the active datasheet, so the table must be the activated object and
             ' not merely open.
-            Etat = My.Component.PreTest.isObjectActivated(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            Etat = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
@@ -282,28 +282,28 @@ Class AU1x5106
                 Return Etat
             End If
 
-            Etat = My.Component.PreTest.IsValidMode(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            Etat = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
             End If
 
             'Verifier que l'on est en table
-            Etat = My.Component.PreTest.isTableViewOk(CStr(Resources.GetStringValue("Var_Table")), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Resources)
+            Etat = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Resources)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
             End If
 
             'Test Champ
-            Etat = My.Component.PreTest.FieldTableOK(CStr(Resources.GetStringValue("Var_Table")), tInitFieldTable, Resources, "")
+            Etat = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
             End If
 
             'Compter les enregistrements
-            Etat = My.Component.PreTest.CountRecord(Resources, CStr(Resources.GetStringValue("Var_Table")), iCountRecord)
+            Etat = My.Component.PreTest.CountRecord(Resources, Resources.GetStringValue("Var_Table"), iCountRecord)
             If Etat.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Etat
@@ -338,7 +338,7 @@ Class AU1x5106
             ' a selection of several rows that starts at Var_Number also passes. A non-numeric
             ' Var_Number or a missing active datasheet throws and is reported as Test_Error.
             If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.SelTop <> CInt(Resources.GetStringValue("Var_Number")) Then
-                result.Message = CStr(Resources.GetStringValue("Html_Response_A"))
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer still returns Ok. The state reports that the test ran, and
                 ' the answer shows up only through Message and the Score left unset.
@@ -381,12 +381,12 @@ Class AU1x5106
             End If
 
             ' The working file is closed before the settings are restored.
-            My.Component.TestComplete.CloseWorkingFile(Resources, IO.Path.Combine(Paths.FullPersonalPath(Resources), CStr(Resources.GetStringValue("File_DestinationName_1"))))
+            My.Component.TestComplete.CloseWorkingFile(Resources, IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
 
             ' This uses the parameters saved in PreInit.
             My.Component.TestComplete.RestoreParamUser(Resources, pioUserParameters)
 
-            My.Component.TestComplete.finalTasks(Paths, Resources, CStr(Resources.GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.finalTasks(Paths, Resources, Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

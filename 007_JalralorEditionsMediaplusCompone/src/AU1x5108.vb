@@ -176,7 +176,7 @@ Friend Class AU1x5108
 
         Dim oDb As Microsoft.Office.Interop.Access.Dao.Database
         Try
-            With CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application)
+            With My.Component.ApplicationManager.Application
                 ' The last argument selects the table in the navigation pane before it is
                 ' opened.
                 .DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acTable, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), True)
@@ -333,7 +333,7 @@ Friend Class AU1x5108
             ' Looks up the date column by name in the active datasheet and casts it to
             ' TextBox. A missing control or a different control type throws, and that is
             ' reported as the Test error.
-            If CType(CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet.Controls(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_FieldDate")), Microsoft.Office.Interop.Access.TextBox).ColumnHidden Then
+            If CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Controls(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_FieldDate")), Microsoft.Office.Interop.Access.TextBox).ColumnHidden Then
                 ' A wrong answer still returns OK. OK means the test ran, and the verdict is
                 ' carried by result.Message, so the order of the checks decides which message
                 ' the learner gets.
@@ -345,7 +345,7 @@ Friend Class AU1x5108
             ' Runs only after the date column is known to be visible. A sort, a filter or a
             ' changed date on the selected row all give response C before the record position
             ' is checked.
-            If ModifDataSheet(CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application)) Then
+            If ModifDataSheet(My.Component.ApplicationManager.Application) Then
 
                 result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
@@ -353,7 +353,7 @@ Friend Class AU1x5108
             End If
             ' CurrentRecord is 1-based, so Var_Number must hold the 1-based position of the
             ' expected row (7 means the seventh row shown).
-            If CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet.CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
+            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
                 result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
@@ -427,14 +427,14 @@ Friend Class AU1x5108
         Try
             ' Or evaluates both operands, so both OrderByOn and FilterOn are read from the
             ' active datasheet even when the first is already True.
-            If CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet.OrderByOn Or CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet.FilterOn Then
+            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.OrderByOn Or My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.FilterOn Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet", "True")
                 Return True
             End If
             'Affectation de la date contenue dans l'enregistrement sélectionné lors de la création de l'utilisateur
             oRecordset = oApplication.CurrentDb.OpenRecordset(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenTable)
             'Se déplace sur l'enregistrement sélectionné
-            oRecordset.Move(CType(CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet.SelTop, Integer) - 1)
+            oRecordset.Move(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.SelTop - 1)
             'Verification si la valeur est vide
             If Not IsDBNull(oRecordset.Fields(Me.tInitFieldTable.Item(CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_OrderDate")))).Value) Then
                 ' DirectCast only accepts a boxed Date, so a field holding any other type
@@ -445,7 +445,7 @@ Friend Class AU1x5108
                 Return True
             End If
             'Verification si numéro d'enregistrement à été modifié
-            If CType(CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access.Application).Screen.ActiveDatasheet, Microsoft.Office.Interop.Access.Form).CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
+            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
                 'Comparaison de la valeur saisie par l'utilisateur avec celle verifié 
                 If dCurrentDate.Day = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateDay")) And dCurrentDate.Month = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateMonth")) And dCurrentDate.Year = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateYear")) Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet", "True")

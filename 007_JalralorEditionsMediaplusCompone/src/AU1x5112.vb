@@ -365,12 +365,12 @@ Friend Class AU1x5112
             ' lets the plain text above match. The cast assumes PreTest has already checked
             ' that the table datasheet is the active object. Without an active datasheet, this
             ' line throws and the error is wrapped as Test_Error.
-            sPlainValue = CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access.Form).Filter.Replace("[", "").Replace("]", "")
+            sPlainValue = My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Filter.Replace("[", "").Replace("]", "")
 
             ' The three checks run from coarse to fine, and each message assumes the earlier
             ' checks passed. Response A means there is no active filter, or the filter does
             ' not touch this field.
-            If Not CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access.Form).FilterOn OrElse sPlainValue.IndexOf(szTmp) = -1 Then
+            If Not My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.FilterOn OrElse sPlainValue.IndexOf(szTmp) = -1 Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Validated)

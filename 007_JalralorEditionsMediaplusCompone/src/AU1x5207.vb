@@ -334,7 +334,7 @@ Friend Class AU1x5207
             ' Both key fields are known to be present at this point, so the index has at least
             ' 2 fields. Exactly 2 passes. An index on category code, article code and one more
             ' field has 3 and gets Html_Response_B.
-            If CType(CType(ListOfPrimaryIndex(0), Dao.Index).Fields, Dao.IndexFields).Count > 2 Then
+            If CType(ListOfPrimaryIndex(0).Fields, Dao.IndexFields).Count > 2 Then
                 result.Message = resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
                 '---------------------------------------
@@ -418,7 +418,7 @@ Friend Class AU1x5207
     ''' </summary>
     Private Function findCodeCatInIndex(ByVal oIndex As Dao.Index) As Boolean
         TraceHelp.DebutTrace(Me.GetType.ToString(), "findCodeCatInIndex")
-        Dim listOfColumns As Dao.IndexFields = CType(oIndex, Dao.Index).Fields
+        Dim listOfColumns As Dao.IndexFields = oIndex.Fields
         For Each col As Dao.Field In listOfColumns
             ' A match returns at once, so the closing trace line below runs only when no field
             ' matches.
@@ -436,7 +436,7 @@ Friend Class AU1x5207
     ''' </summary>
     Private Function findCodeArtInIndex(ByVal oIndex As Dao.Index) As Boolean
         TraceHelp.DebutTrace(Me.GetType.ToString(), "findCodeArtInIndex")
-        Dim listOfColumns As Dao.IndexFields = CType(oIndex, Dao.Index).Fields
+        Dim listOfColumns As Dao.IndexFields = oIndex.Fields
         For Each col As Dao.Field In listOfColumns
             If col.Name.ToLower().ToString() = resources.GetStringValue("var_FieldCodeArt_Name").ToLower() Then
                 Return True

@@ -347,7 +347,7 @@ Friend Class AU1x5414
             pReport = My.Component.ApplicationManager.Application.Reports.Item(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"))
             ' The report is looked up in the open Reports collection. It must still be open,
             ' which PreTest checks with isObjectOpened.
-            pSection = CType(pReport.Section(MsAccess.AcSection.acGroupLevel1Header), MsAccess.Section)
+            pSection = pReport.Section(MsAccess.AcSection.acGroupLevel1Header)
             ' Var_Width_Cm and Var_Width_Pouce go through convertDecimalSeparator before CSng.
             ' CSng parses a string with the current culture's decimal separator.
             pTextBox = CType(pSection.Controls.Item(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextBoxName")), MsAccess.TextBox)

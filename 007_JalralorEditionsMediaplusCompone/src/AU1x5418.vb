@@ -186,8 +186,8 @@ Friend Class AU1x5418
 
                 ' The upper bound is evaluated once. A table with no fields adds nothing, and
                 ' an unknown Var_Table name throws and is wrapped as the InitComplete error.
-                For tIntF = 0 To CType(tDataBase.TableDefs(Resources.GetStringValue("Var_Table")), TableDef).Fields.Count - 1
-                    tInitFieldTable.Add(CType(CType(tDataBase.TableDefs(Resources.GetStringValue("Var_Table")), TableDef).Fields(tIntF), Field).Name)
+                For tIntF = 0 To tDataBase.TableDefs(Resources.GetStringValue("Var_Table")).Fields.Count - 1
+                    tInitFieldTable.Add(tDataBase.TableDefs(Resources.GetStringValue("Var_Table")).Fields(tIntF).Name)
                 Next
 
             Catch ex As WindowsApplicationException

@@ -182,7 +182,7 @@ Friend Class AU1x5422
                 ' Fields are read by index from 0 to Count - 1, so the names keep the table's
                 ' order. A table with no fields leaves the list empty. Each call adds to the list
                 ' and nothing here clears it.
-                For index As Integer = 0 To CInt(.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields.Count) - 1 Step 1
+                For index As Integer = 0 To .TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields.Count - 1 Step 1
                     ' The table definition is looked up again by name on every pass. A missing
                     ' table name fails here and is wrapped as an InitComplete error.
                     tInitFieldTable.Add(.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields(index).Name)

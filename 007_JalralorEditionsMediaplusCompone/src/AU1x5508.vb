@@ -354,9 +354,9 @@ Class AU1x5508
             End If
 
             '#2 Compte les controles ds la section1
-            If oReport.Section(CType(Microsoft.Office.Interop.Access.AcSection.acDetail, Microsoft.Office.Interop.Access.AcSection)).Controls.Count <> 4 Then
+            If oReport.Section(Microsoft.Office.Interop.Access.AcSection.acDetail).Controls.Count <> 4 Then
                 ' The message carries the actual detail-section count in place of #1.
-                result.Message = Me.Resources.GetStringValue("Html_Response_D").Replace("#1", oReport.Section(CType(Microsoft.Office.Interop.Access.AcSection.acDetail, Microsoft.Office.Interop.Access.AcSection)).Controls.Count.ToString)
+                result.Message = Me.Resources.GetStringValue("Html_Response_D").Replace("#1", oReport.Section(Microsoft.Office.Interop.Access.AcSection.acDetail).Controls.Count.ToString)
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -370,7 +370,7 @@ Class AU1x5508
 
             '#4 vérif des propriétés Name des controles ds Styles
             bReportBp = True
-            For Each oControl As Object In oReport.Section(CType(Microsoft.Office.Interop.Access.AcSection.acDetail, Microsoft.Office.Interop.Access.AcSection)).Controls
+            For Each oControl As Object In oReport.Section(Microsoft.Office.Interop.Access.AcSection.acDetail).Controls
                 If Not TypeOf oControl Is Microsoft.Office.Interop.Access.TextBox Then
                     bReportBp = False
                     Exit For
@@ -398,7 +398,7 @@ Class AU1x5508
 
             '#5 Vérif ControlSource
             ' variable tempon pour vérifier la source des champs
-            Dim control1 As Object = oReport.Section(CType(Microsoft.Office.Interop.Access.AcSection.acDetail, Microsoft.Office.Interop.Access.AcSection)).Controls(2)
+            Dim control1 As Object = oReport.Section(Microsoft.Office.Interop.Access.AcSection.acDetail).Controls(2)
             ' Controls(2) is taken by collection index, not by name. Its expression must be
             ' exactly = " " with that spacing, and the comparison is case-sensitive.
             If Not CType(control1, Microsoft.Office.Interop.Access.TextBox).ControlSource = "= "" """ Then

@@ -547,7 +547,7 @@ Friend Class AU1x5612
 
                ' The working file is closed before the settings are restored and before
                ' finalTasks receives its name.
-               My.Component.TestComplete.CloseWorkingFile(Resources, System.IO.Path.Combine(CStr(Paths.FullPersonalPath(Resources)), Resources.GetStringValue("File_DestinationName_1")))
+               My.Component.TestComplete.CloseWorkingFile(Resources, System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
 
                ' This restores the settings saved in PreInit. It depends on PreInit having
                ' reached SaveParamUser.

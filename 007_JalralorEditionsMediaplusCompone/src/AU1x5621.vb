@@ -551,7 +551,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             TraceHelp.FinTrace(Me.GetType().ToString(), "getPivotData")
             ' New Object(-1) {} is a zero-length array, so the property is read with no
             ' arguments.
-            oPivotData = CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access.Form).PivotTable.GetType().InvokeMember("activedata", Reflection.BindingFlags.GetProperty, Nothing, CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access.Form).PivotTable, New Object(-1) {})
+            oPivotData = My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.PivotTable.GetType().InvokeMember("activedata", Reflection.BindingFlags.GetProperty, Nothing, My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.PivotTable, New Object(-1) {})
 
         Catch ioException As Exception
             TraceHelp.FinTrace(Me.GetType().ToString(), "getPivotData")
