@@ -143,14 +143,14 @@ Friend Class AU1x5105
 			' File_DestinationName_1 combined with Paths.FullPersonalPath must give the same file
 			' in Init, PreTest and TestComplete. The database opened here is the one PreTest
 			' expects to find open and TestComplete closes.
-			pioFileInfos = New Base.Component.FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+			pioFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 			pioFolderInfos.FileInfosList.Add(pioFileInfos)
 			Base.Component.FileSystem.FileCopy(pioFolderInfos)
 
 			'---------------------------------------------------------------
 			' Ouverture de la base de données dans l'environnement
 			'---------------------------------------------------------------
-			My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pioFolderInfos.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+			My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pioFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
 			'---------------------------------------------------------------
 			' Tâches de fin de phase
@@ -195,8 +195,8 @@ Friend Class AU1x5105
 
 				' The table is selected in the navigation pane and opened, so the learner starts
 				' from the state that PreTest later requires (open, active, datasheet view).
-				My.Component.ApplicationManager.Application.DoCmd.SelectObject(AcObjectType.acTable, CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), True)
-				My.Component.ApplicationManager.Application.DoCmd.OpenTable(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"))
+				My.Component.ApplicationManager.Application.DoCmd.SelectObject(AcObjectType.acTable, Resources.GetStringValue("Var_Table"), True)
+				My.Component.ApplicationManager.Application.DoCmd.OpenTable(Resources.GetStringValue("Var_Table"))
 
 
 				pioDataBase = My.Component.ApplicationManager.Application.CurrentDb
@@ -205,8 +205,8 @@ Friend Class AU1x5105
 				' table is opened and before the learner edits anything. PreTest compares the
 				' structure against it and Test reads fields by position in it, so this order is
 				' the one the resource indexes refer to.
-				For index = 0 To pioDataBase.TableDefs(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1
-					tInitFieldTable.Add(pioDataBase.TableDefs(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields(index).Name)
+				For index = 0 To pioDataBase.TableDefs(Resources.GetStringValue("Var_Table")).Fields.Count - 1
+					tInitFieldTable.Add(pioDataBase.TableDefs(Resources.GetStringValue("Var_Table")).Fields(index).Name)
 				Next
 			Catch objException As Exceptions.WindowsApplicationException
 				TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -264,7 +264,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' Vérification que le fichier de travail est ouvert
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+			objReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -273,7 +273,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification que la table est présente
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.isObjectExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
+			objReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -282,7 +282,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification que la table est activée
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.isObjectOpened(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
+			objReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -291,7 +291,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification que l'objet est activé
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.isObjectActivated(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
+			objReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -309,7 +309,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification du mode de l'objet
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.IsValidMode(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
+			objReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -318,7 +318,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification de l'affichage de la table
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.isTableViewOk(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), AcCurrentView.acCurViewDatasheet, Resources)
+			objReadyState = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), AcCurrentView.acCurViewDatasheet, Resources)
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
@@ -327,7 +327,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérification de la structure de la table
 			'---------------------------------------------------------------
-			objReadyState = My.Component.PreTest.FieldTableOK(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
+			objReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
 			' The structure is judged against the names captured in InitComplete, not against a
 			' fixed list in the resources.
 			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
@@ -388,23 +388,23 @@ Friend Class AU1x5105
 			' Html_Response_A (nothing added), 9 or 12 gives Html_Response_B with "#1" replaced by
 			' that count, and only 11 goes on to the field checks. A Var_CountRecord value that is
 			' not numeric makes CInt throw, and the error is reported as a Test error.
-			Tbd = Db.TableDefs(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"))
+			Tbd = Db.TableDefs(Resources.GetStringValue("Var_Table"))
 
 			'---------------------------------------------------------------
 			' la table compte un nombre d'enregistrement identique à l'origine
 			'---------------------------------------------------------------
-			If Tbd.RecordCount = CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_CountRecord")) Then
+			If Tbd.RecordCount = CInt(Resources.GetStringValue("Var_CountRecord")) Then
 				'---------------------------------------------------------------
 				' La réponse attendue n'est pas concrétisée 
 				'---------------------------------------------------------------
-				result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+				result.Message = Resources.GetStringValue("Html_Response_A")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
-			ElseIf Tbd.RecordCount <> CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_CountRecord")) + 1 Then
+			ElseIf Tbd.RecordCount <> CInt(Resources.GetStringValue("Var_CountRecord")) + 1 Then
 				'---------------------------------------------------------------
 				' La table ne compte pas un seul enregistrement de plus
 				'---------------------------------------------------------------
-				result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B").Replace("#1", CStr(Tbd.RecordCount))
+				result.Message = Resources.GetStringValue("Html_Response_B").Replace("#1", CStr(Tbd.RecordCount))
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
 			End If
@@ -412,18 +412,18 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' vérificaction du premier champ
 			'---------------------------------------------------------------
-			Rs = Db.OpenRecordset(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), Dao.RecordsetTypeEnum.dbOpenTable)
+			Rs = Db.OpenRecordset(Resources.GetStringValue("Var_Table"), Dao.RecordsetTypeEnum.dbOpenTable)
 			' Seek only works on a table-type recordset whose Index is set first, which is why the
 			' recordset is opened with dbOpenTable and "PrimaryKey" is assigned before seeking.
 			' The record is found by its key value Var_Data1, and NoMatch tells whether it exists.
 			Rs.Index = "PrimaryKey"
-			Rs.Seek("=", CType(Resources, V1.ResourceManager).GetStringValue("Var_Data1"))
+			Rs.Seek("=", Resources.GetStringValue("Var_Data1"))
 
 			If Rs.NoMatch Then
 				'---------------------------------------------------------------
 				' la réponse attendue n'est pas concrétisée
 				'---------------------------------------------------------------
-				result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+				result.Message = Resources.GetStringValue("Html_Response_C")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
 			End If
@@ -442,7 +442,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' Le champ des observations est renseigné
 			'---------------------------------------------------------------
-			If Not IsDBNull(Rs.Fields(tInitFieldTable(CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_OrderObs")))).Value) Then
+			If Not IsDBNull(Rs.Fields(tInitFieldTable(CInt(Resources.GetStringValue("Var_OrderObs")))).Value) Then
 				' The field at position Var_OrderObs must stay empty; filling it counts as a wrong
 				' entry.
 				booIsOk = False
@@ -453,7 +453,7 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				' Tous les champs ne sont pas renseignés
 				'---------------------------------------------------------------
-				result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
+				result.Message = Resources.GetStringValue("Html_Response_D")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
 				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
 			End If
@@ -461,12 +461,12 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' les valeurs ne sont pas exactes.
 			'---------------------------------------------------------------
-			If (Rs.Fields(tInitFieldTable(1)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data2").ToLower) Or _
-				(Rs.Fields(tInitFieldTable(2)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data3").ToLower) Or _
-				(Rs.Fields(tInitFieldTable(3)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data4").ToLower) Or _
-				(Rs.Fields(tInitFieldTable(4)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data5").ToLower) Or _
-				(Rs.Fields(tInitFieldTable(5)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data6").ToLower) Or _
-				(Rs.Fields(tInitFieldTable(6)).Value.ToString.ToLower <> CType(Resources, V1.ResourceManager).GetStringValue("Var_Data7").ToLower) Then
+			If (Rs.Fields(tInitFieldTable(1)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data2").ToLower) Or _
+				(Rs.Fields(tInitFieldTable(2)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data3").ToLower) Or _
+				(Rs.Fields(tInitFieldTable(3)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data4").ToLower) Or _
+				(Rs.Fields(tInitFieldTable(4)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data5").ToLower) Or _
+				(Rs.Fields(tInitFieldTable(5)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data6").ToLower) Or _
+				(Rs.Fields(tInitFieldTable(6)).Value.ToString.ToLower <> Resources.GetStringValue("Var_Data7").ToLower) Then
 				' Fields 1 to 6 are compared as text with Var_Data2 to Var_Data7, ignoring case,
 				' so "Paris" and "PARIS" both match. Field 0 is not compared again because the
 				' Seek already matched it.
@@ -476,11 +476,11 @@ Friend Class AU1x5105
 			' DirectCast only accepts a value that is already a Date, so the field at position
 			' Var_OrderDate must be a Date/Time field. Only day, month and year are compared; any
 			' time of day stored with the date has no effect.
-			Dim dteDate As Date = DirectCast(Rs.Fields(tInitFieldTable(CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_OrderDate")))).Value, Date)
+			Dim dteDate As Date = DirectCast(Rs.Fields(tInitFieldTable(CInt(Resources.GetStringValue("Var_OrderDate")))).Value, Date)
 
-			If (dteDate.Day <> CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_DateDay"))) Or _
-				(dteDate.Month <> CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_DateMonth"))) Or _
-				(dteDate.Year <> CInt(CType(Resources, V1.ResourceManager).GetStringValue("Var_DateYear"))) Then
+			If (dteDate.Day <> CInt(Resources.GetStringValue("Var_DateDay"))) Or _
+				(dteDate.Month <> CInt(Resources.GetStringValue("Var_DateMonth"))) Or _
+				(dteDate.Year <> CInt(Resources.GetStringValue("Var_DateYear"))) Then
 				booIsOk = False
 			End If
 
@@ -490,7 +490,7 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				' Les valeurs ne sont pas exactes.
 				'---------------------------------------------------------------
-				result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
+				result.Message = Resources.GetStringValue("Html_Response_D")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
 				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
 			End If
@@ -551,7 +551,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' fermeture du fichier
 			'---------------------------------------------------------------
-			My.Component.TestComplete.CloseWorkingFile(Resources, Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+			My.Component.TestComplete.CloseWorkingFile(Resources, Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
 
 			'---------------------------------------------------------------
 			' Tâches de fin de phase
@@ -561,7 +561,7 @@ Friend Class AU1x5105
 			'---------------------------------------------------------------
 			' final tasks
 			'---------------------------------------------------------------
-			My.Component.TestComplete.finalTasks(Paths, Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+			My.Component.TestComplete.finalTasks(Paths, Resources, Resources.GetStringValue("File_DestinationName_1"))
 
 		Catch objException As Exceptions.WindowsApplicationException
 			TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -137,8 +137,8 @@ Friend Class AU1x5108
             oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos _
-               (CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), _
-             CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+               (Me.Resources.GetStringValue("File_SourceName_1"), _
+             Me.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
             ' The learner works on this copy in the personal folder, so the source file is
@@ -147,7 +147,7 @@ Friend Class AU1x5108
 
             '* Demarrage du Access avec le fichier à traiter
             CType(My.Component.ApplicationManager.Application, Microsoft.Office.Interop.Access._Application).OpenCurrentDatabase _
-                (System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False)
+                (System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), False)
 
             '*************************************
             '* Application des tâches finales
@@ -179,19 +179,19 @@ Friend Class AU1x5108
             With My.Component.ApplicationManager.Application
                 ' The last argument selects the table in the navigation pane before it is
                 ' opened.
-                .DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acTable, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), True)
+                .DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources.GetStringValue("Var_Table"), True)
                 ' Leaves the table open in datasheet view for editing. PreTest later requires
                 ' it to be open, active and in datasheet view.
-                .DoCmd.OpenTable(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcView.acViewNormal, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
+                .DoCmd.OpenTable(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcView.acViewNormal, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
                 oDb = .CurrentDb()
                 Dim Cpt As Integer
-                For Cpt = 0 To oDb.TableDefs(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1
+                For Cpt = 0 To oDb.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields.Count - 1
                     ' Field names are appended and never cleared. They form the reference list
                     ' for FieldTableOK and the positional lookup in ModifDataSheet.
-                    Me.tInitFieldTable.Add(oDb.TableDefs(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields(Cpt).Name)
+                    Me.tInitFieldTable.Add(oDb.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields(Cpt).Name)
                 Next
                 'Compter le nombre d'enregistrements de la table
-                Me.iCountRecord = oDb.TableDefs(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table")).RecordCount
+                Me.iCountRecord = oDb.TableDefs(Me.Resources.GetStringValue("Var_Table")).RecordCount
             End With
 
         Catch woEx As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -228,7 +228,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de la non corruption du fichier personnel de l'utilisateur
             '**************************
-            oResult = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oResult = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -237,7 +237,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de l'existence de la table
             '**************************
-            oResult = My.Component.PreTest.isObjectExist(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            oResult = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -246,7 +246,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de l'ouverture de la table
             '**************************
-            oResult = My.Component.PreTest.isObjectOpened(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            oResult = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -255,7 +255,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de l'activation de la table
             '**************************
-            oResult = My.Component.PreTest.isObjectActivated(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            oResult = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -273,7 +273,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification du Mode de la Table
             '**************************
-            oResult = My.Component.PreTest.IsValidMode(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            oResult = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -282,7 +282,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de l'ouverture de la table
             '**************************
-            oResult = My.Component.PreTest.isTableViewOk(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Me.Resources)
+            oResult = My.Component.PreTest.isTableViewOk(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Me.Resources)
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -291,7 +291,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification que rien n'a été ajouté sauf JalralorTestUnite
             '**************************
-            oResult = My.Component.PreTest.FieldTableOK(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
+            oResult = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
 
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -300,7 +300,7 @@ Friend Class AU1x5108
             '**************************
             '* Vérification de ne pas avoir ajouter de nouvelle ligne
             '**************************
-            oResult = My.Component.PreTest.CountRecord(Me.Resources, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Me.iCountRecord)
+            oResult = My.Component.PreTest.CountRecord(Me.Resources, Me.Resources.GetStringValue("Var_Table"), Me.iCountRecord)
 
             If (oResult.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.OK) Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -333,11 +333,11 @@ Friend Class AU1x5108
             ' Looks up the date column by name in the active datasheet and casts it to
             ' TextBox. A missing control or a different control type throws, and that is
             ' reported as the Test error.
-            If CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Controls(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_FieldDate")), Microsoft.Office.Interop.Access.TextBox).ColumnHidden Then
+            If CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Controls(Me.Resources.GetStringValue("Var_FieldDate")), Microsoft.Office.Interop.Access.TextBox).ColumnHidden Then
                 ' A wrong answer still returns OK. OK means the test ran, and the verdict is
                 ' carried by result.Message, so the order of the checks decides which message
                 ' the learner gets.
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
@@ -347,14 +347,14 @@ Friend Class AU1x5108
             ' is checked.
             If ModifDataSheet(My.Component.ApplicationManager.Application) Then
 
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
             ' CurrentRecord is 1-based, so Var_Number must hold the 1-based position of the
             ' expected row (7 means the seventh row shown).
-            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(Me.Resources.GetStringValue("Var_Number")) Then
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.OK)
@@ -391,7 +391,7 @@ Friend Class AU1x5108
             '*************************************
             '* Fermeture des classeurs
             '*************************************
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
 
             '*************************************
             '* Restauration de l'utilisateur
@@ -401,7 +401,7 @@ Friend Class AU1x5108
             '***********************************************************************************
             '* Finalisation
             '***********************************************************************************
-            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
         Catch woEx As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -432,27 +432,27 @@ Friend Class AU1x5108
                 Return True
             End If
             'Affectation de la date contenue dans l'enregistrement sélectionné lors de la création de l'utilisateur
-            oRecordset = oApplication.CurrentDb.OpenRecordset(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenTable)
+            oRecordset = oApplication.CurrentDb.OpenRecordset(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenTable)
             'Se déplace sur l'enregistrement sélectionné
             oRecordset.Move(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.SelTop - 1)
             'Verification si la valeur est vide
-            If Not IsDBNull(oRecordset.Fields(Me.tInitFieldTable.Item(CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_OrderDate")))).Value) Then
+            If Not IsDBNull(oRecordset.Fields(Me.tInitFieldTable.Item(CInt(Me.Resources.GetStringValue("Var_OrderDate")))).Value) Then
                 ' DirectCast only accepts a boxed Date, so a field holding any other type
                 ' throws here instead of being converted.
-                dCurrentDate = DirectCast(oRecordset.Fields(Me.tInitFieldTable.Item(CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_OrderDate")))).Value, Date)
+                dCurrentDate = DirectCast(oRecordset.Fields(Me.tInitFieldTable.Item(CInt(Me.Resources.GetStringValue("Var_OrderDate")))).Value, Date)
             Else
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet", "True")
                 Return True
             End If
             'Verification si numéro d'enregistrement à été modifié
-            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Number")) Then
+            If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.CurrentRecord <> CInt(Me.Resources.GetStringValue("Var_Number")) Then
                 'Comparaison de la valeur saisie par l'utilisateur avec celle verifié 
-                If dCurrentDate.Day = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateDay")) And dCurrentDate.Month = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateMonth")) And dCurrentDate.Year = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateYear")) Then
+                If dCurrentDate.Day = CInt(Me.Resources.GetStringValue("Var_DateDay")) And dCurrentDate.Month = CInt(Me.Resources.GetStringValue("Var_DateMonth")) And dCurrentDate.Year = CInt(Me.Resources.GetStringValue("Var_DateYear")) Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet", "True")
                     Return True
                 End If
             Else
-                If Not (dCurrentDate.Day = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateDay")) And dCurrentDate.Month = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateMonth")) And dCurrentDate.Year = CInt(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_DateYear"))) Then
+                If Not (dCurrentDate.Day = CInt(Me.Resources.GetStringValue("Var_DateDay")) And dCurrentDate.Month = CInt(Me.Resources.GetStringValue("Var_DateMonth")) And dCurrentDate.Year = CInt(Me.Resources.GetStringValue("Var_DateYear"))) Then
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "ModifDataSheet", "True")
                     Return True
                 End If

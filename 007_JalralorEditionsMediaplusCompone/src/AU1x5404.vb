@@ -114,14 +114,14 @@ Friend Class AU1x5404
             oFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos
             oFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             oFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(MyBase.Resources)
-            oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(MyBase.Resources.GetStringValue("File_SourceName_1"), MyBase.Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
             Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileSystem.FileCopy(oFolderInfos)
 
             ' The path is built from the same File_DestinationName_1 resource as the copy.
             ' PreTest and TestComplete rebuild it the same way, so all four places must keep
             ' using that key.
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder, MyBase.Resources.GetStringValue("File_DestinationName_1"))))
 
             My.Component.Init.FinalTasks(MyBase.Resources)
 
@@ -158,11 +158,11 @@ Friend Class AU1x5404
         Dim oDb As Database
         Try
             ' ouverture Form-Table
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources.GetStringValue("Var_Form"), True)
             ' The form is opened in design view, so Test can read OptionValue, DefaultValue
             ' and ControlSource. Test gets the form from Application.Forms, which holds only
             ' open forms, so the form must still be open then.
-            My.Component.ApplicationManager.Application.DoCmd.OpenForm(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcFormView.acDesign)
+            My.Component.ApplicationManager.Application.DoCmd.OpenForm(MyBase.Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcFormView.acDesign)
 
             Dim i As Integer
 
@@ -172,8 +172,8 @@ Friend Class AU1x5404
             ' The table's field names are taken here, before the learner works, and this
             ' snapshot is what PreTest passes to FieldTableOK. The list is a class field and
             ' each call appends to it.
-            For i = 0 To CInt(oDb.TableDefs(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1)
-                tInitFieldTable.Add((oDb.TableDefs(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields(i).Name))
+            For i = 0 To CInt(oDb.TableDefs(MyBase.Resources.GetStringValue("Var_Table")).Fields.Count - 1)
+                tInitFieldTable.Add((oDb.TableDefs(MyBase.Resources.GetStringValue("Var_Table")).Fields(i).Name))
             Next i
 
         Catch ex As WindowsApplicationException
@@ -214,35 +214,35 @@ Friend Class AU1x5404
             ' follow.
             My.Component.ApplicationManager.Activate()
 
-            oStateReady = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            oStateReady = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle existence  table
-            oStateReady = My.Component.PreTest.isObjectExist(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, MyBase.Resources)
+            oStateReady = My.Component.PreTest.isObjectExist(MyBase.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle existence Form
-            oStateReady = My.Component.PreTest.isObjectExist(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
+            oStateReady = My.Component.PreTest.isObjectExist(MyBase.Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle ouverture Form
-            oStateReady = My.Component.PreTest.isObjectOpened(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
+            oStateReady = My.Component.PreTest.isObjectOpened(MyBase.Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle activation Form
-            oStateReady = My.Component.PreTest.isObjectActivated(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
+            oStateReady = My.Component.PreTest.isObjectActivated(MyBase.Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
@@ -256,28 +256,28 @@ Friend Class AU1x5404
             End If
 
             ' contrôle activation Mode Form est ouverte
-            oStateReady = My.Component.PreTest.IsValidMode(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
+            oStateReady = My.Component.PreTest.IsValidMode(MyBase.Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle activation Table est fermée
-            oStateReady = My.Component.PreTest.IsValidMode(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, MyBase.Resources)
+            oStateReady = My.Component.PreTest.IsValidMode(MyBase.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, MyBase.Resources)
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle existence Form-Table
-            oStateReady = My.Component.PreTest.SourceFormOK(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
+            oStateReady = My.Component.PreTest.SourceFormOK(MyBase.Resources.GetStringValue("Var_Form"), MyBase.Resources.GetStringValue("Var_Table"), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager))
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
             End If
 
             ' contrôle existence Field 
-            oStateReady = My.Component.PreTest.FieldTableOK(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), tInitFieldTable, MyBase.Resources, "")
+            oStateReady = My.Component.PreTest.FieldTableOK(MyBase.Resources.GetStringValue("Var_Table"), tInitFieldTable, MyBase.Resources, "")
             If oStateReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oStateReady
@@ -326,7 +326,7 @@ Friend Class AU1x5404
         Try
 
             ' ouverture de la form
-            oForm = My.Component.ApplicationManager.Application.Forms(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"))
+            oForm = My.Component.ApplicationManager.Application.Forms(MyBase.Resources.GetStringValue("Var_Form"))
             ' countOptionGroup returns the group through ByRef. Only a count of exactly 1
             ' reaches the code below, so oOptionGroup is always the form's single group there.
             iNumbrOptionGroup = countOptionGroup(oForm, oOptionGroup)
@@ -335,12 +335,12 @@ Friend Class AU1x5404
             ' fails sets the message and returns. Every feedback path returns ReadyState Ok,
             ' and only the end of the block sets a score.
             If iNumbrOptionGroup = 0 Then
-                result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 If iNumbrOptionGroup > 1 Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -375,23 +375,23 @@ Friend Class AU1x5404
                 ' Exactly three option buttons are required. Labels, toggle buttons or check
                 ' boxes inside the group are not counted.
                 If iValue <> 3 Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
-                If Not tLabel.Contains(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option1Label").ToLower()) Or _
-                    Not tLabel.Contains(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option2Label").ToLower()) Or _
-                    Not tLabel.Contains(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option3Label").ToLower()) Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                If Not tLabel.Contains(MyBase.Resources.GetStringValue("Var_Option1Label").ToLower()) Or _
+                    Not tLabel.Contains(MyBase.Resources.GetStringValue("Var_Option2Label").ToLower()) Or _
+                    Not tLabel.Contains(MyBase.Resources.GetStringValue("Var_Option3Label").ToLower()) Then
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
-                If CStr(tValue(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option1Label").ToLower()).ToString()) <> CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option1Value") Or _
-                     CStr(tValue(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option2Label").ToLower()).ToString()) <> CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option2Value") Or _
-                     CStr(tValue(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option3Label").ToLower()).ToString()) <> CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option3Value") Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_F")
+                If tValue(MyBase.Resources.GetStringValue("Var_Option1Label").ToLower()).ToString() <> MyBase.Resources.GetStringValue("Var_Option1Value") Or _
+                     tValue(MyBase.Resources.GetStringValue("Var_Option2Label").ToLower()).ToString() <> MyBase.Resources.GetStringValue("Var_Option2Value") Or _
+                     tValue(MyBase.Resources.GetStringValue("Var_Option3Label").ToLower()).ToString() <> MyBase.Resources.GetStringValue("Var_Option3Value") Then
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_F")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -399,8 +399,8 @@ Friend Class AU1x5404
 
                 ' The group's default must be the first option's value. It is compared as text
                 ' without lower-casing, unlike the bound field below.
-                If oOptionGroup.DefaultValue <> CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Option1Value") Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
+                If oOptionGroup.DefaultValue <> MyBase.Resources.GetStringValue("Var_Option1Value") Then
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_E")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -408,8 +408,8 @@ Friend Class AU1x5404
 
                 ' The bound field is matched without regard to case because both sides are
                 ' lower-cased.
-                If oOptionGroup.ControlSource.ToLower() <> CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_StoredField").ToLower() Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_G")
+                If oOptionGroup.ControlSource.ToLower() <> MyBase.Resources.GetStringValue("Var_StoredField").ToLower() Then
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_G")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -417,8 +417,8 @@ Friend Class AU1x5404
 
                 ' The group caption is looked up in the same tLabel list as the option labels.
                 ' Its label must therefore be among the group's controls.
-                If Not tLabel.Contains(CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_OptionGroupLabel").ToLower()) Then
-                    result.Message = CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_H")
+                If Not tLabel.Contains(MyBase.Resources.GetStringValue("Var_OptionGroupLabel").ToLower()) Then
+                    result.Message = MyBase.Resources.GetStringValue("Html_Response_H")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -472,11 +472,11 @@ Friend Class AU1x5404
 
             ' The working copy is closed before the user settings are restored and finalTasks
             ' runs on the same file name.
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1")))
 
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.pioUserParameters)
 
-            My.Component.TestComplete.finalTasks(Me.Paths, MyBase.Resources, CType(MyBase.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Me.Paths, MyBase.Resources, MyBase.Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -152,9 +152,9 @@ Friend Class AU1x5415
             ' PreTest and TestComplete rebuild the same path, so all three must stay in step.
             oFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(
-                CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue(
                 "File_SourceName_1"),
-                CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue(
                 "File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
@@ -165,7 +165,7 @@ Friend Class AU1x5415
             ' --> OUVERTURE DU FICHIER DE TRAVAIL
             My.Component.ApplicationManager.Application.OpenCurrentDatabase(
                 System.IO.Path.GetFullPath(System.IO.Path.Combine(oFolderInfos.DestinationFolder,
-                CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue(
                 "File_DestinationName_1"))), False, "")
 
             ' --> TACHES FINALES
@@ -215,11 +215,11 @@ Friend Class AU1x5415
             ' -> OUVERTURE DU RAPPORT EN MODE CREATION
             My.Component.ApplicationManager.Application.DoCmd.SelectObject(
                 AcObjectType.acReport,
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), True)
+                Resources.GetStringValue("Var_Report"), True)
             ' The report is first selected in the database window and then opened in design
             ' view. PreTest expects it in this state before the label can be formatted.
             My.Component.ApplicationManager.Application.DoCmd.OpenReport(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
+                Resources.GetStringValue("Var_Report"),
                 AcView.acViewDesign)
 
             ' -> RECUPERER LISTE DES ELEMENTS DE LA TABLE SOURCE
@@ -231,10 +231,10 @@ Friend Class AU1x5415
             ' InitComplete error.
             For iLoop As Integer = 0 To _
                 oDatabase.TableDefs(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1
+                Resources.GetStringValue("Var_Table")).Fields.Count - 1
                 tInitFieldTable.Add(
                     oDatabase.TableDefs(
-                    CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields(
+                    Resources.GetStringValue("Var_Table")).Fields(
                     iLoop).Name)
             Next
 
@@ -302,7 +302,7 @@ Friend Class AU1x5415
             oResult = My.Component.PreTest.IsDatabaseOpened(Resources,
                 System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(
                 Resources),
-                CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue(
                 "File_DestinationName_1"))))
             ' The prerequisite checks run in this order, and the first one that is not ReadyOK
             ' is returned as is. Later checks assume earlier ones passed; for example, the
@@ -313,7 +313,7 @@ Friend Class AU1x5415
             End If
 
             ' --> CONTROLE DE L'EXISTENCE DE LA TABLE
-            oResult = My.Component.PreTest.isObjectExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"),
+            oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"),
                 AcObjectType.acTable, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -322,7 +322,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DE L'EXISTENCE DU RAPPORT
             oResult =
-                My.Component.PreTest.isObjectExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
+                My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -331,7 +331,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DE L'OUVERTURE DU RAPPORT
             oResult =
-                My.Component.PreTest.isObjectOpened(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
+                My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -340,7 +340,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DE SI LE RAPPORT EST ACTIVE
             oResult =
-                My.Component.PreTest.isObjectActivated(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
+                My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -356,7 +356,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DU MODE D'AFFICHAGE
             oResult =
-                My.Component.PreTest.IsValidMode(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"),
+                My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"),
                 AcObjectType.acTable, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -365,7 +365,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DU MODE D'AFFICHAGE
             oResult =
-                My.Component.PreTest.IsValidMode(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
+                My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -374,8 +374,8 @@ Friend Class AU1x5415
 
             ' --> VERIFICATION DES PRE-REQUIS
             oResult =
-                My.Component.PreTest.SourceReportOK(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"),
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"),
+                My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"),
+                Resources.GetStringValue("Var_Table"),
                 Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -384,7 +384,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DU SECTION DU RAPPORT
             oResult = My.Component.PreTest.isSectionReportExist(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), AcSection.acHeader, Resources)
+                Resources.GetStringValue("Var_Report"), AcSection.acHeader, Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -392,7 +392,7 @@ Friend Class AU1x5415
 
             ' --> CONTROLE DE L'EXISTENCE D'UN CONTROLE LABEL
             oResult = My.Component.PreTest.isControlExist(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), AcSection.acHeader, CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue("Var_Report"), AcSection.acHeader, Resources.GetStringValue(
                 "Var_LabelName"),
                 AcControlType.acLabel, CType(Resources, V1.ResourceManager))
             ' The label must exist in the report header and be of label type. Test reads it
@@ -404,9 +404,9 @@ Friend Class AU1x5415
 
             ' --> VERIFICATION DE LA PRESENCE DU LABEL ET DE SON CONTENU STANDARD
             oResult = My.Component.PreTest.TextLabelOK(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), 1,
-                CType(Resources, V1.ResourceManager).GetStringValue(
-                "Var_LabelName"), CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue("Var_Report"), 1,
+                Resources.GetStringValue(
+                "Var_LabelName"), Resources.GetStringValue(
                 "Var_LabelText"), Resources)
             ' TextLabelOK confirms the label still holds the expected text, so the scoring
             ' only judges formatting on the intended label.
@@ -416,7 +416,7 @@ Friend Class AU1x5415
             End If
 
             ' --> VERIFICATION POUR IDENTIFIER SI LES CHAMPS DE LA TABLE SONT ENCORE LA
-            oResult = My.Component.PreTest.FieldTableOK(CType(Resources, V1.ResourceManager).GetStringValue(
+            oResult = My.Component.PreTest.FieldTableOK(Resources.GetStringValue(
                 "Var_Table"), tInitFieldTable, Resources, "")
             ' This compares the current fields of Var_Table with the names recorded in
             ' InitComplete. It detects a learner who removed fields from the table.
@@ -476,7 +476,7 @@ Friend Class AU1x5415
             ' TEST SUR LABEL - PROPRIETE FONTNAME
             ' ---------------------------------------------------------------------------------------------
             Report = My.Component.ApplicationManager.Application.Reports(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"))
+                Resources.GetStringValue("Var_Report"))
             ' Application.Reports holds only open reports, so the lookup above depends on
             ' PreTest having confirmed the report is open and active. The header section read
             ' here is the same one PreTest checked for the label.
@@ -485,14 +485,14 @@ Friend Class AU1x5415
             ' label, this throws and is wrapped as the Test error, which is why PreTest checks
             ' that the label exists first.
             wolabel = section.Controls(
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_LabelName"))
+                Resources.GetStringValue("Var_LabelName"))
             ' Each property check below ends the test as soon as the label still matches its
             ' resource value. It returns ReadyOK with that check's message and leaves Score
             ' unassigned. The font name is compared after ToLower on both sides, so "Arial"
             ' and "ARIAL" count as equal.
             If wolabel.FontName.ToLower() =
-                CType(Resources, V1.ResourceManager).GetStringValue("Var_FontName").ToLower() Then
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue("Var_FontName").ToLower() Then
+                result.Message = Resources.GetStringValue(
                     "Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
@@ -502,12 +502,12 @@ Friend Class AU1x5415
             ' TEST SUR LABEL - PROPRIETE FONTSIZE
             ' ---------------------------------------------------------------------------------------------
             If wolabel.FontSize =
-                CType(CType(Resources, V1.ResourceManager).GetStringValue(
+                CType(Resources.GetStringValue(
                 "Var_FontSize"), Integer) Then
                 ' This is reached only when the font name differs. Var_FontSize is converted
                 ' from a string with CType before the comparison, so a non-numeric resource
                 ' throws and is reported as the Test error.
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue(
+                result.Message = Resources.GetStringValue(
                     "Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
@@ -517,12 +517,12 @@ Friend Class AU1x5415
             ' TEST SUR LABEL - PROPRIETE FORECOLOR
             ' ---------------------------------------------------------------------------------------------
             If wolabel.ForeColor =
-                CType(CType(Resources, V1.ResourceManager).GetStringValue(
+                CType(Resources.GetStringValue(
                 "Var_FontColor"), Integer) Then
                 ' ForeColor is compared with Var_FontColor converted to Integer, so the
                 ' resource must hold the colour as a decimal integer string. A non-numeric
                 ' value throws and is reported as the Test error.
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue(
+                result.Message = Resources.GetStringValue(
                     "Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
@@ -534,7 +534,7 @@ Friend Class AU1x5415
             If Not wolabel.FontItalic Then
                 ' FontItalic is the only check that does not read a resource. A label that is
                 ' not italic ends the test here with message D.
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue(
+                result.Message = Resources.GetStringValue(
                     "Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
@@ -614,7 +614,7 @@ Friend Class AU1x5415
             My.Component.TestComplete.CloseWorkingFile(Resources,
                 System.IO.Path.Combine(Paths.FullPersonalPath(
                 Resources),
-                CType(Resources, V1.ResourceManager).GetStringValue(
+                Resources.GetStringValue(
                 "File_DestinationName_1")))
 
             ' ---------------------------------------------------------------------------------------------
@@ -627,7 +627,7 @@ Friend Class AU1x5415
             ' TACHES FINALES
             ' ---------------------------------------------------------------------------------------------
             My.Component.TestComplete.finalTasks(Paths,
-                Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+                Resources, Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException
 

@@ -121,8 +121,8 @@ Friend Class AU1x5504
             lFolderInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FolderInfos()
             lFolderInfos.SourceFolder = Me.Paths.SourceFilePath
             lFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
-            lFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"),
-                                                                                          CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            lFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"),
+                                                                                          Me.Resources.GetStringValue("File_DestinationName_1"))
             lFolderInfos.FileInfosList.Add(lFileInfos)
             ' The copy must finish before the open below, because the database is opened from
             ' the destination folder and not from the source.
@@ -130,7 +130,7 @@ Friend Class AU1x5504
             ' This path must name the same copied file that PreTest checks with
             ' IsDatabaseOpened and that TestComplete closes. All three combine
             ' FullPersonalPath with File_DestinationName_1.
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(lFolderInfos.DestinationFolder, CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False, "")
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(lFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), False, "")
 
             My.Component.Init.FinalTasks(Me.Resources)
         Catch wae As WindowsApplicationException
@@ -167,16 +167,16 @@ Friend Class AU1x5504
         Try
 
             'select the report report_ClientsDept
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acReport, CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources.GetStringValue("var_ReportClientsDep_Name"), True)
             ' Construction of the list of fields in the table clients 
-            For intI As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name")).Fields.Count - 1
+            For intI As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableClients_Name")).Fields.Count - 1
                 ' Records the field names of the clients table as they are before the trainee
                 ' starts work. PreTest passes this list to FieldTableOK, so InitComplete must
                 ' run before PreTest for the comparison to have a reference.
-                Me.tInitFieldTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name")).Fields(intI).Name)
+                Me.tInitFieldTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableClients_Name")).Fields(intI).Name)
             Next
             'Open the report in design view
-            My.Component.ApplicationManager.Application.DoCmd.OpenReport(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcView.acViewDesign)
+            My.Component.ApplicationManager.Application.DoCmd.OpenReport(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcView.acViewDesign)
 
 
         Catch wae As WindowsApplicationException
@@ -219,31 +219,31 @@ Friend Class AU1x5504
             ' Activate the window of the application if necessary
             My.Component.ApplicationManager.Activate()
             ' Verify if the database opened is correct
-            lReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            lReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify the existence of the table "Clients"
-            lReadyState = My.Component.PreTest.isObjectExist(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            lReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify the existence of the report " Report_ClientDept"
-            lReadyState = My.Component.PreTest.isObjectExist(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
+            lReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' the end user started working on the report
-            lReadyState = My.Component.PreTest.isObjectOpened(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
+            lReadyState = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
-            lReadyState = My.Component.PreTest.isObjectActivated(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
+            lReadyState = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
@@ -255,20 +255,20 @@ Friend Class AU1x5504
                 Return lReadyState
             End If
             'Verify the status of the table and the report in the design mode 
-            lReadyState = My.Component.PreTest.IsValidMode(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
+            lReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             ' The table and the report are both checked for a valid mode before the table's
             ' fields and the report's source are compared.
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
-            lReadyState = My.Component.PreTest.IsValidMode(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
+            lReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify the table integrity
-            lReadyState = My.Component.PreTest.FieldTableOK(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), Me.tInitFieldTable, Me.Resources, "")
+            lReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), Me.tInitFieldTable, Me.Resources, "")
             ' Compares the current table against the field list taken in InitComplete. The
             ' last argument is passed as an empty string.
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
@@ -276,7 +276,7 @@ Friend Class AU1x5504
                 Return lReadyState
             End If
             ' verify that the source of the report is the table client
-            lReadyState = My.Component.PreTest.SourceReportOK(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), Me.Resources)
+            lReadyState = My.Component.PreTest.SourceReportOK(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
             If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
@@ -316,14 +316,14 @@ Friend Class AU1x5504
             ' Access's Reports collection holds only open reports, so this relies on the
             ' report still being open as PreTest checked. If it has been closed, Item throws
             ' and the error is wrapped with the Test error number.
-            Dim oReport As Microsoft.Office.Interop.Access.Report = My.Component.ApplicationManager.Application.Reports.Item(CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_ReportClientsDep_Name"))
+            Dim oReport As Microsoft.Office.Interop.Access.Report = My.Component.ApplicationManager.Application.Reports.Item(Me.Resources.GetStringValue("var_ReportClientsDep_Name"))
 
             ' Count the groupLevels
             Dim iNumberGroupLevels As Integer = countGroupLevels(oReport)
 
             ' If there are no groupLevel
             If iNumberGroupLevels = 0 Then
-                result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_G")
+                result.Message = Me.Resources.GetStringValue("Html_Response_G")
 #If TRACE Then
 
                 ' FinTrace on these early returns is compiled only when TRACE is defined; in
@@ -332,7 +332,7 @@ Friend Class AU1x5504
 #End If
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
             ElseIf iNumberGroupLevels > 2 Then
-                result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_F")
+                result.Message = Me.Resources.GetStringValue("Html_Response_F")
 #If TRACE Then
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_F")
@@ -342,16 +342,16 @@ Friend Class AU1x5504
                 ' Both sides are lowered, so the field name matches regardless of case. The
                 ' two ElseIf branches below cover every header and footer combination, so a
                 ' single level on the town field always returns A or B.
-                If oReport.GroupLevel(0).ControlSource.ToLower = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_reportFieldVille_Name").ToLower Then
+                If oReport.GroupLevel(0).ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldVille_Name").ToLower Then
                     If ((oReport.GroupLevel(0).GroupFooter = False) And (oReport.GroupLevel(0).GroupHeader = False)) Then
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_A")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf ((oReport.GroupLevel(0).GroupFooter = True) Or (oReport.GroupLevel(0).GroupHeader = True)) Then ' first group have a footer
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
@@ -363,7 +363,7 @@ Friend Class AU1x5504
 
                 Else
                     ' the end user has not achieved the required result yet
-                    result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_G")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_G")
 #If TRACE Then
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
@@ -377,88 +377,88 @@ Friend Class AU1x5504
                 ' Check the existance of the footer or Header for a group level 
                 If ((glOne.GroupFooter = False) And (glOne.GroupHeader = False) And (gLTwo.GroupFooter = False) And _
                          (gLTwo.GroupHeader = False)) Then
-                    result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_A")
 #If TRACE Then
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 #End If
                     Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
 
-                ElseIf glOne.ControlSource.ToLower = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_reportFieldVille_Name").ToLower Then
-                    If Not gLTwo.ControlSource.ToLower = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_reportFieldDept_Name").ToLower Then
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                ElseIf glOne.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldVille_Name").ToLower Then
+                    If Not gLTwo.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldDept_Name").ToLower Then
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf (gLTwo.GroupFooter = False) And (gLTwo.GroupHeader = False) Then ' there is no footer and header for group two
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf (gLTwo.GroupFooter = True) And (gLTwo.GroupHeader = False) Then  ' the end user added a footer to group two
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_C")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf (gLTwo.GroupFooter = False) And (gLTwo.GroupHeader = True) Then ' the end user added a header for group two only 
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_D")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf (glOne.GroupFooter = True) Or (glOne.GroupHeader = True) Then ' the end user added a footer to group one or header 
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_E")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     Else
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_H")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_H")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_H")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     End If
-                ElseIf glOne.ControlSource.ToLower = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_reportFieldDept_Name").ToLower Then
+                ElseIf glOne.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldDept_Name").ToLower Then
                     If (glOne.GroupFooter = False) And (glOne.GroupHeader = False) Then ' there is no footer and header for group one
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf glOne.GroupFooter = True And glOne.GroupHeader = False Then ' the end user added a footer to group one
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_C")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf glOne.GroupFooter = False And glOne.GroupHeader = True Then ' the end user added a header for group one only 
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_D")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
-                    ElseIf Not gLTwo.ControlSource.ToLower = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_reportFieldVille_Name").ToLower Then
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_G")
+                    ElseIf Not gLTwo.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldVille_Name").ToLower Then
+                        result.Message = Me.Resources.GetStringValue("Html_Response_G")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
 #End If
                         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
                     ElseIf (gLTwo.GroupFooter = True) Or (gLTwo.GroupHeader = True) Then ' group2 have a footer / header
-                        result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_E")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
@@ -467,7 +467,7 @@ Friend Class AU1x5504
 
                     End If
                 Else
-                    result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
@@ -517,11 +517,11 @@ Friend Class AU1x5504
             End If
             'Tasks intended to update the destination folder of the project 
             'Closing the Access file working
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
             ' restoring the user  parameters 
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.pioUserParameters)
             'Actions intended to finalize the task
-            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
         Catch wae As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

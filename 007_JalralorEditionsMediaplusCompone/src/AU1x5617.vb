@@ -183,7 +183,7 @@ Friend Class AU1x5617
             ' The destination file name key is reused to open the file here, to locate it in
             ' PreTest, and to close and finalize it in TestComplete. All of these must keep
             ' reading the same resource key.
-            lFileInfos = New Base.Component.FileInfos(DirectCast(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            lFileInfos = New Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             pioFolderInfos.FileInfosList.Add(lFileInfos)
             ' The copy must come before the database is opened, because the open call targets
             ' the copy in the learner's personal folder, never the source. The database is
@@ -191,7 +191,7 @@ Friend Class AU1x5617
             Base.Component.FileSystem.FileCopy(pioFolderInfos)
 
             ' Ouverture de la base de données qui se trouve dans le dossier de l'utilisatuer
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pioFolderInfos.DestinationFolder, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False, "")
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pioFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))), False, "")
 
             My.Component.Init.FinalTasks(Resources)
 
@@ -238,20 +238,20 @@ Friend Class AU1x5617
         Try
 
             ' ouverture de la requete Maj
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acQuery, DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources.GetStringValue("var_queryMaj_Name"), True)
 
 
             ' The field names of the table are recorded here, before the query is opened in
             ' design view for the learner. PreTest passes this list to FieldTableOK to detect
             ' fields that were renamed, deleted or changed. The list reflects the database
             ' copied in Init, so this phase must run after Init.
-            For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name")).Fields.Count - 1
-                tInitFieldArticlesTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name")).Fields(i).Name)
+            For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("var_tableArticles_Name")).Fields.Count - 1
+                tInitFieldArticlesTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("var_tableArticles_Name")).Fields(i).Name)
             Next
 
 
             ' Ouverture de la requetes
-            My.Component.ApplicationManager.Application.DoCmd.OpenQuery(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcView.acViewDesign, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
+            My.Component.ApplicationManager.Application.DoCmd.OpenQuery(Resources.GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcView.acViewDesign, Microsoft.Office.Interop.Access.AcOpenDataMode.acEdit)
 
         Catch ex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -302,21 +302,21 @@ Friend Class AU1x5617
             My.Component.ApplicationManager.Activate()
 
             ' Controle que la base de données est ouverte 
-            lReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            lReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' Contrôle que les requêtes existent
-            lReadyState = My.Component.PreTest.isObjectExist(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
+            lReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' Contrôle que la requêtes est jouvert
-            lReadyState = My.Component.PreTest.isObjectOpened(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
+            lReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
             ' The query must exist, be open, and be the active object before its mode is
             ' checked further down.
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
@@ -325,7 +325,7 @@ Friend Class AU1x5617
             End If
 
             ' controle que la requête est activée
-            lReadyState = My.Component.PreTest.isObjectActivated(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
+            lReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
@@ -340,21 +340,21 @@ Friend Class AU1x5617
             End If
 
             ' Controle que la table Articles n'est pas en mode Dessin
-            lReadyState = My.Component.PreTest.IsValidMode(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            lReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' Controle que la requete n'est pas en mode Dessin
-            lReadyState = My.Component.PreTest.IsValidMode(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
+            lReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryMaj_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' Controle que les champs de la table Articles n'ont pas été modifiées, renommés ou supprimées
-            lReadyState = My.Component.PreTest.FieldTableOK(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name"), tInitFieldArticlesTable, Resources, "")
+            lReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableArticles_Name"), tInitFieldArticlesTable, Resources, "")
             ' Compares the current fields against the list recorded in InitComplete. If
             ' InitComplete did not run on this instance, that list is empty.
             If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
@@ -407,14 +407,14 @@ Friend Class AU1x5617
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
         Try
             ' controle si c'est une requete Mise à jour
-            lQueryDef = My.Component.ApplicationManager.Application.CurrentDb.QueryDefs(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_queryMaj_Name"))
+            lQueryDef = My.Component.ApplicationManager.Application.CurrentDb.QueryDefs(Resources.GetStringValue("var_queryMaj_Name"))
             ' The answer is checked in three stages, and the first failure picks the message:
             ' the query type (C), then the assigned field (A), then the expression (B). A
             ' wrong answer is not an error: it still returns OK, and only Message tells it
             ' apart. A query name missing from QueryDefs makes DAO throw, which ends up as
             ' AU1x5617_Test_Error.
             If lQueryDef.Type <> Microsoft.Office.Interop.Access.Dao.QueryDefTypeEnum.dbQUpdate Then
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
@@ -427,24 +427,24 @@ Friend Class AU1x5617
             lString = (pioQuery.formatSQLString(lQueryDef.SQL, False, False)).ToLower
 
             ' Contrôle que le bon champ a été renseigné.
-            If Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=")) And Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name").ToLower & "." & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=")) Then
+            If Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_fieldPU_Name").ToLower & "=")) And Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_tableArticles_Name").ToLower & "." & Resources.GetStringValue("var_fieldPU_Name").ToLower & "=")) Then
                 ' The assigned field may be written bare or qualified with the table name.
                 ' Both names come from resources, so renaming the field or table in the
                 ' practice database requires the resource values to change with it.
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
 
             ' Contrôle que la bonne opération a été réalisée 
-            If Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=" & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "*0.95")) And _
-               Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=" & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name").ToLower & "." & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "*0.95")) And _
-               Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=0.95*" & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower)) And _
-               Not (lString.Replace(" ", "").Contains(DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower & "=0.95*" & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_tableArticles_Name").ToLower & "." & DirectCast(Resources, V1.ResourceManager).GetStringValue("var_fieldPU_Name").ToLower)) Then
+            If Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_fieldPU_Name").ToLower & "=" & Resources.GetStringValue("var_fieldPU_Name").ToLower & "*0.95")) And _
+               Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_fieldPU_Name").ToLower & "=" & Resources.GetStringValue("var_tableArticles_Name").ToLower & "." & Resources.GetStringValue("var_fieldPU_Name").ToLower & "*0.95")) And _
+               Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_fieldPU_Name").ToLower & "=0.95*" & Resources.GetStringValue("var_fieldPU_Name").ToLower)) And _
+               Not (lString.Replace(" ", "").Contains(Resources.GetStringValue("var_fieldPU_Name").ToLower & "=0.95*" & Resources.GetStringValue("var_tableArticles_Name").ToLower & "." & Resources.GetStringValue("var_fieldPU_Name").ToLower)) Then
                 ' Only four spellings pass: pu*0.95, table.pu*0.95, 0.95*pu and 0.95*table.pu,
                 ' each after "pu=". An equivalent expression written another way, such as
                 ' pu*95/100, gets Html_Response_B.
-                result.Message = DirectCast(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
@@ -495,12 +495,12 @@ Friend Class AU1x5617
 
             ' The working file is closed before the settings are restored. finalTasks receives
             ' the same file name, so it runs last, after the file is no longer open.
-            My.Component.TestComplete.CloseWorkingFile(Resources, Path.Combine(Paths.FullPersonalPath(Resources), DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Resources, Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
 
             ' Restores the settings saved by SaveParamUser in PreInit.
             My.Component.TestComplete.RestoreParamUser(Resources, pioUserParameters)
 
-            My.Component.TestComplete.finalTasks(Paths, Resources, DirectCast(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Paths, Resources, Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
