@@ -324,7 +324,7 @@ Friend Class AU1x5102
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
                 'Si forme Normale ou créer automatiquement Table ou Concep diag data ou forme modale
-            ElseIf (My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = 0 Or My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = 3 Or My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = 4) Then
+            ElseIf (My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDesign Or My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = Microsoft.Office.Interop.Access.AcCurrentView.acCurViewPivotTable Or My.Component.ApplicationManager.Application.Forms(Me.Resources.GetStringValue("Var_Form")).CurrentView = Microsoft.Office.Interop.Access.AcCurrentView.acCurViewPivotChart) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")

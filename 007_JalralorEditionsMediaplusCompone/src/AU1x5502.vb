@@ -323,7 +323,7 @@ Friend Class AU1x5502
             End If
 
             'Vérifier si celui-ci est affiché dans le mode attendu (View = 5)
-            If DirectCast(My.Component.ApplicationManager.Application.Reports(Me.Resources.GetStringValue("var_reportClients_Name")), Microsoft.Office.Interop.Access._Report3).CurrentView <> 5 Then
+            If DirectCast(My.Component.ApplicationManager.Application.Reports(Me.Resources.GetStringValue("var_reportClients_Name")), Microsoft.Office.Interop.Access._Report3).CurrentView <> Microsoft.Office.Interop.Access.AcCurrentView.acCurViewPreview Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)

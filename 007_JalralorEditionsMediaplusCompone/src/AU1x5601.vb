@@ -279,9 +279,9 @@ Friend Class AU1x5601
             ' Reads the saved definition of the active query through DAO. The checks below
             ' therefore see its stored state.
             pioDAO = My.Component.ApplicationManager.Application.CurrentDb.QueryDefs(My.Component.ApplicationManager.Application.CurrentObjectName)
-            ' DAO type 0 is a select query. Action, crosstab and other query types get
+            ' Only a select query goes on. Action, crosstab and other query types get
             ' Html_Response_H.
-            If pioDAO.Type <> 0 Then
+            If pioDAO.Type <> Microsoft.Office.Interop.Access.Dao.QueryDefTypeEnum.dbQSelect Then
                 result.Message = Resources.GetStringValue("Html_Response_H")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_H")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)

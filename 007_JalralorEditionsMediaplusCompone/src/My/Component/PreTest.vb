@@ -191,9 +191,9 @@ Friend NotInheritable Class PreTest
         Try
             activeForm = getActiveObject()
             If activeForm IsNot Nothing Then
-                ' CurrentView 0 is design view, where no record can be pending, so the Dirty tests
+                ' Design view has no record that can be pending, so the Dirty tests
                 ' run only in the other views.
-                If activeForm.CurrentView <> 0 Then
+                If activeForm.CurrentView <> Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDesign Then
                     If activeForm.Dirty = True Then
                         With messageBoxContentReturnedIsInEditMode
                             .Message = resources.GetStringValue("General_Message_AK")
