@@ -164,7 +164,7 @@ Namespace Diagnostics
                 ' this method's number.
                 Dim exNew As New WindowsApplicationException("Une erreur est survenue durant la vérification du site de confiance", ex)
                 exNew.Data.Add("url", url)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.IsUrlInTrustedSiteList_Error
+                exNew.ErrorNumber = enuExceptionNumber.IsUrlInTrustedSiteList_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
@@ -284,7 +284,7 @@ Namespace Diagnostics
             Catch ex As Exception
                 Dim exNew As New WindowsApplicationException("Une erreur est survenue durant la vérification du site de confiance pour une uri de type DNS", ex)
                 exNew.Data.Add("url", url.AbsoluteUri)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.CheckForDnsUrlType_Error
+                exNew.ErrorNumber = enuExceptionNumber.CheckForDnsUrlType_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
@@ -357,7 +357,7 @@ Namespace Diagnostics
             Catch ex As Exception
                 Dim exNew As New WindowsApplicationException("Une erreur est survenue durant la vérification du site de confiance pour une uri de type IP", ex)
                 exNew.Data.Add("url", url.AbsoluteUri)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.CheckForIpUrlType_Error
+                exNew.ErrorNumber = enuExceptionNumber.CheckForIpUrlType_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
@@ -420,7 +420,7 @@ Namespace Diagnostics
                 exNew.Data.Add("baseKey", baseKey.Name)
                 exNew.Data.Add("subKeyName", subKeyName)
                 exNew.Data.Add("url", url.AbsoluteUri)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.CheckForIpSubKey_Error
+                exNew.ErrorNumber = enuExceptionNumber.CheckForIpSubKey_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
@@ -483,7 +483,7 @@ Namespace Diagnostics
                 exNew.Data.Add("baseKey", baseKey.Name)
                 exNew.Data.Add("subKeyName", subKeyName)
                 exNew.Data.Add("sKeyName", sKeyName)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.CheckForDnsSubKey_Error
+                exNew.ErrorNumber = enuExceptionNumber.CheckForDnsSubKey_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
@@ -544,7 +544,7 @@ Namespace Diagnostics
                 exNew.Data.Add("key", key.Name)
                 exNew.Data.Add("scheme", scheme)
                 exNew.Data.Add("sValueName", sValueName)
-                CType(exNew, WindowsApplicationException).ErrorNumber = enuExceptionNumber.CheckForScheme_Error
+                exNew.ErrorNumber = enuExceptionNumber.CheckForScheme_Error
                 Trace.TraceError("Error : " & exNew.ToString())
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", GetType(TrustedSite).ToString, MethodBase.GetCurrentMethod.ToString))
