@@ -243,7 +243,6 @@ Public Class Manager
 
             Return lioRoot
         Catch ex As BaseException
-            Dim eine As BaseException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -293,7 +292,6 @@ Public Class Manager
 
             Return lsVersion
         Catch ex As BaseException
-            Dim eine As BaseException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -337,7 +335,6 @@ Public Class Manager
 
             Return lsResults
         Catch ex As WindowsApplicationException
-            Dim eine As WindowsApplicationException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -402,13 +399,11 @@ Public Class Manager
             pioComponentManager.Start()
 
         Catch ex As WindowsApplicationException
-            Dim eine As WindowsApplicationException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
             Throw
         Catch ex As BaseException
-            Dim eine As BaseException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -461,7 +456,6 @@ Public Class Manager
 
             Return lbTrustedSite
         Catch ex As WindowsApplicationException
-            Dim eine As WindowsApplicationException = ex
             BinaryFormatter.Serialize(ex, msException)
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
