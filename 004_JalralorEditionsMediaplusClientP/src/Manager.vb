@@ -356,7 +356,7 @@ Public Class Manager
     End Function
 
     Public Sub Start(ByVal assemblyFolder As String, ByVal serializedArgs As String) Implements IManager.Start
-        Dim assemblyPath As String = ""
+        Dim xmlConfigPath As String = ""
         Dim xmlConfig As Component.XmlConfig.Root
         Try
 #Region "Log"
@@ -372,12 +372,12 @@ Public Class Manager
             pioComponentManager = Nothing
 
             ' Récupération de la config
-            assemblyPath = CombineInsideFolder(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), assemblyFolder)
-            assemblyPath = IO.Path.Combine(assemblyPath, My.Resources.XmlConfigFileName)
-            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(assemblyPath)
+            xmlConfigPath = CombineInsideFolder(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), assemblyFolder)
+            xmlConfigPath = IO.Path.Combine(xmlConfigPath, My.Resources.XmlConfigFileName)
+            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(xmlConfigPath)
 
             ' Check Win8 Process for  UAC tool 
-            If CheckWin8Process(xmlConfig, assemblyPath) Then
+            If CheckWin8Process(xmlConfig, xmlConfigPath) Then
 #Region "Log"
                 Trace.Unindent()
                 Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
