@@ -669,9 +669,7 @@ Public Class Manager
         Dim UsesUiAccess As Boolean = False
         Boolean.TryParse(Config.GetCustomOptionValue("UIAccess"), UsesUiAccess)
 
-        Dim _IsWindows8 As Boolean = IsWindows8Computer()
-
-        If _IsWindows8 = True And UsesUiAccess = True Then
+        If IsWindows8Computer() = True And UsesUiAccess = True Then
             Try
                 ' Get the file of the component ressource in the folder
                 Dim assemblyNames As List(Of String) = Config.GetAssembliesName(Component.XmlConfig.Assembly.EnuType.Ressource)
