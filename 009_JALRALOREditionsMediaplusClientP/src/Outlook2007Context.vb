@@ -115,9 +115,9 @@ Public Class Outlook2007Context
                 ' Polls every 500 ms, with no time limit, until an OUTLOOK process exists in this
                 ' session.
                 Thread.Sleep(500)
-                Dim Process As Process() = System.Diagnostics.Process.GetProcessesByName("OUTLOOK", ".")
-                i = Me.CountProcess(Process)
-                For Each proc As Process In Process
+                Dim outlookProcesses As Process() = System.Diagnostics.Process.GetProcessesByName("OUTLOOK", ".")
+                i = Me.CountProcess(outlookProcesses)
+                For Each proc As Process In outlookProcesses
                     proc.Dispose()
                 Next
             Loop Until i > 0
