@@ -259,21 +259,21 @@ Public Class Main
     End Function
 
     Private Sub GetPackageFolderList()
-        Dim s As String
+        Dim sFolder As String
 
         cboPackageFolder.Items.Clear()
         ' Start stays disabled until a component folder is found. With no package folder, it is
         ' never enabled.
         cmdStart.Enabled = False
 
-        For Each s In IO.Directory.GetDirectories(My.Application.Info.DirectoryPath)
+        For Each sFolder In IO.Directory.GetDirectories(My.Application.Info.DirectoryPath)
 
             ' Only folders that hold a config.xml are listed. The same rule applies to component
             ' folders.
-            If IO.File.Exists(IO.Path.Combine(s, "config.xml")) Then
+            If IO.File.Exists(IO.Path.Combine(sFolder, "config.xml")) Then
                 ' The entry is the folder name relative to the application folder. The + 1 drops
                 ' the path separator.
-                cboPackageFolder.Items.Add(s.Remove(0, My.Application.Info.DirectoryPath.Length + 1))
+                cboPackageFolder.Items.Add(sFolder.Remove(0, My.Application.Info.DirectoryPath.Length + 1))
             End If
 
         Next
@@ -286,7 +286,7 @@ Public Class Main
     End Sub
 
     Private Sub GetComponentList()
-        Dim s As String
+        Dim sFolder As String
         Dim sBaseFolder As String
 
         cboComponentFolder.Items.Clear()
@@ -294,9 +294,9 @@ Public Class Main
 
         sBaseFolder = IO.Path.Combine(My.Application.Info.DirectoryPath, cboPackageFolder.SelectedItem.ToString())
 
-        For Each s In IO.Directory.GetDirectories(sBaseFolder)
-            If IO.File.Exists(IO.Path.Combine(s, "config.xml")) Then
-                cboComponentFolder.Items.Add(s.Remove(0, sBaseFolder.Length + 1))
+        For Each sFolder In IO.Directory.GetDirectories(sBaseFolder)
+            If IO.File.Exists(IO.Path.Combine(sFolder, "config.xml")) Then
+                cboComponentFolder.Items.Add(sFolder.Remove(0, sBaseFolder.Length + 1))
             End If
         Next
 
