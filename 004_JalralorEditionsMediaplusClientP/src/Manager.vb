@@ -203,7 +203,7 @@ Public Class Manager
     End Function
 
     Private Function GetConfigXml(ByVal assemblyFolder As String, ByRef XmlDoc As System.Xml.XmlDocument) As Component.XmlConfig.Root
-        Dim fullPathAssembly As String = ""
+        Dim xmlConfigPath As String = ""
         Dim xmlConfig As Component.XmlConfig.Root
 #Region "Log"
         Trace.WriteLine(String.Format("BEGIN : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -212,9 +212,9 @@ Public Class Manager
 
         Try
             ' Get the content of the XMLConfig
-            fullPathAssembly = CombineInsideFolder(My.Application.Info.DirectoryPath, assemblyFolder)
-            fullPathAssembly = IO.Path.Combine(fullPathAssembly, My.Resources.XmlConfigFileName)
-            If Not IO.File.Exists(fullPathAssembly) Then
+            xmlConfigPath = CombineInsideFolder(My.Application.Info.DirectoryPath, assemblyFolder)
+            xmlConfigPath = IO.Path.Combine(xmlConfigPath, My.Resources.XmlConfigFileName)
+            If Not IO.File.Exists(xmlConfigPath) Then
                 ' Log
 #Region "Log"
                 Trace.TraceInformation(String.Format("Returned value : {0}", "Nothing"))
@@ -224,11 +224,11 @@ Public Class Manager
                 Return Nothing
             End If
 
-            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(fullPathAssembly)
+            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(xmlConfigPath)
             ' Log
 #Region "Log"
             XmlDoc = New Xml.XmlDocument()
-            XmlDoc.Load(fullPathAssembly)
+            XmlDoc.Load(xmlConfigPath)
             Trace.TraceInformation(String.Format("Returned value : {0}", "Ok"))
             Trace.Unindent()
             Trace.WriteLine(String.Format("END : {0} : {1}", Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.ToString))
@@ -257,7 +257,7 @@ Public Class Manager
 
     Public Function GetPackageVersion(ByVal assemblyFolder As String) As String Implements IManager.GetPackageVersion
         Dim retVal As String = ""
-        Dim fullPathAssembly As String = ""
+        Dim xmlConfigPath As String = ""
         Dim xmlConfig As Component.XmlConfig.Root
         ' Log
 #Region "Log"
@@ -267,9 +267,9 @@ Public Class Manager
 #End Region
         Try
             ' Get the content of the XMLConfig
-            fullPathAssembly = CombineInsideFolder(My.Application.Info.DirectoryPath, assemblyFolder)
-            fullPathAssembly = IO.Path.Combine(fullPathAssembly, My.Resources.XmlConfigFileName)
-            If Not IO.File.Exists(fullPathAssembly) Then
+            xmlConfigPath = CombineInsideFolder(My.Application.Info.DirectoryPath, assemblyFolder)
+            xmlConfigPath = IO.Path.Combine(xmlConfigPath, My.Resources.XmlConfigFileName)
+            If Not IO.File.Exists(xmlConfigPath) Then
                 retVal = "0.0.0"
                 ' Log
 #Region "Log"
@@ -280,7 +280,7 @@ Public Class Manager
                 Return retVal
             End If
 
-            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(fullPathAssembly)
+            xmlConfig = Runtime.Serialization.XmlFormatter.Deserialize(Of Component.XmlConfig.Root)(xmlConfigPath)
             retVal = xmlConfig.Properties.Version
             ' Log
 #Region "Log"
@@ -684,11 +684,11 @@ Public Class Manager
                 ' Creation of the MessageBox
                 Dim Ressource As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
                 Dim FrmManager As Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxManager
-                Dim Assembly As System.Reflection.Assembly = Nothing
+                Dim resourceAssembly As System.Reflection.Assembly = Nothing
                 Dim fldRessource As New IO.FileInfo(ComponentPath)
                 ' Load the ressource assembly 
-                Assembly = System.Reflection.Assembly.LoadFrom(System.IO.Path.Combine(fldRessource.DirectoryName, assemblyNames(0)))
-                Dim rmanager As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager("", Assembly)
+                resourceAssembly = System.Reflection.Assembly.LoadFrom(System.IO.Path.Combine(fldRessource.DirectoryName, assemblyNames(0)))
+                Dim rmanager As New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager("", resourceAssembly)
 
                 ' Initialization of the messagebox values
                 Ressource = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.Forms.MessageBoxContent
@@ -697,7 +697,7 @@ Public Class Manager
                 Ressource.Icon = System.Windows.Forms.MessageBoxIcon.Information
 
                 ' Creation of the MessageBox manager
-                FrmManager = New Base.V1.Forms.MessageBoxManager(Assembly)
+                FrmManager = New Base.V1.Forms.MessageBoxManager(resourceAssembly)
                 FrmManager.ShowDialog(Ressource)
 
                 pioComponentManager_Quit("", 7)
