@@ -305,11 +305,11 @@ Friend Class AU7x5102
             '2 - Vérifier que Acticité utilisateur <> Restriction Utilisateur = Résultats.
             If Me.pioCommon.readingPane = Tools.Common.enuStateReadingPane.Inactive Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             ElseIf Me.pioCommon.readingPane <> Tools.Common.enuStateReadingPane.Bottom Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK)
             End If
 

@@ -229,7 +229,7 @@ Friend Class AU7x5106
         Try
             ' "var_dialogboxnames" must hold at least two names separated by ";". With fewer,
             ' the indexing throws and the error is reported as AU7x5106_Test_Error.
-            Dim vsNames() As String = DirectCast(Resources, ResourceManager).GetStringValue("var_dialogboxnames").Split(";"c)
+            Dim vsNames() As String = Resources.GetStringValue("var_dialogboxnames").Split(";"c)
             ' Note the crossed naming: vioHwnd2 comes from the first name and vioHwnd1 from
             ' the second. A zero handle means that window was not found.
             Dim vioHwnd2 As IntPtr = pioDialogBox.getHwndWindow(vsNames(0))
@@ -238,12 +238,12 @@ Friend Class AU7x5106
             ' Neither dialog is open, so the score is 0.
             If vioHwnd2.ToInt32 = 0 And vioHwnd1.ToInt32 = 0 Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Is_OK)
             ElseIf vioHwnd2.ToInt32 = 0 And vioHwnd1.ToInt32 <> 0 Then
                 pioDialogBox.setForeGroundHwnd(vioHwnd1)
                 result.Score = 0
-                result.Message = DirectCast(Resources, ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Is_OK)
             Else
                 pioDialogBox.setForeGroundHwnd(vioHwnd2)

@@ -324,7 +324,7 @@ Friend Class AU7x5109
             ' own message before any reply is searched for.
             If CType(Me.pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
-                result.Message = CType(pioResources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotExchange")
+                result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
                 Return New ReadyState(ReadyState.EnuReadyState.eReady)
             End If
             ' mailsubject is only set by InitComplete, so Test depends on that phase having

@@ -126,7 +126,7 @@ Friend Class AU7x5110
             pioFolderInfos.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
 
             pioFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos( _
-              CStr(Me.Resources.GetStringValue("File_SourceName_1")), CStr(Me.Resources.GetStringValue("File_DestinationName_1")))
+              Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             pioFolderInfos.FileInfosList.Add(pioFileInfos)
 
             ' The copy runs before the folder and items are created, and item creation

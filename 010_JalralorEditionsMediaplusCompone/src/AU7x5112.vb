@@ -132,7 +132,7 @@ Friend Class AU7x5112
             objFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
             ' The source and destination file names come from resources, and a single file is
             ' copied into the personal path.
-            objFileInfos = New Plugin.Base.Component.FileInfos(CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            objFileInfos = New Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             objFolderInfos.FileInfosList.Add(objFileInfos)
             ' The files are copied before the JALRALOR folder and its mails are created.
             ' createJalralorItems receives the same Paths.
@@ -314,7 +314,7 @@ Friend Class AU7x5112
             ' gives B. Only when every check passes is the score 100.
             If Not objMail Is Nothing Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 ' A wrong answer still returns Succes, because the phase itself worked. The
                 ' verdict is carried by result.Score and result.Message, not by the
                 ' ReadyState.
@@ -328,7 +328,7 @@ Friend Class AU7x5112
                     ' and that gives response D.
                     If intIndex <> 3 AndAlso Me.pioJalralorManager.getObjectTaggedFromFolder("mail-" & intIndex.ToString, objJalralorFolder) Is Nothing Then
                         result.Score = 0
-                        result.Message = CType(Me.Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_D")
                         Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
                     End If
                 Next
@@ -342,7 +342,7 @@ Friend Class AU7x5112
                 ' moved to another folder or removed for good.
                 If objMail Is Nothing Then
                     result.Score = 0
-                    result.Message = CType(Me.Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_C")
                     Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
                 Else
                     'test si on est deplace dans le dossier approprie
@@ -353,7 +353,7 @@ Friend Class AU7x5112
                     ' mail.
                     If Not strFolderPath.ToLower = strFolderPath2.ToLower Then
                         result.Score = 0
-                        result.Message = CType(Me.Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                        result.Message = Me.Resources.GetStringValue("Html_Response_B")
                         Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
                     Else
                         result.Score = 100

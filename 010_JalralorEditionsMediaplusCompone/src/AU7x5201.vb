@@ -140,7 +140,7 @@ Friend Class AU7x5201
             foldInfos.DestinationFolder = Paths.FullPersonalPath(Me.Resources)
             ' Both file names come through a cast to V1.ResourceManager, which throws if
             ' Resources is another type. That error then surfaces as Init_Error.
-            Dim fileInfos As New Client.Plugin.Base.Component.FileInfos(DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            Dim fileInfos As New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             foldInfos.FileInfosList.Add(fileInfos)
             Client.Plugin.Base.Component.FileSystem.FileCopy(foldInfos)
 
@@ -316,13 +316,13 @@ Friend Class AU7x5201
             'Récupération de l'ID de la fenêtre
             hWndWindow = pioDialogBox.getHwndWindow(My.Component.ApplicationManager.Application.ActiveExplorer().Caption)
             'Vérifie que le critère de recherche est présent dans la fenêtre
-            If Not pioDialogBox.hasSearchText(hWndWindow, DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_searchcriteria")) Then
+            If Not pioDialogBox.hasSearchText(hWndWindow, Resources.GetStringValue("var_searchcriteria")) Then
                 ' Every failed check still returns a Valid state with Score 0. Valid only
                 ' means the test ran, not that the learner succeeded. The search text is
                 ' checked first, so a missing criterion gives Html_Response_A even when the
                 ' folder is also wrong.
                 result.Score = 0
-                result.Message = DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
             End If
 
@@ -333,14 +333,14 @@ Friend Class AU7x5201
                 ' expected path is looked up again here rather than kept from Init or PreTest.
                 If My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.FolderPath.ToLower() <> pioJalralorManager.getJalralorFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderInbox, Me.Resources).FolderPath.ToLower() Then
                     result.Score = 0
-                    result.Message = DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = Resources.GetStringValue("Html_Response_B")
                     Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
                 End If
             Else
                 ' Having no current folder scores the same as having the wrong folder and gets
                 ' the same Html_Response_B message.
                 result.Score = 0
-                result.Message = DirectCast(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
             End If
 

@@ -276,7 +276,7 @@ Friend Class AU7x5203
             ' raised as an error.
             If oListFinalFolder.Count = 0 Then
                 result.Score = enuScore.NoScore
-                result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
 
             Else
@@ -284,7 +284,7 @@ Friend Class AU7x5203
                 ' gets the same response as creating nothing.
                 If oListFinalFolder.Exists(AddressOf findFolder) = False Then
                     result.Score = enuScore.NoScore
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_A")
                     Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
                 Else
                     result.Score = enuScore.FullScore
@@ -435,7 +435,7 @@ Friend Class AU7x5203
     ''' the right name does not count.
     ''' </summary>
     Private Function findFolder(ByVal oFolder As MAPIFolder) As Boolean
-        If oFolder.Name.ToLower() = CType(Me.Resources, V1.ResourceManager).GetStringValue("var_folder_name").ToLower() And _
+        If oFolder.Name.ToLower() = Me.Resources.GetStringValue("var_folder_name").ToLower() And _
                    oFolder.DefaultItemType = OlItemType.olMailItem Then
             Return True
         Else

@@ -352,7 +352,7 @@ Friend Class AU7x5207
                 Or (ApplicationManager.Application.Session.ExchangeConnectionMode = MsOutlook.OlExchangeConnectionMode.olCachedOffline) _
                 Or (ApplicationManager.Application.Session.Accounts.Count = 0) Then
                 result.Score = 0
-                result.Message = CType(pioResources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotConnection")
+                result.Message = pioResources.GetStringValue("Html_Response_A_NotConnection")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.ok)
             End If
 

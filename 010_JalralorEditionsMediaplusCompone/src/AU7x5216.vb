@@ -210,25 +210,25 @@ Friend Class AU7x5216
             ' var_dialogboxnames is a semicolon-separated list and only its first entry is
             ' used. For example, "X;Y" gives "X". A value with no semicolon splits into a
             ' single element, so index 0 still exists.
-            tabName = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_dialogboxnames").Split(";"c)
+            tabName = Me.Resources.GetStringValue("var_dialogboxnames").Split(";"c)
             mailEdit = pioDialogBox.getHwndWindow(tabName(0))
             ' The rich-edit control (class "RichEdit20WPT", caption from var_tab_name) is
             ' looked up with the message window handle as its parent argument, so this result
             ' depends on the window found in the line above.
-            richEdit = pioDialogBox.getHwndWindow(CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tab_name"), "RichEdit20WPT", mailEdit.ToInt32)
+            richEdit = pioDialogBox.getHwndWindow(Me.Resources.GetStringValue("var_tab_name"), "RichEdit20WPT", mailEdit.ToInt32)
 
             ' The message window is checked before the tab. When both handles are zero, the
             ' learner gets Html_Response_A. Html_Response_B is given only when the window
             ' exists but the tab does not.
             If (mailEdit.ToInt32 = 0) Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 ' A missing window or tab is a graded result with score 0, so the state
                 ' returned is still Ready rather than an error.
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             ElseIf (richEdit.ToInt32 = 0) Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             Else
                 ' Scoring is all or nothing: 100 only when both handles are nonzero, otherwise

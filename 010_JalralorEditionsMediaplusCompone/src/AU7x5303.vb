@@ -278,7 +278,7 @@ Friend Class AU7x5303
             ' at, so response A is only ever given for a real meeting.
             If Not pioAppointmentItem.MeetingStatus = OutlookInterop.OlMeetingStatus.olMeeting Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
@@ -291,7 +291,7 @@ Friend Class AU7x5303
                 If pioAppointmentItem.Recipients(j).Name = pioJalralorManager.getUserContactResolveName(pisContactName3, Resources) Then
                     If Not pioAppointmentItem.Recipients(j).Type = OutlookInterop.OlMeetingRecipientType.olOptional Then
                         result.Score = 0
-                        result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                        result.Message = Resources.GetStringValue("Html_Response_A")
                         Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
                     End If
                 End If

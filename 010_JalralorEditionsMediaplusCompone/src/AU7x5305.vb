@@ -235,7 +235,7 @@ Friend Class AU7x5305
                 ' The selection check runs before the print-style check, so a trainee who
                 ' fails both gets Html_Response_B. The score is only ever 0 or 100.
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 'Remontée des erreurs
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Continue)
             End If
@@ -243,7 +243,7 @@ Friend Class AU7x5305
             'Vérification si la mémo est ouverte
             If Not isMemoSelected() Then
                 result.Score = 0
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Remontée des erreurs
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Continue)
             End If

@@ -155,7 +155,7 @@ Friend Class AU7x5310
 
         Try
             oTaskItem = CType(My.Component.ApplicationManager.Application.CreateItem(Microsoft.Office.Interop.Outlook.OlItemType.olTaskItem), Microsoft.Office.Interop.Outlook.TaskItem)
-            oTaskItem.Subject = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("subject_task")
+            oTaskItem.Subject = Resources.GetStringValue("subject_task")
 
             ' Dates are relative to the day InitComplete runs: start tomorrow, due in three days.
             oTaskItem.StartDate = Today.AddDays(1)
@@ -179,8 +179,8 @@ Friend Class AU7x5310
             ' item-count is read as a string and converted with CInt. For example, "3" loads
             ' item-1, item-2 and item-3. A non-numeric value throws and is reported as
             ' InitComplete_Error. With "0" the list stays empty and Test can only score 0.
-            For i As Integer = 1 To CInt(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("item-count"))
-                tlistRecipients.Add(pioJalralorManager.getUserContactResolveName(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("item-" & i.ToString), Resources))
+            For i As Integer = 1 To CInt(Resources.GetStringValue("item-count"))
+                tlistRecipients.Add(pioJalralorManager.getUserContactResolveName(Resources.GetStringValue("item-" & i.ToString), Resources))
             Next
 
             ' This handle is captured after the task window is activated. PreTest uses it to
@@ -284,7 +284,7 @@ Friend Class AU7x5310
             ' 0 even if the task was assigned correctly.
             If CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
-                result.Message = CType(pioResources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotExchange")
+                result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded)
             End If
 
@@ -295,7 +295,7 @@ Friend Class AU7x5310
             oTaskItem.Save()
             If Not hasCorrectRecipient(oTaskItem) Then
                 result.Score = 0
-                result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded)
             End If
 

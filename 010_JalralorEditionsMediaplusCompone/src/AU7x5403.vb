@@ -275,7 +275,7 @@ Friend Class AU7x5403
                 ' value PreInit stored. A mode change since PreInit therefore affects the
                 ' score. With Or, every operand is evaluated.
                 result.Score = 0
-                result.Message = CType(Me.pioResources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotExchange")
+                result.Message = Me.pioResources.GetStringValue("Html_Response_A_NotExchange")
 
                 ' A zero score still returns ReadyToGo; the outcome is carried by result, not
                 ' by the ready state.

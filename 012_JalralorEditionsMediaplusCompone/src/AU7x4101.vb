@@ -148,7 +148,7 @@ Friend Class AU7x4101
             ' File_SourceName_1 and File_DestinationName_1. The source is taken from
             ' Paths.SourceFilePath and the copy goes to the unit's folder given by
             ' Paths.FullPersonalPath(Resources).
-            oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oFileInfos = New Jalralor.Editions.Mediaplus.Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             oFolderInfos.FileInfosList.Add(oFileInfos)
 
             ' The single file listed above is copied before any folder is shown. The display
@@ -630,7 +630,7 @@ Friend Class AU7x4102
                 ' comes from Html_Response_A, and the state returned is still Ready.
                 result.Score = 0
 
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 

@@ -294,7 +294,7 @@ Friend Class AU7x4103
             'Si le volet de lecture est inactif : Erreur
             If pioCommon.readingPane() = Tools.Common.enuStateReadingPane.Inactive Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue( _
+                result.Message = Resources.GetStringValue( _
         "Html_Response_B")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -303,7 +303,7 @@ Friend Class AU7x4103
             'Si le volet de lecture n'est pas en bas 
             If pioCommon.readingPane() <> Tools.Common.enuStateReadingPane.Bottom Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue( _
+                result.Message = Resources.GetStringValue( _
         "Html_Response_A")
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

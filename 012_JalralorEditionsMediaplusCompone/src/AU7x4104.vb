@@ -176,7 +176,7 @@ Friend Class AU7x4104
             'Créer un message mail
             oNewMail = CType(My.Component.ApplicationManager.Application.CreateItem(OutlookLib.OlItemType.olMailItem), OutlookLib.MailItem)
             'Remplir le corps du mail
-            oNewMail.Body = CType(Resources, Base.V1.ResourceManager).GetStringValue("mail-A_body")
+            oNewMail.Body = Resources.GetStringValue("mail-A_body")
             'Affecter un UserProperties "JALRALOR"
             oNewMail.UserProperties.Add("JALRALOR", OutlookLib.OlUserPropertyType.olText)
             'Enregistre le message
@@ -286,15 +286,15 @@ Friend Class AU7x4104
             ' "", so a subject or recipient the learner never typed also scores 0 here.
             If oMail.Subject = "" Or oMail.To = "" Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             End If
             ' Reached only with a non-empty To. The match ignores case but not spaces or extra
             ' recipients, so "a@x; b@x" fails even when one of them is expected. The subject
             ' text itself is never checked.
-            If oMail.To.ToLower <> CType(Resources, Base.V1.ResourceManager).GetStringValue("mail-A_to").ToLower Then
+            If oMail.To.ToLower <> Resources.GetStringValue("mail-A_to").ToLower Then
                 result.Score = 0
-                result.Message = CType(Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Ready)
             End If
 

@@ -66,7 +66,7 @@ Friend Class AU7x4113
             End If
 
             ' Office 2003 - CommonTasks
-            Dim hwnd As IntPtr = pioDialogBox.getHwndWindow(CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_dialogboxnames"))
+            Dim hwnd As IntPtr = pioDialogBox.getHwndWindow(Resources.GetStringValue("var_dialogboxnames"))
 
             ' An already open dialog is closed first. Otherwise the IsDialogBoxClosed check
             ' below would stop preparation. A zero handle means none was found.
@@ -162,7 +162,7 @@ Friend Class AU7x4113
 
             ' Source and destination names come from resources. The copy finishes before the
             ' practice items are created from Paths.
-            Dim fileInfos As New Plugin.Base.Component.FileInfos(CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            Dim fileInfos As New Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
             folderInfos.FileInfosList.Add(fileInfos)
             Plugin.Base.Component.FileSystem.FileCopy(folderInfos)
 
@@ -355,31 +355,31 @@ Friend Class AU7x4113
             'Check if mails are selected
             If Not Me.isCorrectMailsSelected Then
                 result.Score = 0
-                result.Message = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_E")
+                result.Message = Resources.GetStringValue("Html_Response_E")
                 Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            Dim hwnd As IntPtr = pioDialogBox.getHwndWindow(CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_dialogboxnames"))
+            Dim hwnd As IntPtr = pioDialogBox.getHwndWindow(Resources.GetStringValue("var_dialogboxnames"))
 
             ' A zero handle means no window with the configured name was found, so the print
             ' dialog is not open.
             If (hwnd.ToInt32() = 0) Then
                 result.Score = 0
-                result.Message = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verify print style
-            If Not pioDialogBox.isMemoPrintStyle(hwnd, CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_printStyle")) Then
+            If Not pioDialogBox.isMemoPrintStyle(hwnd, Resources.GetStringValue("var_printStyle")) Then
                 result.Score = 0
-                result.Message = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Resources.GetStringValue("Html_Response_D")
                 Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verify attachment addon
-            If Not pioDialogBox.isCheckedOption(hwnd, CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_attachmentCheckBox")) Then
+            If Not pioDialogBox.isCheckedOption(hwnd, Resources.GetStringValue("var_attachmentCheckBox")) Then
                 result.Score = 0
-                result.Message = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
@@ -426,7 +426,7 @@ Friend Class AU7x4113
             If Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing = False Then
                 ' The names are separated by ";". Each name is looked up and closed on its
                 ' own.
-                Dim DialogBoxes() As String = CType(Resources, Plugin.Base.V1.ResourceManager).GetStringValue("var_dialogboxnames").Split(";"c)
+                Dim DialogBoxes() As String = Resources.GetStringValue("var_dialogboxnames").Split(";"c)
 
                 For i As Integer = 0 To DialogBoxes.Length() - 1
                     ' On the first pass only, the main explorer window, found by its caption,

@@ -211,7 +211,7 @@ Friend Class AU7x4117
                 omail = DirectCast(My.Component.ApplicationManager.Application.CreateItem(OutlookInterop.OlItemType.olMailItem), OutlookInterop.MailItem)
 
                 'Recupere le code body html envoye en parametre.
-                omail.HTMLBody = Me.getHtmlBody(CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_newmail_htmlbody")))
+                omail.HTMLBody = Me.getHtmlBody(Resources.GetStringValue("var_newmail_htmlbody"))
 
                 ' Save must come before reading EntryID, because an unsaved item has no Entry ID.
                 ' TestComplete uses this ID to find and delete the draft.
@@ -231,7 +231,7 @@ Friend Class AU7x4117
                 Dim oDirectoryInfo As New IO.DirectoryInfo(Me.Paths.FullTemplatePath(Resources))
 
                 'Definie l'emplacement du template
-                sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_templatefilename")))
+                sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, Resources.GetStringValue("var_templatefilename"))
 
                 'Supression du Template
                 If IO.File.Exists(sPathTemplate) Then
@@ -309,21 +309,21 @@ Friend Class AU7x4117
             Dim oDirectoryInfo As New IO.DirectoryInfo(Me.Paths.FullTemplatePath(Resources))
 
             'Definie l'emplacement du template
-            sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_templatefilename")))
+            sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, Resources.GetStringValue("var_templatefilename"))
 
             'TEST A : Verifie que le modele a bien ete cree
             If Not IO.File.Exists(sPathTemplate) Then
                 ' A failed check still returns Ready. The outcome is carried only by Score and
                 ' Message, and the checks stop at the first failure in the order A, B, C, D.
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
-                result.Message = CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A"))
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
             'TEST B: Verifie que le modèle contient bien un enibookmark
             If Not isCorrectTemplate(sPathTemplate) Then
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
-                result.Message = CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B"))
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
@@ -332,14 +332,14 @@ Friend Class AU7x4117
                 ' C fails while the draft created in InitComplete is still open in a window. It is
                 ' matched by creation time, not by Entry ID.
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
-                result.Message = CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C"))
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
             'TEST D: Verifie que le mail a bien ete cree a partir du template
             If Not isMailFromTemplate() Then
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
-                result.Message = CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D"))
+                result.Message = Resources.GetStringValue("Html_Response_D")
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
             End If
 
@@ -402,7 +402,7 @@ Friend Class AU7x4117
                 Dim oDirectoryInfo As New IO.DirectoryInfo(Me.Paths.FullTemplatePath(Resources))
 
                 'Definie l'emplacement du template
-                sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_templatefilename")))
+                sPathTemplate = IO.Path.Combine(oDirectoryInfo.Parent.FullName, Resources.GetStringValue("var_templatefilename"))
 
                 'Supression du Template
                 If IO.File.Exists(sPathTemplate) Then
@@ -620,7 +620,7 @@ Friend Class AU7x4117
             ' and a higher number stays as written. The closing "#" keeps "#var_text1#" from
             ' matching inside "#var_text10#".
             For icpt As Integer = 1 To 12
-                sHtmlbody = sHtmlbody.Replace("#var_text" & CStr(icpt) & "#", CStr(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_text" + CStr(icpt))))
+                sHtmlbody = sHtmlbody.Replace("#var_text" & CStr(icpt) & "#", Resources.GetStringValue("var_text" + CStr(icpt)))
             Next
 
         Catch ex As WindowsApplicationException

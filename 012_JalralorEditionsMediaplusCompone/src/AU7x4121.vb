@@ -339,7 +339,7 @@ Friend Class AU7x4121
                 ' is scored 0 with the NotExchange message, and the phase still reports
                 ' Success.
                 result.Score = 0
-                result.Message = CType(pioResources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotExchange")
+                result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
                 ' Success here means the phase ran. The learner's outcome is carried by
                 ' result.Score and result.Message.
                 Return New ReadyState(ReadyState.EnuReadyState.Success)
@@ -350,7 +350,7 @@ Friend Class AU7x4121
             ' No new mail open means nothing was attempted, which scores 0 with response A.
             If oListMail.Count = 0 Then
                 result.Score = 0
-                result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Success)
             End If
 
@@ -360,12 +360,12 @@ Friend Class AU7x4121
             If oMailCurrent IsNot Nothing Then oMailCurrent.GetInspector.Activate()
 
             'ETAPE 4 - RECUPERE LE NOM DU DESTINAIRE DU MAIL
-            strKey = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("item-1")
+            strKey = Resources.GetStringValue("item-1")
             ' Only the first name is lowered. The later comparison ignores case anyway.
-            strNameOfContact = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue(strKey & "_property_firstname").ToLower() & " " & CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue(strKey & "_property_lastname")
+            strNameOfContact = Resources.GetStringValue(strKey & "_property_firstname").ToLower() & " " & Resources.GetStringValue(strKey & "_property_lastname")
 
             'ETAPE 5 - RECUPERE LE NOM DU CONTACT
-            sFileAttachmentName = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue(strKey & "_property_title").Replace(".", " ") & " " & strNameOfContact & ".vcf"
+            sFileAttachmentName = Resources.GetStringValue(strKey & "_property_title").Replace(".", " ") & " " & strNameOfContact & ".vcf"
             ' Each Find depends on the value of sFileAttachmentName assigned just before it.
             ' Moving or reordering these pairs changes which file name each mail is tested
             ' against. Example: title "Dr.", first name "AB" and last name "Cd" give "Dr  ab
@@ -387,7 +387,7 @@ Friend Class AU7x4121
                 ' Score 0 with response A is given when no new mail carries the contact under
                 ' any of the three expected file names.
                 result.Score = 0
-                result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.Success)
             End If
 
@@ -397,7 +397,7 @@ Friend Class AU7x4121
                 ' mail with the plain-name .vcf is the one brought to the front.
                 oMailToMsg.GetInspector.Activate()
                 result.Score = 0
-                result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Success)
             End If
 
@@ -407,7 +407,7 @@ Friend Class AU7x4121
                 ' attachment scores 100 even when a .vcf is also present.
                 oMailToVcf.GetInspector.Activate()
                 result.Score = 0
-                result.Message = CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New ReadyState(ReadyState.EnuReadyState.Success)
             End If
 

@@ -233,14 +233,14 @@ Friend Class AU7x4307
             ' response B when it exists but holds no commands, and 100 otherwise.
             If roMenuItem Is Nothing Then
                 result.Score = 0
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Returning inside Try still runs Finally, so the trace indentation stays
                 ' balanced.
                 Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
             Else
                 If roMenuItem.Controls.Count = 0 Then
                     result.Score = 0
-                    result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = Resources.GetStringValue("Html_Response_B")
                     Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
                 Else
                     result.Score = 100
@@ -327,7 +327,7 @@ Friend Class AU7x4307
                     ' Ampersands are removed and both sides are lowercased before comparing,
                     ' so a caption of "Ma&Menu" matches a resource value of "mamenu". The
                     ' first matching control wins.
-                    If roControl.Caption.Replace("&", "").ToLower = CType(Resources, V1.ResourceManager).GetStringValue("var_menuname").ToLower Then
+                    If roControl.Caption.Replace("&", "").ToLower = Resources.GetStringValue("var_menuname").ToLower Then
                         ' The matched control is cast to CommandBarPopup. If a control with
                         ' the same caption is not a popup, this cast throws, and the calling
                         ' phase wraps the error in its own number.

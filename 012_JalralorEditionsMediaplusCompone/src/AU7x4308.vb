@@ -250,7 +250,7 @@ Friend Class AU7x4308
             ' with the not-Exchange message, whatever sharing items are open.
             If DirectCast(pioResources, ResourceManager).DefaultStoreType <> enuStoreType.Exchange Then
                 result.Score = 0
-                result.Message = DirectCast(pioResources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A_NotExchange")
+                result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
                 Return New ReadyState(ReadyState.EnuReadyState.OK)
             End If
 
@@ -262,7 +262,7 @@ Friend Class AU7x4308
             ' enough for 100.
             If oListNewOpenedShareItem.Count = 0 Then
                 result.Score = 0
-                result.Message = DirectCast(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 Return New ReadyState(ReadyState.EnuReadyState.OK)
             End If
 

@@ -61,7 +61,7 @@ Friend Class AU7x4309
 
             ' Each name in the semicolon-separated list is looked up and closed, so the step
             ' starts with none of these dialogs open.
-            strDialogBox = CStr(pioResources.GetStringValue("var_dialogboxnames")).Split(";"c)
+            strDialogBox = pioResources.GetStringValue("var_dialogboxnames").Split(";"c)
             For i = 0 To strDialogBox.Length - 1
                 hWnd = pioDialogBox.getHwndWindow(strDialogBox(i))
                 ' A zero handle means no window with that name was found, so there is nothing
@@ -266,7 +266,7 @@ Friend Class AU7x4309
                 Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded)
             End If
 
-            Dim strDialogBox As String() = CStr(pioResources.GetStringValue("var_dialogboxnames")).Split(";"c)
+            Dim strDialogBox As String() = pioResources.GetStringValue("var_dialogboxnames").Split(";"c)
             ' Only the first dialog name in the list is scored.
             Dim hWnd As IntPtr = pioDialogBox.getHwndWindow(strDialogBox(0))
 
@@ -338,7 +338,7 @@ Friend Class AU7x4309
             'Remise en place des paramètres Utilisateur
             My.Component.TestComplete.RestoreParamUser(pioUserParameters)
 
-            Dim strDialogBox As String() = CStr(pioResources.GetStringValue("var_dialogboxnames")).Split(";"c)
+            Dim strDialogBox As String() = pioResources.GetStringValue("var_dialogboxnames").Split(";"c)
             For i As Integer = 0 To strDialogBox.Length - 1
 
                 ' On the first pass the explorer window is found by its caption and maximized

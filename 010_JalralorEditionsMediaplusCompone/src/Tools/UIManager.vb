@@ -386,9 +386,9 @@ Public Class UIManager
         Dim sPaneRoleName As String
         Dim sPaneReadingRoleName As String
 
-        sListItemRoleName = pioResources.GetStringValue("Var_UIListItem_RoleName").ToString
-        sPaneRoleName = pioResources.GetStringValue("Var_UIPane_RoleName").ToString
-        sPaneReadingRoleName = pioResources.GetStringValue("Var_UIPane1_RoleName").ToString
+        sListItemRoleName = pioResources.GetStringValue("Var_UIListItem_RoleName")
+        sPaneRoleName = pioResources.GetStringValue("Var_UIPane_RoleName")
+        sPaneReadingRoleName = pioResources.GetStringValue("Var_UIPane1_RoleName")
 
         Select Case role
             Case AccessibleUIItemType.ListItem

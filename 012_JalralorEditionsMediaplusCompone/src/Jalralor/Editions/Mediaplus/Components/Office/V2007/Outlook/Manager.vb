@@ -35,7 +35,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2007.Outlook
                 Return CType(pioPaths, Component.Paths)
             End Get
             Set(ByVal value As Component.Paths)
-                pioPaths = CType(value, Component.Paths)
+                pioPaths = value
             End Set
         End Property
 
