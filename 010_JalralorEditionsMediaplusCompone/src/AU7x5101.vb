@@ -79,12 +79,12 @@ Class AU7x5101
         Dim oResultPreInit As ReadyState
         Try
             oResultPreInit = My.Component.PreInit.IsValidApplication(Resources)
-            If oResultPreInit.ReadyState <> 1 Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultPreInit
             End If
 
             oResultPreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oResultPreInit.ReadyState <> 1 Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultPreInit
             End If
 
@@ -93,7 +93,7 @@ Class AU7x5101
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
             oResultPreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            If oResultPreInit.ReadyState <> 1 Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultPreInit
             End If
 
@@ -203,14 +203,14 @@ Class AU7x5101
         Dim oMail As Microsoft.Office.Interop.Outlook.MailItem = Nothing
         Try
             Dim oResultPreTest As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oResultPreTest.ReadyState <> 1 Then
+            If oResultPreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultPreTest
             End If
 
             ' If no explorer window is open, Test would have no ActiveExplorer to read, so the
             ' phase stops here.
             Dim oResultPreInit As ReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If oResultPreInit.ReadyState <> 1 Then
+            If oResultPreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultPreInit
             End If
 
@@ -289,7 +289,7 @@ Class AU7x5101
             ' If this is not ready, the phase returns before RestoreParamUser, so the settings
             ' saved in PreInit stay unrestored.
             Dim oResultTestComplete As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oResultTestComplete.ReadyState <> 1 Then
+            If oResultTestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oResultTestComplete
             End If
 

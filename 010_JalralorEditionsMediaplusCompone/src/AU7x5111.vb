@@ -70,22 +70,22 @@ Friend Class AU7x5111
             Dim state As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Only a ReadyState of 1 lets the checks continue. Any other state is returned
             ' unchanged, and the steps after it are skipped.
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'Vérifier que la boite de dialogue est fermée
             state = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'Rechercher la boite de dialogue existante pour la fermer
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             'vérifier qu'au moins 1 imprimante est définie
             state = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'Verifier les taches communes
             state = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'Sauvegarder le profil utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
@@ -249,15 +249,15 @@ Friend Class AU7x5111
 
             'vérifier qu'au moins 1 imprimante est définie
             Dim state As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'verifier les taches communes
             state = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'verifier qu'il y ait des explorers d'ouvert
             state = My.Component.PreTest.hasExplorer(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'passer sur l'application
             My.Component.ApplicationManager.Activate(False)
@@ -267,21 +267,21 @@ Friend Class AU7x5111
 
             'verifier que le dossier est correctement cree
             state = My.Component.PreTest.JalralorFolderExists(jalralorFolder, Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'verifier que l'explorer soit visible et valide la vue
             state = My.Component.PreTest.isJalralorFolderActive(jalralorFolder, Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
             'vérifier le nombre d'éléments du dossier
             state = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(jalralorFolder, Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
 
             ' PreTest needs an item tagged "mail-2" in the folder, the same tag that
             ' isCorrectMailsSelected looks for on the selection in Test.
             state = My.Component.PreTest.hasCorrectItemInFolder("mail-2", jalralorFolder, Me.Resources, True)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
 
 
@@ -385,7 +385,7 @@ Friend Class AU7x5111
         Try
             'fonction commune de fin de test
             Dim state As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Not state.ReadyState = 1 Then Return state
+            If Not state.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.OK Then Return state
 
 
             ' Print dialogs are closed before the user's saved parameters are restored and the

@@ -77,7 +77,7 @@ Friend Class AU7x5406
             End If
 
             'exchange sent to account of other type***************************************************
-            If My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = 3 And My.Component.ApplicationManager.Application.Session.Accounts.Count = 0 Then
+            If My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = MSOUTL.OlExchangeStoreType.olNotExchange And My.Component.ApplicationManager.Application.Session.Accounts.Count = 0 Then
                 ' Store type 3 with no accounts gives None, and type 3 with accounts gives
                 ' OtherAccount. Any other type keeps Exchange, the value set by the
                 ' ResourceManager constructor. VB's And evaluates both operands, so both session
@@ -85,7 +85,7 @@ Friend Class AU7x5406
                 CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None
             End If
 
-            If My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = 3 And My.Component.ApplicationManager.Application.Session.Accounts.Count > 0 Then
+            If My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = MSOUTL.OlExchangeStoreType.olNotExchange And My.Component.ApplicationManager.Application.Session.Accounts.Count > 0 Then
                 CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.OtherAccount
             End If
             '******************************************************************************************
