@@ -84,11 +84,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_PreInit_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase de pré - initialisation de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_PreInit_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
-            Throw neO2000
+            Throw newEx
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -159,11 +159,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_Init_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_Init_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "Init")
-            Throw neO2000
+            Throw newEx
         Finally
             ' Drop the references whether or not an exception was raised.
             folderInfosCollection = Nothing
@@ -200,11 +200,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_InitComplete_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase d'initialisation de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_InitComplete_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
-            Throw neO2000
+            Throw newEx
         Finally
             olMailItem = Nothing
         End Try
@@ -236,11 +236,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_PreTest_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase de pré-test de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_PreTest_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-            Throw neO2000
+            Throw newEx
         Finally
             olMail = Nothing
         End Try
@@ -292,11 +292,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "Test")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_Test_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase du test de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_Test_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-            Throw neO2000
+            Throw newEx
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
@@ -341,11 +341,11 @@ Friend Class AU7x5215
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw
         Catch exp As Exception
-            Dim neO2000 As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, exp)
-            neO2000.ErrorNumber = enuExceptionNumber.AU7x5215_TestComplete_Error
-            Trace.TraceError("Error : " & neO2000.ToString)
+            Dim newEx As New WindowsApplicationException("Une erreur est survenue durant la phase du testcomplete de la classe : " & Me.GetType.ToString, exp)
+            newEx.ErrorNumber = enuExceptionNumber.AU7x5215_TestComplete_Error
+            Trace.TraceError("Error : " & newEx.ToString)
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
-            Throw neO2000
+            Throw newEx
         Finally
             olMailItem = Nothing
         End Try

@@ -268,9 +268,9 @@ Friend Class AU7x5311
 
             Dim pintHwnd As IntPtr
             ' Only the first name in the ';'-separated list is used. Split always returns at
-            ' least one element, so straw(0) exists even when the value holds no ';'.
-            Dim straw As String() = Me.Resources.GetStringValue("var_dialogboxnames").Split(";"c)
-            pintHwnd = pioDialogBox.getHwndWindow(straw(0))
+            ' least one element, so dialogBoxNames(0) exists even when the value holds no ';'.
+            Dim dialogBoxNames As String() = Me.Resources.GetStringValue("var_dialogboxnames").Split(";"c)
+            pintHwnd = pioDialogBox.getHwndWindow(dialogBoxNames(0))
 
             ' A zero handle means the dialog window was not found. The learner scores 0, but
             ' the phase still reports IsReady so that grading completes.

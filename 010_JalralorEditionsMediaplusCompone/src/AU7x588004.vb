@@ -50,10 +50,10 @@ Friend Class AU7x588004
             Try
                 Dim sContainerHtmlPath As String = .CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName"))
 
-                Dim reAdyStAteResult = My.Component.PreInit.IsHtmlFileExist(sContainerHtmlPath, Resources)
-                If reAdyStAteResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                Dim readyStateResult = My.Component.PreInit.IsHtmlFileExist(sContainerHtmlPath, Resources)
+                If readyStateResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                     Call TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
-                    Return reAdyStAteResult
+                    Return readyStateResult
                 End If
                 ' The viewer is created only after the container file has been found, using
                 ' the unit's title.

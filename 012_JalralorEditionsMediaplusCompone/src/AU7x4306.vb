@@ -63,25 +63,25 @@ Friend Class AU7x4306
         Trace.Indent()
 
         Try
-            Dim oReadyStateArisToints As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+            Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
             'Vérification de l'activation du module
-            oReadyStateArisToints = My.Component.PreInit.IsValidApplication(Resources)
+            oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its non-Validate state at once. MyBase.PreInit is then
             ' skipped, but Finally still balances the trace indent.
-            If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
 
             'Vérification de la fermeture correcte des dialogBox lors de la précédente exécution
-            oReadyStateArisToints = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+            oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
 
             'Lancement d'une boite de recherche ciblé sur les objets de l'UA
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             'Tâches communes
             '***************************************************************************************
-            oReadyStateArisToints = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+            oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
             '***************************************************************************************
 
             'Sauvegarde des parametres utilisateurs
@@ -237,15 +237,15 @@ Friend Class AU7x4306
         Trace.Indent()
 
         Try
-            Dim oReadyStateArisToints As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+            Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
             '********************************************************************************************
             'Tâches communes PréTest
-            oReadyStateArisToints = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+            oReadyState = My.Component.PreTest.CommonTasks(Resources)
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
 
-            oReadyStateArisToints = My.Component.PreTest.hasExplorer(Resources)
-            If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+            oReadyState = My.Component.PreTest.hasExplorer(Resources)
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
             '********************************************************************************************
 
             'Activer l'application
@@ -367,12 +367,12 @@ Friend Class AU7x4306
             ' method goes straight to the base TestComplete and nothing is removed.
             If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
-                Dim oReadyStateArisToints As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
+                Dim oReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
                 'Tâches Commune TestComplete
-                oReadyStateArisToints = My.Component.TestComplete.CommonTasks(Resources)
+                oReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' An early return here skips the restore of user parameters and all deletions.
-                If Not oReadyStateArisToints.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyStateArisToints
+                If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
 
                 'Restaure les paramètres utilisateurs
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)
