@@ -278,7 +278,6 @@ Friend Class AU7x5207
 
         Dim OutlookTempJalralor As MsOutlook.MAPIFolder = Nothing
         Dim enifolder As MsOutlook.MAPIFolder = Nothing
-        Dim nototodo As MsOutlook.MailItem = Nothing
         enifolder = Nothing
 
 

@@ -110,7 +110,6 @@ Friend Class AU7x5306
     End Function
 
     Public Overrides Function Init() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim pohfolderetr As Microsoft.Office.Interop.Outlook.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "Init")
         Dim och_fichinfo As FileInfos
         Dim ochFolderInfoSource As FolderInfos
@@ -176,7 +175,6 @@ Friend Class AU7x5306
     End Function
 
     Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
-        Dim pohfolderetr As Microsoft.Office.Interop.Outlook.MAPIFolder = Nothing
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
 

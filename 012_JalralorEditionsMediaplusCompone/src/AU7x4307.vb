@@ -114,7 +114,6 @@ Friend Class AU7x4307
     ''' Requires implementation for code initializations
     ''' </summary>
     Public Overrides Function Init() As AssignedUnit.ReadyState
-        Dim rebMoFolder As MAPIFolder = Nothing
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".Init")
         Trace.Indent()
         Dim roFileInfos As FileInfos
@@ -182,7 +181,6 @@ Friend Class AU7x4307
     ''' Requires implementation if your class provides a correction
     ''' </summary>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
-        Dim rebMoFolder As MAPIFolder = Nothing, rebMailItem As AppointmentItem = Nothing
         Trace.WriteLine("DEBUT function " & Me.GetType.ToString & ".PreTest")
         Trace.Indent()
         Try
