@@ -751,7 +751,7 @@ Namespace Tools
       Public Function getNameMruKey(ByVal etype As eMruType) As String
          ' Hex gives uppercase digits without leading zeros or an "&H" prefix. For example, a
          ' value of 255 gives "FF".
-         Return Hex(CInt(etype)).ToString
+         Return Hex(CInt(etype))
       End Function
       Public Sub deleteMruValues(ByRef regkey As RegistryKey)
 

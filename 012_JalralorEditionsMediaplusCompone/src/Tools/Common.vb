@@ -797,7 +797,7 @@ Friend Class Common
 
     ' Hex gives uppercase digits without a prefix, for example &H101F0445 becomes "101F0445". That
     ' string is the registry value name.
-    sreturn = Hex(etype).ToString
+    sreturn = Hex(etype)
 
     Return sreturn
 

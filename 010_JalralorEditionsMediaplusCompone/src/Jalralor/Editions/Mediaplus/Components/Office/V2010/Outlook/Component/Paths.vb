@@ -110,7 +110,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.Com
                 iTemplate = okey.GetValue("Templates", 0).ToString
                 ' Without "UserTemplates", the "Templates" value is taken relative to
                 ' AppData\Microsoft.
-                pisModeles = System.IO.Path.Combine(System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData).ToString, "Microsoft").ToString, iTemplate).ToString
+                pisModeles = System.IO.Path.Combine(System.IO.Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), "Microsoft"), iTemplate)
             Else
                 ' "UserTemplates" is used as stored, not combined with AppData.
                 pisModeles = okey.GetValue("UserTemplates").ToString

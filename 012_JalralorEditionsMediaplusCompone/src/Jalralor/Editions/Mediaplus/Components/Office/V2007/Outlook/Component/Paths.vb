@@ -153,7 +153,7 @@ Public Class Paths
 
             If nav IsNot Nothing Then ChaineUserModels = nav.GetValue("Templates", "").ToString
 
-            pisModeles = IO.Path.Combine(IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData).ToString, "Microsoft").ToString, ChaineUserModels).ToString
+            pisModeles = IO.Path.Combine(IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Microsoft"), ChaineUserModels)
 
         Else
             'Recup chemin templates
