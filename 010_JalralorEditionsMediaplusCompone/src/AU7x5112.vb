@@ -190,7 +190,7 @@ Friend Class AU7x5112
         TraceHelp.DebutTrace(Me.GetType.ToString, "InitComplete")
         Try
             ' Obtenir un objet de type Folder représentant le dossier des éléments supprimés : Environnement de nommage
-            objFolder = CType(CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
+            objFolder = CType(My.Component.ApplicationManager.Application.GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
 
             'obtenir un objet de type MailItem
             objMail = CType(pioJalralorManager.getObjectTaggedFromFolder("mail-3", objFolder), OutlookInterop.MailItem)
@@ -202,16 +202,16 @@ Friend Class AU7x5112
             Dim strViewActiveName As String
             ' The active view name must be read before the copy and apply below. It is the
             ' only way to return to this view once JALRALOR has been applied.
-            strViewActiveName = CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CurrentFolder.CurrentView.Name
+            strViewActiveName = My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.CurrentView.Name
 
             'crée une copie de la vue
-            CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CurrentFolder.CurrentView.Copy("JALRALOR", OutlookInterop.OlViewSaveOption.olViewSaveOptionThisFolderEveryone)
+            My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.CurrentView.Copy("JALRALOR", OutlookInterop.OlViewSaveOption.olViewSaveOptionThisFolderEveryone)
 
             'applique de la vue sur le dossier JALRALOR
-            CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CurrentFolder.Views.Item("JALRALOR").Apply()
+            My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.Views.Item("JALRALOR").Apply()
 
             'récupère un control de type Commandbar
-            objCommandbar = CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CommandBars.FindControl(, 7623)
+            objCommandbar = My.Component.ApplicationManager.Application.ActiveExplorer.CommandBars.FindControl(, 7623)
 
             'déplir le noeud où se trouve le dossier JALRALOR
             If Not objCommandbar Is Nothing Then 'replier le noeud quand on se trouve à la racine du dossier JALRALOR
@@ -220,13 +220,13 @@ Friend Class AU7x5112
                 ' Nothing, and that step is then skipped.
                 boolResult = pioCommon.executeControl(objCommandbar)
                 If Not boolResult Then
-                    objCommandbar = CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CommandBars.FindControl(, 7626)
+                    objCommandbar = My.Component.ApplicationManager.Application.ActiveExplorer.CommandBars.FindControl(, 7626)
                     If Not objCommandbar Is Nothing Then pioCommon.executeControl(objCommandbar)
                 End If
             End If
 
             'restaure la vue précedemment sauvegarder
-            CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CurrentFolder.Views.Item(strViewActiveName).Apply()
+            My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.Views.Item(strViewActiveName).Apply()
 
             ' suppression du repertoire Jalralor en MAPI
             pioCommon.emptyTheFolder(Resources, Paths)
@@ -335,7 +335,7 @@ Friend Class AU7x5112
 
 
                 'obtenir un objet de type Folder pour le dossier des éléments supprimés : Environnement de nommage
-                objInboxFolder = CType(CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
+                objInboxFolder = CType(My.Component.ApplicationManager.Application.GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
                 'obtenir un objet de type MailItem cense etre present lors de ce test 
                 objMail = Me.pioJalralorManager.getObjectTaggedFromFolder("mail-3", objInboxFolder)
                 ' Mail-3 is gone from JALRALOR but is not in deleted items. It was either
@@ -346,7 +346,7 @@ Friend Class AU7x5112
                     Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
                 Else
                     'test si on est deplace dans le dossier approprie
-                    strFolderPath = CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).ActiveExplorer.CurrentFolder.FolderPath
+                    strFolderPath = My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath
                     Dim strFolderPath2 As String = objInboxFolder.FolderPath
                     ' The folder paths are compared without regard to case. The learner must
                     ' be looking at the deleted-items folder itself, not only have deleted the
@@ -397,7 +397,7 @@ Friend Class AU7x5112
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)
 
             'obtenir un objet de type folder éléments supprimés
-            objFolder = CType(CType(My.Component.ApplicationManager.Application, OutlookInterop.Application).GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
+            objFolder = CType(My.Component.ApplicationManager.Application.GetNamespace("MAPI"), OutlookInterop._NameSpace).GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderDeletedItems)
 
             'obtenir un objet de type MailItem
             objMail = CType(pioJalralorManager.getObjectTaggedFromFolder("mail-3", objFolder), OutlookInterop.MailItem)

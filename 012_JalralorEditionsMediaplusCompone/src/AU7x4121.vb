@@ -140,16 +140,16 @@ Friend Class AU7x4121
             End If
 
             'ETAPE 5 -  DEFINI LE TYPE DE MAIL PAR DEFAUT 
-            If (CType(CType(CType(My.Component.ApplicationManager.Application, Application).Session.DefaultStore, Store).ExchangeStoreType, Integer) = CType(OlExchangeStoreType.olNotExchange, Integer)) _
-                And (CType(CType(My.Component.ApplicationManager.Application, Application).Session.Accounts, Accounts).Count = 0) Then
+            If (My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = OlExchangeStoreType.olNotExchange) _
+                And (My.Component.ApplicationManager.Application.Session.Accounts.Count = 0) Then
                 ' The store type stays at the ResourceManager default, Exchange, unless the
                 ' default store is not Exchange. In that case the account count picks None (no
                 ' accounts) or OtherAccount (at least one). Both tests use And, which
                 ' evaluates both sides.
                 CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None
             End If
-            If (CType(CType(CType(My.Component.ApplicationManager.Application, Application).Session.DefaultStore, Store).ExchangeStoreType, Integer) = CType(OlExchangeStoreType.olNotExchange, Integer)) _
-                And (CType(CType(My.Component.ApplicationManager.Application, Application).Session.Accounts, Accounts).Count > 0) Then
+            If (My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = OlExchangeStoreType.olNotExchange) _
+                And (My.Component.ApplicationManager.Application.Session.Accounts.Count > 0) Then
                 CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.OtherAccount
             End If
 
