@@ -548,7 +548,7 @@ Friend Class AU7x5109
         ''' </summary>
         Public Overrides ReadOnly Property HtmlQuery() As String
             Get
-                Select Case CType(Me, AU7x5109.ResourceManager).DefaultStoreType
+                Select Case Me.DefaultStoreType
                     Case enuStoreType.None
                         Return MyBase.GetStringValue("Html_Query_NotExchange")
                     Case Else

@@ -38,7 +38,7 @@ Public Class Paths
         Get
             ' This is the default property, so indexing a Paths instance with a resource manager
             ' returns the exercise folder inside the personal folder.
-            Return IO.Path.Combine(CType(Me, Client.Plugin.Interfaces.V1.Component.Paths).PersonalFolder, oresource.GetStringValue("JalralorExercise_Folder"))
+            Return IO.Path.Combine(Me.PersonalFolder, oresource.GetStringValue("JalralorExercise_Folder"))
         End Get
     End Property
 
