@@ -144,8 +144,8 @@ Friend Class AU1x5113
             FolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             FileInfos = New FileInfos( _
-            CType(Resources, ResourceManager).GetStringValue("File_SourceName_1"), _
-            CType(Resources, ResourceManager).GetStringValue("File_DestinationName_1"))
+            Resources.GetStringValue("File_SourceName_1"), _
+            Resources.GetStringValue("File_DestinationName_1"))
             ' Only this one file is copied. Its destination name is also used to open, check and
             ' close the database in the later phases.
             FolderInfos.FileInfosList.Add(FileInfos)
@@ -510,8 +510,8 @@ Friend Class AU1x5113
         Try
             ' OrElse stops here when FilterOn is False, so Filter is read only for an active
             ' filter. Brackets are removed so that "[Field]" and "Field" count as the same name.
-            If ((CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).FilterOn = False) OrElse (CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).Filter.Replace("[", "").Replace("]", "").IndexOf(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_FilterTitle")) = -1)) Then
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+            If ((CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).FilterOn = False) OrElse (CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).Filter.Replace("[", "").Replace("]", "").IndexOf(Resources.GetStringValue("Var_FilterTitle")) = -1)) Then
+                result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' A wrong attempt still returns Ok. The failure reaches the learner only through
                 ' result.Message, and Score keeps the value the new Result was created with.
@@ -522,8 +522,8 @@ Friend Class AU1x5113
             ' present.
             If (CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, _
                 Microsoft.Office.Interop.Access._Form3). _
-            Filter.Replace("[", "").Replace("]", "").IndexOf(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_FilterTitle") & "=" & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Title") & """") = -1) Then
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+            Filter.Replace("[", "").Replace("]", "").IndexOf(Resources.GetStringValue("Var_FilterTitle") & "=" & """" & Resources.GetStringValue("Var_Title") & """") = -1) Then
+                result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -532,8 +532,8 @@ Friend Class AU1x5113
             ' same rule holds in filter and filter2 below.
             If ((CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, _
                 Microsoft.Office.Interop.Access._Form3). _
-            Filter.Replace("[", "").Replace("]", "").IndexOf(CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_FilterVille") & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Ville") & """") = -1)) Then
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_C")
+            Filter.Replace("[", "").Replace("]", "").IndexOf(Resources.GetStringValue("Var_FilterVille") & """" & Resources.GetStringValue("Var_Ville") & """") = -1)) Then
+                result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -544,20 +544,20 @@ Friend Class AU1x5113
                                     Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1. _
                                    ResourceManager).GetStringValue("Var_FilterVille") & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client. _
                                     Plugin.Base.V1. _
-                                   ResourceManager).GetStringValue("Var_Ville") & """)))" & " AND" & " (" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_FilterTitle") & "=" & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Title") & """" & ")"
+                                   ResourceManager).GetStringValue("Var_Ville") & """)))" & " AND" & " (" & Resources.GetStringValue("Var_FilterTitle") & "=" & """" & Resources.GetStringValue("Var_Title") & """" & ")"
             ' Same two conditions with the title first, so the learner may apply the town and
             ' title filters in either order.
             filter2 = "(((" & CType(Resources, _
                                     Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1. _
                                    ResourceManager).GetStringValue("Var_FilterTitle") & "=" & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client. _
                                     Plugin.Base.V1. _
-                                   ResourceManager).GetStringValue("Var_Title") & """)))" & " AND" & " (" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_FilterVille") & """" & CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Ville") & """" & ")"
+                                   ResourceManager).GetStringValue("Var_Title") & """)))" & " AND" & " (" & Resources.GetStringValue("Var_FilterVille") & """" & Resources.GetStringValue("Var_Ville") & """" & ")"
             ' VB reads "x = y = False" as "(x = y) = False", so each half means "differs from that
             ' ordering". And evaluates both halves, and the branch is taken only when the filter
             ' matches neither order. This comparison ignores case, unlike the IndexOf checks
             ' above, which are case-sensitive.
             If (((CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).Filter.Replace("[", "").Replace("]", "").ToLower = filter.ToLower() = False) And (CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet, Microsoft.Office.Interop.Access._Form3).Filter.Replace("[", "").Replace("]", "").ToLower = filter2.ToLower() = False))) Then
-                result.Message = CType(Resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_D")
+                result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -677,9 +677,9 @@ Friend Class AU1x5113
         Try
             ' The snapshot is opened on the table by name, so the counts cover every row of the
             ' table whatever filter the learner has set on the datasheet.
-            DAO_ = oApplication.CurrentDb.OpenRecordset(CType(Resources, ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenSnapshot)
+            DAO_ = oApplication.CurrentDb.OpenRecordset(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.Dao.RecordsetTypeEnum.dbOpenSnapshot)
             'Count the town
-            Town = "[" & CType(Resources, ResourceManager).GetStringValue("Var_FieldVille") & "]='" & CType(Resources, ResourceManager).GetStringValue("Var_Ville") & "'"
+            Town = "[" & Resources.GetStringValue("Var_FieldVille") & "]='" & Resources.GetStringValue("Var_Ville") & "'"
             DAO_.FindFirst(Town) 'find town
             ' When FindFirst finds nothing, NoMatch is already True, the loop does not run, and
             ' the count stays 0.
@@ -690,7 +690,7 @@ Friend Class AU1x5113
 
             ' Same counting scheme as for the town, using the title field and value. Var_Title has
             ' the same single-quote restriction.
-            Title = "[" & CType(Resources, ResourceManager).GetStringValue("Var_FieldTitle") & "]='" & CType(Resources, ResourceManager).GetStringValue("Var_Title") & "'"
+            Title = "[" & Resources.GetStringValue("Var_FieldTitle") & "]='" & Resources.GetStringValue("Var_Title") & "'"
             DAO_.FindFirst(Title)    'Find title
             Do Until DAO_.NoMatch
                 CountTitle = CountTitle + 1
@@ -701,7 +701,7 @@ Friend Class AU1x5113
             ' A mismatch asks the learner to start again with the current file instead of grading
             ' the filter. CInt throws on a non-numeric resource value, and that error is wrapped
             ' below as the FindTownTitle error.
-            If (CountTitle <> CInt(CType(Resources, ResourceManager).GetStringValue("Var_CountTitle")) Or (CountTown <> CInt(CType(Resources, ResourceManager).GetStringValue("Var_CountVille")))) Then
+            If (CountTitle <> CInt(Resources.GetStringValue("Var_CountTitle")) Or (CountTown <> CInt(Resources.GetStringValue("Var_CountVille")))) Then
                 'Show a warning and start again with current file
                 With MessageBox
                     .Message = oResources.GetStringValue("General_Message_D")

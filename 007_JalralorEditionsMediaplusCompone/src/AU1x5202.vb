@@ -139,12 +139,12 @@ Friend Class AU1x5202
             fiFolderInfos.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
             ' The destination name is read again in PreTest and TestComplete to rebuild the
             ' same path. All three uses must refer to the same resource key.
-            fiFileInfos = New FileInfos(CType(Me.Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            fiFileInfos = New FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             fiFolderInfos.FileInfosList.Add(fiFileInfos)
             ' Transfert du fichier de travail ......
             FileSystem.FileCopy(fiFolderInfos)
             ' Ouverture du fichier de travail ......
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(fiFolderInfos.DestinationFolder, CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False)
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(fiFolderInfos.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), False)
             ' Tâches intermédiaires avant la vérification des champs ......
             My.Component.Init.FinalTasks(Me.Resources)
         Catch ex As WindowsApplicationException
@@ -172,15 +172,15 @@ Friend Class AU1x5202
         Try
             ' The orders table is selected in the navigation pane before its fields are read
             ' and the table is opened.
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(AccessInterop.AcObjectType.acTable, CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(AccessInterop.AcObjectType.acTable, Me.Resources.GetStringValue("var_tableCommandes_Name"), True)
             Dim i As Integer
             ' If the table has no fields, the loop runs zero times.
-            For i = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name")).Fields.Count - 1
-                Me.tInitFieldTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name")).Fields(i).Name)
+            For i = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name")).Fields.Count - 1
+                Me.tInitFieldTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name")).Fields(i).Name)
             Next i
             ' The table opens in datasheet view in edit mode, which is the state the PreTest
             ' checks expect.
-            My.Component.ApplicationManager.Application.DoCmd.OpenTable(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), AccessInterop.AcView.acViewNormal, AccessInterop.AcOpenDataMode.acEdit)
+            My.Component.ApplicationManager.Application.DoCmd.OpenTable(Me.Resources.GetStringValue("var_tableCommandes_Name"), AccessInterop.AcView.acViewNormal, AccessInterop.AcOpenDataMode.acEdit)
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
             Throw
@@ -216,26 +216,26 @@ Friend Class AU1x5202
             ' active.
             My.Component.ApplicationManager.Activate()
             ' ****** 4ème Teste ****** (Tester ici FIchier ouvert)
-            currentState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            currentState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If currentState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentState
             End If
 
             ' ****** 5ème Teste ****** 
-            currentState = My.Component.PreTest.isObjectExist(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
+            currentState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
             If currentState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentState
             End If
             ' ****** 6ème Teste ****** 
-            currentState = My.Component.PreTest.isObjectOpened(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
+            currentState = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
             If currentState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentState
             End If
             ' ****** 7ème Teste ****** 
-            currentState = My.Component.PreTest.isObjectActivated(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
+            currentState = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
             If currentState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentState
@@ -248,7 +248,7 @@ Friend Class AU1x5202
                 Return currentState
             End If
 
-            currentState = My.Component.PreTest.IsValidMode(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
+            currentState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableCommandes_Name"), AccessInterop.AcObjectType.acTable, Resources)
             If currentState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentState
@@ -283,12 +283,12 @@ Friend Class AU1x5202
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
         Try
             ' ****** 1ème Teste ****** 
-            With My.Component.ApplicationManager.Application.CurrentDb.TableDefs(CType(Me.Resources, V1.ResourceManager).GetStringValue("var_tableCommandes_Name"))
+            With My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name"))
                 ' The field count is checked first, so every later check runs on a table of
                 ' exactly three fields. This keeps positions 0 and 1 in range for the order
                 ' check further down.
                 If .Fields.Count <> 3 Then
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_A")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                     ' A failed check still returns Ok, because the phase itself worked. The
                     ' learner's outcome is carried only by result.Message, and the score is
@@ -300,27 +300,27 @@ Friend Class AU1x5202
                 For i = 0 To .Fields.Count - 1
                     ' Names are compared in lower case, so the learner's capitalisation of a
                     ' field name does not affect the grade.
-                    If .Fields(i).Name.ToLower = CType(Me.Resources, V1.ResourceManager).GetStringValue("var_FieldRegle_Name").ToLower Then
+                    If .Fields(i).Name.ToLower = Me.Resources.GetStringValue("var_FieldRegle_Name").ToLower Then
                         bolHasRegle = True
                         ' The type is kept only for the field matching the payment field name.
                         DcmTypeFieldReference = .Fields(i).Type
                     End If
-                    If .Fields(i).Name.ToLower = CType(Me.Resources, V1.ResourceManager).GetStringValue("var_FieldNumCom_Name").ToLower Then
+                    If .Fields(i).Name.ToLower = Me.Resources.GetStringValue("var_FieldNumCom_Name").ToLower Then
                         iColNum_Com = i
                     End If
-                    If .Fields(i).Name.ToLower = CType(Me.Resources, V1.ResourceManager).GetStringValue("var_FieldDateCom_Name").ToLower Then
+                    If .Fields(i).Name.ToLower = Me.Resources.GetStringValue("var_FieldDateCom_Name").ToLower Then
                         iColDate_Com = i
                     End If
                 Next
                 ' ****** 2ème Teste ****** 
                 If Not bolHasRegle Then
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_B")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
                 ' ****** 3ème Teste ****** 
                 If DcmTypeFieldReference <> Access2.DataTypeEnum.dbBoolean Then
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_C")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_C")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -328,7 +328,7 @@ Friend Class AU1x5202
                 ' -1 is the starting value of both indexes and means no field with that name
                 ' was found.
                 If iColNum_Com = -1 Or iColDate_Com = -1 Then
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_E")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_E")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -338,7 +338,7 @@ Friend Class AU1x5202
                 ' runs after the -1 check, so a missing field gets its own message rather than
                 ' a position message.
                 If iColNum_Com <> 0 Or iColDate_Com <> 1 Then
-                    result.Message = CType(Me.Resources, V1.ResourceManager).GetStringValue("Html_Response_D")
+                    result.Message = Me.Resources.GetStringValue("Html_Response_D")
                     Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
                     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
@@ -379,11 +379,11 @@ Friend Class AU1x5202
                 Return currentState
             End If
             ' fermeture du fichier de travail ....
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
             ' Restauration des paramètres utilisateur
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.pioUserParameters)
             ' Vérifie si des fichiers temporaire existent dans le dossier personnel. Si oui, il les supprime tous !
-            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, CType(Me.Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Throw

@@ -131,7 +131,7 @@ Class AU1x5403
             foiFolderInfos.DestinationFolder = Paths.FullPersonalPath(Resources)
 
             'Fichier de test
-            fifFileInfos = New Client.Plugin.Base.Component.FileInfos(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            fifFileInfos = New Client.Plugin.Base.Component.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
             foiFolderInfos.FileInfosList.Add(fifFileInfos)
             ' The copy must finish before the database is opened from the destination folder
@@ -139,7 +139,7 @@ Class AU1x5403
             Client.Plugin.Base.Component.FileSystem.FileCopy(foiFolderInfos)
 
             'Ouverture du fichier Access
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(foiFolderInfos.DestinationFolder, CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(System.IO.Path.GetFullPath(System.IO.Path.Combine(foiFolderInfos.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
             'Tâches final
             My.Component.Init.FinalTasks(Resources)
@@ -175,15 +175,15 @@ Class AU1x5403
 
         Try
             'Ouverture du formulaire
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), True)
-            My.Component.ApplicationManager.Application.DoCmd.OpenForm(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcFormView.acDesign, , , Microsoft.Office.Interop.Access.AcFormOpenDataMode.acFormPropertySettings, Microsoft.Office.Interop.Access.AcWindowMode.acWindowNormal)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources.GetStringValue("Var_Form"), True)
+            My.Component.ApplicationManager.Application.DoCmd.OpenForm(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcFormView.acDesign, , , Microsoft.Office.Interop.Access.AcFormOpenDataMode.acFormPropertySettings, Microsoft.Office.Interop.Access.AcWindowMode.acWindowNormal)
             ' Taken after the form is opened. The table's fields below are read through this
             ' object.
             dbsAccess = My.Component.ApplicationManager.Application.CurrentDb
 
             'Dernières initialisations
-            For i As Integer = 0 To dbsAccess.TableDefs(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1
-                tInitFieldTable.Add(dbsAccess.TableDefs(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields(i).Name)
+            For i As Integer = 0 To dbsAccess.TableDefs(Resources.GetStringValue("Var_Table")).Fields.Count - 1
+                tInitFieldTable.Add(dbsAccess.TableDefs(Resources.GetStringValue("Var_Table")).Fields(i).Name)
             Next i
 
         Catch myException As WindowsApplicationException
@@ -226,35 +226,35 @@ Class AU1x5403
             My.Component.ApplicationManager.Activate()
 
             'Test que la PJ est ouverte
-            AssignedUnitsCustomError = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            AssignedUnitsCustomError = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que la table existe
-            AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire existe
-            AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire est ouvert
-            AssignedUnitsCustomError = My.Component.PreTest.isObjectOpened(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire est activé
-            AssignedUnitsCustomError = My.Component.PreTest.isObjectActivated(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
@@ -268,28 +268,28 @@ Class AU1x5403
             End If
 
             'Test que le formulaire est en mode normal
-            AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que la table est en mode normal
-            AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
+            AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que l'information existe dans la source de données
-            AssignedUnitsCustomError = My.Component.PreTest.SourceFormOK(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Form"), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), CType(Resources, Client.Plugin.Base.V1.ResourceManager))
+            AssignedUnitsCustomError = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_Table"), CType(Resources, Client.Plugin.Base.V1.ResourceManager))
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le champ de la table existe
-            AssignedUnitsCustomError = My.Component.PreTest.FieldTableOK(CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
+            AssignedUnitsCustomError = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
             If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
@@ -328,13 +328,13 @@ Class AU1x5403
             End If
 
             'Fermeture du fichier
-            My.Component.TestComplete.CloseWorkingFile(Resources, System.IO.Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Resources, System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
 
             'Restauration des paramètres utilisateur
             My.Component.TestComplete.RestoreParamUser(Resources, pioUserParameters)
 
             'Tache finales
-            My.Component.TestComplete.finalTasks(Paths, Resources, CType(Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Paths, Resources, Resources.GetStringValue("File_DestinationName_1"))
         Catch myException As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
             Throw

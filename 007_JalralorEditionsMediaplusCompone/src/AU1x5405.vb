@@ -177,7 +177,7 @@ Friend Class AU1x5405
 
             ' The same File_DestinationName_1 key is read again when opening, checking and
             ' closing the copy. All these reads must name the same file.
-            lioFileInfos = New PluginComponent.FileInfos(CType(Resources, V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            lioFileInfos = New PluginComponent.FileInfos(Resources.GetStringValue("File_SourceName_1"), Resources.GetStringValue("File_DestinationName_1"))
 
             lioFolders.FileInfosList.Add(lioFileInfos)
 
@@ -187,7 +187,7 @@ Friend Class AU1x5405
             ' The copy in the personal folder is opened, never the source, so the learner's
             ' edits do not touch the source file. GetFullPath turns a relative personal path
             ' into an absolute one.
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(IO.Path.GetFullPath(IO.Path.Combine(lioFolders.DestinationFolder, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(IO.Path.GetFullPath(IO.Path.Combine(lioFolders.DestinationFolder, Resources.GetStringValue("File_DestinationName_1"))))
 
             My.Component.Init.FinalTasks(Resources)
 
@@ -231,18 +231,18 @@ Friend Class AU1x5405
         Try
             'Performs tasks that the InitComplete step has to run
             '------------------------------------------------
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(MsAccess.AcObjectType.acReport, CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), True)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(MsAccess.AcObjectType.acReport, Resources.GetStringValue("Var_Report"), True)
             ' The report must stay open in design view. Application.Reports lists only open
             ' reports, and Test looks the report up there by name.
-            My.Component.ApplicationManager.Application.DoCmd.OpenReport(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcView.acViewDesign)
+            My.Component.ApplicationManager.Application.DoCmd.OpenReport(Resources.GetStringValue("Var_Report"), MsAccess.AcView.acViewDesign)
             lioDb = My.Component.ApplicationManager.Application.CurrentDb
 
             ' This copies the table's field names as they are before the learner works, so
             ' PreTest can compare them with the current ones. A missing table raises here and
             ' is reported as an InitComplete error. The Count bound is read once, when the
             ' loop starts.
-            For i As Integer = 0 To lioDb.TableDefs.Item(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1
-                tInitFieldTable.Add(lioDb.TableDefs.Item(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table")).Fields.Item(i).Name)
+            For i As Integer = 0 To lioDb.TableDefs.Item(Resources.GetStringValue("Var_Table")).Fields.Count - 1
+                tInitFieldTable.Add(lioDb.TableDefs.Item(Resources.GetStringValue("Var_Table")).Fields.Item(i).Name)
             Next
 
         Catch ex As WindowsApplicationException
@@ -300,7 +300,7 @@ Friend Class AU1x5405
             My.Component.ApplicationManager.Activate()
 
             'Check if destination db is open
-            lioReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            lioReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -308,7 +308,7 @@ Friend Class AU1x5405
             End If
 
             'Check if db contain objects to work
-            lioReadyState = My.Component.PreTest.isObjectExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
+            lioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -316,7 +316,7 @@ Friend Class AU1x5405
             End If
 
 
-            lioReadyState = My.Component.PreTest.isObjectExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
+            lioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -324,7 +324,7 @@ Friend Class AU1x5405
             End If
 
             'Check if objects open
-            lioReadyState = My.Component.PreTest.isObjectOpened(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
+            lioReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -332,7 +332,7 @@ Friend Class AU1x5405
             End If
 
             'Check if objects activate
-            lioReadyState = My.Component.PreTest.isObjectActivated(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
+            lioReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -347,21 +347,21 @@ Friend Class AU1x5405
             End If
 
 
-            lioReadyState = My.Component.PreTest.IsValidMode(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
+            lioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
-            lioReadyState = My.Component.PreTest.IsValidMode(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
+            lioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
-            lioReadyState = My.Component.PreTest.SourceReportOK(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), Resources)
+            lioReadyState = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -369,14 +369,14 @@ Friend Class AU1x5405
             End If
 
             ' The section count is passed as the literal 7.
-            lioReadyState = My.Component.PreTest.countSectionsReportOK(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), 7, CType(Resources, V1.ResourceManager))
+            lioReadyState = My.Component.PreTest.countSectionsReportOK(Resources.GetStringValue("Var_Report"), 7, CType(Resources, V1.ResourceManager))
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lioReadyState
             End If
 
-            lioReadyState = My.Component.PreTest.isSectionReportExist(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcSection.acFooter, Resources)
+            lioReadyState = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acFooter, Resources)
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -385,7 +385,7 @@ Friend Class AU1x5405
 
             ' This depends on tInitFieldTable having been filled by InitComplete. If that step
             ' never ran, the list is empty.
-            lioReadyState = My.Component.PreTest.FieldTableOK(CType(Resources, V1.ResourceManager).GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
+            lioReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
             If Not lioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Log end Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -445,7 +445,7 @@ Friend Class AU1x5405
             'Performs tasks that the Test step has to run
             '------------------------------------------------
 
-            lioReport = My.Component.ApplicationManager.Application.Reports.Item(CType(Resources, V1.ResourceManager).GetStringValue("Var_Report"))
+            lioReport = My.Component.ApplicationManager.Application.Reports.Item(Resources.GetStringValue("Var_Report"))
 
             ' If the header has no controls, the loop does not run and both flags stay False,
             ' which leads to Html_Response_A. If the report has no header section, Section
@@ -457,7 +457,7 @@ Friend Class AU1x5405
                     ' Both sides are lowercased, so the match ignores case. For example,
                     ' "Sales" matches "SALES". Spaces and punctuation must still be exactly
                     ' the same.
-                    If CType(lioReport.Section(MsAccess.AcSection.acHeader).Controls.Item(iCountControls), MsAccess.Label).Caption.ToLower = CType(Resources, V1.ResourceManager).GetStringValue("Var_Text").ToLower Then
+                    If CType(lioReport.Section(MsAccess.AcSection.acHeader).Controls.Item(iCountControls), MsAccess.Label).Caption.ToLower = Resources.GetStringValue("Var_Text").ToLower Then
                         bPresenceText = True
                     End If
                 End If
@@ -474,7 +474,7 @@ Friend Class AU1x5405
             '------------------------------------------------
 
             If bPresenceButton = True Then
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_B")
+                result.Message = Resources.GetStringValue("Html_Response_B")
 
                 'Log End Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
@@ -484,7 +484,7 @@ Friend Class AU1x5405
             End If
 
             If bPresenceText = False Then
-                result.Message = CType(Resources, V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Resources.GetStringValue("Html_Response_A")
 
                 'Log End Of The method
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
@@ -545,7 +545,7 @@ Friend Class AU1x5405
             End If
             'Performs tasks that the TestComplete step has to run
             '------------------------------------------------
-            My.Component.TestComplete.CloseWorkingFile(Resources, IO.Path.Combine(Paths.FullPersonalPath(Resources), CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Resources, IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))
             'Restore user parameters
 
             My.Component.TestComplete.RestoreParamUser(Resources, pioUserParameters)
@@ -553,7 +553,7 @@ Friend Class AU1x5405
             'Performs tasks that the TestComplete step has to run
             '------------------------------------------------          
 
-            My.Component.TestComplete.finalTasks(Paths, Resources, CType(Resources, V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Paths, Resources, Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException
             'Log end Of The method

@@ -119,7 +119,7 @@ Friend Class AU1x5414
             pLocalFolderStruct.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
             'Ajout du fichier a copier
-            oCopiedFile = New Base.Component.FileInfos(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            oCopiedFile = New Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
             ' File_DestinationName_1 is reused in PreTest and TestComplete to rebuild this
             ' path. It is opened non-exclusively with an empty password. PreTest compares
             ' against Path.GetFullPath of the same combination, so both must be built the same
@@ -130,7 +130,7 @@ Friend Class AU1x5414
             Base.Component.FileSystem.FileCopy(pLocalFolderStruct)
 
             'Ouverture du fichier dans le répertoire ou l'on travaille
-            My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pLocalFolderStruct.DestinationFolder, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False, "")
+            My.Component.ApplicationManager.Application.OpenCurrentDatabase(Path.GetFullPath(Path.Combine(pLocalFolderStruct.DestinationFolder, Me.Resources.GetStringValue("File_DestinationName_1"))), False, "")
 
             'Tache user final
             My.Component.Init.FinalTasks(Me.Resources)
@@ -168,16 +168,16 @@ Friend Class AU1x5414
 
             ' The report is selected in the database window, then opened in design view, so
             ' its sections and controls can be reached through Reports later.
-            My.Component.ApplicationManager.Application.DoCmd.SelectObject(MsAccess.AcObjectType.acReport, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), True)
-            My.Component.ApplicationManager.Application.DoCmd.OpenReport(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcView.acViewDesign)
+            My.Component.ApplicationManager.Application.DoCmd.SelectObject(MsAccess.AcObjectType.acReport, Me.Resources.GetStringValue("Var_Report"), True)
+            My.Component.ApplicationManager.Application.DoCmd.OpenReport(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcView.acViewDesign)
             pDataB = My.Component.ApplicationManager.Application.CurrentDb
             ' Count - 1 gives 0 To -1 for a table with no fields, so the loop does not run. If
             ' Var_Table is missing, TableDefs throws here and this surfaces as
             ' InitComplete_Error, before PreTest's own existence check.
-            For iCycle = 0 To CInt(pDataB.TableDefs(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields.Count - 1)
+            For iCycle = 0 To CInt(pDataB.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields.Count - 1)
                 ' The index is boxed with CObj because the DAO Item takes a Variant. A number
                 ' there selects by position, while a string would select by name.
-                tInitFieldTable.Add(pDataB.TableDefs(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table")).Fields.Item(CObj(iCycle)).Name)
+                tInitFieldTable.Add(pDataB.TableDefs(Me.Resources.GetStringValue("Var_Table")).Fields.Item(CObj(iCycle)).Name)
             Next
 
         Catch ex As WindowsApplicationException
@@ -225,35 +225,35 @@ Friend Class AU1x5414
             My.Component.ApplicationManager.Activate()
 
             'Verifie que la database est bien ouverte
-            readystate = My.Component.PreTest.IsDatabaseOpened(Me.Resources, Path.GetFullPath(Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+            readystate = My.Component.PreTest.IsDatabaseOpened(Me.Resources, Path.GetFullPath(Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie l'existence de la table
-            readystate = My.Component.PreTest.isObjectExist(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Me.Resources)
+            readystate = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie l'existence du rapport
-            readystate = My.Component.PreTest.isObjectExist(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
+            readystate = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie que l'objet est ouvert
-            readystate = My.Component.PreTest.isObjectOpened(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
+            readystate = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie que l'objet est activé
-            readystate = My.Component.PreTest.isObjectActivated(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
+            readystate = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
@@ -267,42 +267,42 @@ Friend Class AU1x5414
             End If
 
             'Verifie que le mode est valide pour pouvoir utiliser nos acces au differents objets
-            readystate = My.Component.PreTest.IsValidMode(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Me.Resources)
+            readystate = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie que le mode est valide pour pouvoir utiliser nos acces au differents objets
-            readystate = My.Component.PreTest.IsValidMode(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
+            readystate = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie que le rapport source est correct
-            readystate = My.Component.PreTest.SourceReportOK(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Me.Resources)
+            readystate = My.Component.PreTest.SourceReportOK(Me.Resources.GetStringValue("Var_Report"), Me.Resources.GetStringValue("Var_Table"), Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verify existing report section
-            readystate = My.Component.PreTest.isSectionReportExist(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Me.Resources)
+            readystate = My.Component.PreTest.isSectionReportExist(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Me.Resources)
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verify existing control
-            readystate = My.Component.PreTest.isControlExist(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextBoxName"), MsAccess.AcControlType.acTextBox, CType(Me.Resources, Base.V1.ResourceManager))
+            readystate = My.Component.PreTest.isControlExist(Me.Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Me.Resources.GetStringValue("Var_TextBoxName"), MsAccess.AcControlType.acTextBox, CType(Me.Resources, Base.V1.ResourceManager))
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
             End If
 
             'Verifie que la table possede les champs
-            readystate = My.Component.PreTest.FieldTableOK(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
+            readystate = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
             If readystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readystate
@@ -344,21 +344,21 @@ Friend Class AU1x5414
 
         Try
             'Recupere notre objet report puis section puis textbox
-            pReport = My.Component.ApplicationManager.Application.Reports.Item(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Report"))
+            pReport = My.Component.ApplicationManager.Application.Reports.Item(Me.Resources.GetStringValue("Var_Report"))
             ' The report is looked up in the open Reports collection. It must still be open,
             ' which PreTest checks with isObjectOpened.
             pSection = pReport.Section(MsAccess.AcSection.acGroupLevel1Header)
             ' Var_Width_Cm and Var_Width_Pouce go through convertDecimalSeparator before CSng.
             ' CSng parses a string with the current culture's decimal separator.
-            pTextBox = CType(pSection.Controls.Item(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_TextBoxName")), MsAccess.TextBox)
+            pTextBox = CType(pSection.Controls.Item(Me.Resources.GetStringValue("Var_TextBoxName")), MsAccess.TextBox)
 
             'Verifie si unites metrique ou imperial
             If RegionInfo.CurrentRegion.IsMetric Then
                 'Cm
-                intMultiply = CSng(pComModule.convertDecimalSeparator(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Width_Cm")))
+                intMultiply = CSng(pComModule.convertDecimalSeparator(Me.Resources.GetStringValue("Var_Width_Cm")))
             Else
                 'Pouce
-                intMultiply = CSng(pComModule.convertDecimalSeparator(CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Var_Width_Pouce")))
+                intMultiply = CSng(pComModule.convertDecimalSeparator(Me.Resources.GetStringValue("Var_Width_Pouce")))
             End If
 
             'Verification que la largeur du textbox corresponde à la valeur.
@@ -369,7 +369,7 @@ Friend Class AU1x5414
                 ' RegionInfo.CurrentRegion.IsMetric only decides which of the two is expected.
                 ' The comparison is exact and Width is whole twips, so a fractional resource
                 ' value can never match.
-                result.Message = CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 ' A wrong width is still an Ok state. Ok means the test ran, not that the
                 ' answer passed. The score is not set here, and result keeps the message from
@@ -425,11 +425,11 @@ Friend Class AU1x5414
             End If
 
             'Fermeture du fichier
-            My.Component.TestComplete.CloseWorkingFile(Me.Resources, Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+            My.Component.TestComplete.CloseWorkingFile(Me.Resources, Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1")))
             'Restauration des paramètres utilisateur modifiés
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Me.pioUserParameters)
             'Tache user classique de post-test
-            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, CType(Me.Resources, Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+            My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")

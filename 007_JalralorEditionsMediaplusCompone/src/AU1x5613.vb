@@ -107,7 +107,7 @@ Friend Class AU1x5613
 			fosFolders.SourceFolder = Me.Paths.SourceFilePath
                fosFolders.DestinationFolder = Me.Paths.FullPersonalPath(Me.Resources)
 
-			fisFiles = New Client.Plugin.Base.Component.FileInfos(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_SourceName_1"), DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+			fisFiles = New Client.Plugin.Base.Component.FileInfos(Me.Resources.GetStringValue("File_SourceName_1"), Me.Resources.GetStringValue("File_DestinationName_1"))
 
 			fosFolders.FileInfosList.Add(fisFiles)
 			' The exercise file is copied from the source folder into the learner's personal
@@ -120,7 +120,7 @@ Friend Class AU1x5613
                    System.IO.Path.GetFullPath( _
                        System.IO.Path.Combine( _
                        fosFolders.DestinationFolder, _
-                       DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))), False)
+                       Me.Resources.GetStringValue("File_DestinationName_1"))), False)
 
 
 			My.Component.Init.FinalTasks(Me.Resources)
@@ -153,21 +153,21 @@ Friend Class AU1x5613
 		Try
                ' The third argument is InDatabaseWindow. Passing True selects the query in the
                ' navigation pane without opening it.
-               My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acQuery, DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_QuerySelect"), True)
+               My.Component.ApplicationManager.Application.DoCmd.SelectObject(Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources.GetStringValue("var_QuerySelect"), True)
 
                ' This snapshots the column names of both tables after the copy is opened and
                ' before the learner works. PreTest compares the current tables against these
                ' lists. The lists are never cleared, so running this method a second time appends
                ' the names again.
-               For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name")).Fields.Count - 1
+               For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableClients_Name")).Fields.Count - 1
                    tInitFieldClientsTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs( _
-                                                   DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name")).Fields.Item(i).Name)
+                                                   Me.Resources.GetStringValue("var_tableClients_Name")).Fields.Item(i).Name)
 
                Next i
 
-               For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name")).Fields.Count - 1
+               For i As Integer = 0 To My.Component.ApplicationManager.Application.CurrentDb.TableDefs(Me.Resources.GetStringValue("var_tableCommandes_Name")).Fields.Count - 1
                    tInitFieldCommandesTable.Add(My.Component.ApplicationManager.Application.CurrentDb.TableDefs( _
-                                                   DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name")).Fields.Item(i).Name)
+                                                   Me.Resources.GetStringValue("var_tableCommandes_Name")).Fields.Item(i).Name)
 
                Next i
 
@@ -209,21 +209,21 @@ Friend Class AU1x5613
 			ReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, _
                                                                   System.IO.Path.GetFullPath(System.IO.Path.Combine( _
                                                                        Me.Paths.FullPersonalPath(Me.Resources), _
-                                                                       DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))))
+                                                                       Me.Resources.GetStringValue("File_DestinationName_1"))))
 			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return ReadyState
 			End If
 
 			' Vérifier que les tables existent toujours
-			ReadyState = My.Component.PreTest.isObjectExist(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), _
+			ReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), _
 															Microsoft.Office.Interop.Access.AcObjectType.acTable, _
 															Me.Resources)
 			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return ReadyState
 			End If
-			ReadyState = My.Component.PreTest.isObjectExist(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), _
+			ReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 															Microsoft.Office.Interop.Access.AcObjectType.acTable, _
 															Me.Resources)
 			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -238,14 +238,14 @@ Friend Class AU1x5613
 			End If
 
 			' Vérifier que les tables sont fermées
-			ReadyState = My.Component.PreTest.IsValidMode(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), _
+			ReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), _
 														  Microsoft.Office.Interop.Access.AcObjectType.acTable, _
 														  Me.Resources)
 			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return ReadyState
 			End If
-			ReadyState = My.Component.PreTest.IsValidMode(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), _
+			ReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 														  Microsoft.Office.Interop.Access.AcObjectType.acTable, _
 														  Me.Resources)
 			If ReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -254,7 +254,7 @@ Friend Class AU1x5613
 			End If
 
 			' Vérifier que les champs existent
-			ReadyState = My.Component.PreTest.FieldTableOK(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name"), _
+			ReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), _
 														   tInitFieldClientsTable, _
 														   Me.Resources, _
 														   "")
@@ -262,7 +262,7 @@ Friend Class AU1x5613
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return ReadyState
 			End If
-			ReadyState = My.Component.PreTest.FieldTableOK(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name"), _
+			ReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 														   tInitFieldCommandesTable, _
 														   Me.Resources, _
 														   "")
@@ -314,7 +314,7 @@ Friend Class AU1x5613
                ' Both failure answers still return Ok. The outcome is reported through
                ' result.Message, and Score is set only on success.
                If lstTmp.Count = 0 Then
-                   result.Message = DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
+                   result.Message = Me.Resources.GetStringValue("Html_Response_A")
                    Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                Else
@@ -333,8 +333,8 @@ Friend Class AU1x5613
                        ' tables in the other order does not match, even if it is otherwise
                        ' correct.
                        If tmp.Count = 2 AndAlso _
-                           (tmp(0).ToLower = DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableClients_Name").ToLower And _
-                           tmp(1).ToLower = DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name").ToLower) Then
+                           (tmp(0).ToLower = Me.Resources.GetStringValue("var_tableClients_Name").ToLower And _
+                           tmp(1).ToLower = Me.Resources.GetStringValue("var_tableCommandes_Name").ToLower) Then
 
                            ' The "where " keyword is removed so that only the condition text is
                            ' searched.
@@ -345,9 +345,9 @@ Friend Class AU1x5613
                            ' null". That null test is what makes the left join return only
                            ' customers without orders.
                            If _
-                                sTmp.Contains(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_fieldCodeCli_Name").ToLower & " is null") _
+                                sTmp.Contains(Me.Resources.GetStringValue("var_fieldCodeCli_Name").ToLower & " is null") _
                                Or _
-                                sTmp.Contains(DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_tableCommandes_Name").ToLower & "." & DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("var_fieldCodeCli_Name").ToLower & " is null") Then
+                                sTmp.Contains(Me.Resources.GetStringValue("var_tableCommandes_Name").ToLower & "." & Me.Resources.GetStringValue("var_fieldCodeCli_Name").ToLower & " is null") Then
 
                                Result_B = True
                                ' The first matching query is enough, so the remaining candidates
@@ -364,7 +364,7 @@ Friend Class AU1x5613
                    ' in the expected order with the null condition. The learner then gets
                    ' response B instead of A.
                    If Result_B = False Then
-                       result.Message = DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
+                       result.Message = Me.Resources.GetStringValue("Html_Response_B")
                        Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                    Else
@@ -411,12 +411,12 @@ Friend Class AU1x5613
                ' the destination file name.
                My.Component.TestComplete.CloseWorkingFile(Me.Resources, _
                                                           System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), _
-                                                                                 DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1")))
+                                                                                 Me.Resources.GetStringValue("File_DestinationName_1")))
 			' restaurer les réglages de l'utilisateur
                My.Component.TestComplete.RestoreParamUser(Me.Resources, pioUserParameters)
 
 			' finaliser les tâches communes
-               My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, DirectCast(Me.Resources, Client.Plugin.Base.V1.ResourceManager).GetStringValue("File_DestinationName_1"))
+               My.Component.TestComplete.finalTasks(Me.Paths, Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
 
 		Catch exp As WindowsApplicationException
 			Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
