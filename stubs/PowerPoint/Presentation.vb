@@ -147,7 +147,7 @@ Namespace Microsoft.Office.Interop.PowerPoint
             If _closed Then Return
             App.CheckAlive()
             _closed = True
-            DirectCast(App.Presentations, Presentations).Remove(Me)
+            App.Presentations.Remove(Me)
         End Sub
 
         Public Sub ApplyTemplate(ByVal FileName As String)
