@@ -78,7 +78,7 @@ Friend Class AU1x5105
 			objReadyState = My.Component.PreInit.IsValidApplication(Resources)
 			' When the application is not available, the state is returned at once and
 			' MyBase.PreInit is not called.
-			If objReadyState.ReadyState<>AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState<>AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return objReadyState
 			End If
@@ -252,7 +252,7 @@ Friend Class AU1x5105
 			' Control tasks
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.CommonTasks(Resources)
-			If objReadyState.ReadyState() <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState() <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -265,7 +265,7 @@ Friend Class AU1x5105
 			' Vérification que le fichier de travail est ouvert
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End	If
@@ -274,7 +274,7 @@ Friend Class AU1x5105
 			' vérification que la table est présente
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -283,7 +283,7 @@ Friend Class AU1x5105
 			' vérification que la table est activée
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -292,7 +292,7 @@ Friend Class AU1x5105
 			' vérification que l'objet est activé
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -301,7 +301,7 @@ Friend Class AU1x5105
 			' vérification que l'objet n'est pas en mode saisie
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -310,7 +310,7 @@ Friend Class AU1x5105
 			' vérification du mode de l'objet
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -319,7 +319,7 @@ Friend Class AU1x5105
 			' vérification de l'affichage de la table
 			'---------------------------------------------------------------
 			objReadyState = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), AcCurrentView.acCurViewDatasheet, Resources)
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -330,7 +330,7 @@ Friend Class AU1x5105
 			objReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
 			' The structure is judged against the names captured in InitComplete, not against a
 			' fixed list in the resources.
-			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return objReadyState
 			End If
@@ -399,14 +399,14 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				result.Message = Resources.GetStringValue("Html_Response_A")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 			ElseIf Tbd.RecordCount <> CInt(Resources.GetStringValue("Var_CountRecord")) + 1 Then
 				'---------------------------------------------------------------
 				' La table ne compte pas un seul enregistrement de plus
 				'---------------------------------------------------------------
 				result.Message = Resources.GetStringValue("Html_Response_B").Replace("#1", CStr(Tbd.RecordCount))
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			'---------------------------------------------------------------
@@ -425,7 +425,7 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				result.Message = Resources.GetStringValue("Html_Response_C")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			'---------------------------------------------------------------
@@ -455,7 +455,7 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				result.Message = Resources.GetStringValue("Html_Response_D")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			'---------------------------------------------------------------
@@ -492,7 +492,7 @@ Friend Class AU1x5105
 				'---------------------------------------------------------------
 				result.Message = Resources.GetStringValue("Html_Response_D")
 				TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+				Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 
@@ -524,7 +524,7 @@ Friend Class AU1x5105
 			Rs = Nothing
 		End Try
 		TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-		Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.state_ok)
+		Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 	End Function
 
 
@@ -543,7 +543,7 @@ Friend Class AU1x5105
 			' Tâches classiques
 			'---------------------------------------------------------------
 			objReadyState = My.Component.TestComplete.CommonTasks(Resources)
-			If objReadyState.ReadyState()<>AssignedUnit.ReadyState.EnuReadyState.state_ok Then
+			If objReadyState.ReadyState()<>AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return objReadyState
 			End If

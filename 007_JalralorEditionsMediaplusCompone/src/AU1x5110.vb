@@ -77,7 +77,7 @@ Class AU1x5110
        'Vérifie la présence de office 
        Dim rReadyState As AssignedUnit.ReadyState = Actions.PreInit.IsValidApplication(Me.Resources)
        ' When Access is not ready, the state is returned without running the base PreInit.
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
          Return rReadyState
        End If
@@ -202,7 +202,7 @@ Class AU1x5110
 		Try
 			'0) Tâches génériques 
 			Dim rReadyState As AssignedUnit.ReadyState = Actions.PreTest.CommonTasks(Me.Resources)
-			If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return rReadyState
 			End If
@@ -212,7 +212,7 @@ Class AU1x5110
 
        'Vérification que la base est bien ouverte
        rReadyState = Actions.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
@@ -222,49 +222,49 @@ Class AU1x5110
        ' Each check returns the first non-Ready state, so the order matters: the database must be
        ' open before the table is looked for, and the table must exist before it is checked as
        ' open.
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
        '3) Vérification que l'objet est ouvert 
        rReadyState = Actions.PreTest.isObjectOpened(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
 			'4) Vérification que l'objet est activé 
        rReadyState = Actions.PreTest.isObjectActivated(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
        '5) Vérification que l'objet est en saisie
        rReadyState = Actions.PreTest.IsInEditMode(Me.Resources, False)
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
        '6) Vérification que le mode de la table est bien en mode table
        rReadyState = Actions.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
        '7) Vérification de l'affichage de la table
        rReadyState = Actions.PreTest.isTableViewOk(Me.Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Me.Resources)
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
 
        '8) Vérification de la structure de la table.
        rReadyState = Actions.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
-       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+       If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
          TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
          Return rReadyState
        End If
@@ -309,7 +309,7 @@ Class AU1x5110
            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
            ' A failed answer still returns Ready. The outcome is carried by result, whose Score
            ' is left as the new Result set it.
-           Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+           Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If
 
          '2) ouverture de la table par un recordset
@@ -327,7 +327,7 @@ Class AU1x5110
            '4.1) l'enregistement existe 
            result.Message = Me.Resources.GetStringValue("Html_Response_B")
            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-           Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+           Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If
 
          '5) Réussite de l'exercice
@@ -355,7 +355,7 @@ Class AU1x5110
      End Try
 
      TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+     Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
    End Function
 
 
@@ -365,7 +365,7 @@ Class AU1x5110
 		Try
 			'0) Tâches génériques
 			Dim rReadyState As AssignedUnit.ReadyState = Actions.TestComplete.CommonTasks(Me.Resources)
-			If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return rReadyState
        End If

@@ -75,7 +75,7 @@ Friend Class AU1x5111
         Try
 
             Dim ReadyStatus As Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ReadyStatus
             End If
@@ -246,7 +246,7 @@ Friend Class AU1x5111
         Try
 
             Dim ReadyStatus As Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
@@ -257,61 +257,61 @@ Friend Class AU1x5111
             ' Recherche du fichier traité
             '================================================================
             ReadyStatus = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.IsInEditMode(Resources, False)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.isTableViewOk(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewDatasheet, Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = My.Component.PreTest.CountRecord(Resources, Resources.GetStringValue("Var_Table"), iCountRecord)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
 
             ReadyStatus = DateEmpty(Resources, My.Component.ApplicationManager.Application)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReadyStatus
             End If
@@ -363,13 +363,13 @@ Friend Class AU1x5111
             If CType(My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Controls(Resources.GetStringValue("Var_FieldDate")), Microsoft.Office.Interop.Access.TextBox).ColumnHidden Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.OrderBy.IndexOf(sFormat) = -1 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the expected sort is present, so a mismatch here means extra text.
@@ -379,7 +379,7 @@ Friend Class AU1x5111
             If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.OrderBy <> sFormat Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -397,7 +397,7 @@ Friend Class AU1x5111
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -461,7 +461,7 @@ Friend Class AU1x5111
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, result)
             Else
                 TraceHelp.FinTrace(Me.GetType.ToString, "DateEmpty", "Ok")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
         Catch appExcept As Common.Exceptions.WindowsApplicationException
@@ -497,7 +497,7 @@ Friend Class AU1x5111
 
             ' A non-ReadyOK status here skips closing, restoring and cleanup altogether.
             Dim ReadyStatus As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ReadyStatus
             End If

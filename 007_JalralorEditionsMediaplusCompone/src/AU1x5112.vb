@@ -373,7 +373,7 @@ Friend Class AU1x5112
             If Not My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.FilterOn OrElse sPlainValue.IndexOf(szTmp) = -1 Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Validated)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The field is filtered but not on the exact value, which must be in double
@@ -381,7 +381,7 @@ Friend Class AU1x5112
             If sPlainValue.IndexOf(szTmp & "=" & """" & Resources.GetStringValue("Var_Ville") & """") = -1 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Validated)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Exact comparison of the whole filter text. Extra conditions or different
@@ -389,7 +389,7 @@ Friend Class AU1x5112
             If sPlainValue.ToString <> szTmp & "=" & """" & Resources.GetStringValue("Var_Ville") & """" & ")" Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Validated)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is set only here. All three wrong-answer branches still return
@@ -411,7 +411,7 @@ Friend Class AU1x5112
         End Try
 
         Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Validated)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -504,10 +504,10 @@ Friend Class AU1x5112
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "FindTown", "ShowDialogAndStartAgain")
                 ' This returns a waiting state with a warning dialog instead of a score. The
                 ' learner can correct the data, and PreTest runs again.
-                Return New ReadyState(ReadyState.EnuReadyState.WaitingForAssignedUnitToBeValidated, oMessageBoxContent)
+                Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMessageBoxContent)
             Else
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "FindTown", "Ok")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Validated)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
         Catch oWEx As WindowsApplicationException

@@ -75,7 +75,7 @@ Friend Class AU1x5115
             prioReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
             ' If something do not work well in the previous step, return the current state point 
-            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.AssignedunitIsReady Then
+            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 ' Returned before the common tasks run, so an invalid application leaves the
                 ' settings unsaved.
@@ -190,7 +190,7 @@ Friend Class AU1x5115
             prioReadyState = My.Component.PreTest.CommonTasks(Resources)
 
             ' If something do not work well in the previous step, return the current state point 
-            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.AssignedunitIsReady Then
+            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return prioReadyState
             End If
@@ -202,7 +202,7 @@ Friend Class AU1x5115
 
 
             ' If something do not work well in the previous step, return the current state point 
-            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.AssignedunitIsReady Then
+            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return prioReadyState
             End If
@@ -255,7 +255,7 @@ Friend Class AU1x5115
                 ' reports ready, with response A and no score.
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.AssignedunitIsReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'On vérifie que la base stagiaire n'est pas déjà ouverte dans une autre instance d'access
@@ -297,7 +297,7 @@ Friend Class AU1x5115
 
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.AssignedunitIsReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The only place a score is set. Every early return leaves Score as the new Result
@@ -334,7 +334,7 @@ Friend Class AU1x5115
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.AssignedunitIsReady)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -352,7 +352,7 @@ Friend Class AU1x5115
             prioReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' If something do not work well in the previous step, return the current state point 
-            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.AssignedunitIsReady Then
+            If prioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return prioReadyState
             End If

@@ -54,7 +54,7 @@ Friend Class AU1x5201
             'Check if the current application is supported by the assigned unit 
             pioTmpReadyProgramState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' An early return here skips CommonTasks, SaveParamUser and MyBase.PreInit.
-            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 name.FinTrace(Me.GetType().ToString, "PreInit")
                 Return pioTmpReadyProgramState
             End If
@@ -150,7 +150,7 @@ Friend Class AU1x5201
             'Do all common prétest tasks
             pioTmpReadyProgramState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 name.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioTmpReadyProgramState
             End If
@@ -163,14 +163,14 @@ Friend Class AU1x5201
 
             ' If the copy is not the open database, the test does not go on to read its
             ' tables.
-            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 name.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioTmpReadyProgramState
             End If
 
             'Check if we are in Edit mode
             pioTmpReadyProgramState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 name.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioTmpReadyProgramState
             End If
@@ -180,7 +180,7 @@ Friend Class AU1x5201
             If (My.Component.ApplicationManager.getObjectInCurrentDb(Me.Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable) IsNot Nothing) Then
                 'Check if the orders table exists and if we are in the right mode 
                 pioTmpReadyProgramState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-                If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     name.FinTrace(Me.GetType().ToString, "PreTest")
                     Return pioTmpReadyProgramState
                 End If
@@ -217,7 +217,7 @@ Friend Class AU1x5201
                 ' and message A is the feedback.
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -232,7 +232,7 @@ Friend Class AU1x5201
             If pioTmpTableDef.Fields.Count() <> 2 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim pioTmpLstFieldName As New List(Of String)
@@ -245,7 +245,7 @@ Friend Class AU1x5201
             If Not pioTmpLstFieldName.Contains(Me.Resources.GetStringValue("var_FieldNumCom_Name").ToLower) Or Not pioTmpLstFieldName.Contains(Me.Resources.GetStringValue("var_FieldDateCom_Name").ToLower) Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim pioTmpFieldNumCom As Field
@@ -262,7 +262,7 @@ Friend Class AU1x5201
 
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -282,7 +282,7 @@ Friend Class AU1x5201
             If pioTmpLstIndexPrimary.Count <> 1 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim fieldsList As IndexFields = DirectCast(pioTmpLstIndexPrimary(0).Fields, IndexFields)
@@ -292,7 +292,7 @@ Friend Class AU1x5201
             If fieldsList.Count = 0 OrElse DirectCast(fieldsList.Item(0), Field).Name.ToLower <> Me.Resources.GetStringValue("var_FieldNumCom_Name").ToLower Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 name.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is the only place a score is set. Reaching it means every check above
@@ -315,7 +315,7 @@ Friend Class AU1x5201
         ' "Ok" is traced only on a full pass, because every failed check returns before this
         ' line.
         name.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -328,7 +328,7 @@ Friend Class AU1x5201
             pioTmpReadyProgramState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' If the common tasks are not Ready, the working file stays open and the user
             ' parameters are not restored.
-            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioTmpReadyProgramState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 name.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioTmpReadyProgramState
             End If

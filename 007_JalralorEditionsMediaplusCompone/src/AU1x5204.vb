@@ -75,7 +75,7 @@ Friend Class AU1x5204
 
             ' Returning here skips CommonTasks, SaveParamUser and FinalTasks, so no user
             ' parameters are saved when the application check fails.
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return vriReadyState
             End If
@@ -262,7 +262,7 @@ Friend Class AU1x5204
             'Controls Access has launched '------------------------------------
 
             vriReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -274,7 +274,7 @@ Friend Class AU1x5204
             'Controls Database is opened '------------------------------------------
 
             vriReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -282,7 +282,7 @@ Friend Class AU1x5204
             'Controls Table exist '-----------------------------------------------
 
             vriReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -290,7 +290,7 @@ Friend Class AU1x5204
             'Controls Table is opened '-----------------------------------------'
 
             vriReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -298,7 +298,7 @@ Friend Class AU1x5204
             'Controls Table is activated ''''''''''''''''''''''''''''''''''''''''''''
 
             vriReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -307,7 +307,7 @@ Friend Class AU1x5204
 
             vriReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
 
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -316,7 +316,7 @@ Friend Class AU1x5204
             'Controls that the right window is opened
 
             vriReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -324,7 +324,7 @@ Friend Class AU1x5204
             '-------------------table
 
             vriReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableCommandes_Name"), tInitFieldTable, Resources, "")
-            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return vriReadyState
             End If
@@ -402,7 +402,7 @@ Friend Class AU1x5204
 
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -416,7 +416,7 @@ Friend Class AU1x5204
                 If vidxIndexFields.Count = 0 OrElse CType(vidxIndexFields(0), Field).Name.ToLower <> Resources.GetStringValue("var_FieldNumCom_Name").ToLower Then
                     result.Message = Resources.GetStringValue("Html_Response_D")
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
 
             End If
@@ -428,7 +428,7 @@ Friend Class AU1x5204
 
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -440,7 +440,7 @@ Friend Class AU1x5204
 
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             ElseIf vriaicField.ValidationRule = "<0" _
                 Or vriaicField.ValidationRule = "<=0" _
@@ -450,7 +450,7 @@ Friend Class AU1x5204
 
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -459,7 +459,7 @@ Friend Class AU1x5204
                 ' Only emptiness is checked, so any non-empty validation text passes.
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -491,7 +491,7 @@ Friend Class AU1x5204
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -515,7 +515,7 @@ Friend Class AU1x5204
             'Controls Database is opened '------------------------------------
 
             vriReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If vriReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return vriReadyState
             End If

@@ -71,7 +71,7 @@ Class AU1x5205
 		Try
 			' Check if the opened application works with the desktop.
 			Dim lRes As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' PreInit completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreInit")
 				Return lRes
@@ -199,7 +199,7 @@ Class AU1x5205
 		Try
 			' Check if the application works with the desktop and has been initialized.
 			Dim lRes As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -212,7 +212,7 @@ Class AU1x5205
 			lRes = My.Component.PreTest.IsDatabaseOpened(Me.Resources, _
 											System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), _
 																	Me.Resources.GetStringValue("File_DestinationName_1"))))
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -222,7 +222,7 @@ Class AU1x5205
 			lRes = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 									 Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
 
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -232,7 +232,7 @@ Class AU1x5205
 			lRes = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 									 Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
 
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -242,7 +242,7 @@ Class AU1x5205
 			lRes = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 									 Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
 
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -250,7 +250,7 @@ Class AU1x5205
 
 			' Check if the application is in edition mode
 			lRes = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -260,7 +260,7 @@ Class AU1x5205
 			lRes = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableCommandes_Name"), _
 									 Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
 
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -268,7 +268,7 @@ Class AU1x5205
 
 			' Check if selected field belongs to the table.
 			lRes = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableCommandes_Name"), Me.tInitFieldTable, Me.Resources, Me.Resources.GetStringValue("var_FieldDateCom_Name"))
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Test completed with error(s).
 				FinTrace(Me.GetType.ToString, "PreTest")
 				Return lRes
@@ -317,7 +317,7 @@ Class AU1x5205
 				result.Message = Me.Resources.GetStringValue("Html_Response_B")
 				FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
-				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 
@@ -338,7 +338,7 @@ Class AU1x5205
 				result.Message = Me.Resources.GetStringValue("Html_Response_A")
 				FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Both branches end up using the user's own locale ID, because the else branch is
@@ -374,7 +374,7 @@ Class AU1x5205
 				result.Message = Me.Resources.GetStringValue("Html_Response_C")
 				FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 
-				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+				Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			End If
 
 			' The test completed with success.
@@ -397,7 +397,7 @@ Class AU1x5205
 			oMyCultureInfo = Nothing
 		End Try
 		FinTrace(Me.GetType.ToString, "Test", "Ok")
-		Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Complete)
+		Return New Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 	End Function
 
@@ -407,7 +407,7 @@ Class AU1x5205
 		Try
 			' Check if the opened application works with the desktop.
 			Dim lRes As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-			If lRes.ReadyState <> ReadyState.EnuReadyState.Complete Then
+			If lRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' TestComplete completed with error(s).
 				FinTrace(Me.GetType.ToString, "TestComplete")
 				Return lRes

@@ -66,7 +66,7 @@ Friend Class AU1x5206
 
         Try
             Rstate = My.Component.PreInit.IsValidApplication(Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return Rstate
             End If
@@ -194,7 +194,7 @@ Friend Class AU1x5206
             ' The checks run in a fixed order and the first state that is not ErrNoError is
             ' returned. This order decides which condition the trainee is told about.
             Rstate = My.Component.PreTest.CommonTasks(Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
@@ -204,38 +204,38 @@ Friend Class AU1x5206
             ' This path must match the one Init opened. Otherwise the check reports that the
             ' trainee's database is not open.
             Rstate = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
 
             Rstate = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
 
             Rstate = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
 
             Rstate = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
 
             Rstate = My.Component.PreTest.IsInEditMode(Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
 
 
             Rstate = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
@@ -243,7 +243,7 @@ Friend Class AU1x5206
             ' The field being graded is passed along with the field list captured in
             ' InitComplete.
             Rstate = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Resources, Resources.GetStringValue("var_FieldCodeCat_Name"))
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return Rstate
             End If
@@ -320,20 +320,20 @@ Friend Class AU1x5206
             If bNeedRowSourceTypeProperty = False Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' This compares against Access's "Value List" row source type in lower case. Any
             ' other type, such as a table or query, gets response A.
             If fldColl.Properties.Item("rowsourcetype").Value.ToString.ToLower <> "value list" Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             If bNeedRowSourceProperty = False Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The expected values are lowercased once here so that the comparison below
@@ -367,7 +367,7 @@ Friend Class AU1x5206
             If ListeValueParam.Count <> ListeValueTrainee.Count Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 Dim IncludAllPropertyExist As Boolean = True
                 For Each item As String In ListeValueParam
@@ -383,7 +383,7 @@ Friend Class AU1x5206
                 If Not IncludAllPropertyExist Then
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -391,7 +391,7 @@ Friend Class AU1x5206
                 If sColumnCountPropertyValue <> "1" Then
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -399,7 +399,7 @@ Friend Class AU1x5206
                 If sColumnHeadsPropertyValue.ToLower = "true" Then
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -426,7 +426,7 @@ Friend Class AU1x5206
         End Try
 
         Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.ErrNoError)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
 
     End Function
@@ -451,7 +451,7 @@ Friend Class AU1x5206
 
         Try
             Rstate = My.Component.TestComplete.CommonTasks(Resources)
-            If Rstate.ReadyState <> ReadyState.EnuReadyState.ErrNoError Then
+            If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return Rstate
             End If

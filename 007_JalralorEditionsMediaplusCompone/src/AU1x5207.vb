@@ -72,7 +72,7 @@ Friend Class AU1x5207
             ' When the application is not valid, the method returns before any common tasks
             ' run and without calling MyBase.PreInit.
             readyState = My.Component.PreInit.IsValidApplication(resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return readyState
             End If
@@ -193,7 +193,7 @@ Friend Class AU1x5207
             ' the database must be the working copy before the table is looked up, and the
             ' table must exist before the open, active and mode checks mean anything.
             readyState = My.Component.PreTest.CommonTasks(resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -203,7 +203,7 @@ Friend Class AU1x5207
             '----------------------
             My.Component.ApplicationManager.Activate()
             readyState = My.Component.PreTest.IsDatabaseOpened(resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(resources), resources.GetStringValue("File_DestinationName_1"))))
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -212,7 +212,7 @@ Friend Class AU1x5207
             'Vérifier si la table : var_tableArticles_Name existe.
             '----------------------
             readyState = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -221,7 +221,7 @@ Friend Class AU1x5207
             'Vérifier si la table : var_tableArticles_Name est ouverte.
             '----------------------
             readyState = My.Component.PreTest.isObjectOpened(resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -230,7 +230,7 @@ Friend Class AU1x5207
             'Vérifier si la table : var_tableArticles_Name est activée.
             '----------------------
             readyState = My.Component.PreTest.isObjectActivated(resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -239,7 +239,7 @@ Friend Class AU1x5207
             'Vérifier si l'application n'est pas en mode edition.
             '----------------------
             readyState = My.Component.PreTest.IsInEditMode(resources, False)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -248,7 +248,7 @@ Friend Class AU1x5207
             'Vérifier si la table var_tableArticles_Name est ouverte en mode:design .
             '----------------------
             readyState = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -257,7 +257,7 @@ Friend Class AU1x5207
             'Vérifier si le champ code cat existe.  
             '----------------------
             readyState = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, resources, resources.GetStringValue("var_FieldCodeCat_Name"))
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -266,7 +266,7 @@ Friend Class AU1x5207
             'Vérifier si le champ code art existe.  
             '----------------------
             readyState = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, resources, resources.GetStringValue("var_FieldCodeArt_Name"))
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return readyState
             End If
@@ -316,7 +316,7 @@ Friend Class AU1x5207
                 '---------------------------------------
                 'le traitement s'est effectué correctement
                 '---------------------------------------
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' With exactly one index left, both predicates look at that one index. Or
@@ -328,7 +328,7 @@ Friend Class AU1x5207
                 '---------------------------------------
                 'le traitement s'est effectué correctement
                 '---------------------------------------
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Both key fields are known to be present at this point, so the index has at least
@@ -340,7 +340,7 @@ Friend Class AU1x5207
                 '---------------------------------------
                 'le traitement s'est effectué correctement
                 '---------------------------------------
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '---------------------------------------
@@ -363,7 +363,7 @@ Friend Class AU1x5207
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -378,7 +378,7 @@ Friend Class AU1x5207
             '-------------------------
             Dim readyState As Base.AssignedUnit.ReadyState
             readyState = My.Component.TestComplete.CommonTasks(resources)
-            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToStart Then
+            If readyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return readyState
             End If

@@ -72,7 +72,7 @@ Friend Class AU1x5208
         Try
             'Verifie que l'application courante soit Access
             Dim result As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return result
             End If
@@ -195,7 +195,7 @@ Friend Class AU1x5208
             'Vérifier que le paramétrage n'est pas erroné 'Avec un asynchisme forcé !
 
             Dim oResult As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -209,37 +209,37 @@ Friend Class AU1x5208
             oResult = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             ' The path is built with GetFullPath exactly as in Init, so the open database
             ' matches the file copied there.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -247,26 +247,26 @@ Friend Class AU1x5208
             ' The category code, article code and family code fields must all still be present
             ' compared with the snapshot. The last argument names the field being checked.
             oResult = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Me.Resources, Me.Resources.GetStringValue("var_FieldCodeCat_Name"))
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Me.Resources, Me.Resources.GetStringValue("var_FieldCodeArt_Name"))
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             oResult = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Me.Resources, Me.Resources.GetStringValue("var_FieldCodeFamily_Name"))
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             ' The learner must not have changed the primary key taken in InitComplete.
             oResult = My.Component.PreTest.IsValidPrimaryKey(Me.Resources.GetStringValue("var_tableArticles_Name"), oListFieldIndexInit, Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -316,7 +316,7 @@ Friend Class AU1x5208
             If oIndexFound = False Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
                 ' Scoring is all or nothing: the one check passing gives the full 100.
@@ -337,7 +337,7 @@ Friend Class AU1x5208
             jbrowserDB = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -348,7 +348,7 @@ Friend Class AU1x5208
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             Dim oResult As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If

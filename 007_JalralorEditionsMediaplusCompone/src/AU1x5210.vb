@@ -65,7 +65,7 @@ Friend Class AU1x5210
             Dim oeReadyState As ReadyState
 
             oeReadyState = My.Component.PreInit.IsValidApplication(MyBase.Resources)
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreInit")
                 Return oeReadyState
             End If
@@ -169,7 +169,7 @@ Friend Class AU1x5210
             ' The checks run in this order and the first non-Valid state is returned as is, so
             ' the later checks and the base PreTest are skipped.
             oeReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oeReadyState
             End If
@@ -177,7 +177,7 @@ Friend Class AU1x5210
             My.Component.ApplicationManager.Activate()
 
             oeReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oeReadyState
             End If
@@ -186,19 +186,19 @@ Friend Class AU1x5210
             ' OpenRecordset would throw and the failure would be reported under the Test error
             ' number.
             oeReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableContacts_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oeReadyState
             End If
 
             oeReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oeReadyState
             End If
 
             oeReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableContacts_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oeReadyState
             End If
@@ -240,7 +240,7 @@ Friend Class AU1x5210
                 ' which here gets a message but no score.
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -261,7 +261,7 @@ Friend Class AU1x5210
             ofDB = Nothing
         End Try
         FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -272,7 +272,7 @@ Friend Class AU1x5210
             oeReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             ' Returning here skips closing the working file and restoring the settings saved
             ' in PreInit.
-            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oeReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oeReadyState
             End If

@@ -89,7 +89,7 @@ Friend Class AU1x5211
 
       ' An early return here skips SaveParamUser, so pioUserParameters stays Nothing.
       ' TestComplete later passes that field to RestoreParamUser.
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.readyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
         Return rsRes
       End If
@@ -251,7 +251,7 @@ Friend Class AU1x5211
       rsRes = My.Component.PreTest.CommonTasks(Me.Resources)
       ' The checks run in order and stop at the first state that is not OK. That state is
       ' returned without MyBase.PreTest being called.
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.ReadyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
         Return rsRes
       End If
@@ -263,21 +263,21 @@ Friend Class AU1x5211
       rsRes = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
       ' This checks against the same path that Init opened, so the check fails if the learner
       ' has switched to another database.
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.ReadyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
         Return rsRes
       End If
 
       'Test si l'objet existe.
       rsRes = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.ReadyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
         Return rsRes
       End If
 
       'Test si les modifications sont en cours
       rsRes = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.ReadyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
         Return rsRes
       End If
@@ -285,7 +285,7 @@ Friend Class AU1x5211
       'Vérifier le mode d'ouverture de l'objet
       'actuellement en ouverture avec modification.
       rsRes = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.ReadyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
         Return rsRes
       End If
@@ -333,7 +333,7 @@ Friend Class AU1x5211
       If System.IO.File.Exists(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Resources.GetStringValue("var_fileExport"))) = False Then
         result.Message = Resources.GetStringValue("Html_Response_A")
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-        Return New AssignetUnit.ReadyState(AssignetUnit.ReadyState.EnuReadyState.readyStateOK)
+        Return New AssignetUnit.ReadyState(AssignetUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       Dim oFile As System.IO.FileInfo
@@ -346,7 +346,7 @@ Friend Class AU1x5211
       If oFile.Length <> CLng(Resources.GetStringValue("var_fileSize")) Then
         result.Message = Resources.GetStringValue("Html_Response_A")
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-        Return New AssignetUnit.ReadyState(AssignetUnit.ReadyState.EnuReadyState.readyStateOK)
+        Return New AssignetUnit.ReadyState(AssignetUnit.ReadyState.EnuReadyState.Ok)
       End If
 
       ' Scoring is all-or-nothing: 100 is given only after both the existence check and the size
@@ -397,7 +397,7 @@ Friend Class AU1x5211
       rsRes = My.Component.TestComplete.CommonTasks(Me.Resources)
       ' If the common tasks fail, the method returns at once, so the working file is not closed
       ' and the user settings are not restored.
-      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.readyStateOK Then
+      If rsRes.ReadyState <> AssignetUnit.ReadyState.EnuReadyState.Ok Then
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
         Return rsRes
       End If

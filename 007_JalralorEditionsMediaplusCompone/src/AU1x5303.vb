@@ -115,7 +115,7 @@ Friend Class AU1x5303
             rdsReturnState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' On a non-Ready result the shared tasks and the saving of user settings are
             ' skipped, so pioUserParameters stays as it was.
-            If rdsReturnState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdsReturnState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rdsReturnState
             End If
@@ -295,7 +295,7 @@ Friend Class AU1x5303
             ' checks decides which message the learner sees. The database must be open before
             ' objects are looked up, and an object must exist before it is checked for being
             ' open or active.
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
@@ -305,21 +305,21 @@ Friend Class AU1x5303
 
             ' Vérifie que la base de travail est ouverte
             rsTmp = My.Component.PreTest.IsDatabaseOpened(Me.Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Vérifie que la table existe
             rsTmp = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Vérifie que le form existe
             rsTmp = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
@@ -327,7 +327,7 @@ Friend Class AU1x5303
             ' Check is visible
             ' ----------------
             rsTmp = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
@@ -335,42 +335,42 @@ Friend Class AU1x5303
             ' Check gets focus 
             ' ----------------
             rsTmp = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' On ne veut pas être en mode modif
             rsTmp = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Contrôle que le mode est OK pour le form
             rsTmp = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Contrôle que le mode est OK pour la table
             rsTmp = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Contrôle que la table a bien le bon champ
             rsTmp = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), tInitFieldTable, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
 
             ' Contrôle que le form a bien le bon contrôle
             rsTmp = My.Component.PreTest.ControlFormOK(Me.Resources.GetStringValue("Var_Form"), tInitControlForm, Me.Resources)
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsTmp
             End If
@@ -418,7 +418,7 @@ Friend Class AU1x5303
             If frm.RecordSource.ToLower = Me.Resources.GetStringValue("Var_Table").ToLower Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Any record source other than the expected final one, matched without regard to
@@ -427,7 +427,7 @@ Friend Class AU1x5303
             If frm.RecordSource.ToLower <> Me.Resources.GetStringValue("Var_EndSourceForm").ToLower Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is the only place in the class that sets a score; it is reached only when
@@ -454,7 +454,7 @@ Friend Class AU1x5303
 
         ' Reached only when the full match set Score to 100.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -477,7 +477,7 @@ Friend Class AU1x5303
             rsTmp = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' A non-Ready result returns before the working file is closed and the user
             ' settings are restored.
-            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsTmp
             End If

@@ -93,7 +93,7 @@ Friend Class AU1x5305
             'Vérification de l'application
             Dim toReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' An early return skips SaveParamUser and FinalTasks, and also MyBase.PreInit.
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -297,7 +297,7 @@ Friend Class AU1x5305
             '------------------------------------
             'Vérification de l'environnement
             Dim toReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -309,7 +309,7 @@ Friend Class AU1x5305
             '------------------------------------
             'Vérifie que le fichier de Test est ouvert
             toReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -317,7 +317,7 @@ Friend Class AU1x5305
             '-------------------------------------
             'Coherence de la base : existence de l'objet table
             toReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -325,7 +325,7 @@ Friend Class AU1x5305
             '-------------------------------------
             'Coherence de la base : existence de l'objet formulaire
             toReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -333,7 +333,7 @@ Friend Class AU1x5305
             '-----------------------------------
             'Coherence de la base : formulaire déjà ouvert
             toReadyState = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -341,7 +341,7 @@ Friend Class AU1x5305
             '-----------------------------------
             'Coherence de la base : formulaire activé
             toReadyState = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -349,7 +349,7 @@ Friend Class AU1x5305
             '------------------------------------
             'Coherence de la base : pas deja en mode edition
             toReadyState = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -357,7 +357,7 @@ Friend Class AU1x5305
             '**************************************
             'Coherence de la base : formulaire deja en mode conception
             toReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -365,7 +365,7 @@ Friend Class AU1x5305
             '-----------------------------------
             'Coherence de la base : table en mode normal
             toReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -373,21 +373,21 @@ Friend Class AU1x5305
             '-----------------------------------
             'Coherence de fichier forme source : donnees inchangées
             toReadyState = My.Component.PreTest.SourceFormOK(Me.Resources.GetStringValue("Var_Form"), Me.Resources.GetStringValue("Var_SourceForm"), Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
             '----------------------------------
             'Coherence table : champs inchangés 
             toReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), tInitFieldTable, Me.Resources, "")
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
             '-----------------------------------------
             'Coherence formulaire : Controles inchangés 
             toReadyState = My.Component.PreTest.ControlFormOK(Me.Resources.GetStringValue("Var_Form"), Me.tInitControlForm, Me.Resources)
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If
@@ -435,7 +435,7 @@ Friend Class AU1x5305
             Dim toReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' If the environment is not Ready, the method returns before the working file is
             ' closed and before user parameters are restored.
-            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If toReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodBase.GetCurrentMethod.Name)
                 Return toReadyState
             End If

@@ -124,7 +124,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             Dim result As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning early here also skips SaveParamUser. pioUserParameters then stays
             ' Nothing, and TestComplete later passes that Nothing to RestoreParamUser.
-            If Not result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return result
@@ -343,7 +343,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             ' which message the learner sees. Later checks assume earlier ones passed; for
             ' example, the form must exist and be open before its record source or controls
             ' are read.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -357,7 +357,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                                                           Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The path is built from the same folder and file name as in Init. Only the copied
             ' file counts as the exercise database.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -366,7 +366,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier si la table CLIENTS existe
             oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableCommandes"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -374,7 +374,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier si la table COMMANDES existe
             oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableClients"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -382,7 +382,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier si le formulaire existe
             oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -390,7 +390,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier si la sous-formulaire existe
             oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_SubForm"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -398,7 +398,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier si aucun objet n'est ouvert
             oResult = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -406,7 +406,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier l'existence du formulaire et s'il est bien activé 
             oResult = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -414,7 +414,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier s'il ne se trouve pas  en mode saisie
             oResult = My.Component.PreTest.IsInEditMode(Resources, False)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -422,7 +422,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier le mode d'affichage du formulaire ouvert
             oResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -430,7 +430,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier le mode d'affichage de la table CLIENTS
             oResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_TableCommandes"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -438,7 +438,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Vérifier le mode d'affichage de la table COMMANDES
             oResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_TableClients"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -449,7 +449,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             ' SourceFormOK is the shared check for the main form. The subform check below is
             ' this class's own SourceSubFormOK, which may open the subform itself and always
             ' closes it again if it did.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -457,7 +457,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+ Controler la source de données du sous-formulaire
             oResult = SourceSubFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm"), Resources.GetStringValue("Var_SourceSubForm"), Resources)
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -467,7 +467,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             oResult = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_TableCommandes"), tInitFieldTable1, Resources, "")
             ' These compare the current tables with the field lists captured in InitComplete.
             ' If InitComplete did not run, the lists are empty.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState        
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -475,7 +475,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
             '+Controler (la cohérence des champs) de la table COMMANDES
             oResult = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_TableClients"), tInitFieldTable2, Resources, "")
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState        
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -486,7 +486,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             ' ControlFormOK306 uses CompareList306, so controls present at InitComplete must
             ' keep their names, types and positions. Controls listed after them are not
             ' checked.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -495,7 +495,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             oResult = ControlSubFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm"), tInitControlSubForm, Resources, "")
             ' The comparison uses the subform snapshot from InitComplete, not the main form's
             ' list.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'effectuer un Log Trace puis return du readyState
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
@@ -559,7 +559,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'Controler la source de données du sous-formulaire
             If Not ioSubForm.LinkChildFields = Resources.GetStringValue("Var_FieldCode") Or Not ioSubForm.LinkMasterFields = Resources.GetStringValue("Var_FieldCode") Then
@@ -567,7 +567,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The score is all or nothing. 100 is set only when the subform control exists and
             ' both link fields match; no partial score is set anywhere.
@@ -594,7 +594,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
 
         ' Test returns Ready on every graded path. Success or failure is carried by
         ' result.Score and result.Message, not by the returned state.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -619,7 +619,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             Dim oResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Returning here skips closing the working file and restoring the user settings
             ' for this call.
-            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Terminer log
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
@@ -708,7 +708,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             End If
             'Terminer log
             Call TraceHelp.FinTrace(Me.GetType.ToString, "ControlFormOK306", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch exAccess As WindowsApplicationException
             'Terminer log
             Call TraceHelp.FinTrace(Me.GetType.ToString, "ControlFormOK306")
@@ -808,7 +808,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             End If
             'Terminer log
             Call TraceHelp.FinTrace(Me.GetType.ToString, "SourceSubFormOK", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
         Catch exAccess As WindowsApplicationException
             'Terminer log
@@ -955,7 +955,7 @@ Friend Class AU1x5306 : Inherits AssignedUnitModel
             End If
             'Terminer log
             Call TraceHelp.FinTrace(Me.GetType.ToString, "ControlSubFormOK", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
         Catch exAccess As WindowsApplicationException

@@ -64,7 +64,7 @@ Friend Class AU1x5307
             ' On a non-Ready state PreInit returns before SaveParamUser runs, so
             ' pioUserParameters stays Nothing.
             isReady = My.Component.PreInit.IsValidApplication(Resources)
-            If isReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If isReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return isReady
             End If
@@ -199,7 +199,7 @@ Friend Class AU1x5307
             ' Each check returns the first non-Ready state and skips the rest. The order
             ' matters: database open, objects exist, form open and active, edit mode and view
             ' mode, then sources and controls.
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
@@ -212,97 +212,97 @@ Friend Class AU1x5307
             ' File_DestinationName_1 as used in Init and TestComplete.
             boTmpState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableCommandes"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableClients"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_SourceForm"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_SourceSubForm1"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_SourceSubForm2"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.IsInEditMode(Resources, True)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SourceForm"), Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm1"), Resources.GetStringValue("Var_SourceSubForm1"), Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm2"), Resources.GetStringValue("Var_SourceSubForm2"), Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.ControlFormOK(Resources.GetStringValue("Var_Form"), tInitControlForm, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.ControlFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm1"), Resources.GetStringValue("Var_SourceSubForm1"), tInitControlSubForm1, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
 
             boTmpState = My.Component.PreTest.ControlFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_SubForm2"), Resources.GetStringValue("Var_SourceSubForm2"), tInitControlSubForm2, Resources)
-            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If boTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return boTmpState
             End If
@@ -353,7 +353,7 @@ Friend Class AU1x5307
                 ' error.
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'Parcours tous les champs des tables commandes
             For i As Integer = 1 To 4
@@ -365,7 +365,7 @@ Friend Class AU1x5307
                     ' "Var_Field3_Name".
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -377,7 +377,7 @@ Friend Class AU1x5307
                     ' table, so the seven field keys split 4 and 3 between rs1 and rs2.
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -401,7 +401,7 @@ Friend Class AU1x5307
                 ' "5", so a resource value "05" never matches.
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -422,7 +422,7 @@ Friend Class AU1x5307
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -437,7 +437,7 @@ Friend Class AU1x5307
             ' --------------------------------------------------------------------
             Dim BoTmpState As AssignedUnit.ReadyState
             BoTmpState = My.Component.TestComplete.CommonTasks(Resources)
-            If BoTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If BoTmpState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return BoTmpState
             End If

@@ -103,7 +103,7 @@ Friend Class AU1x5308
             'Check wether task is performed with the minimal required version
             Dim readyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             'Chec Minimal requirement otherwise return readystate or whether assigned unit needs to continue
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 ' Returning here skips the common tasks, the saving of user parameters and the
                 ' base PreInit.
@@ -276,7 +276,7 @@ Friend Class AU1x5308
         Try
             'Execute Pre-Test step
             Dim readyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -291,42 +291,42 @@ Friend Class AU1x5308
             ' not run.
             readyState = My.Component.PreTest.IsDatabaseOpened(Resources, sfile)
 
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'La variable "Var_TableCommandes" existe
             readyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableCommandes"), MsAccess.AcObjectType.acTable, Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'La variable "Var_TableLignescommandes" existe
             readyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_TableLignesCommandes"), MsAccess.AcObjectType.acTable, Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'Check whether a table is opened in edit mode
             readyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'Check whether table commandes is opened in design mode
             readyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_TableCommandes"), MsAccess.AcObjectType.acTable, Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'Check whether table commandes fields are well formatted
             readyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_TableCommandes"), tInitFieldTable1, Resources, "")
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -334,14 +334,14 @@ Friend Class AU1x5308
 
             'Check whether table LignesCommandes is opened in design mode
             readyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_TableLignesCommandes"), MsAccess.AcObjectType.acTable, Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
 
             'Check whether table LignesCommandes fields are well Formatted
             readyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_TableLignesCommandes"), tInitFieldTable2, Resources, "")
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return readyState
             End If
@@ -385,14 +385,14 @@ Friend Class AU1x5308
             If ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("Var_TableCommandes")).RecordCount <> CInt(Resources.GetStringValue("Var_iRecordTableCommandes")) Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SetReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Suppression des numéros des lignes de commandes
             If ApplicationManager.Application.CurrentDb.TableDefs(Resources.GetStringValue("Var_TableLignesCommandes")).RecordCount <> CInt(Resources.GetStringValue("Var_iRecordTableLignescommandes")) Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SetReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is all-or-nothing: 100 only when both row counts match.
@@ -411,7 +411,7 @@ Friend Class AU1x5308
             Throw appException
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SetReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -430,7 +430,7 @@ Friend Class AU1x5308
             ' An early return here skips closing the working file, restoring the user
             ' parameters and the final tasks. The Finally block still runs.
             Dim readyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SetReady Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return readyState
             End If

@@ -77,7 +77,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
             ' saved or changed.
             pioReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return pioReadyState
             End If
@@ -231,7 +231,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
             ' Each check returns the first state that is not Ready, so the order of these
             ' checks decides which problem the trainee is told about.
             pioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -240,63 +240,63 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
 
             ' The path is built the same way as in Init, so it names the copy opened there.
             pioReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
 
             pioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             pioReadyState = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_Table"), Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
 
             ' The table is checked against the names recorded in InitComplete.
             pioReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return pioReadyState
             End If
@@ -342,7 +342,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
                 If CType(pioForm.Controls.Item(Resources.GetStringValue("Var_LabelName")), Microsoft.Office.Interop.Access.Label).Tag = "JALRALOR" Then
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -350,7 +350,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
             If Not pioMyForm.FindControlName(pioForm, Resources.GetStringValue("Var_FieldName")) Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' CInt throws on a non-numeric resource, which surfaces as AU1x5402_Test_Error.
@@ -359,7 +359,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
             If pioForm.Controls.Count < CInt(Resources.GetStringValue("Var_CountControl")) Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Reached only when the setup mark is gone, the field control exists and the
             ' control count is met.
@@ -380,7 +380,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
             pioMyForm = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     '****************************************************************************************************************
@@ -398,7 +398,7 @@ Friend Class AU1x5402 : Inherits AssignedUnitModel
         Try
             Dim pioReadyState As AssignedUnit.ReadyState
             pioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return pioReadyState
             End If

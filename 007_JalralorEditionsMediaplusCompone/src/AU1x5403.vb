@@ -81,7 +81,7 @@ Class AU1x5403
             ' Returning here leaves pioUserParameters unset, because the user settings are
             ' saved only after this check. TestComplete later passes that field to
             ' RestoreParamUser.
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
@@ -217,7 +217,7 @@ Class AU1x5403
             ' database is open before objects are looked up, and the form exists before it is
             ' tested as open and active.
             AssignedUnitsCustomError = My.Component.PreTest.CommonTasks(Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
@@ -227,70 +227,70 @@ Class AU1x5403
 
             'Test que la PJ est ouverte
             AssignedUnitsCustomError = My.Component.PreTest.IsDatabaseOpened(Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que la table existe
             AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire existe
             AssignedUnitsCustomError = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire est ouvert
             AssignedUnitsCustomError = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire est activé
             AssignedUnitsCustomError = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que Access est en mode normal
             AssignedUnitsCustomError = My.Component.PreTest.IsInEditMode(Resources, False)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le formulaire est en mode normal
             AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), Microsoft.Office.Interop.Access.AcObjectType.acForm, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que la table est en mode normal
             AssignedUnitsCustomError = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que l'information existe dans la source de données
             AssignedUnitsCustomError = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_Table"), CType(Resources, Client.Plugin.Base.V1.ResourceManager))
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
 
             'Test que le champ de la table existe
             AssignedUnitsCustomError = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If
@@ -322,7 +322,7 @@ Class AU1x5403
             ' A not-ready result here skips closing the file, restoring the settings and the
             ' final tasks.
             AssignedUnitsCustomError = My.Component.TestComplete.CommonTasks(Resources)
-            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If Not AssignedUnitsCustomError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, cstrProcedureName)
                 Return AssignedUnitsCustomError
             End If

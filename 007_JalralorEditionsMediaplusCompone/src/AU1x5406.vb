@@ -68,7 +68,7 @@ Friend Class AU1x5406
             ' The application is checked before anything else. If it is not Ready, no settings are
             ' saved and nothing is changed.
             State = My.Component.PreInit.IsValidApplication(Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return State
             End If
@@ -184,7 +184,7 @@ Friend Class AU1x5406
             ' Each check returns on the first state that is not Ready, so the learner is told
             ' about only the first problem found.
             State = My.Component.PreTest.CommonTasks(Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
@@ -193,13 +193,13 @@ Friend Class AU1x5406
             ' Same full path that Init opened. Any other open database is reported instead of
             ' being tested.
             State = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
@@ -207,55 +207,55 @@ Friend Class AU1x5406
             ' Existence is checked before opened and activated, so a missing report is reported as
             ' missing rather than as closed.
             State = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.IsInEditMode(Resources, False)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.countSectionsReportOK(Resources.GetStringValue("Var_Report"), 7, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
 
             State = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acFooter, Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
@@ -263,7 +263,7 @@ Friend Class AU1x5406
             ' Compares the table's current fields with the snapshot from InitComplete, so
             ' InitComplete must have run first.
             State = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return State
             End If
@@ -306,7 +306,7 @@ Friend Class AU1x5406
                 ' graded outcome, not an error. Score is set only on the full-success path.
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' A page footer without a control named Var_ControlName gets response A, the same as
@@ -315,7 +315,7 @@ Friend Class AU1x5406
                 If Not objCommon.FindControlName(oSection, Resources.GetStringValue("Var_ControlName")) Then
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -324,7 +324,7 @@ Friend Class AU1x5406
             If TypeOf oSection.Controls(Resources.GetStringValue("Var_ControlName")) IsNot Microsoft.Office.Interop.Access.TextBox Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Case-insensitive, and the answer fails only if it matches neither accepted
@@ -334,7 +334,7 @@ Friend Class AU1x5406
                CType(oSection.Controls(Resources.GetStringValue("Var_ControlName")), Microsoft.Office.Interop.Access.TextBox).ControlSource.ToLower <> Resources.GetStringValue("Var_ControlSource2").ToLower Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when every check passed. This is the only place a score is given.
@@ -358,7 +358,7 @@ Friend Class AU1x5406
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -368,7 +368,7 @@ Friend Class AU1x5406
             Dim State As AssignedUnit.ReadyState
 
             State = My.Component.TestComplete.CommonTasks(Resources)
-            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If State.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return State
             End If

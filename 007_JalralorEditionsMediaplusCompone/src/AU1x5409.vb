@@ -73,7 +73,7 @@ Friend Class AU1x5409
             'appel de la méthode PreInit du composant partagé
             Dim tRValue As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A not-ready state returns at once, and MyBase.PreInit is then not called.
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return tRValue
             End If
@@ -269,7 +269,7 @@ Friend Class AU1x5409
             Dim tRValue As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its not-ready state as soon as it fails, so later checks and
             ' MyBase.PreTest are skipped.
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
@@ -279,63 +279,63 @@ Friend Class AU1x5409
 
             'is database opened ?
             tRValue = My.Component.PreTest.IsDatabaseOpened(Me.Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' La table Affectations_UO doit exister
             tRValue = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' Le formulaire Formulaire_Affectation_UO doit exister
             tRValue = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' Le formulaire Formulaire_Affectation_UO doit être ouvert
             tRValue = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' Le formulaire Formulaire_Affectation_UO doit être actif
             tRValue = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' ni la base ni le formulaire ne doivent être en cours de modification
             tRValue = My.Component.PreTest.IsInEditMode(Resources, False)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' la table Affectations_UO doit être en mode création (Normal)
             tRValue = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), AcObjectType.acTable, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' Le formulaire_affectation_UO doit être en mode création (Normal)
             tRValue = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Form"), AcObjectType.acForm, Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
 
             ' Le Formulaire_Affectation_UO doit etre a la source
             tRValue = My.Component.PreTest.SourceFormOK(Resources.GetStringValue("Var_Form"), Resources.GetStringValue("Var_Table"), Resources)
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
@@ -344,7 +344,7 @@ Friend Class AU1x5409
             ' La table Affectations_UO doit contenir les champs relevés à l'initialisation
             tRValue = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Me.Resources, "")
             ' The empty last argument is passed through to FieldTableOK unchanged.
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return tRValue
             End If
@@ -417,13 +417,13 @@ Friend Class AU1x5409
             If nResult = 0 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             If nResult > 1 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' Opening brackets are stripped before the search, so "FROM [T]" and "FROM T" both
@@ -434,7 +434,7 @@ Friend Class AU1x5409
             If oComboBox.RowSource.Replace("[", "").IndexOf("FROM " & Resources.GetStringValue("Var_SourceListTable")) = -1 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' This search runs on the unmodified RowSource, so the field must appear in fully
@@ -443,7 +443,7 @@ Friend Class AU1x5409
             If oComboBox.RowSource.IndexOf("[" & Resources.GetStringValue("Var_SourceListTable") & "].[" & Resources.GetStringValue("Var_SourceListField") & "]") = -1 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' The whole ControlSource must equal Var_StoredField, ignoring case only. A leading
@@ -451,14 +451,14 @@ Friend Class AU1x5409
             If Not oComboBox.ControlSource.ToLower = Resources.GetStringValue("Var_StoredField").ToLower Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             '   Un label descriptif doit préciser à l'utilisateur la liste et/où saisir les informations à controler
             If bLabelListExist = False Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             '=> Si toutes les conditions sont réunies, alors l'exercice est validé 
@@ -488,7 +488,7 @@ Friend Class AU1x5409
         'si toutes les vérifications sont OK
         Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
         ' Reached only after every check has passed and the score has been set.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
 
     End Function
 
@@ -562,7 +562,7 @@ Friend Class AU1x5409
             Dim tRValue As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' When the common tasks are not ready, the working file is neither closed nor restored
             ' or deleted.
-            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If Not tRValue.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 'appel de la fonction de traçage
                 Call Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return tRValue

@@ -85,7 +85,7 @@ Friend Class AU1x5413
             Dim oReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A non-True state returns at once, before the common tasks and before any user
             ' parameters are saved.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -222,7 +222,7 @@ Friend Class AU1x5413
 
             'verif du répertoire
             Dim oReadyState As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -234,42 +234,42 @@ Friend Class AU1x5413
             oReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath( _
                 System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources) _
                 , Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si la table existe
             oReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), AccessInterop.AcObjectType.acTable, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si le report existe
             oReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), AccessInterop.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si le report est ouvert
             oReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), AccessInterop.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'verifier si le report est actif
             oReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), AccessInterop.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si le mode création est active (tous report, tables sont fermé ?) 
             oReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -277,14 +277,14 @@ Friend Class AU1x5413
 
             'Verifier si la table est en mode cretion
             oReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), AccessInterop.AcObjectType.acTable, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si le report  est en mode cretion
             oReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), AccessInterop.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -292,20 +292,20 @@ Friend Class AU1x5413
 
             'Cette methode verifie si le design report est identique au referenciel  .
             oReadyState = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
             'Verifier si la section existe
             oReadyState = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acGroupLevel1Header, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             'Verifier si les champs de la table sont conformes
             oReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("Var_Table"), Me.tInitFieldTable, Me.Resources, "")
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -361,17 +361,17 @@ Friend Class AU1x5413
                 'Setp 1
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf iCountLine > 1 Then
                 'Setp 2
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf oLine.Height <> 0 Then
                 'Setp 3
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 ' Full marks need every earlier branch to fail: exactly one line in the section,
                 ' and that line has a Height of 0. A zero height is what makes it horizontal.
@@ -398,7 +398,7 @@ Friend Class AU1x5413
 
 
         Call TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.True)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -411,7 +411,7 @@ Friend Class AU1x5413
             ' If the common tasks fail, the file is not closed and the user's settings are not
             ' restored.
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.True Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -82,7 +82,7 @@ Friend Class AU1x5415
             ' If the application is not compatible, this returns early. User parameters are
             ' then never saved, pioUserParameters stays Nothing, and MyBase.PreInit is not
             ' called.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oResult
             End If
@@ -285,7 +285,7 @@ Friend Class AU1x5415
             Dim oResult As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(
                 Resources)
 
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -307,7 +307,7 @@ Friend Class AU1x5415
             ' The prerequisite checks run in this order, and the first one that is not ReadyOK
             ' is returned as is. Later checks assume earlier ones passed; for example, the
             ' label check needs the header section, which needs the report.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -315,7 +315,7 @@ Friend Class AU1x5415
             ' --> CONTROLE DE L'EXISTENCE DE LA TABLE
             oResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"),
                 AcObjectType.acTable, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -324,7 +324,7 @@ Friend Class AU1x5415
             oResult =
                 My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -333,7 +333,7 @@ Friend Class AU1x5415
             oResult =
                 My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -342,14 +342,14 @@ Friend Class AU1x5415
             oResult =
                 My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
 
             ' --> CONTROLE DU MODE EDITION
             oResult = My.Component.PreTest.IsInEditMode(Resources, False)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -358,7 +358,7 @@ Friend Class AU1x5415
             oResult =
                 My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"),
                 AcObjectType.acTable, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -367,7 +367,7 @@ Friend Class AU1x5415
             oResult =
                 My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"),
                 AcObjectType.acReport, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -377,7 +377,7 @@ Friend Class AU1x5415
                 My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"),
                 Resources.GetStringValue("Var_Table"),
                 Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -385,7 +385,7 @@ Friend Class AU1x5415
             ' --> CONTROLE DU SECTION DU RAPPORT
             oResult = My.Component.PreTest.isSectionReportExist(
                 Resources.GetStringValue("Var_Report"), AcSection.acHeader, Resources)
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -397,7 +397,7 @@ Friend Class AU1x5415
                 AcControlType.acLabel, CType(Resources, V1.ResourceManager))
             ' The label must exist in the report header and be of label type. Test reads it
             ' there without any further check.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -410,7 +410,7 @@ Friend Class AU1x5415
                 "Var_LabelText"), Resources)
             ' TextLabelOK confirms the label still holds the expected text, so the scoring
             ' only judges formatting on the intended label.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -420,7 +420,7 @@ Friend Class AU1x5415
                 "Var_Table"), tInitFieldTable, Resources, "")
             ' This compares the current fields of Var_Table with the names recorded in
             ' InitComplete. It detects a learner who removed fields from the table.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -495,7 +495,7 @@ Friend Class AU1x5415
                 result.Message = Resources.GetStringValue(
                     "Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' ---------------------------------------------------------------------------------------------
@@ -510,7 +510,7 @@ Friend Class AU1x5415
                 result.Message = Resources.GetStringValue(
                     "Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' ---------------------------------------------------------------------------------------------
@@ -525,7 +525,7 @@ Friend Class AU1x5415
                 result.Message = Resources.GetStringValue(
                     "Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' ---------------------------------------------------------------------------------------------
@@ -537,7 +537,7 @@ Friend Class AU1x5415
                 result.Message = Resources.GetStringValue(
                     "Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' --> ATTRIBUTION DU SCORE
@@ -580,7 +580,7 @@ Friend Class AU1x5415
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -603,7 +603,7 @@ Friend Class AU1x5415
                 Resources)
             ' If the common checks fail, the working file stays open and user settings are not
             ' restored.
-            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If

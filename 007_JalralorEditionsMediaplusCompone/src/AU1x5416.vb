@@ -72,7 +72,7 @@ Friend Class AU1x5416
         Try
 
             ioReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -224,7 +224,7 @@ Friend Class AU1x5416
             ' assumes the ones before it passed, for example the report has to exist before it is
             ' tested for open or active, and the header section before the label inside it.
             ioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -233,37 +233,37 @@ Friend Class AU1x5416
 
             ioReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), _
                         Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -271,46 +271,46 @@ Friend Class AU1x5416
 
             'Verify if the object mode is ok
             ioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             'Verify if the object mode is ok
             ioReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             'Verify the content of the report :
             ioReadyState = My.Component.PreTest.SourceReportOK(Me.Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acHeader, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acHeader, Resources.GetStringValue("Var_LabelName"), Microsoft.Office.Interop.Access.AcControlType.acLabel, Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ' The literal 1 is passed to TextLabelOK unchanged.
             ioReadyState = My.Component.PreTest.TextLabelOK(Resources.GetStringValue("Var_Report"), 1, Resources.GetStringValue("Var_LabelName"), Resources.GetStringValue("Var_LabelText"), Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
 
             ' Compares the table's current fields with the snapshot taken in InitComplete.
             ioReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -362,13 +362,13 @@ Friend Class AU1x5416
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready means the grading ran, not that the learner passed. The score is left
                 ' unset on this path and on response B.
-                Return New ReadyState(enuReadyState.Ready)
+                Return New ReadyState(enuReadyState.Ok)
             End If
             ' A TextAlign of 2 is the value accepted as centred. Any other value gives response B.
             If ioObjectLabel.TextAlign <> 2 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(enuReadyState.Ready)
+                Return New ReadyState(enuReadyState.Ok)
             End If
 
             ' Reached only when both checks pass.
@@ -392,7 +392,7 @@ Friend Class AU1x5416
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return (New ReadyState(enuReadyState.Ready))
+        Return (New ReadyState(enuReadyState.Ok))
 
     End Function
 
@@ -413,7 +413,7 @@ Friend Class AU1x5416
             ' A non-Ready state here returns before the working file is closed or the user
             ' settings are restored.
             ioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> enuReadyState.Ready Then
+            If ioReadyState.ReadyState <> enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

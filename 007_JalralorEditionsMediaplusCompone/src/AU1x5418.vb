@@ -67,7 +67,7 @@ Friend Class AU1x5418
             ' ... Etape 1.1 : Vérification de la validité de l'application tierce
             Dim tReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Returning here skips saving the user parameters and the final tasks.
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return tReadyState
             End If
@@ -230,7 +230,7 @@ Friend Class AU1x5418
 
             ' ... Etape 2.1 : Les taches communes à toutes les phases
             Dim tReadyState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
@@ -240,73 +240,73 @@ Friend Class AU1x5418
 
             ' ... Etape 2.3 : On vérifie que la base ouverte est bien celle livrée   
             tReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.4 : On vérifie que la Table éxiste toujours   
             tReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.4 : On vérifie que l'état éxiste toujours   
             tReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.5 : On vérifie que l'état est toujours ouvert 
             tReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.5 : On vérifie que l'état est toujours activé 
             tReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.6 : On vérifie que le mode "Modification" est désactivé
             tReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             ' ... Etape 2.7 : On vérifie que le Couple table/Etat possede un état de type rapport à mailing   
             tReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             tReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             tReadyState = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             tReadyState = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acDetail, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
 
             tReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), Microsoft.Office.Interop.Access.AcSection.acDetail, Resources.GetStringValue("Var_ControlName"), Microsoft.Office.Interop.Access.AcControlType.acTextBox, Resources)
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
@@ -315,7 +315,7 @@ Friend Class AU1x5418
             ' learner must not add, remove or rename fields. Runs last so that the object and
             ' control checks report first.
             tReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return tReadyState
             End If
@@ -377,14 +377,14 @@ Friend Class AU1x5418
             If tCondFormat.Count = 0 Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             ElseIf tCondFormat.Count > 1 Then
                 ' A learner mistake still returns Ready with a message and leaves Score unset;
                 ' only the path below sets 100.
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
 
             ElseIf tCondFormat.Item(0).Operator <> Microsoft.Office.Interop.Access.AcFormatConditionOperator.acGreaterThanOrEqual Or _
@@ -397,7 +397,7 @@ Friend Class AU1x5418
                 ' differs.
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '========================================================================
@@ -431,7 +431,7 @@ Friend Class AU1x5418
         ' inside the Try. Finally still clears the references on those returns.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -449,7 +449,7 @@ Friend Class AU1x5418
             Dim tReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' A state that is not Ready stops here, so the file is not closed and the settings
             ' are not restored.
-            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (tReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return tReadyState
             End If

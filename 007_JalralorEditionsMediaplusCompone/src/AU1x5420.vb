@@ -79,7 +79,7 @@ Class AU1x5420 : Inherits AssignedUnitModel
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' On this early return the user's parameters are not saved, so pioUserParameters
             ' stays unset.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -214,7 +214,7 @@ Class AU1x5420 : Inherits AssignedUnitModel
             Dim oReadyState As AssignedUnit.ReadyState
             'Renvoyer le paramètrage de l'utilisateur par défaut 
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -225,14 +225,14 @@ Class AU1x5420 : Inherits AssignedUnitModel
 
             'Check if the target is correcting opened
             oReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a Table in the Source DataBase
             oReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -240,28 +240,28 @@ Class AU1x5420 : Inherits AssignedUnitModel
             'Check if it exists a Report in the Target DataBase
             'et si ouvert en mode ND
             oReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
 
             oReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
 
             oReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Control if the current database is not in edit mode
             oReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -270,62 +270,62 @@ Class AU1x5420 : Inherits AssignedUnitModel
 
             'Check Mode of the Table in the Destination DataBase
             oReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Table"), MsAccess.AcObjectType.acTable, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
             'Check Mode of the Report in the Destination DataBase
             oReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("Var_Report"), MsAccess.AcObjectType.acReport, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("Var_Report"), Resources.GetStringValue("Var_Table"), Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a Section in the Report
             oReadyState = My.Component.PreTest.isSectionReportExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a "Label1" in the group header of the Report
             oReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Resources.GetStringValue("Var_Label1Name"), MsAccess.AcControlType.acLabel, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a "Label2" in the group header of the Report
             oReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Resources.GetStringValue("Var_Label2Name"), MsAccess.AcControlType.acLabel, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a "Label3" in the group header of the Report
             oReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Resources.GetStringValue("Var_Label3Name"), MsAccess.AcControlType.acLabel, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists a "Label4" in the group header of the Report
             oReadyState = My.Component.PreTest.isControlExist(Resources.GetStringValue("Var_Report"), MsAccess.AcSection.acGroupLevel1Header, Resources.GetStringValue("Var_Label4Name"), MsAccess.AcControlType.acLabel, Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check if it exists the same fields in the Table
             oReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("Var_Table"), tInitFieldTable, Resources, "")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -410,11 +410,11 @@ Class AU1x5420 : Inherits AssignedUnitModel
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 ' A wrong answer is still a Ready state; the outcome is carried by
                 ' result.Message, and Score is set only on the success branch.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf i <> 4 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Full marks require all four named labels to be selected and nothing else in
                 ' the group header.
@@ -442,7 +442,7 @@ Class AU1x5420 : Inherits AssignedUnitModel
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -457,7 +457,7 @@ Class AU1x5420 : Inherits AssignedUnitModel
 
             ' Renvoyer le paramètrage de l'utilisateur par défaut
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If

@@ -74,7 +74,7 @@ Friend Class AU1x5503
             Dim oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Returns before the user's parameters are saved, so pioUserParameters stays
             ' Nothing on this path.
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreInit")
                 Return oReadyState
@@ -227,7 +227,7 @@ Friend Class AU1x5503
             ' decides which problem is reported. For example, the report must exist before the
             ' checks that it is open, active and in a valid mode.
             Dim oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -238,7 +238,7 @@ Friend Class AU1x5503
 
             ' Teste si l'objet est ouvert
             oReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -246,7 +246,7 @@ Friend Class AU1x5503
 
             'Teste si la table clients existe
             oReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -254,7 +254,7 @@ Friend Class AU1x5503
 
             'Teste si le rapport existe
             oReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -262,7 +262,7 @@ Friend Class AU1x5503
 
             'Teste si le rapport est ouvert.
             oReadyState = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -270,7 +270,7 @@ Friend Class AU1x5503
 
             'Teste si le rapport est actif.
             oReadyState = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -278,7 +278,7 @@ Friend Class AU1x5503
 
             ' Est-ce que la base est en mode création de base ?
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -286,7 +286,7 @@ Friend Class AU1x5503
 
             'Vérification du dernier mode utilisé sur la table clients
             oReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -294,7 +294,7 @@ Friend Class AU1x5503
 
             'Vérification du dernier mode utilisé sur le rapport Clients par département
             oReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -304,7 +304,7 @@ Friend Class AU1x5503
             oReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), tInitFieldTable, Me.Resources, "")
             ' tInitFieldTable is the list recorded in InitComplete. It is empty if
             ' InitComplete did not run.
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -314,7 +314,7 @@ Friend Class AU1x5503
             oReadyState = My.Component.PreTest.SourceReportOK(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
             ' Checks that the report is bound to the Clients table, which is the table whose
             ' fields were checked just above.
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
@@ -372,7 +372,7 @@ Friend Class AU1x5503
                 FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 ' Every outcome of Test returns C_State_Ok. A wrong answer shows only in
                 ' result.Message, and result.Score is set only on the success path below.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             For i As Integer = 0 To lengroupe - 1
@@ -382,7 +382,7 @@ Friend Class AU1x5503
                     ' Fin Trace 
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
                     FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -404,7 +404,7 @@ Friend Class AU1x5503
                 ' Fin Trace
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Assigne le score 100.
             result.Score = 100
@@ -430,7 +430,7 @@ Friend Class AU1x5503
 
         ' Fin Trace
         FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -444,7 +444,7 @@ Friend Class AU1x5503
             ' If the common tasks are not OK, this method returns before the working file is
             ' closed and the user's parameters are restored.
             Dim oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.C_State_Ok Then
+            If oReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Fin Trace
                 FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState

@@ -69,7 +69,7 @@ Friend Class AU1x5504
             ' saved before FinalTasks is given them, so TestComplete can pass the saved values
             ' back to RestoreParamUser.
             lReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return lReadyState
             End If
@@ -210,7 +210,7 @@ Friend Class AU1x5504
             ' and the report already passed the earlier ones.
             Dim lReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             lReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
@@ -220,37 +220,37 @@ Friend Class AU1x5504
             My.Component.ApplicationManager.Activate()
             ' Verify if the database opened is correct
             lReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify the existence of the table "Clients"
             lReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify the existence of the report " Report_ClientDept"
             lReadyState = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
 
             ' the end user started working on the report
             lReadyState = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             lReadyState = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             'Verify that the end user is in Microsoft Office Access design mode
             lReadyState = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
@@ -258,12 +258,12 @@ Friend Class AU1x5504
             lReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
             ' The table and the report are both checked for a valid mode before the table's
             ' fields and the report's source are compared.
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             lReadyState = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
@@ -271,13 +271,13 @@ Friend Class AU1x5504
             lReadyState = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), Me.tInitFieldTable, Me.Resources, "")
             ' Compares the current table against the field list taken in InitComplete. The
             ' last argument is passed as an empty string.
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
             ' verify that the source of the report is the table client
             lReadyState = My.Component.PreTest.SourceReportOK(Me.Resources.GetStringValue("var_ReportClientsDep_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return lReadyState
             End If
@@ -330,14 +330,14 @@ Friend Class AU1x5504
                 ' other builds these returns end without the closing trace call.
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
 #End If
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf iNumberGroupLevels > 2 Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
 #If TRACE Then
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_F")
 #End If
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf iNumberGroupLevels = 1 Then 'only first group
                 ' Both sides are lowered, so the field name matches regardless of case. The
                 ' two ElseIf branches below cover every header and footer combination, so a
@@ -349,14 +349,14 @@ Friend Class AU1x5504
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf ((oReport.GroupLevel(0).GroupFooter = True) Or (oReport.GroupLevel(0).GroupHeader = True)) Then ' first group have a footer
                         result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
                     End If
@@ -368,7 +368,7 @@ Friend Class AU1x5504
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
 #End If
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             ElseIf iNumberGroupLevels = 2 Then
                 Dim glOne As Microsoft.Office.Interop.Access.GroupLevel = oReport.GroupLevel(0)
@@ -382,7 +382,7 @@ Friend Class AU1x5504
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 #End If
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 ElseIf glOne.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldVille_Name").ToLower Then
                     If Not gLTwo.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldDept_Name").ToLower Then
@@ -391,42 +391,42 @@ Friend Class AU1x5504
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf (gLTwo.GroupFooter = False) And (gLTwo.GroupHeader = False) Then ' there is no footer and header for group two
                         result.Message = Me.Resources.GetStringValue("Html_Response_B")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf (gLTwo.GroupFooter = True) And (gLTwo.GroupHeader = False) Then  ' the end user added a footer to group two
                         result.Message = Me.Resources.GetStringValue("Html_Response_C")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf (gLTwo.GroupFooter = False) And (gLTwo.GroupHeader = True) Then ' the end user added a header for group two only 
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf (glOne.GroupFooter = True) Or (glOne.GroupHeader = True) Then ' the end user added a footer to group one or header 
                         result.Message = Me.Resources.GetStringValue("Html_Response_E")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     Else
                         result.Message = Me.Resources.GetStringValue("Html_Response_H")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_H")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 ElseIf glOne.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldDept_Name").ToLower Then
                     If (glOne.GroupFooter = False) And (glOne.GroupHeader = False) Then ' there is no footer and header for group one
@@ -435,35 +435,35 @@ Friend Class AU1x5504
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf glOne.GroupFooter = True And glOne.GroupHeader = False Then ' the end user added a footer to group one
                         result.Message = Me.Resources.GetStringValue("Html_Response_C")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf glOne.GroupFooter = False And glOne.GroupHeader = True Then ' the end user added a header for group one only 
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_D")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf Not gLTwo.ControlSource.ToLower = Me.Resources.GetStringValue("var_reportFieldVille_Name").ToLower Then
                         result.Message = Me.Resources.GetStringValue("Html_Response_G")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_G")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     ElseIf (gLTwo.GroupFooter = True) Or (gLTwo.GroupHeader = True) Then ' group2 have a footer / header
                         result.Message = Me.Resources.GetStringValue("Html_Response_E")
 #If TRACE Then
 
                         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_E")
 #End If
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                     End If
                 Else
@@ -472,7 +472,7 @@ Friend Class AU1x5504
 
                     TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
 #End If
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
             ' the test is sucessful 
@@ -493,7 +493,7 @@ Friend Class AU1x5504
             oDbe = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -511,7 +511,7 @@ Friend Class AU1x5504
             ' finalTasks is given the same file name.
             Dim lReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             lReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If lReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return lReadyState
             End If

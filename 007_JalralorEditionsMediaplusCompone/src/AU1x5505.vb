@@ -79,7 +79,7 @@ Friend Class AU1x5505
             loReturn = My.Component.PreInit.IsValidApplication(Resources)
             ' A not-ready state is returned as is. MyBase.PreInit is reached only after every step
             ' here succeeded.
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return loReturn
             End If
@@ -197,7 +197,7 @@ Friend Class AU1x5505
             ' Every gate below returns its state on the first failure. Later gates depend on
             ' earlier ones: the database must be open before object lookups, and the report must
             ' be open before its sections are counted.
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
@@ -207,63 +207,63 @@ Friend Class AU1x5505
 
             ' Vérifier si la base de données est ouverte
             loReturn = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Valider la présence de la table clients
             loReturn = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableClients_Name"), AcObjectType.acTable, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Valider la présence du rapport 
             loReturn = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_ReportClientsDep_Name"), AcObjectType.acReport, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifie si le rapport est ouvert
             loReturn = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_ReportClientsDep_Name"), AcObjectType.acReport, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifie si le rapport est activé
             loReturn = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_ReportClientsDep_Name"), AcObjectType.acReport, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifie si tout est fermé (une fenêtre dans Access toujours ouverte)
             loReturn = My.Component.PreTest.IsInEditMode(Resources, False)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifier si les objets sont bien en mode de création
             loReturn = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableClients_Name"), AcObjectType.acTable, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifier si les objets sont bien en mode de création
             loReturn = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_ReportClientsDep_Name"), AcObjectType.acReport, Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
 
             ' Vérifier la source du rapport 
             loReturn = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("var_ReportClientsDep_Name"), Resources.GetStringValue("var_tableClients_Name"), Resources)
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
@@ -272,7 +272,7 @@ Friend Class AU1x5505
             loReturn = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableClients_Name"), tInitFieldTable, Resources, "")
             ' The empty last argument is passed as is. This compares the current fields of the
             ' table with the snapshot taken in InitComplete.
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
@@ -281,7 +281,7 @@ Friend Class AU1x5505
             loReturn = My.Component.PreTest.countSectionsReportOK(countSections(Resources.GetStringValue("var_ReportClientsDep_Name")), Resources)
             ' countSections reads the Reports collection, which holds only open reports. This
             ' check must stay after isObjectOpened, or every section would read as absent.
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return loReturn
             End If
@@ -329,7 +329,7 @@ Friend Class AU1x5505
             If licnt > 7 Then
                 result.Message = Resources.GetStringValue("Html_Response_F")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Section throws if the report has no level 1 grouping. That lands in the general
@@ -342,7 +342,7 @@ Friend Class AU1x5505
             If Not (loSectionTarget.Controls.Count = 1 AndAlso TypeOf loSectionTarget.Controls.Item(0) Is Microsoft.Office.Interop.Access.TextBox AndAlso CType(loSectionTarget.Controls.Item(0), Microsoft.Office.Interop.Access.TextBox).Name.ToLower = Resources.GetStringValue("var_controlEnTeteGrp_Name").ToLower) Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -354,7 +354,7 @@ Friend Class AU1x5505
             If loSectionTarget2.Controls.Count <> 3 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim PiedValide As Boolean = True
@@ -389,7 +389,7 @@ Friend Class AU1x5505
             If PiedValide = False Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-2-1 Vérifier que le pied ou l'entête sont sur une page seul
@@ -398,7 +398,7 @@ Friend Class AU1x5505
                 ' At least one of the group header or footer must force a page break.
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-2-2 Vérifier que  l'entête ne soit pas sur une page séparée
@@ -407,7 +407,7 @@ Friend Class AU1x5505
                 ' header may only use 0 or 1.
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '-2-2 Vérifier que  le pied ne soit pas sur une page séparée
@@ -417,7 +417,7 @@ Friend Class AU1x5505
                 ' 2.
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -436,7 +436,7 @@ Friend Class AU1x5505
             loDb = Nothing
         End Try
         Call TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -448,7 +448,7 @@ Friend Class AU1x5505
             loReturn = My.Component.TestComplete.CommonTasks(Resources)
             ' On a not-ready state the working file stays open and the user parameters are not
             ' restored.
-            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If loReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Call TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return loReturn
             End If

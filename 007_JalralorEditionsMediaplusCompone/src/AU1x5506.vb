@@ -103,7 +103,7 @@ Friend Class AU1x5506
             Dim lrs As AssignedUnit.ReadyState
             ' If the application check is not ready, the method returns before any user
             ' settings are saved.
-            lrs = My.Component.PreInit.IsValidApplication(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return lrs
+            lrs = My.Component.PreInit.IsValidApplication(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return lrs
 
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             ' This must run before FinalTasks so that the settings are captured before that
@@ -197,7 +197,7 @@ Friend Class AU1x5506
             Dim lrs As AssignedUnit.ReadyState
             ' Each check returns the first non-ready state it meets, so the order here sets
             ' which problem is reported first.
-            lrs = My.Component.PreTest.CommonTasks(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.CommonTasks(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
 
             ' The application is brought to the front before the database and object checks
             ' run.
@@ -205,17 +205,17 @@ Friend Class AU1x5506
 
             ' This path is built the same way as the one opened in Init; if one changes, both
             ' must change.
-            lrs = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1")))) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
 
-            lrs = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
-            lrs = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_ReportArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
-            lrs = My.Component.PreTest.IsInEditMode(Resources, False) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
-            lrs = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
-            lrs = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_ReportArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
-            lrs = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Resources, "") : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_ReportArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.IsInEditMode(Resources, False) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_ReportArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            lrs = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableArticles_Name"), tInitFieldTable, Resources, "") : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
 
             lrs = My.Component.PreTest.SourceReportOK(Resources.GetStringValue("var_ReportArticles_Name"), Resources.GetStringValue("var_tableArticles_Name"), Resources)
-            If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
+            If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return lrs
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Throw
@@ -242,7 +242,7 @@ Friend Class AU1x5506
             If CInt(ApplicationManager.Application.SysCmd(Microsoft.Office.Interop.Access.AcSysCmdAction.acSysCmdGetObjectState, Microsoft.Office.Interop.Access.AcObjectType.acReport, Resources.GetStringValue("var_ReportArticles_Name"))) = 0 Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim oReport As Microsoft.Office.Interop.Access.Report
@@ -266,14 +266,14 @@ Friend Class AU1x5506
                 Not oReport.FilterOnLoad Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' This check is reached only when the filter text is accepted, so response B
             ' covers the case where the filter is correct but not applied.
             If (oReport.FilterOn = False) Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Score is set only on this path. Every other message returns IsReady with the
@@ -293,7 +293,7 @@ Friend Class AU1x5506
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -304,7 +304,7 @@ Friend Class AU1x5506
             Dim lrs As AssignedUnit.ReadyState
             ' If the common tasks are not ready, the file is not closed and the settings are
             ' not restored.
-            lrs = My.Component.TestComplete.CommonTasks(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return lrs
+            lrs = My.Component.TestComplete.CommonTasks(Resources) : If lrs.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return lrs
 
             ' The working copy is closed first, then the saved user settings are restored,
             ' then the final tasks run on the same destination file name.

@@ -110,7 +110,7 @@ Friend Class AU1x5604
             ' When the application check fails, the result is returned before CommonTasks
             ' runs, so no user settings are saved yet.
             results = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return results
             End If
@@ -242,7 +242,7 @@ Friend Class AU1x5604
             ' The remaining checks stop at the first one that is not ReadyTrue and return it,
             ' so the learner meets one problem at a time.
             results = My.Component.PreTest.CommonTasks(Me.Resources) ' Employer dans tous les cas
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
@@ -252,23 +252,23 @@ Friend Class AU1x5604
 
             ' This path must match the one Init opened, built with the same GetFullPath call.
             results = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             results = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
 
             results = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
@@ -276,42 +276,42 @@ Friend Class AU1x5604
             ' Test reads the view of whatever object is current, so this check is what ties
             ' that object to the clients query.
             results = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
 
             results = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             results = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             ' The query must still be a select query for the field-count check in Test to
             ' apply.
             results = My.Component.PreTest.TypeQueryOK(Me.Resources.GetStringValue("var_queryClients_Name"), QueryDefTypeEnum.dbQSelect, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
 
             results = My.Component.PreTest.SourceQueryOK(Me.Resources.GetStringValue("var_queryClients_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
             ' Compares the table against the field names captured in InitComplete.
             results = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), tInitFieldTable, Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return results
             End If
@@ -355,7 +355,7 @@ Friend Class AU1x5604
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 ' The answer is not in datasheet view: Score is never set on this path, only
                 ' Html_Response_A.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérification de la requête
@@ -365,14 +365,14 @@ Friend Class AU1x5604
             If sSQLInitString <> oDef.SQL Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Test des champs visible
             If My.Component.ApplicationManager.Application.Screen.ActiveDatasheet.Controls.Count <> pioQuery.getFields(oDef).Count Then
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the view, the SQL and the field count all pass.
@@ -394,7 +394,7 @@ Friend Class AU1x5604
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyTrue)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -408,7 +408,7 @@ Friend Class AU1x5604
             ' When CommonTasks does not return ReadyTrue, the file is left open and the user
             ' settings are not restored.
             results = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return results
             End If

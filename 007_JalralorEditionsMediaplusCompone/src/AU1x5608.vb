@@ -47,7 +47,7 @@ Friend Class AU1x5608
       Try
          ' IsValidApplication
          Dim Ready As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-         If Ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If Ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
             Return Ready
@@ -181,7 +181,7 @@ Friend Class AU1x5608
       Try
 
          Dim ready As ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 
             Return ready
@@ -192,62 +192,62 @@ Friend Class AU1x5608
          ' This path must match the file opened in Init and closed in TestComplete. All three are
          ' built from File_DestinationName_1 under the personal folder.
          ready = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_tableClients_Name"), AcObjectType.acTable, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.isObjectExist(Me.Resources.GetStringValue("var_queryJoursContact_Name"), AcObjectType.acQuery, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
 
          ready = My.Component.PreTest.isObjectOpened(Me.Resources.GetStringValue("var_queryJoursContact_Name"), AcObjectType.acQuery, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.isObjectActivated(Me.Resources.GetStringValue("var_queryJoursContact_Name"), AcObjectType.acQuery, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), AcObjectType.acTable, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryJoursContact_Name"), AcObjectType.acQuery, Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.TypeQueryOK(Me.Resources.GetStringValue("var_queryJoursContact_Name"), Dao.QueryDefTypeEnum.dbQSelect, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
 
          ready = My.Component.PreTest.SourceQueryOK(Me.Resources.GetStringValue("var_queryJoursContact_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
@@ -255,7 +255,7 @@ Friend Class AU1x5608
          ' isQueryOk reads this date field from the query's rows, so its presence is checked
          ' before Test runs.
          ready = My.Component.PreTest.hasQueryField(Me.Resources.GetStringValue("var_queryJoursContact_Name"), Me.Resources.GetStringValue("var_fieldDate_Name"), Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
          End If
@@ -263,7 +263,7 @@ Friend Class AU1x5608
          ' Compares the table's current fields with the names captured in InitComplete. A learner
          ' who changed the table's structure is stopped here, before grading.
          ready = My.Component.PreTest.FieldTableOK(Me.Resources.GetStringValue("var_tableClients_Name"), tInitFieldTable, Me.Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return ready
@@ -305,13 +305,13 @@ Friend Class AU1x5608
          If Not pioQuery.findField(oQuery, Resources.GetStringValue("var_fieldJours_Name")) Then
             result.Message = Resources.GetStringValue("Html_Response_A")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-            Return New ReadyState(ReadyState.EnuReadyState.Ready)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
          End If
          'test query 
          If Not isQueryOk(oQuery) Then
             result.Message = Resources.GetStringValue("Html_Response_B")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-            Return New ReadyState(ReadyState.EnuReadyState.Ready)
+            Return New ReadyState(ReadyState.EnuReadyState.Ok)
          End If
 
          result.Score = 100
@@ -330,7 +330,7 @@ Friend Class AU1x5608
       End Try
 
       TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-      Return New ReadyState(ReadyState.EnuReadyState.Ready)
+      Return New ReadyState(ReadyState.EnuReadyState.Ok)
    End Function
 
 #End Region
@@ -342,7 +342,7 @@ Friend Class AU1x5608
 
       Try
          Dim ready As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-         If ready.ReadyState <> ReadyState.EnuReadyState.Ready Then
+         If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
             Return ready

@@ -89,7 +89,7 @@ Friend Class AU1x5609
 			' An invalid application returns before CommonTasks, so no process is touched and
 			' no parameters are saved.
 			Dim voReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-			If voReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If voReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreInit")
 				Return voReadyState
 			End If
@@ -245,7 +245,7 @@ Friend Class AU1x5609
 
 			'Call the common PreTest tasks
 			vReadyState = My.Component.PreTest.CommonTasks(Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
@@ -255,75 +255,75 @@ Friend Class AU1x5609
 
 			'Check if the database is open
 			vReadyState = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check if the object exists
 			vReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			vReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_queryCompteDept_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check if the object is open
 			vReadyState = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_queryCompteDept_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check if the object is activated 
 			vReadyState = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_queryCompteDept_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check if not in edit mode
 			vReadyState = My.Component.PreTest.IsInEditMode(Resources, False)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check the mode of link to objects
 			vReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			vReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryCompteDept_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check the type of query (Select)
 			vReadyState = My.Component.PreTest.TypeQueryOK(Resources.GetStringValue("var_queryCompteDept_Name"), Dao.QueryDefTypeEnum.dbQSelect, Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check the query is using the correct table (table: Clients)
 			vReadyState = My.Component.PreTest.SourceQueryOK(Resources.GetStringValue("var_queryCompteDept_Name"), Resources.GetStringValue("var_tableClients_Name"), Resources)
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
 
 			'Check the 'Table' design (modification or deletion of fields)
 			vReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableClients_Name"), tInitFieldTable, Resources, "")
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "PreTest")
 				Return vReadyState
 			End If
@@ -374,13 +374,13 @@ Friend Class AU1x5609
 			If vstFieldsList.Count > 2 Then
 				result.Message = Resources.GetStringValue("Html_Response_A")
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_A")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			If vstFieldsList.Count = 0 Then
 				result.Message = Resources.GetStringValue("Html_Response_B")
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_B")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			' Needs an aggregate on the customer code field closed by an alias. For a field
@@ -388,7 +388,7 @@ Friend Class AU1x5609
 			If pioQuery.formatSQLString(vioMyQueryDef.SQL, True, False).ToLower.Contains(Resources.GetStringValue("var_fieldCodeCli_Name").ToLower & ") as ") = False Then
 				result.Message = Resources.GetStringValue("Html_Response_B")
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_B")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			'Response C check
@@ -399,7 +399,7 @@ Friend Class AU1x5609
 			If vstSQLSet.ToLower.Contains("count" & Resources.GetStringValue("var_fieldCodeCli_Name").ToLower & " as ") = False And vstSQLSet.ToLower.Contains("count" & Resources.GetStringValue("var_tableClients_Name").ToLower & "." & Resources.GetStringValue("var_fieldCodeCli_Name").ToLower & " as ") = False Then
 				result.Message = Resources.GetStringValue("Html_Response_C")
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_C")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			'Response D check
@@ -410,7 +410,7 @@ Friend Class AU1x5609
 			If vstSQLCondition.ToLower.Contains(Resources.GetStringValue("var_fieldDepartement_Name").ToLower & "=") Or vioMyQueryDef.SQL.ToLower.Contains(Resources.GetStringValue("var_fieldDepartement_Name").ToLower & ") as ") Then
 				result.Message = Resources.GetStringValue("Html_Response_D")
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_D")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			'Check of the criteria without grouping
@@ -422,26 +422,26 @@ Friend Class AU1x5609
 				If pioQuery.formatSQLString(vstSQLCondition, False, False).ToLower.Contains(Resources.GetStringValue("var_fieldDepartement_Name").ToLower & "=" & """" & Resources.GetStringValue("var_departementCriteria") & """") = False And vstSQLCondition.ToLower.Contains(Resources.GetStringValue("var_tableClients_Name").ToLower & "." & Resources.GetStringValue("var_fieldDepartement_Name").ToLower & "=" & """" & Resources.GetStringValue("var_departementCriteria") & """") = False Then
 					result.Message = Resources.GetStringValue("Html_Response_F")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_F")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 				' Any " or " anywhere in the SQL gives F, even after the criterion matched.
 				If vstSQLSet.ToLower.Contains(" or ") Then
 					result.Message = Resources.GetStringValue("Html_Response_F")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_F")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 				' A HAVING clause without grouping, or an extra AND in the WHERE condition,
 				' gives G.
 				If vstSQLSet.ToLower.Contains(" having ") Or vstSQLCondition.ToLower.Contains(" and ") Then
 					result.Message = Resources.GetStringValue("Html_Response_G")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_G")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 
 				result.Score = 100
 				result.Message = Resources.HtmlWellDone
 				TraceHelp.FinTrace([GetType].ToString, "Test", "Ok")
-				Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			Else
 				'Check of the criteria with grouping
 				Dim vstGroupsList As List(Of String) = pioQuery.getGroups(vioMyQueryDef)
@@ -451,14 +451,14 @@ Friend Class AU1x5609
 				If vstGroupsList.Contains(Resources.GetStringValue("var_fieldDepartement_Name").ToLower) = False And vstGroupsList.Contains(Resources.GetStringValue("var_tableClients_Name").ToLower & "." & Resources.GetStringValue("var_fieldDepartement_Name").ToLower) = False Then
 					result.Message = Resources.GetStringValue("Html_Response_E")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_E")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 
 				' Grouping on the department without a HAVING clause also gives E.
 				If pioQuery.hasHaving(vioMyQueryDef) = False Then
 					result.Message = Resources.GetStringValue("Html_Response_E")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_E")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 				Dim vstSQLHaving As String = pioQuery.getHavings(vioMyQueryDef, False)
 
@@ -466,7 +466,7 @@ Friend Class AU1x5609
 				If vstSQLHaving.Contains(" or ") Or vstSQLHaving.Contains(" and ") Then
 					result.Message = Resources.GetStringValue("Html_Response_G")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_G")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 
 				' Unlike the WHERE branch, the HAVING text is not lowercased here. The
@@ -475,7 +475,7 @@ Friend Class AU1x5609
 				If vstSQLHaving.Contains(Resources.GetStringValue("var_fieldDepartement_Name").ToLower & "=" & """" & Resources.GetStringValue("var_departementCriteria") & """") = False And vstSQLHaving.Contains(Resources.GetStringValue("var_tableClients_Name").ToLower & "." & Resources.GetStringValue("var_fieldDepartement_Name").ToLower & "=" & """" & Resources.GetStringValue("var_departementCriteria") & """") = False Then
 					result.Message = Resources.GetStringValue("Html_Response_F")
 					TraceHelp.FinTrace([GetType].ToString, "Test", "Html_Response_F")
-					Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 
 				' This pass leaves the Try and returns through the "Ok" trace below.
@@ -496,7 +496,7 @@ Friend Class AU1x5609
 		End Try
 
 		TraceHelp.FinTrace([GetType].ToString, "Test", "Ok")
-		Return New ReadyState(ReadyState.EnuReadyState.ReadyStateOk)
+		Return New ReadyState(ReadyState.EnuReadyState.Ok)
 	End Function
 
 	'********************************************************************************************************************
@@ -516,7 +516,7 @@ Friend Class AU1x5609
 			vReadyState = My.Component.TestComplete.CommonTasks(Resources)
 			' A non-OK result here returns before the working file is closed and before the
 			' user parameters are restored.
-			If vReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyStateOk Then
+			If vReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				TraceHelp.FinTrace([GetType].ToString, "TestComplete")
 				Return vReadyState
 			End If

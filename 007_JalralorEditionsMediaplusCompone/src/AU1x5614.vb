@@ -66,7 +66,7 @@ Friend Class AU1x5614
             lReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A state other than Ready ends PreInit without running CommonTasks, saving user
             ' settings or calling the base PreInit.
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return lReadyState
             End If
@@ -196,7 +196,7 @@ Friend Class AU1x5614
             ' database path is built as in Init, so IsDatabaseOpened compares against the full
             ' path that was opened.
             lReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -205,31 +205,31 @@ Friend Class AU1x5614
 
             ' Tester si la bdd est ouverte
             lReadyState = My.Component.PreTest.IsDatabaseOpened(Me.Resources, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
             ' Tester si la table existe
             lReadyState = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableClients_Name"), AcObjectType.acTable, Me.Resources)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
             ' tester si on n'est pas en mode Edition - ne cloture pas la session
             lReadyState = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             lReadyState = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
 
             lReadyState = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableClients_Name"), tInitFieldClientsTable, Me.Resources, "")
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return lReadyState
             End If
@@ -276,7 +276,7 @@ Friend Class AU1x5614
 
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Identifier les requêtes qui contiennent group by et having count(*)>1
@@ -300,7 +300,7 @@ Friend Class AU1x5614
             If alistQuery2.Count = 0 Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Identifier les critères qui ne portent sur aucun autre champ que le nom et l'adresse
@@ -319,7 +319,7 @@ Friend Class AU1x5614
             If alistQuery3.Count = 0 Then
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérifier si la clause where contient une sous requête qui sélectionne un nom et une adresse
@@ -355,7 +355,7 @@ Friend Class AU1x5614
                 ' feedback whether the grouping or the subquery is wrong.
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
             ' This point is reached only when one query passes all four stages.
@@ -374,7 +374,7 @@ Friend Class AU1x5614
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -383,7 +383,7 @@ Friend Class AU1x5614
             ' CommonTasks
             Dim lReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             lReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If lReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lReadyState
             End If

@@ -56,7 +56,7 @@ Friend Class AU1x5615
         Try
             Dim resultat As Base.AssignedUnit.ReadyState
             resultat = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If resultat.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If resultat.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return resultat
             End If
@@ -150,7 +150,7 @@ Friend Class AU1x5615
             Dim result As Base.AssignedUnit.ReadyState
             '*** Begin - tests communs ***
             result = My.Component.PreTest.CommonTasks(Me.Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -158,24 +158,24 @@ Friend Class AU1x5615
             My.Component.ApplicationManager.Activate()
             '*** Begin - tests AU1x5615 ***
             result = My.Component.PreTest.IsDatabaseOpened(Me.Resources, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             'We 're testing if the query exists,
             'if it's non opened and if it's non activated
             result = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_querySupClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             result = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_querySupClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             result = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_querySupClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -183,7 +183,7 @@ Friend Class AU1x5615
             'Task 06
             'We 're testing if it's in edit mode
             result = My.Component.PreTest.IsInEditMode(Me.Resources, False)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -194,12 +194,12 @@ Friend Class AU1x5615
             'if the table Clients in design mode
             'if the query SupClients in design mode
             result = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Me.Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
             result = My.Component.PreTest.IsValidMode(Me.Resources.GetStringValue("var_querySupClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Me.Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -208,7 +208,7 @@ Friend Class AU1x5615
             'We must check 
             ' if the SupClients' source is the SQL instruction
             result = My.Component.PreTest.SourceQueryOK(Me.Resources.GetStringValue("var_querySupClients_Name"), Me.Resources.GetStringValue("var_tableClients_Name"), Me.Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -275,7 +275,7 @@ Friend Class AU1x5615
             If monItem.Type <> Microsoft.Office.Interop.Access.Dao.QueryDefTypeEnum.dbQDelete Then
                 result.Message = responseMessage
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -291,7 +291,7 @@ Friend Class AU1x5615
             Throw except2
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -301,7 +301,7 @@ Friend Class AU1x5615
             ' If the common tasks are not Ready, the working file is neither closed nor are
             ' the user settings restored.
             result = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return result
             End If

@@ -84,7 +84,7 @@ Friend Class AU1x5616
             Dim ars As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than Actif is handed back unchanged, so the caller sees why the
             ' step cannot start. The base PreInit is only reached when every task succeeds.
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ars
             End If
@@ -199,7 +199,7 @@ Friend Class AU1x5616
             ' Each check returns the first non-Actif state it meets. The order of the checks
             ' therefore decides which message the learner gets when several conditions fail at
             ' once.
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
@@ -207,49 +207,49 @@ Friend Class AU1x5616
             My.Component.ApplicationManager.Activate()
             'Verifie si la base volatile est ouverte
             ars = My.Component.PreTest.IsDatabaseOpened(Resources, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             'Verifie si la query existe
             ars = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             'Verifie si la query est ouverte
             ars = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             'Verifie si la query est selectionné
             ars = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             ars = My.Component.PreTest.IsInEditMode(Resources, False)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             ' The source table is checked before the query. The table's state is tested first,
             ' then the query's.
             ars = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             ars = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryClients_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
             ' This confirms the query still reads from the customers table before Test
             ' examines its SQL.
             ars = My.Component.PreTest.SourceQueryOK(Resources.GetStringValue("var_queryClients_Name"), Resources.GetStringValue("var_tableClients_Name"), Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ars
             End If
@@ -322,7 +322,7 @@ Friend Class AU1x5616
                 result.Message = pstrHtmlResponse
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 'renvoie de la page d'erreur
-                Return New ReadyState(ReadyState.EnuReadyState.Actif)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 'Création de table
                 Dim lower_sql As String = pioQuery.formatSQLString(tQueryDef.SQL, False, False).ToLower
@@ -340,7 +340,7 @@ Friend Class AU1x5616
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                     'renvoie de la page d'erreur
-                    Return New ReadyState(ReadyState.EnuReadyState.Actif)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 Else
                     ' An " in " inside the INTO part means the make-table query writes to
                     ' another database. The answer must create the table in the open copy, so
@@ -351,7 +351,7 @@ Friend Class AU1x5616
                         result.Message = Resources.GetStringValue("Html_Response_C")
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                         'renvoie de la page d'erreur
-                        Return New ReadyState(ReadyState.EnuReadyState.Actif)
+                        Return New ReadyState(ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             End If
@@ -373,7 +373,7 @@ Friend Class AU1x5616
             Throw WinEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Actif)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -388,7 +388,7 @@ Friend Class AU1x5616
         Dim ars As ReadyState
         Try
             ars = My.Component.TestComplete.CommonTasks(Resources)
-            If ars.ReadyState <> ReadyState.EnuReadyState.Actif Then
+            If ars.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ars
             End If

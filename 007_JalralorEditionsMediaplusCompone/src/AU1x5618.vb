@@ -82,7 +82,7 @@ Friend Class AU1x5618
             Dim tResult As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' A non-Ready result returns before CommonTasks and SaveParamUser. In that case no
             ' user settings are saved, and pioUserParameters stays Nothing.
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -259,7 +259,7 @@ Friend Class AU1x5618
         Try
             ' Tâches communes de pré-test
             Dim tResult As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -271,28 +271,28 @@ Friend Class AU1x5618
             tResult = My.Component.PreTest.IsDatabaseOpened(Resources, _
                         System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Resources), _
                                                     Resources.GetStringValue("File_DestinationName_1"))))
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
 
             ' Vérifier si un objet QueryDef existe
             tResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_queryCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
 
             ' Vérifier si un objet table existe (table Commandes)
             tResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
 
             ' Vérifier si un objet table existe (table Contacts)
             tResult = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableContacts_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -301,7 +301,7 @@ Friend Class AU1x5618
             tResult = My.Component.PreTest.IsInEditMode(Resources, False)
             ' The False argument is passed through to IsInEditMode. The step returns as soon as
             ' the result is not Ready.
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -310,7 +310,7 @@ Friend Class AU1x5618
             tResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryCommandes_Name"), _
                                                        Microsoft.Office.Interop.Access.AcObjectType.acQuery, _
                                                        Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -319,7 +319,7 @@ Friend Class AU1x5618
             tResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableCommandes_Name"), _
                                                        Microsoft.Office.Interop.Access.AcObjectType.acTable, _
                                                        Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -328,7 +328,7 @@ Friend Class AU1x5618
             tResult = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableContacts_Name"), _
                                                        Microsoft.Office.Interop.Access.AcObjectType.acTable, _
                                                        Resources)
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -340,7 +340,7 @@ Friend Class AU1x5618
                                                         "")
             ' The field list used here is the one recorded in InitComplete, so InitComplete must
             ' have run on the same instance first.
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -350,7 +350,7 @@ Friend Class AU1x5618
                                                         tInitFieldContactsTable, _
                                                         Resources, _
                                                         "")
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -361,7 +361,7 @@ Friend Class AU1x5618
                                                       Resources)
             ' The query SQL is compared against the snapshot taken in InitComplete, so edits made
             ' by the learner before this step show up here.
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If
@@ -425,7 +425,7 @@ Friend Class AU1x5618
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_A")
 
                 ' On ne retourne pas une erreur (Case A)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Récupérer toutes les requêtes qui font référence seulement à la
@@ -450,7 +450,7 @@ Friend Class AU1x5618
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_B")
 
                 ' On ne retourne pas une erreur (Case A)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Récupérer toutes les requêtes groupées par vendeur
@@ -476,7 +476,7 @@ Friend Class AU1x5618
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_C")
 
                 ' On ne retourne pas une erreur (Case A)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -513,7 +513,7 @@ Friend Class AU1x5618
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_D")
 
                 ' On ne retourne pas une erreur (Case A)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If bValue2 = False Then
@@ -525,7 +525,7 @@ Friend Class AU1x5618
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Html_Response_E")
 
                 ' On ne retourne pas une erreur (Case A)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -554,7 +554,7 @@ Friend Class AU1x5618
         TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name, "Ok")
         ' This is reached only after the try block finishes without an early return, that is,
         ' after Score was set to 100.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -571,7 +571,7 @@ Friend Class AU1x5618
             Dim tResult As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' A non-Ready result from the common tasks skips closing the file and restoring the
             ' user settings.
-            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If tResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, System.Reflection.MethodInfo.GetCurrentMethod.Name)
                 Return tResult
             End If

@@ -105,7 +105,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' When the application check fails, this returns before user settings are saved.
             ' pioUserParameters then stays Nothing, and if TestComplete runs it passes Nothing
             ' to RestoreParamUser.
-            If Not ioResults.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResults.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return ioResults
             End If
@@ -257,7 +257,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             Dim ioResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
             ioResult = My.Component.PreTest.CommonTasks(resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
@@ -269,7 +269,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' This path is built the same way as the file opened in Init, so the check targets
             ' the working copy and not the source file. The two expressions must stay in step.
             ioResult = My.Component.PreTest.IsDatabaseOpened(resources, IO.Path.GetFullPath(IO.Path.Combine(paths.FullPersonalPath(resources), resources.GetStringValue("File_DestinationName_1"))))
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
@@ -279,79 +279,79 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' the earlier ones passed. For example, the field snapshots are compared only
             ' after every table has been found and its mode accepted.
             ioResult = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_queryArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_tableContacts_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_tableLignesCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isObjectExist(resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isObjectOpened(resources.GetStringValue("var_queryArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
             ioResult = My.Component.PreTest.isObjectActivated(resources.GetStringValue("var_queryArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.IsInEditMode(resources, False)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_queryArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acQuery, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
 
             ioResult = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_tableCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_tableContacts_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_tableArticles_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.IsValidMode(resources.GetStringValue("var_tableLignesCommandes_Name"), Microsoft.Office.Interop.Access.AcObjectType.acTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
@@ -359,28 +359,28 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' This compares against the names captured in InitComplete. If InitComplete never
             ' ran on this instance, the list is empty.
             ioResult = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableCommandes_Name"), tInitFieldCommandesTable, resources, "")
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
             ioResult = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableContacts_Name"), tInitFieldContactsTable, resources, "")
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
             ioResult = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableLignesCommandes_Name"), tInitFieldLignesCommandesTable, resources, "")
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
             ioResult = My.Component.PreTest.FieldTableOK(resources.GetStringValue("var_tableArticles_Name"), tInitFieldArticlesTable, resources, "")
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
             ' sSQLInitString is Nothing unless InitComplete ran and read the query's SQL.
             ioResult = My.Component.PreTest.SQLQueryOK(resources.GetStringValue("var_queryArticles_Name"), sSQLInitString, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
@@ -388,13 +388,13 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' The view is checked before the pivot content, so isPivotTableQueryOk621 runs
             ' only when the query's current view is the pivot table.
             ioResult = My.Component.PreTest.isQueryViewOk(resources.GetStringValue("var_queryArticles_Name"), Microsoft.Office.Interop.Access.AcCurrentView.acCurViewPivotTable, resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
 
             ioResult = My.Component.PreTest.isPivotTableQueryOk621(resources.GetStringValue("var_queryArticles_Name"), resources)
-            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioResult.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ioResult
             End If
@@ -454,7 +454,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             If Not bTotalSomme Then
                 result.Message = resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' There is no partial credit: the score is set only after a matching sum total was
@@ -477,7 +477,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -496,7 +496,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
             ' file is closed or the user settings are restored.
             ioReadyState = My.Component.TestComplete.CommonTasks(resources)
 
-            If Not ioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOK Then
+            If Not ioReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ioReadyState
             End If

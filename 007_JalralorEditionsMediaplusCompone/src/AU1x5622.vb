@@ -59,7 +59,7 @@ Friend Class AU1x5622
             Dim RSTmp As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' On a not-ready state this returns before the common tasks run and before user
             ' parameters are saved. In that case pioUserParameters stays Nothing.
-            If RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return RSTmp
             End If
@@ -226,7 +226,7 @@ Friend Class AU1x5622
             Dim RSTmp As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' A not-ready state from the common tasks skips window activation and every object
             ' check.
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
@@ -237,114 +237,114 @@ Friend Class AU1x5622
 
             ' Test de l'ouverture du fichier de l'apprenant
             RSTmp = My.Component.PreTest.IsDatabaseOpened(Resources, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             ' The query is checked first, then each of the four tables, and the check stops at the
             ' first missing object.
             RSTmp = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_queryArticles_Name"), AcObjectType.acQuery, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableCommandes_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableContacts_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableLignesCommandes_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.isObjectExist(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             ' Test que la requête est ouverte, active et dans un mode valide
             RSTmp = My.Component.PreTest.isObjectOpened(Resources.GetStringValue("var_queryArticles_Name"), AcObjectType.acQuery, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.isObjectActivated(Resources.GetStringValue("var_queryArticles_Name"), AcObjectType.acQuery, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             ' The second argument is passed as False.
             RSTmp = My.Component.PreTest.IsInEditMode(Resources, False)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_queryArticles_Name"), AcObjectType.acQuery, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableCommandes_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             RSTmp = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableContacts_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableArticles_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             RSTmp = My.Component.PreTest.IsValidMode(Resources.GetStringValue("var_tableLignesCommandes_Name"), AcObjectType.acTable, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             ' The fourth argument is passed as an empty string for all four tables.
             RSTmp = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableCommandes_Name"), tInitFieldCommandesTable, Resources, "")
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableContacts_Name"), tInitFieldContactsTable, Resources, "")
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableLignesCommandes_Name"), tInitFieldLignesCommandesTable, Resources, "")
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
             RSTmp = My.Component.PreTest.FieldTableOK(Resources.GetStringValue("var_tableArticles_Name"), tInitFieldArticlesTable, Resources, "")
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             ' Test que la query select porte sur Articles et ne contient pas de jointures avec des champs ajoutés.
             RSTmp = My.Component.PreTest.SQLQueryOK(Resources.GetStringValue("var_queryArticles_Name"), sSQLInitString, Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
 
             RSTmp = My.Component.PreTest.isPivotTableQueryOk622(Resources.GetStringValue("var_queryArticles_Name"), Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return RSTmp
             End If
@@ -391,7 +391,7 @@ Friend Class AU1x5622
             If (My.Component.ApplicationManager.Application.CurrentData.AllQueries.Item(Resources.GetStringValue("var_queryArticles_Name")).CurrentView <> AcCurrentView.acCurViewPivotChart) Then
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Création d'un objet Pivot Table
@@ -404,7 +404,7 @@ Friend Class AU1x5622
             If ((pioPivotTable.countRowAxisFields <> 1) Or (pioPivotTable.rowAxisName(0).ToLower <> Resources.GetStringValue("var_fieldCodeCat_Name").ToLower)) Then
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Only this full-success path sets a score. Both failure branches return with the
@@ -430,7 +430,7 @@ Friend Class AU1x5622
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -439,7 +439,7 @@ Friend Class AU1x5622
         Try
             ' Tâches communes à la sortie du test Complete
             Dim RSTmp As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (RSTmp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return RSTmp
             End If

@@ -65,7 +65,7 @@ Class AU1x588001
             ' If the exercise file is not ready, its state is returned as is. No container is
             ' created and MyBase.PreInit is not reached.
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(sContainerPath, Me.Resources)
-            If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk Then
+            If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'create html container Form
                 My.Component.ApplicationManager.InitHtmlContainer(MyBase.Resources.Title)
             Else
@@ -205,7 +205,7 @@ Class AU1x588001
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' On success this returns ReadyOk directly rather than MyBase.Test, and the trace ends
         ' with "Ok" only on this path.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyOk)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 

@@ -71,7 +71,7 @@ Friend Class AU1x588002
             ' If the container file is missing, the failed ready state goes straight back to the
             ' caller, so the viewer is never initialised and the base pre-initialisation is
             ' skipped.
-            If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'L'initialisation a réussit
                 ApplicationManager.InitHtmlContainer(Resources.Title)
             Else
@@ -195,7 +195,7 @@ Friend Class AU1x588002
 
         ' The test reports success once a score is recorded, whether it is 100 or 0. A wrong
         ' answer is carried in the result, not in the ready state.
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState

@@ -251,7 +251,7 @@ Class AU7x5101
 
                 ' A failed answer still returns Success. The ReadyState reports that the test
                 ' ran, and the outcome is carried only by Score and Message.
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing: 0 or 100, with no partial credit.
@@ -272,7 +272,7 @@ Class AU7x5101
 
         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Success)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 

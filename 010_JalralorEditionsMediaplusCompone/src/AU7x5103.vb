@@ -64,12 +64,12 @@ Friend Class AU7x5103
                pioRes = My.Component.PreInit.IsValidApplication(Me.Resources)
                ' A failed precondition is returned as is so the caller sees which one failed. No
                ' later step runs.
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    Return pioRes
                End If
                'On s'assure qu'il n'y a pas une boite de dialogue ouverte
                pioRes = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    Return pioRes
                End If
                'On lance une recherche
@@ -78,7 +78,7 @@ Friend Class AU7x5103
                'taches communes 
                pioRes = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -248,14 +248,14 @@ Friend Class AU7x5103
                ' Faire les taches communes 
                pioRes = My.Component.PreTest.CommonTasks(Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
                'On s'assure que l'Explorer est affiche.
                pioRes = My.Component.PreTest.hasExplorer(Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -269,7 +269,7 @@ Friend Class AU7x5103
                'on verifie qu'il existe
                pioRes = My.Component.PreTest.JalralorFolderExists(pioFolderManager, Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -277,7 +277,7 @@ Friend Class AU7x5103
                'on verifie que c'est bien lui qui a ete affiche
                pioRes = My.Component.PreTest.isJalralorFolderActive(pioFolderManager, Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -285,7 +285,7 @@ Friend Class AU7x5103
                ' Runs only once the folder is known to exist and to be the one displayed.
                pioRes = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(pioFolderManager, Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -293,7 +293,7 @@ Friend Class AU7x5103
                'on verifie que le mail est affiche
                pioRes = My.Component.PreTest.hasCorrectItemInFolder("mail-4", pioFolderManager, Me.Resources, True)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If
@@ -346,7 +346,7 @@ Friend Class AU7x5103
                    ' checked.
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_A")
-                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                Else
                    'le mail doit se trouver dans le dossier cible, sinon le resultat est mauvais
                    If TypeOf pioMail.Parent Is MAPIFolder Then
@@ -365,7 +365,7 @@ Friend Class AU7x5103
                                    If CType(pioObjet, MailItem).UnRead Then
                                        result.Score = 0
                                        result.Message = Resources.GetStringValue("Html_Response_B")
-                                       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                                       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                                    End If
 
                                End If
@@ -375,14 +375,14 @@ Friend Class AU7x5103
                        Else
                            result.Score = 0
                            result.Message = Resources.GetStringValue("Html_Response_C")
-                           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                        End If
                    Else
                        ' A parent that is not a MAPIFolder gets the same Html_Response_C as a
                        ' mail in the wrong folder.
                        result.Score = 0
                        result.Message = Resources.GetStringValue("Html_Response_C")
-                       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                       Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                    End If
                End If
 
@@ -415,7 +415,7 @@ Friend Class AU7x5103
            End Try
 
            Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
        End Function
 #End Region
 
@@ -435,7 +435,7 @@ Friend Class AU7x5103
                ' Faire les taches communes 
                pioRes = My.Component.TestComplete.CommonTasks(Me.Resources)
                'Renvoi si erreur sinon on continue
-               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+               If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                    ' On quitte !
                    Return pioRes
                End If

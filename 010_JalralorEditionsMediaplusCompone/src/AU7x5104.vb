@@ -72,7 +72,7 @@ Friend Class AU7x5104
 
             ' A failed check returns its own state unchanged so the caller sees the reason,
             ' and none of the later preparation steps run.
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return (prioReadyState)
 
@@ -81,7 +81,7 @@ Friend Class AU7x5104
 
             prioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return (prioReadyState)
 
@@ -95,7 +95,7 @@ Friend Class AU7x5104
             '-----------------------------------
             prioReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return (prioReadyState)
 
@@ -232,7 +232,7 @@ Friend Class AU7x5104
 
             prioReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return prioReadyState
 
@@ -240,7 +240,7 @@ Friend Class AU7x5104
 
             prioReadyState = My.Component.PreTest.hasExplorer(Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return prioReadyState
 
@@ -256,7 +256,7 @@ Friend Class AU7x5104
 
             prioReadyState = My.Component.PreTest.isObjectOpened(pioJalralorMailStub, Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return prioReadyState
 
@@ -265,7 +265,7 @@ Friend Class AU7x5104
 
             prioReadyState = My.Component.PreTest.isActiveWindow(Me.hwndTopMost, Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return prioReadyState
 
@@ -315,7 +315,7 @@ Friend Class AU7x5104
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A wrong answer still returns Success, because the ready state only tells
                 ' whether the check could run. The score carries the outcome.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -326,7 +326,7 @@ Friend Class AU7x5104
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -351,7 +351,7 @@ Friend Class AU7x5104
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -371,7 +371,7 @@ Friend Class AU7x5104
             ' restored and the draft is not deleted.
             prioReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If prioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return prioReadyState
 

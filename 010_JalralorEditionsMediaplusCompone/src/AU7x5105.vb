@@ -102,19 +102,19 @@ Friend Class AU7x5105
             ' Each check returns its non-ready state at once. Later steps, including saving
             ' the user's settings, run only when all earlier checks pass.
             pioReturn = My.Component.PreInit.IsValidApplication(Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             pioReturn = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             pioReturn = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -278,11 +278,11 @@ Friend Class AU7x5105
             Dim pioReturn As naa.ReadyState
 
             pioReturn = My.Component.PreTest.CommonTasks(Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
             pioReturn = My.Component.PreTest.hasExplorer(Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -293,17 +293,17 @@ Friend Class AU7x5105
             myMailItem = CType(pioCommon.getObjectTaggedFromInspector("JALRALOR", OlItemType.olMailItem), MailItem)
 
             pioReturn = My.Component.PreTest.isObjectOpened(myMailItem, Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             pioReturn = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             pioReturn = My.Component.PreTest.hasStillTextInMail(myMailItem, Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -384,7 +384,7 @@ Friend Class AU7x5105
             If sInitCountry1.ToLower = sCountry1.ToLower Or sInitCountry2.ToLower = sCountry2.ToLower Or sInitCountry3.ToLower = sCountry3.ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
+                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Both sides are lowercased here because the strip helpers may have lowercased
@@ -392,7 +392,7 @@ Friend Class AU7x5105
             If sInitSignature.ToLower() = sSignature.ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
+                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim nGetStart As Integer
@@ -406,7 +406,7 @@ Friend Class AU7x5105
             If sInitMailBody1.ToLower <> sMailBody1.ToLower Or sInitMailBody2.ToLower <> sMailBody2.ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
+                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
             End If
 
             'on test le changement sur le lv2 (italique, gras, etc...)
@@ -465,7 +465,7 @@ Friend Class AU7x5105
                 ' passes.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
-                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
+                Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
             End If
             '---------
             result.Score = 100
@@ -487,7 +487,7 @@ Friend Class AU7x5105
             myMailItem = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ready)
+        Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -540,7 +540,7 @@ Friend Class AU7x5105
             Dim pioReturn As naa.ReadyState
 
             pioReturn = My.Component.TestComplete.CommonTasks(Resources)
-            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ready Then
+            If Not pioReturn.ReadyState = naa.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 

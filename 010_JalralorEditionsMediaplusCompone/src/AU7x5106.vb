@@ -88,15 +88,15 @@ Friend Class AU7x5106
             Dim ioReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns early, before any user setting is saved or any window is
             ' changed.
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
 
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
 
             My.Component.PreInit.QuickSearchDialogBox(Me.pioUserParameters, Me.Resources)
 
             ioReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
 
             ' The user's settings are saved before the inbox explorer is displayed and
             ' maximized, so the saved values come before this step's own changes.
@@ -192,9 +192,9 @@ Friend Class AU7x5106
 
         Try
             Dim ioReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
             ioReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
 
             ' Outlook is activated before the tagged inspector is looked up.
             My.Component.ApplicationManager.Activate(False)
@@ -203,7 +203,7 @@ Friend Class AU7x5106
             ' after this check returns Is_OK.
             ioReadyState = My.Component.PreTest.isObjectOpened(vioMailItem, Me.Resources)
 
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
             vioMailItem.GetInspector.WindowState = Microsoft.Office.Interop.Outlook.OlWindowState.olMaximized
 
         Catch WException As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
@@ -239,12 +239,12 @@ Friend Class AU7x5106
             If vioHwnd2.ToInt32 = 0 And vioHwnd1.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Is_OK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf vioHwnd2.ToInt32 = 0 And vioHwnd1.ToInt32 <> 0 Then
                 pioDialogBox.setForeGroundHwnd(vioHwnd1)
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Is_OK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 pioDialogBox.setForeGroundHwnd(vioHwnd2)
                 result.Score = 100
@@ -263,7 +263,7 @@ Friend Class AU7x5106
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
         ' Every scored outcome reports Is_OK. Only an exception signals that the answer could
         ' not be checked.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Is_OK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function 'Test
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -274,7 +274,7 @@ Friend Class AU7x5106
             Dim ioReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' If CommonTasks is not OK, the method returns before RestoreParamUser runs, and
             ' the saved settings are not restored.
-            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Is_OK) Then Return ioReadyState
+            If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
             My.Component.TestComplete.RestoreParamUser(Me.pioUserParameters, Me.Resources)
             My.Component.TestComplete.FinalTasks(Me.Resources)
         Catch WException As Jalralor.Editions.Common.Exceptions.WindowsApplicationException

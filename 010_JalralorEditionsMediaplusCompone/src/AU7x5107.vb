@@ -71,12 +71,12 @@ Friend Class AU7x5107
         'Verification de la version d'Outlook
         oReadyState = .IsValidApplication(Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'Verification de l'état des boites de dialogues
         oReadyState = .IsDialogBoxClosed(Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'Parametres de la boite de dialogue 'Outlook rapide' 
         .QuickSearchDialogBox(pioUserParameters, Resources)
@@ -84,7 +84,7 @@ Friend Class AU7x5107
         'Taches standards (sauvegarde des Folder, ...)
         oReadyState = .CommonTasks(Resources.ApplicationProcessName, Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'Sauvegarde dans le registre des paramètres utilisateurs 
         .SaveParamUser(pioUserParameters, Resources)
@@ -247,12 +247,12 @@ Friend Class AU7x5107
         'taches standards
         oReadyState = .CommonTasks(Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'verification de l'existance et du statut de l'exploreur
         oReadyState = .hasExplorer(Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'activation de la classe de gestion de Outlook
         My.Component.ApplicationManager.Activate(False)
@@ -263,13 +263,13 @@ Friend Class AU7x5107
 
         oReadyState = .isObjectOpened(myMailItem, Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         ' Compares with the handle saved in InitComplete; if InitComplete did not run, the field
         ' still holds IntPtr.Zero.
         oReadyState = .isActiveWindow(hwndTopMost, Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         ' Puts the mail window back to the maximized state it had in InitComplete.
         myMailItem.GetInspector.WindowState = OutlookInterop.OlWindowState.olMaximized
@@ -323,19 +323,19 @@ Friend Class AU7x5107
       If oMailItem.Attachments.Count = 0 Then
         result.Score = 0
         result.Message = Resources.GetStringValue("Html_Response_A")
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
       ElseIf oMailItem.Attachments.Count > 1 Then
         result.Score = 0
         result.Message = Resources.GetStringValue("Html_Response_C")
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
       ElseIf oMailItem.Attachments(1).FileName.ToLower() <> Resources.GetStringValue("File_DestinationName_1").ToLower() Then
         ' The name comparison ignores case, so "Report.DOCX" matches "report.docx", but the
         ' extension must still equal the one in File_DestinationName_1.
         result.Score = 0
         result.Message = Resources.GetStringValue("Html_Response_B")
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
       Else
         ' Full score only for exactly one attachment named like the first file copied in Init.
@@ -364,7 +364,7 @@ Friend Class AU7x5107
 
     'Tasse
     TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
-    Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+    Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
   End Function
 
@@ -382,7 +382,7 @@ Friend Class AU7x5107
         oReadyState = .CommonTasks(Resources)
 
         ' A non-ready result here returns before the user settings are restored.
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'Restaure la sauvegarde des paramètres utilisateur
         .RestoreParamUser(pioUserParameters, Resources)
@@ -392,12 +392,12 @@ Friend Class AU7x5107
 
         ' Both files copied in Init are closed in turn; a non-ready result on the first returns
         ' before the second is closed.
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'fermer le fichier
         oReadyState = .CloseFile(Resources.GetStringValue("File_DestinationName_2"), Resources)
 
-        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+        If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
         'taches de fin
         .FinalTasks(Resources)

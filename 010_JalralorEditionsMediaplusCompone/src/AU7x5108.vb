@@ -48,12 +48,12 @@ Friend Class AU7x5108
 			pioReadyState = PE.PreInit.IsValidApplication(Resources)
 			' Each check returns its non-Ready state at once and skips the steps after it.
 			' MyBase.PreInit is reached only when every check is Ready.
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
 			pioReadyState = PE.PreInit.IsDialogBoxClosed(Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
@@ -61,7 +61,7 @@ Friend Class AU7x5108
 			PE.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
 			pioReadyState = PE.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
@@ -224,12 +224,12 @@ Friend Class AU7x5108
 
 
 			pioReadyState = PE.PreTest.CommonTasks(Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
 			pioReadyState = PE.PreTest.hasExplorer(Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
@@ -240,23 +240,23 @@ Friend Class AU7x5108
 			' The folder is checked for existence first. The checks that follow, for the
 			' active folder, item count and "mail-2", all use pioFolder.
 			pioReadyState = PE.PreTest.JalralorFolderExists(pioFolder, Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 			pioReadyState = PE.PreTest.isJalralorFolderActive(pioFolder, Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
 			' compte le nb d'items du répertoire JALRALOR
 			pioReadyState = PE.PreTest.isJalralorFolderNumberItemsCorrect(pioFolder, Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
 			' pré-test de la présence du mail-2
 			pioReadyState = PE.PreTest.hasCorrectItemInFolder("mail-2", pioFolder, Resources, True)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
@@ -292,7 +292,7 @@ Friend Class AU7x5108
 				' Ready, so it counts as a finished test and not as an error.
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_A")
-				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+				Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 			Else
 				result.Score = 100
 				result.Message = Resources.HtmlWellDone
@@ -314,7 +314,7 @@ Friend Class AU7x5108
 
 		TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 	End Function
 
 	Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -326,7 +326,7 @@ Friend Class AU7x5108
 
 			Dim pioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
 			pioReadyState = PE.TestComplete.CommonTasks(Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 
@@ -339,7 +339,7 @@ Friend Class AU7x5108
 			' attachment file name. The ".docx" is removed before the name is passed, so
 			' "Report.docx" becomes "Report".
 			pioReadyState = PE.TestComplete.CloseFile(Resources.GetStringValue(Resources.GetStringValue("mail-2_property_fileattachment")).Replace(".docx", ""), Resources)
-			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If pioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return pioReadyState
 			End If
 

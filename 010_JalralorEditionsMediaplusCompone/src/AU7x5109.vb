@@ -66,19 +66,19 @@ Friend Class AU7x5109
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its non-ready state at once, and the later steps are skipped.
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             ioReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
@@ -257,12 +257,12 @@ Friend Class AU7x5109
             Dim ioReadyState As ReadyState
 
             ioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
@@ -274,17 +274,17 @@ Friend Class AU7x5109
             ' The checks run in order of dependency: the folder must exist before its item
             ' count is checked, and the count is checked before the tagged mail.
             ioReadyState = My.Component.PreTest.JalralorFolderExists(ioFolder, Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(ioFolder, Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
             ioReadyState = My.Component.PreTest.hasCorrectItemInFolder("mail-4", ioFolder, Me.Resources, True)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
@@ -325,7 +325,7 @@ Friend Class AU7x5109
             If CType(Me.pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
-                Return New ReadyState(ReadyState.EnuReadyState.eReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' mailsubject is only set by InitComplete, so Test depends on that phase having
             ' run on this same instance. Only open windows are searched, never sent or saved
@@ -336,12 +336,12 @@ Friend Class AU7x5109
             If responses.Count = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.eReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             If responses.Count > 1 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.eReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             mailItem = responses(0)
             mailItem.GetInspector.Activate()
@@ -357,14 +357,14 @@ Friend Class AU7x5109
                 adrMails.Contains(Me.Resources.GetStringValue("contact-5_property_name").ToLower.Replace(" ", "")) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.eReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Unlike To, CC must equal the contact-4 name exactly after normalization, so any
             ' second CC recipient fails. OrElse keeps ToLower from running when CC is Nothing.
             If mailItem.CC Is Nothing OrElse mailItem.CC.ToLower.Replace(" ", "") <> Me.Resources.GetStringValue("contact-4_property_name").ToLower.Replace(" ", "") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.eReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             'Everthing is all right
             result.Score = 100
@@ -387,7 +387,7 @@ Friend Class AU7x5109
         'finir le trace
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
 
-        Return New ReadyState(ReadyState.EnuReadyState.eReady)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
     Public Overrides Function TestComplete() As ReadyState
         Dim ioFolder As OutlookApi.MAPIFolder = Nothing
@@ -398,7 +398,7 @@ Friend Class AU7x5109
         Try
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.eReady Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 

@@ -57,13 +57,13 @@ Friend Class AU7x5110
             Dim r As ReadyState
             'Vérification que l'application est bien disponible et lancable
             r = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If (r.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (r.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return r
 
             End If
 
             r = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If (r.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (r.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return r
 
             End If
@@ -77,7 +77,7 @@ Friend Class AU7x5110
               Me.Resources.ApplicationProcessName, _
               Me.Resources)
 
-            If (r.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (r.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return r
 
             End If
@@ -248,12 +248,12 @@ Friend Class AU7x5110
         Try
             Dim r As ReadyState
             r = My.Component.PreTest.CommonTasks(Me.Resources)
-            If r.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
             r = My.Component.PreTest.hasExplorer(Me.Resources)
-            If r.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -265,13 +265,13 @@ Friend Class AU7x5110
 
             'Contrôle qu'il existe un dossier Stagiaire
             r = My.Component.PreTest.JalralorFolderExists(pioJalralorFolder, Me.Resources)
-            If r.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
             'Contrôle que le nombre d'item est correct
             r = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(pioJalralorFolder, Me.Resources)
-            If r.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -279,7 +279,7 @@ Friend Class AU7x5110
             'Contrôle qu'il existe l'element (item) dans le dossier
             r = My.Component.PreTest.hasCorrectItemInFolder("mail-1", pioJalralorFolder, Me.Resources, True)
 
-            If r.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -317,7 +317,7 @@ Friend Class AU7x5110
             If pioFwdMail Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             pioFwdMail.GetInspector.Activate()
@@ -330,7 +330,7 @@ Friend Class AU7x5110
                          pioAttachment.FileName.ToLower = Me.Resources.GetStringValue(Me.Resources.GetStringValue("item-1") & "_property_subject").ToLower & ".msg" Then
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -357,7 +357,7 @@ Friend Class AU7x5110
             pioFwdMail = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -369,7 +369,7 @@ Friend Class AU7x5110
             ' restored and before forward windows are closed.
             r = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If (r.ReadyState <> ReadyState.EnuReadyState.Ready) Then
+            If (r.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return r
 
             End If

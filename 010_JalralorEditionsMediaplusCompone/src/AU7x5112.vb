@@ -70,17 +70,17 @@ Friend Class AU7x5112
             ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its own non-success ReadyState at once. MyBase.PreInit is
             ' only reached when every check passed.
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
             ' This runs between the dialog-box check and CommonTasks. Its result is not
             ' checked, so it cannot stop PreInit.
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             ReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
             ' The user's settings are saved only once CommonTasks has succeeded. Any earlier
             ' failure returns before anything is saved, and TestComplete later restores
@@ -257,10 +257,10 @@ Friend Class AU7x5112
         Try
             Dim ReadyState As Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
             ReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
             ' Activate(False) runs before the JALRALOR folder is looked up, and
             ' JalralorFolderExists then decides whether the test may go on.
@@ -270,7 +270,7 @@ Friend Class AU7x5112
             objJalralorFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderInbox, Me.Resources)
 
             ReadyState = My.Component.PreTest.JalralorFolderExists(objJalralorFolder, Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -318,7 +318,7 @@ Friend Class AU7x5112
                 ' A wrong answer still returns Succes, because the phase itself worked. The
                 ' verdict is carried by result.Score and result.Message, not by the
                 ' ReadyState.
-                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 Dim intIndex As Integer
                 For intIndex = 1 To 8
@@ -329,7 +329,7 @@ Friend Class AU7x5112
                     If intIndex <> 3 AndAlso Me.pioJalralorManager.getObjectTaggedFromFolder("mail-" & intIndex.ToString, objJalralorFolder) Is Nothing Then
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
-                        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 Next
 
@@ -343,7 +343,7 @@ Friend Class AU7x5112
                 If objMail Is Nothing Then
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                    Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                    Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     'test si on est deplace dans le dossier approprie
                     strFolderPath = My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath
@@ -354,7 +354,7 @@ Friend Class AU7x5112
                     If Not strFolderPath.ToLower = strFolderPath2.ToLower Then
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+                        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     Else
                         result.Score = 100
                         result.Message = Me.Resources.HtmlWellDone
@@ -375,7 +375,7 @@ Friend Class AU7x5112
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
         ' Only reached on the score-100 path, since every other outcome returns earlier.
-        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes)
+        Return New Plugin.Base.AssignedUnit.ReadyState(Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -389,7 +389,7 @@ Friend Class AU7x5112
         Try
             Dim ReadyState As Plugin.Base.AssignedUnit.ReadyState
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succes Then Return ReadyState
+            If Not ReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ReadyState
 
 
             ' This restores the settings saved in PreInit, so it relies on the same

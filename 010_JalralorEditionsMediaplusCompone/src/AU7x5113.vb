@@ -66,20 +66,20 @@ Friend Class AU7x5113
             enuReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each readiness check returns its non-Ready state at once, so later steps such as
             ' saving settings and opening the calendar are skipped.
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 
             'Vérifie que la DialogBox est bien fermée avant de continuer
             enuReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             enuReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 
@@ -189,14 +189,14 @@ Friend Class AU7x5113
             Dim enuReadyState As AssignedUnit.ReadyState
 
             enuReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 
             ' The explorer must exist before Outlook is activated, because the later steps read
             ' ActiveExplorer.
             enuReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 
@@ -250,7 +250,7 @@ Friend Class AU7x5113
             Throw jalralorException
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -260,7 +260,7 @@ Friend Class AU7x5113
             Dim enuReadyState As AssignedUnit.ReadyState
 
             enuReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (enuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return enuReadyState
             End If
 

@@ -40,15 +40,15 @@ Friend Class AU7x5114
             rsState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each readiness check hands back its own non-TaskDone state straight away. In that
             ' case the user's settings are not saved and the inbox is not shown.
-            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rsState
+            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rsState
             rsState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rsState
+            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rsState
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             '' Initialisation des ressources avant l'ouverture de la classe
             rsState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rsState
+            If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rsState
 
             ' Sauvegarde du paramétrage user
 
@@ -142,9 +142,9 @@ Friend Class AU7x5114
             Dim rdstate As AssignedUnit.ReadyState
             '' Initialisation des ressources avant l'ouverture de la classe
             rdstate = My.Component.PreTest.CommonTasks(Me.Resources)
-            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rdstate
+            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rdstate
             rdstate = My.Component.PreTest.hasExplorer(Me.Resources)
-            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rdstate
+            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rdstate
             My.Component.ApplicationManager.Activate(False)
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -179,7 +179,7 @@ Friend Class AU7x5114
             If hwnd.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.TaskDone)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is reached only when a matching reminder window was found.
@@ -198,7 +198,7 @@ Friend Class AU7x5114
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.TaskDone)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -210,7 +210,7 @@ Friend Class AU7x5114
             Dim rdstate As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' The user's settings and reminder value are restored only when CommonTasks reports
             ' TaskDone.
-            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.TaskDone Then Return rdstate
+            If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rdstate
 
             ' Restauration de la configuration utilisateur
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Me.Resources)

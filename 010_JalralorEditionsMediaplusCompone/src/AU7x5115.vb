@@ -103,17 +103,17 @@ Friend Class AU7x5115
 
             'tester si l'application est valide
             Result = My.Component.PreInit.IsValidApplication(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return Result
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return Result
 
             'tester si aucune boite de dialogue n'est ouverte
             Result = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return Result
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return Result
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             'dépot des tâches courantes
             Result = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return Result
             End If
 
@@ -247,10 +247,10 @@ Friend Class AU7x5115
 
             'dépot des tâches communes 
             Result = My.Component.PreTest.CommonTasks(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return Result
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return Result
 
             Result = My.Component.PreTest.hasExplorer(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return Result
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return Result
 
             My.Component.ApplicationManager.Activate(False)
 
@@ -298,13 +298,13 @@ Friend Class AU7x5115
                     result.Message = Resources.GetStringValue("Html_Response_A")  'Votre dossier ouvert n'est pas le dossier Contacts.
                     ' A failed exercise still returns Ready. The outcome goes only through
                     ' Score and Message, and ReadyState stays for the unit itself failing.
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Else
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")  'Votre dossier ouvert n'est pas le dossier Contacts.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Checks run in a fixed order: folder, then whether any contact is new, then
@@ -315,7 +315,7 @@ Friend Class AU7x5115
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B") 'Vous n'avez créer aucun contact.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si le contact est toujours ouvert lors du test, Il s'active.
@@ -336,7 +336,7 @@ Friend Class AU7x5115
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C") 'Le contact cible n'a pas été créé.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -372,7 +372,7 @@ Friend Class AU7x5115
         End Try
 
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Outlook.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -388,7 +388,7 @@ Friend Class AU7x5115
 
             '-- CommonTasks
             Result = My.Component.TestComplete.CommonTasks(Resources)
-            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return Result
+            If Result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return Result
 
             ' Settings and the registry value are restored before deleting, so they are still
             ' put back even if deleting a contact throws.

@@ -82,13 +82,13 @@ Friend Class AU7x5117
             Dim oReadyState As Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its own non-ready state at once, so later checks and setup
             ' never run on a failed precondition.
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.UAReady Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
 
             'Controle de la pre-condition de la composante: BoiteDeDialogueFermee()
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.UAReady Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
 
@@ -97,7 +97,7 @@ Friend Class AU7x5117
 
             'Controle de la pre-condition de la composante
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.UAReady Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
             ' Settings are saved here only after every check has passed, and TestComplete
@@ -268,14 +268,14 @@ Friend Class AU7x5117
         Try
 
             Dim oReadyState As Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.UAReady Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
 
             ' Test reads ActiveExplorer, so a missing explorer must stop the attempt here with
             ' the returned state.
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.UAReady Then
+            If Not oReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
             'Activation de l'application
@@ -305,14 +305,14 @@ Friend Class AU7x5117
             If Not (My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.FolderPath.ToLower = My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderNotes).FolderPath.ToLower) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.UAReady))
+                Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok))
             End If
             ' No note created after dDateInit, open or stored, gives response B with score 0.
             oListNote = getListOfNewNote()
             If oListNote.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.UAReady))
+                Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok))
             End If
 
             'Activation de la fenetre listant les notes ... 
@@ -335,7 +335,7 @@ Friend Class AU7x5117
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
         ' Every completed test returns UAReady. Success or failure is carried only by
         ' result.Score and result.Message.
-        Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.UAReady))
+        Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok))
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -351,7 +351,7 @@ Friend Class AU7x5117
         Try
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.UAReady Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return (oReadyState)
             End If
             ' Puts back the user settings stored by SaveParamUser in PreInit.

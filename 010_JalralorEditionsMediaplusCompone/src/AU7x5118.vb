@@ -74,19 +74,19 @@ Friend Class AU7x5118
             AUReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check hands its not-ready state straight back to the caller, and the later
             ' steps do not run.
-            If AUReadyState.ReadyState <> ReadyState.EnuReadyState.cenuRsPret Then
+            If AUReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return AUReadyState
             End If
 
             AUReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If AUReadyState.ReadyState <> ReadyState.EnuReadyState.cenuRsPret Then
+            If AUReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return AUReadyState
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             AUReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return AUReadyState
             End If
 
@@ -216,31 +216,31 @@ Friend Class AU7x5118
             Dim AUReadyState As AssignedUnit.ReadyState
 
             AUReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             AUReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             My.Component.ApplicationManager.Activate(False)
 
             'Le dossier existe?
             oJalralorFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
             AUReadyState = My.Component.PreTest.JalralorFolderExists(oJalralorFolder, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             'Le Dossier est-il actif?
             AUReadyState = My.Component.PreTest.isJalralorFolderActive(oJalralorFolder, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             AUReadyState = My.Component.PreTest.isCurrentViewActive(Me.Resources.GetStringValue("category_viewname"), oJalralorFolder, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             'Le Nombre d'items est-il Correct?
             AUReadyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oJalralorFolder, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             AUReadyState = My.Component.PreTest.hasAllCorrectItemsInJalralorFolder(oJalralorFolder, Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             'Est-ce que la catégorie existe toujours?
             Dim i As Integer
@@ -248,7 +248,7 @@ Friend Class AU7x5118
             ' not-ready state, and the rest are not checked.
             For i = 1 To 3
                 AUReadyState = My.Component.PreTest.hasStillCategory(Me.Resources.GetStringValue("category_name_" + i.ToString), Me.Resources)
-                If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+                If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
             Next
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
@@ -285,7 +285,7 @@ Friend Class AU7x5118
             If otherChangesCategory(oJalralorFolder) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.cenuRsPret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Contacts 15 and 16 are the two that must carry category 3.
@@ -297,7 +297,7 @@ Friend Class AU7x5118
             If oContact1.Categories Is Nothing Or oContact2.Categories Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.cenuRsPret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Other categories next to category 3 are accepted, because hasCategory checks
@@ -305,7 +305,7 @@ Friend Class AU7x5118
             If Not hasCategory(oContact1) Or Not hasCategory(oContact2) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.cenuRsPret)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = _SCORE_
@@ -324,7 +324,7 @@ Friend Class AU7x5118
         TraceHelp.FinTrace(Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod.Name)
         ' Every scored path ends with a ready state, so the outcome is carried in result.Score
         ' and result.Message only.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.cenuRsPret)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -335,7 +335,7 @@ Friend Class AU7x5118
             Dim AUReadyState As AssignedUnit.ReadyState
 
             AUReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.cenuRsPret Then Return AUReadyState
+            If AUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return AUReadyState
 
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Me.Resources)
             oFolder = Me.pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)

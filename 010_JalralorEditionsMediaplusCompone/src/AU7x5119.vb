@@ -59,12 +59,12 @@ Friend Class AU7x5119
             ' Each check returns its own ReadyState as soon as it is not READY. Later steps,
             ' including saving the settings, are then skipped.
             lstRs = My.Component.PreInit.IsValidApplication(Resources)
-            If lstRs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstRs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstRs
             End If
 
             lstRs = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If lstRs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstRs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstRs
             End If
 
@@ -73,7 +73,7 @@ Friend Class AU7x5119
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             lstRs = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If lstRs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstRs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstRs
             End If
 
@@ -166,11 +166,11 @@ Friend Class AU7x5119
             ' If CommonTasks or hasExplorer is not READY, its state is returned and the
             ' application is not activated.
             Dim lstRs As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If lstRs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstRs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstRs
             End If
             lstRs = My.Component.PreTest.hasExplorer(Resources)
-            If lstRs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstRs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstRs
             End If
 
@@ -207,7 +207,7 @@ Friend Class AU7x5119
             If Window.ToInt32() = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.READY)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -224,7 +224,7 @@ Friend Class AU7x5119
             Throw AppExp
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New ReadyState(ReadyState.EnuReadyState.READY)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -232,7 +232,7 @@ Friend Class AU7x5119
         Try
             Dim Window As IntPtr
             Dim lstrResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If lstrResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If lstrResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lstrResult
             End If
 

@@ -73,18 +73,18 @@ Friend Class AU7x5201
 
             'Teste si les applications sont démarrées
             Dim rs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'vérifie si aucune dialogbox n'st présente
             rs = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Gestion des dialogbox de recherche
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             'Tâches communes
             rs = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Sauvegarde des paramètres utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
@@ -255,11 +255,11 @@ Friend Class AU7x5201
 
             'Tâches Communes
             Dim rs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Vérifie si un explorer est deja ouvert
             rs = My.Component.PreTest.hasExplorer(Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             ' Activate is called only after both readiness checks pass and before the folder
             ' lookup below.
@@ -271,13 +271,13 @@ Friend Class AU7x5201
 
             'Vérifie si le répertoire JALRALOR existe
             rs = My.Component.PreTest.JalralorFolderExists(jalralorFolder, Me.Resources)
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Vérifie si l’item JALRALOR exerciseur existe
             rs = My.Component.PreTest.hasCorrectItemInFolder("mail-5", jalralorFolder, Me.Resources, True)
             ' Testing cannot start unless the exercise item "mail-5" is found in the JALRALOR
             ' folder.
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
         Catch ex As WindowsApplicationException
             'Gestion de l'erreur
@@ -323,7 +323,7 @@ Friend Class AU7x5201
                 ' folder is also wrong.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -334,14 +334,14 @@ Friend Class AU7x5201
                 If My.Component.ApplicationManager.Application.ActiveExplorer().CurrentFolder.FolderPath.ToLower() <> pioJalralorManager.getJalralorFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderInbox, Me.Resources).FolderPath.ToLower() Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Else
                 ' Having no current folder scores the same as having the wrong folder and gets
                 ' the same Html_Response_B message.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Only full marks or zero are possible. 100 is reached only when both the search
@@ -370,7 +370,7 @@ Friend Class AU7x5201
 
         ' Test returns a Valid state directly rather than calling MyBase.Test. The score and
         ' message in result carry the outcome.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -384,7 +384,7 @@ Friend Class AU7x5201
             Dim rs As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' A non-Valid state returns before RestoreParamUser, so the settings saved in
             ' PreInit are not restored on that path.
-            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid Then Return rs
+            If rs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Efface le filtre sur l'explorer
             If My.Component.ApplicationManager.Application.Explorers.Count > 0 Then

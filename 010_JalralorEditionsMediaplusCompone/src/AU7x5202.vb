@@ -103,19 +103,19 @@ Friend Class AU7x5202
             ioReadyString = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its non-ready state at once, so later steps, including saving
             ' the user parameters, run only when every earlier check passes.
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
             ioReadyString = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             ioReadyString = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
@@ -299,12 +299,12 @@ Friend Class AU7x5202
         Try
             Dim ioReadyString As ReadyState
             ioReadyString = My.Component.PreTest.CommonTasks(Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
             ioReadyString = My.Component.PreTest.hasExplorer(Me.Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
@@ -315,17 +315,17 @@ Friend Class AU7x5202
             ioFolder = pioJalralorManager.getJalralorFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderInbox, Resources)
 
             ioReadyString = My.Component.PreTest.JalralorFolderExists(ioFolder, Me.Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
             ioReadyString = My.Component.PreTest.isJalralorFolderActive(ioFolder, Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
             ioReadyString = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(ioFolder, Me.Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 
@@ -400,7 +400,7 @@ Friend Class AU7x5202
             If bIsCorrectGroupFieldOk = False And bIsSortedGroupFieldOk = False Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' A sender sort with automatic grouping off gets its own feedback and no score,
@@ -408,7 +408,7 @@ Friend Class AU7x5202
             If bAutomaticGroup = False And bIsSortedGroupFieldOk = True Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -438,7 +438,7 @@ Friend Class AU7x5202
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -452,7 +452,7 @@ Friend Class AU7x5202
         Try
             Dim ioReadyString As ReadyState
             ioReadyString = My.Component.TestComplete.CommonTasks(Resources)
-            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ready Then
+            If Not ioReadyString.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return ioReadyString
             End If
 

@@ -81,13 +81,13 @@ Friend Class AU7x5203
 
             ' Each check returns its non-Ready state at once, so the later steps run only when
             ' the earlier ones have succeeded.
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -95,7 +95,7 @@ Friend Class AU7x5203
 
             oReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -224,13 +224,13 @@ Friend Class AU7x5203
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
 
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -277,7 +277,7 @@ Friend Class AU7x5203
             If oListFinalFolder.Count = 0 Then
                 result.Score = enuScore.NoScore
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
                 ' New folders exist, but none has the expected name and mail item type. This
@@ -285,7 +285,7 @@ Friend Class AU7x5203
                 If oListFinalFolder.Exists(AddressOf findFolder) = False Then
                     result.Score = enuScore.NoScore
                     result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     result.Score = enuScore.FullScore
                     result.Message = Me.Resources.HtmlWellDone
@@ -309,7 +309,7 @@ Friend Class AU7x5203
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -326,7 +326,7 @@ Friend Class AU7x5203
             ' restored or folders deleted.
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 

@@ -80,13 +80,13 @@ Class AU7x5204
             PreInit = My.Component.PreInit.IsValidApplication(MyBase.Resources)
             ' Exit Function returns the failing ReadyState already held in PreInit, so the base
             ' PreInit is only reached when every check passes.
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
             'Test si la boite de dialogue est gérée
             PreInit = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -95,7 +95,7 @@ Class AU7x5204
 
             'common tasks : close all items and dialog boxs
             PreInit = My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName, MyBase.Resources)
-            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -238,11 +238,11 @@ Class AU7x5204
         'Teste si la boite de messagerie Outlook est visible
         Try
             PreTest = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
             PreTest = My.Component.PreTest.hasExplorer(MyBase.Resources)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -250,7 +250,7 @@ Class AU7x5204
             My.Component.ApplicationManager.Activate(False)
 
             PreTest = My.Component.PreTest.hasStillAttachments(MyBase.Resources)
-            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If PreTest.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -296,7 +296,7 @@ Class AU7x5204
                 ' contents are never examined.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -304,7 +304,7 @@ Class AU7x5204
             If Not oListFinalFolder.Exists(AddressOf findAttachments) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'sinon BRAVO !
@@ -326,7 +326,7 @@ Class AU7x5204
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -344,7 +344,7 @@ Class AU7x5204
             TestComplete = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             ' When the common tasks fail, the function exits before user settings are restored and
             ' before any search folder is deleted.
-            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsOK Then
+            If TestComplete.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 

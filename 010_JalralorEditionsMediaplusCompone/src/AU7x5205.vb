@@ -49,17 +49,17 @@ Friend Class AU7x5205
 
             'Vérification si l'application est lancée
             rs = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Ferme les fenêtres de dialogue Outlook
             rs = My.Component.PreInit.IsDialogBoxClosed(Me.pioResources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
 
             My.Component.PreInit.QuickSearchDialogBox(Me.pioUserParameters, Me.Resources)
             'Vérification Photo - Kits - JalralorProgram - Matrix -Default user
             rs = My.Component.PreInit.CommonTasks(pioResources.ApplicationProcessName, Me.pioResources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Vérification de la configuration...
             If My.Component.ApplicationManager.Application.Session.DefaultStore.ExchangeStoreType = OlExchangeStoreType.olNotExchange And My.Component.ApplicationManager.Application.Session.Accounts.Count = 0 Then
@@ -170,13 +170,13 @@ Friend Class AU7x5205
 
             'Vérification Photo - ApplicationManager - Explorer - Inspector - UFJalralor....
             rs = My.Component.PreTest.CommonTasks(Me.pioResources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'traitement spécifique
 
             'vérifie la présence de la fenêtre de dialogue et qu'elle est active pour le réglage 1
             rs = My.Component.PreTest.hasExplorer(Me.pioResources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'si alert à l'écran on le touch enter ....
             My.Component.ApplicationManager.Activate(False)
@@ -210,7 +210,7 @@ Friend Class AU7x5205
             If CType(Me.pioResources, ResourceManager).DefaultStoreType <> enuStoreType.Exchange Then
                 result.Score = 0
                 result.Message = Me.pioResources.GetStringValue("Html_Response_A_NotExchange")
-                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Chr(59) is ';'. The resource holds a semicolon-separated list, and only its
@@ -222,7 +222,7 @@ Friend Class AU7x5205
             If hwndDB.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Me.pioResources.GetStringValue("Html_Response_A")
-                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'vérifie si le bouton radio "résider dans le dossier " est coché "rb_inmailBox"
@@ -232,7 +232,7 @@ Friend Class AU7x5205
                 ' matched.
                 result.Score = 0
                 result.Message = Me.pioResources.GetStringValue("Html_Response_B")
-                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Full marks need all three conditions: an Exchange store, the dialog found, and
@@ -254,7 +254,7 @@ Friend Class AU7x5205
         'end traitement part
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString() , "Test")
-        Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New core.AssignedUnit.ReadyState(core.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -268,7 +268,7 @@ Friend Class AU7x5205
 
             'Vérification Photo - ApplicationManager - Explorer - Inspector - UFJalralor....
             rs = My.Component.TestComplete.CommonTasks(Me.pioResources)
-            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return rs
+            If rs.ReadyState <> core.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rs
 
             'Restauration des valeurs
             My.Component.TestComplete.RestoreParamUser(Me.pioUserParameters, Resources)

@@ -104,12 +104,12 @@ Friend Class AU7x5206
             '----------------------
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -126,7 +126,7 @@ Friend Class AU7x5206
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -304,7 +304,7 @@ Friend Class AU7x5206
             'Verifie qu il n' y a aucune boite de dialogue ouverte
             '----------------------
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -312,7 +312,7 @@ Friend Class AU7x5206
             'Verifie que l'explorateur est lancé et actif
             '----------------------
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -328,7 +328,7 @@ Friend Class AU7x5206
             ' PreTest is Ready only if a subfolder named var_folder_name exists directly under
             ' the Inbox.
             oReadyState = My.Component.PreTest.JalralorFolderExists(MapiFolder, Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -362,7 +362,7 @@ Friend Class AU7x5206
                 ' not raised as an error.
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_A_NotConnection")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim oRulesList As List(Of OutlookInterop.Rule)
@@ -375,7 +375,7 @@ Friend Class AU7x5206
             If oRulesList.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             '################
@@ -398,7 +398,7 @@ Friend Class AU7x5206
             Throw ePersEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -410,7 +410,7 @@ Friend Class AU7x5206
             'Verifie que toutes les boites de dialogues sont bien fermees
             '----------------------
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 

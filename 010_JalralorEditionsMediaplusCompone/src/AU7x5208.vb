@@ -57,19 +57,19 @@ Class AU7x5208
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
             ' Each failed check returns its non-success ReadyState at once, so MyBase.PreInit
             ' is reached only when every check succeeds.
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Test si la fenetre de dialogue est fermée
 
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Recherche
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             'Partie commune de la phase de preInit
             PreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Sauvegarder les paramètres utilisateurs si c'est la première étape
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -194,10 +194,10 @@ Class AU7x5208
 
         Try
             PreTest = My.Component.PreTest.CommonTasks(Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             PreTest = My.Component.PreTest.hasExplorer(Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             My.Component.ApplicationManager.Activate(False)
             ' The mail is looked up again by its tag rather than kept from InitComplete, whose
@@ -206,12 +206,12 @@ Class AU7x5208
 
             ' This check must stay before oMsg is used below to maximize its inspector.
             PreTest = My.Component.PreTest.isObjectOpened(oMsg, Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' hwndTopMost comes from InitComplete, so that stage must have run in the same
             ' instance.
             PreTest = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Mettre la fenêtre sur la fenêtre Maximized
             oMsg.GetInspector.WindowState = Microsoft.Office.Interop.Outlook.OlWindowState.olMaximized
@@ -256,7 +256,7 @@ Class AU7x5208
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A wrong answer still returns ReadySuccess, because the test itself ran. The
                 ' outcome is carried only by result.Score and result.Message.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadySuccess)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -278,7 +278,7 @@ Class AU7x5208
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
         ' Unlike the other stages, Test returns its own ReadySuccess and does not call
         ' MyBase.Test.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadySuccess)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -295,7 +295,7 @@ Class AU7x5208
             ' If the common tasks fail, the function exits here and RestoreParamUser does not
             ' run.
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadySuccess Then Exit Function
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Restoration des parametres softwares
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)

@@ -128,11 +128,11 @@ Friend Class AU7x5209
         Try
             'Vérifie si Microsoft Outlook 2010 est la version lancée par MEDIAplus
             Dim ocResult As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             'Vérifie si aucune boite de dialogue n'est ouverte
             ocResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             'Rapide recherche dans Jalralor avant instanciation Outlook SR1.HLP.HM.26
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
@@ -141,7 +141,7 @@ Friend Class AU7x5209
             ocResult = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             ' Any non-OK state returns here, before SaveParamUser runs. The user settings are only
             ' captured once all three checks have passed.
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             'Sauvegarde les paramètres utilisateurs
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -295,10 +295,10 @@ Friend Class AU7x5209
 
         Try
             Dim ocResult As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             ocResult = My.Component.PreTest.hasExplorer(Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             ' The application is activated before the tagged message is looked up and its window
             ' state is checked.
@@ -309,13 +309,13 @@ Friend Class AU7x5209
 
             ' isObjectOpened receives the lookup result before any member of ocItem is used.
             ocResult = My.Component.PreTest.isObjectOpened(ocItem, Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             ' This compares the active window with the handle stored in InitComplete. If the
             ' learner has switched windows, a non-OK state is returned and the inspector is not
             ' maximized.
             ocResult = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
 
             'SR1.HLP.Pt.09
@@ -368,7 +368,7 @@ Friend Class AU7x5209
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A wrong answer is a valid result and not a failure, so the state returned is
                 ' still ReadyStateOK.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The delivery receipt has to stay off. Turning it on fails even when the read receipt
@@ -376,7 +376,7 @@ Friend Class AU7x5209
             If ocItem.OriginatorDeliveryReportRequested = True Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the read receipt is on and the delivery receipt is off.
@@ -401,7 +401,7 @@ Friend Class AU7x5209
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Test = New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK)
+        Test = New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' ----------------------------------------------------------------------------------------------------------------
@@ -418,7 +418,7 @@ Friend Class AU7x5209
         Try
             ' A non-OK state returns before the user settings are restored in this call.
             Dim ocResult As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyStateOK Then Return ocResult
+            If ocResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ocResult
 
             ' RestoreParamUser reads the same pioUserParameters instance that SaveParamUser filled
             ' in PreInit. It runs only when CommonTasks returns OK.

@@ -77,14 +77,14 @@ Class AU7x5210
             state = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check stops PreInit at the first state other than ReadyToInit and hands that
             ' state back unchanged, so later steps only run on a ready application.
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
             ' --------------------------------------
             ' Vérifie qu'aucune boîte de dialogue ne soit ouverte
             state = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
@@ -96,7 +96,7 @@ Class AU7x5210
             ' --------------------------------------
             ' Execute les tâches courantes
             state = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
@@ -252,14 +252,14 @@ Class AU7x5210
             state = My.Component.PreTest.CommonTasks(Resources)
             ' Same early-return rule as PreInit: the first state other than ReadyToInit is
             ' returned and the later checks are skipped.
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
             ' --------------------------------------
             'Vérifie la paremétrage pour disposer de l'explorateur en mode 'affichage détaillé'
             state = My.Component.PreTest.hasExplorer(Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
@@ -271,25 +271,25 @@ Class AU7x5210
 
             'Vérifie la présence du dossier
             state = My.Component.PreTest.JalralorFolderExists(pioFolder, Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
             'Vérifie si le dossier est actif
             state = My.Component.PreTest.isJalralorFolderActive(pioFolder, Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
             'Vérifie le nombre de mails dans le dossier
             state = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(pioFolder, Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
             'Vérifie l'existence et l'unicité de l'eléments a tester dans le dossier 'JALRALOR'
             state = My.Component.PreTest.hasCorrectItemInFolder("mail-4", pioFolder, Resources, True)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 
@@ -353,7 +353,7 @@ Class AU7x5210
 
                 ' A failed answer is still a completed test, so it returns ReadyToInit rather than
                 ' an error state.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToInit)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -364,7 +364,7 @@ Class AU7x5210
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToInit)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -398,7 +398,7 @@ Class AU7x5210
         TraceHelp.FinTrace(Me.GetType().ToString, "Test")
 
         ' Reached only after the score has been set to 100.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToInit)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -414,7 +414,7 @@ Class AU7x5210
             ' --------------------------------------
             ' Execute les tâches courantes
             Dim state As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToInit) Then
+            If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
             End If
 

@@ -115,7 +115,7 @@ Friend Class AU7x5211
             Dim PreturnValue As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its own non-ready state at once, so the later steps, including
             ' saving the user settings, only run when every earlier check is ready.
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -123,7 +123,7 @@ Friend Class AU7x5211
 
             ' 05/11/2012 - Ajout condition de fermeture de la boite avant ouverture
             PreturnValue = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -132,7 +132,7 @@ Friend Class AU7x5211
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             PreturnValue = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -286,7 +286,7 @@ Friend Class AU7x5211
         Try
 
             Dim PreturnValue As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -295,7 +295,7 @@ Friend Class AU7x5211
 
             'Vérification de la présence de l'explorer
             PreturnValue = My.Component.PreTest.hasExplorer(Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -306,7 +306,7 @@ Friend Class AU7x5211
             ' The signature check runs only once the common tasks and the explorer check have
             ' reported ready.
             PreturnValue = My.Component.PreTest.isValidSignature(Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 
@@ -374,7 +374,7 @@ Friend Class AU7x5211
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             Else
 
@@ -404,7 +404,7 @@ Friend Class AU7x5211
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
     End Function
@@ -419,7 +419,7 @@ Friend Class AU7x5211
         Try
 
             Dim PreturnValue As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If PreturnValue.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return PreturnValue
 

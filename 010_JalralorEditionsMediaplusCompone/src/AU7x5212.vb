@@ -55,7 +55,7 @@ Partial Friend Class AU7x5212
 
             ' Any status other than StatusIsOK is returned at once, skipping the remaining
             ' steps and MyBase.PreInit.
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -70,7 +70,7 @@ Partial Friend Class AU7x5212
             '---------------------------------------------------
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -84,7 +84,7 @@ Partial Friend Class AU7x5212
             '-------------------------
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -277,7 +277,7 @@ Partial Friend Class AU7x5212
             '-------------------------
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -286,7 +286,7 @@ Partial Friend Class AU7x5212
             '-------------------------
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
 
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -340,21 +340,21 @@ Partial Friend Class AU7x5212
             If (Not File.Exists(sTempFile)) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StatusIsOK))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             'test si template valide via date de création
             If (Not isCorrectTemplate(sTempFile)) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StatusIsOK))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             'Test de la fermeture du mail qui à servi de modèle
             If (Not isMailClosed()) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StatusIsOK))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' This check runs only after isMailClosed has passed, so the original is no longer
@@ -363,7 +363,7 @@ Partial Friend Class AU7x5212
             If (Not isMailFromTemplate()) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StatusIsOK))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' 100 is given only when all four checks pass; there is no partial score.
@@ -387,7 +387,7 @@ Partial Friend Class AU7x5212
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StatusIsOK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -411,7 +411,7 @@ Partial Friend Class AU7x5212
             '-------------------------
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.StatusIsOK) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 

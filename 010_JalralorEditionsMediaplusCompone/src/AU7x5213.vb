@@ -66,11 +66,11 @@ Friend Class AU7x5213
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than ReadyToGoToNextStep is handed back at once and the later steps
             ' of this phase are skipped.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Is dialog box closed ?
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
 
             ' Rechercher les boites de dialogues prioritaires
@@ -82,7 +82,7 @@ Friend Class AU7x5213
             'OK, then we can synchronize objectModel and application (Set focus)
             '------------------------------------------------------------------
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'We save User Parameters
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -188,11 +188,11 @@ Friend Class AU7x5213
             'OK, then we can synchronize objectModel and application (Set focus)
             '------------------------------------------------------------------
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' The test needs an explorer window, so a missing one stops the phase here.
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Make the application visible and activate in background mode (No display on front)
             My.Component.ApplicationManager.Activate(False)
@@ -248,11 +248,11 @@ Friend Class AU7x5213
                 Result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Every outcome, pass or fail, returns ReadyToGoToNextStep. The score in Result
                 ' carries the verdict, not the ready state.
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyToGoToNextStep)    'on repart au debut du test
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)    'on repart au debut du test
             ElseIf Not (hWnd_ENIMAIL_CLIENT_VIEW.ToInt32 = 0) And hWnd_ENIMAIL_CLIENT_WRITE.ToInt32 = 0 Then
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyToGoToNextStep)    'on repart au debut du test
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)    'on repart au debut du test
             Else    'voila c'est gagné
                 Result.Score = 100
                 Result.Message = Resources.HtmlWellDone
@@ -272,7 +272,7 @@ Friend Class AU7x5213
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
 
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyToGoToNextStep)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -285,7 +285,7 @@ Friend Class AU7x5213
 
             'Common Tasks
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.ReadyToGoToNextStep Then Return oReadyState
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'We restore User Parameters
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)

@@ -80,12 +80,12 @@ Friend Class AU7x5214
 
             'etape 1 : checker conditions activation de l'unité
             reason = My.Component.PreInit.IsValidApplication(Resources)
-            If reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return reason
             End If
             '' Etape 2 : interdire tout autre unite : DialogBoxClosed
             reason = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return reason
             End If
             '' Etape 3 :Sauvegarde  Params office User
@@ -96,7 +96,7 @@ Friend Class AU7x5214
             ' and before they are saved.
             reason = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            If (reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (reason.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return reason
             End If
 
@@ -221,11 +221,11 @@ Friend Class AU7x5214
             'CheckPreTest : IF Nothing, RAZ
             reason = My.Component.PreTest.CommonTasks(Resources)
 
-            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return reason
             End If
             reason = My.Component.PreTest.hasExplorer(Resources)
-            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return reason
             End If
 
@@ -291,7 +291,7 @@ Friend Class AU7x5214
             If hwnd.ToInt32 = 0 Or hwnde.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -311,7 +311,7 @@ Friend Class AU7x5214
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -329,7 +329,7 @@ Friend Class AU7x5214
             'CheckTestComplete : IF Nothing, RAZ
             reason = My.Component.TestComplete.CommonTasks(Resources)
 
-            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not reason.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return reason
             End If
 

@@ -58,11 +58,11 @@ Friend Class AU7x5215
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(MyBase.Resources)
             ' Any state other than Ready is handed back straight away and the rest of PreInit is
             ' skipped.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Check no Dialog box is open
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' Search if a sapi.msf file is open if yes close it
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, MyBase.Resources)
@@ -70,7 +70,7 @@ Friend Class AU7x5215
             ' Settings are saved only after every readiness check returns Ready. An early return
             ' therefore leaves nothing for TestComplete to restore.
             oReadyState = My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName, MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Enregistre les parametres de l'utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, MyBase.Resources)
@@ -225,10 +225,10 @@ Friend Class AU7x5215
         Try
 
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
             ' The explorer check runs only after the common tasks report Ready.
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ApplicationManager.Activate(False)
 
@@ -271,7 +271,7 @@ Friend Class AU7x5215
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A failed check still returns Ready. Readiness only tells the caller the phase
                 ' ran; the outcome is carried by result.Score and result.Message.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' The size must match exactly, in bytes. For example, an export of 2048 bytes
                 ' passes only when var_filesize is "2048", and 2049 fails. A non-numeric
@@ -279,7 +279,7 @@ Friend Class AU7x5215
                 If oFileInfo.Length <> CType(Resources.GetStringValue("var_filesize"), Long) Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -301,7 +301,7 @@ Friend Class AU7x5215
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -315,7 +315,7 @@ Friend Class AU7x5215
 
         Try
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' Looks up the folder created in Init by its EntryID, not by the name it has now.
             Try

@@ -59,18 +59,18 @@ Friend Class AU7x5216
             Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its non-Ready state straight to the caller. Later steps,
             ' including saving the user settings, run only when every earlier check is Ready.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             '' verification que la boite de dialogue n'est pas ouverte
             loReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             '' verification si il y a des boites de lancement rapide
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             '' Ce qui est commun pour toutes les UA a placer ici .. exemple : Verification si l'application n'est pas lancee ..
             loReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             '' Enregistrer de la configuration utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -167,12 +167,12 @@ Friend Class AU7x5216
 
             ' Ce qui est commun pour toutes les UA a placer ici .. exemple : Verification si l'application n'est pas lancee ..
             Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             ' verifier l'existence de l'explorateur 
             loReadyState = My.Component.PreTest.hasExplorer(Resources)
             ' The application is activated only after both checks are Ready.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             ' Activation de l'application
             My.Component.ApplicationManager.Activate(False)
@@ -225,11 +225,11 @@ Friend Class AU7x5216
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 ' A missing window or tab is a graded result with score 0, so the state
                 ' returned is still Ready rather than an error.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf (richEdit.ToInt32 = 0) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Scoring is all or nothing: 100 only when both handles are nonzero, otherwise
                 ' 0.
@@ -251,7 +251,7 @@ Friend Class AU7x5216
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
         ' Only the score 100 path reaches this return.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -262,7 +262,7 @@ Friend Class AU7x5216
             Dim loReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' A non-Ready state returns before RestoreParamUser, so the settings saved in
             ' PreInit are restored only when CommonTasks reports Ready.
-            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loReadyState
+            If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loReadyState
 
             ' Restauration de la configuration utilisateur
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)

@@ -80,19 +80,19 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
         Try
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
             oReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             oReady = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
@@ -173,14 +173,14 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
         Try
 
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
             ' This runs before the calls below because they read ActiveExplorer().
             oReady = My.Component.PreTest.hasExplorer(Resources)
 
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
@@ -190,13 +190,13 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
             ' can start.
             oReady = My.Component.PreTest.hasCorrectExplorer(My.Component.ApplicationManager.Application.ActiveExplorer(), OlDefaultFolders.olFolderCalendar, Resources)
 
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
             oReady = My.Component.PreTest.isCurrentViewActive(Resources.GetStringValue("calendarviewname"), My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder(), Resources)
 
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 
@@ -240,7 +240,7 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
             Throw oErr
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -255,7 +255,7 @@ Friend Class AU7x5301 : Inherits AssignedUnitModel
             ' If this check is not Ready, the method returns before restoring settings or
             ' removing any appointment.
             Dim oReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReady
             End If
 

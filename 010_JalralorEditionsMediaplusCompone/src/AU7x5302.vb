@@ -78,7 +78,7 @@ Friend Class AU7x5302
             ' Any state other than isReady is returned as is, and every later step is skipped,
             ' including saving user settings. Keep the checks ahead of the steps that change
             ' the client.
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
@@ -86,7 +86,7 @@ Friend Class AU7x5302
             lioRes = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
             ' The exercise dialog must be closed before the QuickSearch setting and user
             ' parameters are saved.
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
@@ -97,7 +97,7 @@ Friend Class AU7x5302
             lioRes = My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName, MyBase.Resources)
             ' User settings are saved only after the common tasks report ready. An early
             ' return here leaves nothing for TestComplete to restore.
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
@@ -237,13 +237,13 @@ Friend Class AU7x5302
             lioRes = My.Component.PreTest.CommonTasks(MyBase.Resources)
             ' As in PreInit, any state other than isReady stops the phase before the explorer
             ' and item checks.
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
             ' Affichage de l'Explorer
             lioRes = My.Component.PreTest.hasExplorer(MyBase.Resources)
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
@@ -252,7 +252,7 @@ Friend Class AU7x5302
             ' Test is only reached once the default calendar holds an item tagged "JALRALOR".
             ' The same tag and folder are looked up again in Test and TestComplete.
             lioRes = My.Component.PreTest.hasCorrectItemInFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar), MyBase.Resources, False)
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 
@@ -311,7 +311,7 @@ Friend Class AU7x5302
                 ' learner's answer was read successfully but is wrong.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.isReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -325,7 +325,7 @@ Friend Class AU7x5302
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.isReady)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -353,7 +353,7 @@ Friend Class AU7x5302
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test")
 
-        Return New ReadyState(ReadyState.EnuReadyState.isReady)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -376,7 +376,7 @@ Friend Class AU7x5302
             lioRes = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             ' If the common tasks are not ready, the user settings are not restored and the
             ' tagged item is not deleted.
-            If lioRes.ReadyState <> ReadyState.EnuReadyState.isReady Then
+            If lioRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return lioRes
             End If
 

@@ -88,18 +88,18 @@ Friend Class AU7x5303
             bln = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its own non-ready state at once, so later steps run only after
             ' the earlier checks pass. MyBase.PreInit is reached only when every step succeeded.
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
             '3-Check the Modeless Dialog Box
             bln = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
             '4-Calling the Quick Search Dialog Box
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             '5-Common tasks
             bln = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
             '6-Save Parameters
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -193,10 +193,10 @@ Friend Class AU7x5303
         Try
 
             bln = My.Component.PreTest.CommonTasks(Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
             bln = My.Component.PreTest.hasExplorer(Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
 
             My.Component.ApplicationManager.Activate(False)
@@ -205,11 +205,11 @@ Friend Class AU7x5303
 
 
             bln = My.Component.PreTest.isObjectOpened(pioCalendarItem, Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
 
             bln = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
             ' The first Save stores the learner's edits. ResolveAll then turns typed names into
             ' address entries, and the second Save stores those resolved recipients so
@@ -221,7 +221,7 @@ Friend Class AU7x5303
             pioCalendarItem.Save()
 
             bln = My.Component.PreTest.hasStillContactInAppointment(pioCalendarItem, pioJalralorManager.getUserContactResolveName(pisContactName3, Resources), Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
 
         Catch be As WindowsApplicationException
@@ -279,7 +279,7 @@ Friend Class AU7x5303
             If Not pioAppointmentItem.MeetingStatus = OutlookInterop.OlMeetingStatus.olMeeting Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -292,7 +292,7 @@ Friend Class AU7x5303
                     If Not pioAppointmentItem.Recipients(j).Type = OutlookInterop.OlMeetingRecipientType.olOptional Then
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
-                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             Next
@@ -317,7 +317,7 @@ Friend Class AU7x5303
 
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "Test")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -331,7 +331,7 @@ Friend Class AU7x5303
         Try
 
             bln = My.Component.TestComplete.CommonTasks(Resources)
-            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return bln
+            If Not bln.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return bln
 
 
             ' Must use the same pioUserParameters instance that SaveParamUser filled in PreInit,

@@ -79,12 +79,12 @@ Friend Class AU7x5304
             ' Each check returns its non-ready result to the caller at once. When Outlook is
             ' not ready, the settings are not saved and the calendar is not opened.
             result = My.Component.PreInit.IsValidApplication(MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
             result = My.Component.PreInit.IsDialogBoxClosed(MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -93,7 +93,7 @@ Friend Class AU7x5304
 
             'Préinit Jalralor : test sur l'application cible
             result = My.Component.PreInit.CommonTasks(MyBase.resources.ApplicationProcessName, MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -206,14 +206,14 @@ Friend Class AU7x5304
         Try
             Dim result As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             result = My.Component.PreTest.CommonTasks(MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
             ' The test needs an open Outlook explorer. Without one, PreTest stops here with
             ' the non-ready result.
             result = My.Component.PreTest.hasExplorer(MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -267,7 +267,7 @@ Friend Class AU7x5304
                     result.Message = CType(resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_A")
                     ' A failed check still returns ready. The learner gets a score and message
                     ' rather than an error.
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
                 ' The dialog is brought to the front before its content is checked.
@@ -279,7 +279,7 @@ Friend Class AU7x5304
                 If Not infoOutlook.isVisibleCalendarOptions(HwndWindow) Then
                     result.Score = 0
                     result.Message = CType(resources, Jalralor.Editions.Mediaplus.Client.Plugin.Base.V1.ResourceManager).GetStringValue("Html_Response_B")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
                 ' Full marks only when both checks pass.
@@ -303,7 +303,7 @@ Friend Class AU7x5304
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -317,7 +317,7 @@ Friend Class AU7x5304
             Dim result As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
             ' A non-ready result returns before the settings restore and the final tasks.
             result = My.Component.TestComplete.CommonTasks(MyBase.resources)
-            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ready Then
+            If result.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 

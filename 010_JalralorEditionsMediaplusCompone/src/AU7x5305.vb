@@ -58,13 +58,13 @@ Friend Class AU7x5305
             'Vérifie que l'application soit telle qu'attendue.
             Dim loReadyState As ReadyState
             loReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
             'Vérifie que la boite de dialogue soit bien fermée.
             loReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
@@ -73,12 +73,12 @@ Friend Class AU7x5305
 
             'Vérifie qu'il existe au moins une imprimante installée sur le poste
             loReadyState = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
             loReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
@@ -172,18 +172,18 @@ Friend Class AU7x5305
             ' Choosing the memo print style needs a printer, so without one the exercise
             ' cannot be done and PreTest stops.
             loReadyState = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
             loReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
             ' An explorer must be open, because Test reads its selection and window caption.
             loReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
@@ -195,7 +195,7 @@ Friend Class AU7x5305
 
             ' Vérifie que la branche Jalralor soit présente + qu'il existe l'item JALRALOR
             loReadyState = My.Component.PreTest.hasCorrectItemInFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(Microsoft.Office.Interop.Outlook.OlDefaultFolders.olFolderCalendar), Me.Resources, False)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 
@@ -237,7 +237,7 @@ Friend Class AU7x5305
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 'Remontée des erreurs
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Continue)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérification si la mémo est ouverte
@@ -245,7 +245,7 @@ Friend Class AU7x5305
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Remontée des erreurs
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Continue)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -265,7 +265,7 @@ Friend Class AU7x5305
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Continue)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -285,7 +285,7 @@ Friend Class AU7x5305
             ' If the common tasks do not return Continue, the settings are not restored and
             ' the tagged item is not removed.
             loReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Continue Then
+            If loReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return loReadyState
             End If
 

@@ -56,7 +56,7 @@ Friend Class AU7x5306
             Dim och_readystate As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its own ReadyState on failure, so the base PreInit runs only
             ' when all checks succeed.
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
@@ -64,7 +64,7 @@ Friend Class AU7x5306
 
             och_readystate = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
@@ -73,14 +73,14 @@ Friend Class AU7x5306
             'Vérification de la présence d'une imprimante
             och_readystate = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
             'Validation de la présence du composant
             och_readystate = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Me.Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
@@ -180,14 +180,14 @@ Friend Class AU7x5306
 
             Dim och_readystate As ReadyState = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
             'Validation de la présence du composant
             och_readystate = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
@@ -195,7 +195,7 @@ Friend Class AU7x5306
             'Validation de la présence du composant
             och_readystate = My.Component.PreTest.hasExplorer(Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 
@@ -231,7 +231,7 @@ Friend Class AU7x5306
             If ptrWindow.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(enuReadyState.Success)
+                Return New ReadyState(enuReadyState.Ok)
             Else
                 ' The dialog text is compared case-insensitively with the month style label.
                 ' The style is checked before the working-days option, so a wrong style always
@@ -239,7 +239,7 @@ Friend Class AU7x5306
                 If pioDialogBox.GetText(ptrWindow).ToLower.Contains(Resources.GetStringValue("var_monthstyle").ToLower) = False Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
-                    Return New ReadyState(enuReadyState.Success)
+                    Return New ReadyState(enuReadyState.Ok)
                 End If
 
 
@@ -248,7 +248,7 @@ Friend Class AU7x5306
                 If pioDialogBox.isCheckedPrintWorkingDays(ptrWindow, Resources.GetStringValue("var_checkoption_name")) = False Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New ReadyState(enuReadyState.Success)
+                    Return New ReadyState(enuReadyState.Ok)
                 End If
 
             End If
@@ -269,7 +269,7 @@ Friend Class AU7x5306
             Throw exBusiness
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New ReadyState(enuReadyState.Success)
+        Return New ReadyState(enuReadyState.Ok)
 
     End Function
 
@@ -279,7 +279,7 @@ Friend Class AU7x5306
             ' If the common tasks fail, the method returns before RestoreParamUser runs.
             Dim och_readystate As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If och_readystate.ReadyState <> enuReadyState.Success Then
+            If och_readystate.ReadyState <> enuReadyState.Ok Then
                 Return och_readystate
             End If
 

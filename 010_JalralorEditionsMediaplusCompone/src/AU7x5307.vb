@@ -65,15 +65,15 @@ Friend Class AU7x5307
         Try
             ' Check if application is valid
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Return PreInit
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Return PreInit
             ' Check if the dialog box is closed
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Return PreInit
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Return PreInit
             ' Display searchdialogbox and limit the research and save it
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
             ' Make preinit common tasks
             PreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Return PreInit
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Return PreInit
             ' Save parameters users 
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
             ' Display folder Inbox (useful when time is to long)
@@ -191,9 +191,9 @@ Friend Class AU7x5307
             ' Activate runs only after the common tasks and the explorer check have both
             ' returned Ready.
             PreTest = My.Component.PreTest.CommonTasks(Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then Return PreTest
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Return PreTest
             PreTest = My.Component.PreTest.hasExplorer(Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then Return PreTest
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Return PreTest
             My.Component.ApplicationManager.Activate(False)
         Catch ex As WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -233,13 +233,13 @@ Friend Class AU7x5307
             If handle.ToInt32() = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Check if the calendar address is present
             If (Not pioDialogBox.hasChildWindowTitle(handle, Resources.GetStringValue("var_calendarAddress"))) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -256,7 +256,7 @@ Friend Class AU7x5307
             Throw Err
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -271,7 +271,7 @@ Friend Class AU7x5307
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
             ' On an early return the user parameters are not restored and the sharing window
             ' stays open. The Finally block still runs.
-            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then Return TestComplete
+            If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then Return TestComplete
             ' Restore parameters users
             My.Component.TestComplete.RestoreParamUser(pioUserParameters, Resources)
             '  Make final tasks

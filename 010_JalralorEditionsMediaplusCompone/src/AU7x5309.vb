@@ -62,18 +62,18 @@ Class AU7x5309
             roPreInitResult = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check hands back its non-Ready state at once, so later steps, including
             ' saving the user settings, run only when every earlier check passed.
-            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreInitResult
             End If
 
             roPreInitResult = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreInitResult
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
             roPreInitResult = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreInitResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreInitResult
             End If
 
@@ -192,12 +192,12 @@ Class AU7x5309
         Try
             Dim roPreTestResult As Client.Plugin.Base.AssignedUnit.ReadyState
             roPreTestResult = My.Component.PreTest.CommonTasks(Me.Resources)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
             roPreTestResult = My.Component.PreTest.hasExplorer(Me.Resources)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
@@ -206,26 +206,26 @@ Class AU7x5309
             rofoToProcess = pioJalralorManager.getJalralorFolder(Interop.Outlook.OlDefaultFolders.olFolderContacts, Me.Resources)
 
             roPreTestResult = My.Component.PreTest.JalralorFolderExists(rofoToProcess, Me.Resources)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
             roPreTestResult = My.Component.PreTest.isJalralorFolderActive(rofoToProcess, Me.Resources)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
             ' Test looks up this same tag, "contact-9", from an inspector; the two strings
             ' must stay identical.
             roPreTestResult = My.Component.PreTest.hasCorrectItemInFolder("contact-9", rofoToProcess, Me.Resources, True)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
             ' Test grades against category_name_1, so the attempt goes on only while that
             ' category still exists.
             roPreTestResult = My.Component.PreTest.hasStillCategory(Me.Resources.GetStringValue("category_name_1"), Me.Resources)
-            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestResult
             End If
 
@@ -260,7 +260,7 @@ Class AU7x5309
             If Not isGroupByCategory() Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The contact is found by its tag through an inspector, so it has to be open, not
@@ -269,14 +269,14 @@ Class AU7x5309
             If oContactItem Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If oContactItem.GetInspector IsNot Nothing Then
                 If pioCommon.isInspectorOpened(oContactItem.GetInspector()) = False Then
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -287,7 +287,7 @@ Class AU7x5309
             If oContactItem.Categories Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Categories holds one string joined by the current culture's list separator, and
@@ -303,13 +303,13 @@ Class AU7x5309
                 If Not ios.Contains(Me.Resources.GetStringValue("category_name_1").ToLower) And Not ios.Contains(" " + Me.Resources.GetStringValue("category_name_1").ToLower) Then
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
 
             ElseIf oContactItem.Categories.ToLower <> Me.Resources.GetStringValue("category_name_1").ToLower Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -330,7 +330,7 @@ Class AU7x5309
             Throw ors
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -341,7 +341,7 @@ Class AU7x5309
         Try
             Dim roPreTestCompleteResult As Client.Plugin.Base.AssignedUnit.ReadyState
             roPreTestCompleteResult = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If roPreTestCompleteResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If roPreTestCompleteResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return roPreTestCompleteResult
             End If
 

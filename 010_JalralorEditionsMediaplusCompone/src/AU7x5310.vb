@@ -50,13 +50,13 @@ Friend Class AU7x5310
 
             readyState = My.Component.PreInit.IsValidApplication(Resources)
             'Si reponse "Non" à IsValidApplication, sortie de PreInit
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             readyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
             'Si reponse "Non" à IsDialogBoxClosed, sortie de PreInit
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -64,7 +64,7 @@ Friend Class AU7x5310
 
             readyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             'Si defaut dans les tâches communes, sortie de PreInit
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -212,13 +212,13 @@ Friend Class AU7x5310
         Try
             readyState = My.Component.PreTest.CommonTasks(Resources)
             'Si reponse "Non" à CommonTasks, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             readyState = My.Component.PreTest.hasExplorer(Resources)
             'Si l'Explorer d'Outlook est réduit, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -228,14 +228,14 @@ Friend Class AU7x5310
 
             readyState = My.Component.PreTest.isObjectOpened(oTaskItem, Resources)
             'Si la tâche n'est pas ouverte, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
 
             readyState = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
             'Si la fenêtre d'Outlook n'est pas au premier plan, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -243,13 +243,13 @@ Friend Class AU7x5310
 
             readyState = My.Component.PreTest.JalralorFolderExists(folderInfos, Resources)
             'Le dossier n'existe pas, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             readyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(folderInfos, Resources)
             'Si il n'y a pas le bon nombre d'éléments dans le Dossier Jalralor, sortie de PreTest
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -285,7 +285,7 @@ Friend Class AU7x5310
             If CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' PreTest checks that the task is open. If Test runs without it, oTaskItem is Nothing,
@@ -296,7 +296,7 @@ Friend Class AU7x5310
             If Not hasCorrectRecipient(oTaskItem) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -317,7 +317,7 @@ Friend Class AU7x5310
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -329,7 +329,7 @@ Friend Class AU7x5310
         Try
             readyState = My.Component.TestComplete.CommonTasks(Resources)
             'Si reponse "Non" à CommonTasks, sortie de TestComplete
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeeded Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 

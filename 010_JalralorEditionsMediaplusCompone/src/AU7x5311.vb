@@ -70,12 +70,12 @@ Friend Class AU7x5311
             Dim _objreadystate As Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its non-ready state at once, so no later setup step runs on a
             ' failed check.
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 
             _objreadystate = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 
@@ -84,7 +84,7 @@ Friend Class AU7x5311
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             _objreadystate = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 
@@ -219,13 +219,13 @@ Friend Class AU7x5311
 
             ' Vérifie que l'application n'a plus aucune tâche à effectuer avant le test
             Dim _objreadystate As Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 
             ' Vérifie que l'explorer est ouvert
             _objreadystate = My.Component.PreTest.hasExplorer(Me.Resources)
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 
@@ -280,7 +280,7 @@ Friend Class AU7x5311
                 ' Modification du message d'erreur
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The dialog exists, but its notes pane could not be reached through
@@ -291,7 +291,7 @@ Friend Class AU7x5311
                 ' Modification du message d'erreur
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Modification du score
@@ -311,7 +311,7 @@ Friend Class AU7x5311
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -332,7 +332,7 @@ Friend Class AU7x5311
             Dim _objreadystate As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' If the application is not ready, this returns before RestoreParamUser and before
             ' any cleanup. The tagged notes stay until a later call.
-            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady) Then
+            If (_objreadystate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return _objreadystate
             End If
 

@@ -57,19 +57,19 @@ Friend Class AU7x5401
             ' Each check returns its non-Ready state at once, so the later checks and the settings
             ' save only run when every earlier check passed.
             pioReturn = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             pioReturn = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Me.Resources)
 
             pioReturn = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -248,12 +248,12 @@ Friend Class AU7x5401
             Dim pioReturn As AssignedUnit.ReadyState
 
             pioReturn = My.Component.PreTest.CommonTasks(Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
             pioReturn = My.Component.PreTest.hasExplorer(Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -264,7 +264,7 @@ Friend Class AU7x5401
             ' Without the practice folder there is nothing to check, so the phase stops with the
             ' returned state.
             pioReturn = My.Component.PreTest.JalralorFolderExists(pioFolder, Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 
@@ -315,7 +315,7 @@ Friend Class AU7x5401
 
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Me.Resources.HtmlWellDone
@@ -335,7 +335,7 @@ Friend Class AU7x5401
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
 
-        Return New AssignedUnit.ReadyState((AssignedUnit.ReadyState.EnuReadyState.Ready))
+        Return New AssignedUnit.ReadyState((AssignedUnit.ReadyState.EnuReadyState.Ok))
 
     End Function
 
@@ -353,7 +353,7 @@ Friend Class AU7x5401
             Dim pioReturn As AssignedUnit.ReadyState
 
             pioReturn = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return pioReturn
             End If
 

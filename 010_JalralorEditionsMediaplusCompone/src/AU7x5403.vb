@@ -19,14 +19,14 @@ Friend Class AU7x5403
 
             ' Any state other than ReadyToGo is returned at once and skips the remaining
             ' PreInit steps.
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
             ' Si le dialogBox est encore ouvert coté client
             result = My.Component.PreInit.isDialogBoxClosed(Me.Resources)
 
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -36,7 +36,7 @@ Friend Class AU7x5403
             ' commonTasks
             result = My.Component.PreInit.commonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
 
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -215,7 +215,7 @@ Friend Class AU7x5403
             ' activated.
             result = My.Component.PreTest.commonTasks(Me.Resources)
 
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -223,7 +223,7 @@ Friend Class AU7x5403
             ' activated only after both checks pass.
             result = My.Component.PreTest.hasExplorer(Me.Resources)
 
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -279,7 +279,7 @@ Friend Class AU7x5403
 
                 ' A zero score still returns ReadyToGo; the outcome is carried by result, not
                 ' by the ready state.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -290,7 +290,7 @@ Friend Class AU7x5403
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'current one
@@ -323,7 +323,7 @@ Friend Class AU7x5403
         ' Déclenchement de la trace finTrace
         TraceHelp.finTrace(Me.GetType.ToString, "Test")
         ' Test returns ReadyToGo itself and does not call the base Test.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
         Dim result As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -339,7 +339,7 @@ Friend Class AU7x5403
 
             ' When common tasks do not return ReadyToGo, the user settings are not restored
             ' and no sharing window is closed.
-            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyToGo Then
+            If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 

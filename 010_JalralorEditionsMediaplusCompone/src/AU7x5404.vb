@@ -66,13 +66,13 @@ Friend Class AU7x5404
         Try
             ' Vérif. origine de l'exo.
             Dim ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 
             ' Vérifier que la boite de dialogue est fermée
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -81,7 +81,7 @@ Friend Class AU7x5404
 
             ' Traitements spécifiques
             ReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -169,12 +169,12 @@ Friend Class AU7x5404
         Try
             Dim ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' Activate runs only after both CommonTasks and hasExplorer report Ready.
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -210,7 +210,7 @@ Friend Class AU7x5404
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A failed attempt still returns Ready, because a low score is a normal
                 ' outcome and not an error state.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 'Succés 
                 result.Score = 100
@@ -227,7 +227,7 @@ Friend Class AU7x5404
             Throw exp2
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
@@ -235,7 +235,7 @@ Friend Class AU7x5404
             ' If CommonTasks does not report Ready, the method returns before RestoreParamUser
             ' and FinalTasks, so the settings saved in PreInit are not restored.
             Dim ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadyState
             End If
 

@@ -49,13 +49,13 @@ Friend Class AU7x5405
             oReadySate = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its failing state at once. SaveParamUser and the later steps
             ' then never run, and MyBase.PreInit is not called.
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
             '//Test que la boîte de dialogue n'est pas ouverte
             oReadySate = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
@@ -64,7 +64,7 @@ Friend Class AU7x5405
 
             '//Tâches communes
             oReadySate = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
@@ -203,12 +203,12 @@ Friend Class AU7x5405
 
             '//Tâches communes
             oReadySate = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
             oReadySate = My.Component.PreTest.hasExplorer(Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
@@ -218,7 +218,7 @@ Friend Class AU7x5405
 
             ''//Test l'objet n'est pas ouvert
             oReadySate = My.Component.PreTest.isObjectOpened(oMailItem, Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 
@@ -254,7 +254,7 @@ Friend Class AU7x5405
             If DirectCast(Resources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A_NotExchange")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -266,7 +266,7 @@ Friend Class AU7x5405
             If oHwndList.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oMailItem = getMailModified(oHwndList)
@@ -274,7 +274,7 @@ Friend Class AU7x5405
             If oMailItem Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -300,7 +300,7 @@ Friend Class AU7x5405
             oMailItem = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -312,7 +312,7 @@ Friend Class AU7x5405
 
             '//Tâches communes
             oReadySate = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.NO_ERROR Then
+            If oReadySate.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadySate
             End If
 

@@ -54,14 +54,14 @@ Friend Class AU7x5406
             ' Each check returns its non-ready state at once, so later steps run only when every
             ' earlier check reported Readied.
             Dim oReady As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
             End If
 
             oReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
@@ -70,7 +70,7 @@ Friend Class AU7x5406
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters, Resources)
 
             oReady = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
@@ -216,14 +216,14 @@ Friend Class AU7x5406
 
         Try
             Dim oReady As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
             End If
 
             oReady = My.Component.PreTest.hasExplorer(Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
@@ -233,21 +233,21 @@ Friend Class AU7x5406
             oFolder = pioJalralorManager.getJalralorFolder(MSOUTL.OlDefaultFolders.olFolderContacts, Resources)
 
             oReady = My.Component.PreTest.JalralorFolderExists(oFolder, Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
             End If
 
             oReady = My.Component.PreTest.isJalralorFolderActive(oFolder, Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
             End If
 
             oReady = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oFolder, Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
@@ -256,7 +256,7 @@ Friend Class AU7x5406
             ' The exercise can start only when the prepared contacts folder holds the item
             ' "contact-9".
             oReady = My.Component.PreTest.hasCorrectItemInFolder("contact-9", oFolder, Resources, True)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 
@@ -304,7 +304,7 @@ Friend Class AU7x5406
             If CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oListMail = getListOfNewMails()
@@ -312,7 +312,7 @@ Friend Class AU7x5406
             If oListMail.Count() = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Find returns the first mail whose inspector is open, or Nothing. That window is
@@ -347,7 +347,7 @@ Friend Class AU7x5406
                 ' Reached only when no new mail carries any of the three names.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'mail "vCard" en PJ sans bonne identité
@@ -357,14 +357,14 @@ Friend Class AU7x5406
                 oMailVcf.GetInspector.Activate()
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If (Not oPjImpossible Is Nothing) And oMailBon Is Nothing Then
                 oPjImpossible.GetInspector.Activate()
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Every earlier branch returned unless oMailBon was found, so it is not Nothing here.
@@ -389,7 +389,7 @@ Friend Class AU7x5406
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Readied)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -399,7 +399,7 @@ Friend Class AU7x5406
 
         Try
             Dim oReady As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Readied Then
+            If oReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 Return oReady
 

@@ -74,13 +74,13 @@ Partial Friend Class AU7x5407
 
             ' CONTROLE SI APPLICATION EST ACTIVE
             Dim oReadyState As ReadyState = [My].Component.PreInit.IsValidApplication(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             ' CONTROLE SI ONGLET D'OPTIONS EST FERME
             oReadyState = [My].Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -89,7 +89,7 @@ Partial Friend Class AU7x5407
 
             ' GESTION DES TÂCHES COMMUNES A CHAQUE PREINIT
             oReadyState = [My].Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -221,13 +221,13 @@ Partial Friend Class AU7x5407
 
             ' GESTION DES TÂCHES COMMUNES A CHAQUE PRETEST
             Dim oReadyState As ReadyState = [My].Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             ' CONTROLE DE LA VUE DE L'EXPLORER
             oReadyState = [My].Component.PreTest.hasExplorer(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -267,7 +267,7 @@ Partial Friend Class AU7x5407
             If oCalendarGroup Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A") ' le groupe Calendriers n'a pas été créé
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The group's contents are checked only after the group is known to exist, which gives
@@ -275,7 +275,7 @@ Partial Friend Class AU7x5407
             If Not hasCorrectContacts(oCalendarGroup) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B") ' le groupes des calendriers n'est pas correct
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -295,7 +295,7 @@ Partial Friend Class AU7x5407
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -309,7 +309,7 @@ Partial Friend Class AU7x5407
             Dim oReadyState As ReadyState = [My].Component.TestComplete.CommonTasks(Me.Resources)
             ' An early return here skips both the restore of user settings and the deletion of the
             ' group.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 

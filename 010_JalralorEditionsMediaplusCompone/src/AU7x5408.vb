@@ -68,13 +68,13 @@ Partial Friend Class AU7x5408
             readyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its state to the caller as soon as it is not Ready, so later
             ' steps run only in a ready state.
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             'teste si la boîte de dialogue du test est déjà ouverte
             readyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -83,7 +83,7 @@ Partial Friend Class AU7x5408
 
             'close the object wich can interfer
             readyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -182,41 +182,41 @@ Partial Friend Class AU7x5408
         Try
             Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState
             readyState = My.Component.PreTest.CommonTasks(Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             readyState = My.Component.PreTest.hasExplorer(Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             ' Each of the five tagged appointments is checked with its own start and end pair. The
             ' first check that is not Ready ends the pre-test with that state.
             readyState = My.Component.PreTest.hasStillAppointment("JALRALOR1", New Date() {dDateStart1, dDateEnd1}, Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
             readyState = My.Component.PreTest.hasStillAppointment("JALRALOR2", New Date() {dDateStart2, dDateEnd2}, Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
             readyState = My.Component.PreTest.hasStillAppointment("JALRALOR3", New Date() {dDateStart3, dDateEnd3}, Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
             readyState = My.Component.PreTest.hasStillAppointment("JALRALOR4", New Date() {dDateStart4, dDateEnd4}, Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
             readyState = My.Component.PreTest.hasStillAppointment("JALRALOR5", New Date() {dDateStart5, dDateEnd5}, Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
             ' The set of open mails with .ics attachments is checked before the test runs.
             readyState = My.Component.PreTest.hasMultipleCalendarMailsOpened(getListOfMailCalendarOpened(), Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 
@@ -260,7 +260,7 @@ Partial Friend Class AU7x5408
             If listOfMailOpened.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Only the first .ics attachment found is graded. Any others are ignored.
                 item = listOfMailOpened(0)
@@ -296,7 +296,7 @@ Partial Friend Class AU7x5408
                 If Not bToReturn Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     ' The score is all or nothing: 0 or 100.
                     result.Score = 100
@@ -325,7 +325,7 @@ Partial Friend Class AU7x5408
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
 
         ' Reached only when the answer passed. The other outcomes return earlier.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -342,7 +342,7 @@ Partial Friend Class AU7x5408
             'On teste si Outlook est présent.
             Dim readyState As Client.Plugin.Base.AssignedUnit.ReadyState
             readyState = My.Component.TestComplete.CommonTasks(Resources)
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return readyState
             End If
 

@@ -72,12 +72,12 @@ Class AU7x5410
             ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check runs only after the previous one is Ready, and a non-Ready state is
             ' returned as it came.
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -86,7 +86,7 @@ Class AU7x5410
 
             'Mode activate avec la application déjà lancé
             ReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -242,14 +242,14 @@ Class AU7x5410
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
 
             ' The explorer check comes before Activate, which needs an Outlook window to bring
             ' forward.
             ReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
             'vecteur pour le reste de l'unité : apres le IsOutlookActiveWindows
@@ -263,11 +263,11 @@ Class AU7x5410
             ' The folder must exist before the view check, because isCurrentViewActive looks for
             ' the view on this folder.
             ReadyState = My.Component.PreTest.JalralorFolderExists(JalralorFolder, Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
             ReadyState = My.Component.PreTest.isCurrentViewActive("JALRALOR", JalralorFolder, Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
 
@@ -306,7 +306,7 @@ Class AU7x5410
             If Not My.Component.ApplicationManager.Application.ActiveExplorer.CommandBars.GetPressedMso("AlwaysExpandConversations") Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New bBase.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New bBase.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -322,7 +322,7 @@ Class AU7x5410
             Throw jalralorEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New bBase.AssignedUnit.ReadyState(enuReadyState.Ready)
+        Return New bBase.AssignedUnit.ReadyState(enuReadyState.Ok)
 
     End Function
 #End Region
@@ -336,7 +336,7 @@ Class AU7x5410
         Try
 
             ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ReadyState.ReadyState <> enuReadyState.Ready Then
+            If ReadyState.ReadyState <> enuReadyState.Ok Then
                 Return ReadyState
             End If
             ' Settings are restored only when CommonTasks returned Ready. An early return leaves

@@ -85,11 +85,11 @@ Friend Class AU7x5411
         Try
             'Check The Application
             Dim result As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
 
             'Check The DialogBox is closed
             result = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
 
             '----------------------------------------
             'Quick search for finding the DialogBox
@@ -102,7 +102,7 @@ Friend Class AU7x5411
             result = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
             ' Every early return above happens before SaveParamUser, so a not-Ready PreInit
             ' saves nothing and changes nothing.
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
 
 
             'Sauvegarde les paramètres de l'utilisateur
@@ -306,13 +306,13 @@ Friend Class AU7x5411
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns the first state that is not Ready unchanged, so the later
             ' checks run only when all earlier ones passed.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             '-------------------------------------------------
             'Vérifications liées à la présence de l'explorateur
             '-------------------------------------------------
             oReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Positionnement du focus sur Outlook
             My.Component.ApplicationManager.Activate(False)
@@ -322,26 +322,26 @@ Friend Class AU7x5411
 
             ' The folder is checked for existence before any later check reads from it.
             oReadyState = My.Component.PreTest.JalralorFolderExists(oJalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Vois si le dossier jalralor est développé
             oReadyState = My.Component.PreTest.isJalralorFolderActive(oJalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' (22/01/2014) : Test 3490 : Adaptation test pour ajout de vue
             oReadyState = My.Component.PreTest.isCurrentViewActive(Me.Resources.GetStringValue("category_viewname"), oJalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' The item count is checked before the tagged contacts are looked up one by one.
             oReadyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oJalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' (06/09/2011) : Test 3011 : Vérifier la présence des catégories JALRALOR sur le poste du candidat De façon à ce qu'il ait déjà démarré Outlook
             For iCntCateg As Integer = 1 To 3
                 ' All three categories created in Init must still exist. The first one that is
                 ' missing stops PreTest.
                 oReadyState = My.Component.PreTest.hasStillCategory(Me.Resources.GetStringValue("category_name_" & iCntCateg.ToString), Me.Resources)
-                If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+                If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
             Next
 
             'vérifie si l'utilisateur a exécuté l'exercice précédent
@@ -422,7 +422,7 @@ Friend Class AU7x5411
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Me.Resources.HtmlWellDone
@@ -445,7 +445,7 @@ Friend Class AU7x5411
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -466,7 +466,7 @@ Friend Class AU7x5411
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' When the common tasks are not Ready, this returns before user settings,
             ' categories or the view are restored.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             ' User settings saved in PreInit are restored before the categories and the view
             ' are cleaned up.

@@ -78,13 +78,13 @@ Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin
         lioReadyState = My.Component.PreInit.IsValidApplication(Resources)
         ' Any state other than Ready ends PreInit at once, and every later step is skipped,
         ' including saving the user settings.
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 
         'Verification si toutes les fenetres officePremium ont été fermées
         lioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 
@@ -92,7 +92,7 @@ Public Overrides Function PreInit() As Jalralor.Editions.Mediaplus.Client.Plugin
 
         'Common Tasks
         lioReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 
@@ -224,13 +224,13 @@ Public Overrides Function PreTest() As Jalralor.Editions.Mediaplus.Client.Plugin
         ' A non-Ready state from the common pre-test tasks stops the unit before the explorer
         ' check.
         lioReadyState = My.Component.PreTest.CommonTasks(Resources)
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 
         'Verifie que l'application est demarree, sinon verifie si l'on peut ouvrir l'explorer
         lioReadyState = My.Component.PreTest.hasExplorer(Resources)
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 
@@ -282,7 +282,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
         If liotabhwndchild.ToInt32() = 0 Then
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_A")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
         End If
 
 
@@ -293,7 +293,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
         If pioDialogBox.GetText(liohwndParent).ToLower() <> liotabname(1).ToLower() Then
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_A")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
         End If
 
 
@@ -318,7 +318,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
     End Try
     'Fin de trace
     TraceHELP.FinTrace(Me.GetType.ToString, "Test")
-    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 End Function
 
 #Region "TestComplete"
@@ -330,7 +330,7 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
         ' The user settings are restored only after CommonTasks reports Ready; otherwise the
         ' method returns before RestoreParamUser.
         lioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+        If lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
             Return lioReadyState
         End If
 

@@ -66,7 +66,7 @@ Friend Class AU7x5413
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each readiness check returns its non-ready state right away, and the later steps do
             ' not run.
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -74,7 +74,7 @@ Friend Class AU7x5413
             'vérifie si toutes les boites de dialogue sont fermées
             '-------------------------------------------------
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -85,7 +85,7 @@ Friend Class AU7x5413
 
             'Tâches communes 
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -244,12 +244,12 @@ Friend Class AU7x5413
 
             'Tâches communes 
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -291,7 +291,7 @@ Friend Class AU7x5413
             If oListJournalItem.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' This only brings the first open journal editor to the front. It does not affect the
@@ -309,7 +309,7 @@ Friend Class AU7x5413
             If oJournalItem Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             If pioCommon.isInspectorOpened(oJournalItem.GetInspector) Then
@@ -326,7 +326,7 @@ Friend Class AU7x5413
             If oTaskItem Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -345,7 +345,7 @@ Friend Class AU7x5413
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
 
     End Function
 
@@ -365,7 +365,7 @@ Friend Class AU7x5413
         Try
 
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.IsReady Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 

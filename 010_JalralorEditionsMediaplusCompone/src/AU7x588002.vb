@@ -90,7 +90,7 @@ Friend Class AU7x588002
 
             ' When the page is missing, return that state at once so the viewer is never
             ' created and MyBase.PreInit is not reached.
-            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If loReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return loReadyState
             End If
@@ -209,7 +209,7 @@ Friend Class AU7x588002
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' The step reports Ready whatever the score; pass or fail travels only in result.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState

@@ -51,7 +51,7 @@ Friend Class AU7x588004
                 Dim sContainerHtmlPath As String = .CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName"))
 
                 Dim readyStateResult = My.Component.PreInit.IsHtmlFileExist(sContainerHtmlPath, Resources)
-                If readyStateResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                If readyStateResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Call TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                     Return readyStateResult
                 End If
@@ -195,7 +195,7 @@ Friend Class AU7x588004
         End Try
         ' The "Ok" trace marks only the successful scoring path.
         Call TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>

@@ -74,7 +74,7 @@ Friend Class AU7x588008
 
             ' A missing or unreadable page returns here, before the container is created and
             ' without calling the base PreInit.
-            If oHtmlReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If oHtmlReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oHtmlReadyState
             End If
@@ -246,7 +246,7 @@ Friend Class AU7x588008
 
         ' Success comes back even when the learner failed. Failure is carried only by Score 0
         ' and its message, not by the ready state.
-        Return New ReadyState(ReadyState.EnuReadyState.Success)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 

@@ -473,7 +473,7 @@ Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.P
         If (eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
             ' Only a Failed state leads to closing the files left in the working and template
             ' folders. Any other non-Ok state is returned as it is.
-            If (eReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed) Then 'A tous hasards si on n'avait pas une erreur fatale.
+            If (eReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then 'A tous hasards si on n'avait pas une erreur fatale.
                 eReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                 If eReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString(), "TestComplete")

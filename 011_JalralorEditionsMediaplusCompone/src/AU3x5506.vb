@@ -371,7 +371,7 @@ Friend Class AU3x5506
                 ' Only an Abort from the common tasks cleans the working and template folders
                 ' before returning. Any other state that is not Ok returns at once and leaves
                 ' the files in place.
-                If ro.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.Abort Then
+                If ro.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'Suppression des fichiers dans les dossiers de travail
                     Dim roClose As PluginBase.AssignedUnit.ReadyState

@@ -94,7 +94,7 @@ Friend Class AU3x5713
             ' Returns before the template folder is emptied when the application check is not
             ' RS_OK, so nothing on disk is touched in that case.
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
@@ -228,7 +228,7 @@ Friend Class AU3x5713
 
             ' Each check returns the first non-OK ReadyState at once, so every later check
             ' runs only when the earlier ones passed.
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -238,14 +238,14 @@ Friend Class AU3x5713
 
             oReadyState = My.Component.PreTest.GetDocument(Resources, workingDoc, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(resources), resources.GetStringValue("File_DestinationName_1"))))
 
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsDocumentActive(Resources, workingDoc)
 
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -258,7 +258,7 @@ Friend Class AU3x5713
 
             oReadyState = My.Component.PreTest.IsBookmarkOK(Resources, workingDoc, BM_Array)
 
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -266,7 +266,7 @@ Friend Class AU3x5713
             ' Kept after the bookmark check, in line with the warning below.
             oReadyState = My.Component.PreTest.isMergedDocument(Resources, workingDoc)
 
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -322,7 +322,7 @@ Friend Class AU3x5713
                 result.Score = 0
                 result.Message = resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' La condition doit porter sur un champ de fusion.
@@ -330,7 +330,7 @@ Friend Class AU3x5713
                 result.Score = 0
                 result.Message = resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             Select Case testMessageState(ruleField.Code.Text)
@@ -363,7 +363,7 @@ Friend Class AU3x5713
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.RS_OK)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -383,15 +383,15 @@ Friend Class AU3x5713
             Dim oReadyState As ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 ' When the test is unavailable, the files are still closed so the copied
                 ' documents are not left open. A failed close returns its own state instead of
                 ' RS_UnvailableTest.
-                If (oReadyState.ReadyState = ReadyState.EnuReadyState.RS_UnvailableTest) Then
+                If (oReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     ' Si le test n'est pas applicable, on s'assure de la fermeture des fichiers
                     Dim oCloseState As ReadyState
                     oCloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(resources), Paths.FullTemplatePath(resources), resources)
-                    If (oCloseState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+                    If (oCloseState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
                     End If
@@ -410,7 +410,7 @@ Friend Class AU3x5713
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before RestoreParamApplication, so application settings
             ' are then not restored.
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -424,7 +424,7 @@ Friend Class AU3x5713
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(resources), Paths.FullTemplatePath(resources), resources)
             ' Final sweep over the destination and template folders. Its failure is returned
             ' even though the settings are already restored.
-            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.RS_OK) Then
+            If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

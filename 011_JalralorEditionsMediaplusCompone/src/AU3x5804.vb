@@ -466,7 +466,7 @@ Friend Class AU3x5804
                 ' A Nothing state still empties the Jalralor folders before returning; any
                 ' other non-Ok state returns with no cleanup. If the cleanup itself fails, its
                 ' state is returned instead.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Nothing] Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Supprimer le fichier de travail de l'utilisateur et le modèle dans le dossier Jalralor
                     Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -72,7 +72,7 @@ Friend Class AU3x588002
             Dim oRes As AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(usHtmlFileFullPath, Me.Resources)
             ' If the HTML file check is not Ready, return before the browser window is opened and
             ' skip MyBase.PreInit, so no window is left to close.
-            If oRes.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oRes.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oRes
             End If
@@ -192,7 +192,7 @@ Friend Class AU3x588002
         ' The "Ok" trace is written only after a score and message were set.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Unlike the other phases, this returns Ready directly and does not call MyBase.Test.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState

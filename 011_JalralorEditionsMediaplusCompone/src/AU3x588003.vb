@@ -71,7 +71,7 @@ Friend Class AU3x588003
             ' The file must exist before the viewer is created. On any other state the result
             ' goes back to the caller and InitHtmlContainer is not reached.
             Dim loResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(objTools.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_AnimComp_Reference"), Resources.GetStringValue("HtmlContainer_FileName")), Resources)
-            If loResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.AllFilesExist Then
+            If loResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return loResult
             End If
@@ -189,7 +189,7 @@ Friend Class AU3x588003
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' The ready state is AllFilesExist whatever the score; success or failure is carried
         ' only by result.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.AllFilesExist)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>Phase de fin du test</summary>

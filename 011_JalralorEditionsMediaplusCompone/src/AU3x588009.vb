@@ -76,7 +76,7 @@ result = My.Component.PreInit.IsHtmlFileExist(pathFichier, Resources)
 
 ' When the file is missing or not ready, the caller gets that state back and the
 ' HTML container is never opened.
-If Not result.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+If Not result.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 	TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 	Return result
 End If
@@ -211,7 +211,7 @@ TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
 ' Returns Ready directly rather than deferring to the base class. The outcome is
 ' carried only by the ByRef result.
-Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 End Function
 

@@ -78,7 +78,7 @@ Friend Class AU3x588010
     ''' <summary>
     '''  Pre initialize the unit and check if all needed files exist
     ''' </summary>
-    ''' <returns>if all needed files exist then return <see cref="Base.AssignedUnit.ReadyState.EnuReadyState.enuReadyReady"></see>
+    ''' <returns>if all needed files exist then return <see cref="Base.AssignedUnit.ReadyState.EnuReadyState.Ok"></see>
     ''' else return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuMissingData"></seealso>
     ''' </returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the preinitialization phase </exception>
@@ -95,7 +95,7 @@ Friend Class AU3x588010
             readyState = My.Component.PreInit.IsHtmlFileExist(pagePath, Me.Resources)
             ' When the page is missing, the not-ready state goes straight back to the caller.
             ' The container is then never created and MyBase.PreInit is skipped.
-            If Not (readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.enuReadyReady) Then
+            If Not (readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' FinTrace is called on every exit path so each DebutTrace entry has a
                 ' matching end in the trace.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -128,7 +128,7 @@ Friend Class AU3x588010
     ''' <summary>
     ''' Includes animated flash file to the container html
     ''' </summary>
-    ''' <returns> return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuReadyReady"></seealso></returns>
+    ''' <returns> return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.Ok"></seealso></returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the initialization phase </exception>
 
     Public Overloads Overrides Function Init() As Base.AssignedUnit.ReadyState
@@ -158,7 +158,7 @@ Friend Class AU3x588010
     ''' <summary>
     ''' Activates some components of the unit
     ''' </summary>
-    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuReadyReady"></seealso></returns>
+    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.Ok"></seealso></returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the initialisationcomplete phase </exception>
 
     Public Overloads Overrides Function InitComplete() As Base.AssignedUnit.ReadyState
@@ -184,7 +184,7 @@ Friend Class AU3x588010
     ''' <summary>
     ''' Validating that the unit and the page's container are ready to test.
     ''' </summary>
-    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuReadyReady"></seealso></returns>
+    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.Ok"></seealso></returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the pre-test phase</exception>
     Public Overloads Overrides Function PreTest() As Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -209,7 +209,7 @@ Friend Class AU3x588010
     ''' <summary>
     ''' Executes a user's score verification
     ''' </summary>
-    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuReadyReady"></seealso></returns>
+    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.Ok"></seealso></returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the test phase</exception>
     Public Overloads Overrides Function Test(ByRef result As Result) As Base.AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
@@ -244,12 +244,12 @@ Friend Class AU3x588010
         ' Only the success path of Test adds "Ok" to its closing trace entry.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Returns ready whatever the score; the learner's outcome travels only in result.
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.enuReadyReady)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     ''' <summary>
     ''' Making cleaning phase in the unit
     ''' </summary>
-    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.enuReadyReady"></seealso></returns>
+    ''' <returns>return <seealso cref="Base.AssignedUnit.ReadyState.enuReadyState.Ok"></seealso></returns>
     ''' <exception cref="WindowsApplicationException">A problem occurred during the testComplete phase</exception>
 
     Public Overloads Overrides Function TestComplete() As Base.AssignedUnit.ReadyState

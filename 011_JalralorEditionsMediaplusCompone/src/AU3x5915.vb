@@ -348,7 +348,7 @@ Inherits AssignedUnitModel
             ' Word. On Fatal, the exercise files are still closed first.
             If oReadystate.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                If oReadystate.ReadyState = ReadyState.EnuReadyState.Fatal Then
+                If oReadystate.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' This cleanup runs even on the fatal path. If the cleanup fails, its own
                     ' state replaces the fatal one.

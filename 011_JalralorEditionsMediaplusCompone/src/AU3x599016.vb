@@ -74,7 +74,7 @@ Friend Class AU3x599016
 																My.Component.PreInit.IsHtmlFileExist(sURLMES, Resources)
 			' Any state other than Ready is handed back as is, and the HTML container is then
 			' not created.
-			If oRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready Then
+			If oRs.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok Then
 				TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 				Return oRs
 			End If
@@ -242,7 +242,7 @@ Friend Class AU3x599016
 			Throw oAuException
 		End Try
 		TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ready)
+		Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.enuReadyState.Ok)
 	End Function
 
 	Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState

@@ -69,11 +69,11 @@ Friend Class AU7x4101
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
             ' Exit Function returns the value last assigned to PreInit. The caller therefore
             ' receives this helper's non-ready state, and none of the later steps run.
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' on test si la boite de dialogue est fermée
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' --> précisement ici vu qu’il faut fermer DBOx, perdre le focus n’est pas grave
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
@@ -81,7 +81,7 @@ Friend Class AU7x4101
             ' On test la présence et le bon état de fonctionnement de l'application
             ' Penser à modifier le paramètre 2 pour l'application
             PreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' Settings are saved only after every readiness check has passed, and before the
             ' Inbox explorer is opened maximised below. The saved copy therefore holds the
@@ -231,10 +231,10 @@ Friend Class AU7x4101
             PreTest = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns its own non-ready state at once, so a later check runs only
             ' when every earlier one reported Ready.
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             PreTest = My.Component.PreTest.hasExplorer(Resources)
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             ' Outlook is brought to the front before the open-item and active-window checks
             ' below.
@@ -246,13 +246,13 @@ Friend Class AU7x4101
             ' object is not a MailItem, the CType throws and the error is raised with the
             ' PreTest number.
             PreTest = My.Component.PreTest.isObjectOpened(oMailItem, Resources)
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             PreTest = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             PreTest = My.Component.PreTest.isCheckBoxOk(oMailItem, Resources)
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
         Catch ex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException
             Throw
@@ -297,7 +297,7 @@ Friend Class AU7x4101
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
-                If Not TestComplete.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return TestComplete
+                If Not TestComplete.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return TestComplete
 
                 ' Restores what PreInit saved into pioUserParameters. This runs before the
                 ' item clean-up below, and is skipped entirely when CommonTasks does not
@@ -414,11 +414,11 @@ Friend Class AU7x4102
             PreInit = My.Component.PreInit.IsValidApplication(Resources)
             ' As in AU7x4101, Exit Function hands back the non-ready state of the failed check
             ' and skips the remaining steps.
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' on test si la boite de dialogue est fermée
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' --> précisement ici vu qu’il faut fermer DBOx, perdre le focus n’est pas grave
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
@@ -426,7 +426,7 @@ Friend Class AU7x4102
             ' On test la présence et le bon état de fonctionnement de l'application
             ' Penser à modifier le paramètre 2 pour l'application
             PreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Exit Function
+            If Not PreInit.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' Saved after all readiness checks and before the Inbox is shown, so TestComplete
             ' restores the learner's own settings.
@@ -576,10 +576,10 @@ Friend Class AU7x4102
             PreTest = My.Component.PreTest.CommonTasks(Resources)
             ' Each check returns its own non-ready state at once; Activate runs only when both
             ' report Ready.
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             PreTest = My.Component.PreTest.hasExplorer(Resources)
-            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return PreTest
+            If Not PreTest.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return PreTest
 
             ' Brings Outlook to the front before the Test phase. This unit makes no item or
             ' window checks beyond this.
@@ -631,7 +631,7 @@ Friend Class AU7x4102
                 result.Score = 0
 
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' There is no partial score: the result is either 0 or 100.
@@ -655,7 +655,7 @@ Friend Class AU7x4102
         End Try
         ' -----------------------
         ' Retour en cas de Succes
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -681,7 +681,7 @@ Friend Class AU7x4102
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
                 ' Returning here also skips RestoreParamUser, so the settings saved in PreInit
                 ' stay unrestored whenever CommonTasks is not Ready.
-                If Not TestComplete.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return TestComplete
+                If Not TestComplete.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return TestComplete
 
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)
 

@@ -71,13 +71,13 @@ Friend Class AU7x4104
             RestOfReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its non-Ready state at once, so later checks run only when
             ' earlier ones pass; the application check comes first.
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
 
             '-----------------------
             ' Internet : test si aucune boîte de dialogue n'est ouverte
             '-----------------------
             RestOfReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
 
             '-----------------------
             ' Outlook : partie test si une boîte de dialogue est ouverte  
@@ -88,7 +88,7 @@ Friend Class AU7x4104
             ' Outlook : Test commun
             '-----------------------
             RestOfReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
 
             '----------------------- 
             ' Common : sauvegarde des parametres utilisateur
@@ -226,9 +226,9 @@ Friend Class AU7x4104
             ' Outlook : Test commun
             '-----------------------
             RestOfReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
             RestOfReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
 
             ' Outlook is brought forward before the inspector lookup and the active-window
             ' check, which depend on what is in front.
@@ -239,9 +239,9 @@ Friend Class AU7x4104
             '-----------------------
             oMail = CType(pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookLib.OlItemType.olMailItem), OutlookLib.MailItem)
             RestOfReadyState = My.Component.PreTest.isObjectOpened(oMail, Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
             RestOfReadyState = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+            If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
             ' Reached only when the mail is open and its window is active.
             oMail.GetInspector.WindowState = OutlookLib.OlWindowState.olMaximized
 
@@ -287,7 +287,7 @@ Friend Class AU7x4104
             If oMail.Subject = "" Or oMail.To = "" Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Reached only with a non-empty To. The match ignores case but not spaces or extra
             ' recipients, so "a@x; b@x" fails even when one of them is expected. The subject
@@ -295,7 +295,7 @@ Friend Class AU7x4104
             If oMail.To.ToLower <> Resources.GetStringValue("mail-A_to").ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The full score needs a non-empty subject and the exact recipient; every other
@@ -317,7 +317,7 @@ Friend Class AU7x4104
         '-------------------------------------------------
         '22/01/2008 cette fonction ne doit pas etre modifie
         '-------------------------------------------------
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -339,7 +339,7 @@ Friend Class AU7x4104
                 ' Outlook : Test commun
                 '-----------------------
                 RestOfReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return RestOfReadyState
+                If RestOfReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return RestOfReadyState
 
                 '-----------------------
                 ' On remet les parametres  de la bar d'outlook 

@@ -88,7 +88,7 @@ Class AU7x4105
                 My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its own non-Ready state at once. The later steps and the base
             ' PreInit are then skipped.
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
             '***********************************************************************************
@@ -111,7 +111,7 @@ Class AU7x4105
 
             '3. Vérifier la fermeture des fenêtres de dialogue ***********************************
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
             '***********************************************************************************
@@ -123,7 +123,7 @@ Class AU7x4105
 
             '5. Vérifier les tâches communes pour le PreInitialisation ***************************
             ioReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
             '***********************************************************************************
@@ -277,14 +277,14 @@ Class AU7x4105
 
             '1.Vérifier les éléments communs du PreTest **********************************************
             Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
             '*****************************************************************************************
 
             '   Verifier si la fenetre principale de l'application est ouverte
             ioReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ioReadyState
             End If
 
@@ -302,7 +302,7 @@ Class AU7x4105
             ioReadyState = My.Component.PreTest.isObjectOpened(objMessageTagged, Resources)
             ' A non-Ready state returns before the tagged message's inspector is touched, so its
             ' window state is only changed when the check passes.
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'l'ouverture de l'élément lors du correction automatique sera de façon automatique. 
                 Return ioReadyState
             End If
@@ -374,14 +374,14 @@ Class AU7x4105
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Returning here skips the final Return, but the Finally block still closes the
                 ' trace indentation.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf hwndDialogbox.ToInt32() = 0 And hwndObject.ToInt32() <> 0 Then
                 ' The second window is brought to the front so the learner sees the window they
                 ' actually opened next to response B.
                 pioDialogBox.setForeGroundHwnd(hwndObject)
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' This branch is reached whenever the index 0 dialog box is found, whether or not
                 ' the second window is also open. It always scores 100 and brings the dialog box
@@ -410,7 +410,7 @@ Class AU7x4105
 
         ' Only the full-marks branch reaches this line, because the two zero-score branches return
         ' earlier.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -437,7 +437,7 @@ Class AU7x4105
                 '   Voir fonction Common
                 Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = _
                      My.Component.TestComplete.CommonTasks(Resources)
-                If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return ioReadyState
                 End If
                 '******************************************************************************************

@@ -87,17 +87,17 @@ Friend Class AU7x4107
 			oReadyState = My.Component.PreInit.IsValidApplication(Resources)
 			' An early Return skips MyBase.PreInit. The base call is reached only when every
 			' check reports IsReady, while Finally still balances the trace indent.
-			If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+			If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' Dans le cas où la fenêtre de recherche rapide a été affichée sur le PC, la fermer
                My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
                ' 2eme étape common
                oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
 			' 3eme étape : Sauvegarde les parametres utilisateur
                My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -365,11 +365,11 @@ Friend Class AU7x4107
 
                ' 1ere étape
                oReadyState = My.Component.PreTest.CommonTasks(Resources)
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' 2eme étape
                oReadyState = My.Component.PreTest.hasExplorer(Resources)
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' 3eme étape
                ' Focus sur la fenêtre d'Outlook
@@ -382,17 +382,17 @@ Friend Class AU7x4107
                oReadyState = My.Component.PreTest.isObjectOpened(oMailItem, Resources)
                ' isObjectOpened runs on the result of the tag search. The later steps use
                ' oMailItem only after this check has passed.
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' 5eme étape
                oReadyState = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' 7eme étape
                oReadyState = My.Component.PreTest.hasStillTextInMail(oMailItem, Resources)
                ' The inspector is maximized only after every check has passed. An early return
                ' leaves the window as the candidate left it.
-               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+               If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                ' position de mail maximisée sur l'ecran
                oMailItem.GetInspector.WindowState = Microsoft.Office.Interop.Outlook.OlWindowState.olMaximized
@@ -452,7 +452,7 @@ Friend Class AU7x4107
                If sInitCountry1 = sGetCountry1 Or sInitCountry2 = sGetCountry2 Or sInitCountry3 = sGetCountry3 Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_A") ' "Ne pas modifier le texte concernant les pays bénéficiaires de l'aide"
-                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                ' The signature paragraph must also differ from its baseline, or the attempt
@@ -460,7 +460,7 @@ Friend Class AU7x4107
                If sInitSignature = sGetSignature Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_B") ' "Ne pas modifier la signature dans le courrier, uniquement le corps du mail  d'apres la lettre remise."
-                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                ' These checks work the other way: both body paragraphs must equal their baselines
@@ -468,7 +468,7 @@ Friend Class AU7x4107
                If sInitMailBody1 <> sGetBodyMail Or sInitMailBody2 <> sGetMailBody2 Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_C") ' "Ne pas modifier le texte de base fourni dans le courrier original"
-                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                ' La comparaison des 2 body vont se faire en comparant 2 chaines de caracteres après leur mise en formte, c'est à dire :
@@ -502,7 +502,7 @@ Friend Class AU7x4107
                If sGetBodyMailFromMail.ToLower <> sGetBodyMailOK_Put1.ToLower And sGetBodyMailFromMail.ToLower <> sGetBodyMailOK_Put2.ToLower Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_D")
-                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                ' Si on arrive ici, c'est que toutes les conditions sont tenues => GAGNE (on a bien fait le travail demandé)
@@ -523,7 +523,7 @@ Friend Class AU7x4107
                System.Diagnostics.Trace.Unindent()
                System.Diagnostics.Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
            End Try
-           Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+           Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
        End Function
 #End Region
 
@@ -548,7 +548,7 @@ Friend Class AU7x4107
                    oReadyState = My.Component.TestComplete.CommonTasks(Resources)
 				' If the common tasks are not ready, the saved settings are not restored and
 				' the base TestComplete is skipped.
-				If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return oReadyState
+				If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                    ' 2eme étape : Restaure les parametres utilisateur
 				My.Component.TestComplete.RestoreParamUser(pioUserParameters)

@@ -73,11 +73,11 @@ Friend Class AU7x4108
             ' With Exit Function, VB returns the current value of PreInit, so the failed
             ' ReadyState reaches the caller and MyBase.PreInit is skipped. The Finally block
             ' still balances the trace indent.
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'On test s'il y a déjà une boite de dialog ouverte qui gène
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             ' Runs before SaveParamUser, on the same pioUserParameters object that
             ' SaveParamUser then receives.
@@ -85,7 +85,7 @@ Friend Class AU7x4108
 
             'Initialisation des données
             PreInit = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'On sauve les paramètres utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -227,11 +227,11 @@ Friend Class AU7x4108
             PreTest = My.Component.PreTest.CommonTasks(Resources)
             ' Each check assigns PreTest and exits on failure, so later checks, including the
             ' maximize below, run only when all earlier ones gave ReadyOK.
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Test si un explorateur existe
             PreTest = My.Component.PreTest.hasExplorer(Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'On active Outlook au premier plan
             My.Component.ApplicationManager.Activate()
@@ -241,11 +241,11 @@ Friend Class AU7x4108
 
             'Test si le mail est ouvert
             PreTest = My.Component.PreTest.isObjectOpened(objMailItem, Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Test si la fenêtre d'Outlook est au premier plan
             PreTest = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'On maximise le mail
             objMailItem.GetInspector.WindowState = oOutlook.OlWindowState.olMaximized
@@ -288,7 +288,7 @@ Friend Class AU7x4108
             If objMailItem.Attachments.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' More than one attachment scores 0 even when one of them is the expected file, so
@@ -296,7 +296,7 @@ Friend Class AU7x4108
             If objMailItem.Attachments.Count > 1 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Outlook collections start at 1, so Item(1) is the only attachment here. The
@@ -306,7 +306,7 @@ Friend Class AU7x4108
             If objMailItem.Attachments.Item(1).FileName.ToLower <> Resources.GetStringValue("File_DestinationName_1").ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Full marks only for exactly one attachment whose name equals
@@ -329,7 +329,7 @@ Friend Class AU7x4108
 
         ' Test returns ReadyOK itself and never calls MyBase.Test; a wrong answer is reported
         ' through result.Score, not through the ReadyState.
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyOK)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>ultimes méthodes d'action lors de la validation de la tâche</summary>
@@ -351,7 +351,7 @@ Friend Class AU7x4108
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Resources)
-                If TestComplete.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+                If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
                 'On restaure la boite de dialog
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)
@@ -360,11 +360,11 @@ Friend Class AU7x4108
                 TestComplete = My.Component.TestComplete.CloseFile(Resources.GetStringValue("File_DestinationName_1"), Resources)
                 ' A failure closing the first file stops here, leaving the second file open
                 ' and FinalTasks not run.
-                If TestComplete.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+                If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
                 'On ferme le second fichier
                 TestComplete = My.Component.TestComplete.CloseFile(Resources.GetStringValue("File_DestinationName_2"), Resources)
-                If TestComplete.ReadyState <> ReadyState.EnuReadyState.ReadyOK Then Exit Function
+                If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
                 'Tâches finales
                 My.Component.TestComplete.FinalTasks(Resources)

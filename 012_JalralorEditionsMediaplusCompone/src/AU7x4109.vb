@@ -64,16 +64,16 @@ Friend Class AU7x4109
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns the first failing state at once. The base PreInit is reached
             ' only when all of them pass.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
             oReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             ' Settings are saved only after every check above has passed, so a PreInit that
@@ -185,11 +185,11 @@ Friend Class AU7x4109
             ' The order matters: the folder must exist before its active state, item count and
             ' tagged item are checked. Each check returns the first state that is not Passed.
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             ' The application is activated before the folder lookup and the state checks that
@@ -197,21 +197,21 @@ Friend Class AU7x4109
             My.Component.ApplicationManager.Activate()
             jalralorFolder = pioJalralorManager.getJalralorFolder(Outlk.OlDefaultFolders.olFolderInbox, Me.Resources)
             oReadyState = My.Component.PreTest.JalralorFolderExists(jalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             oReadyState = My.Component.PreTest.isJalralorFolderActive(jalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             'check the number of mails in this folder
             oReadyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(jalralorFolder, Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.hasCorrectItemInFolder("mail-4", jalralorFolder, Me.Resources, True)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -250,7 +250,7 @@ Friend Class AU7x4109
                 ' mail is unread.
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' The parent is compared by FolderPath after ToLower, so a difference only in
             ' letter case still counts as the exercise folder. A parent that is not a
@@ -260,12 +260,12 @@ Friend Class AU7x4109
                 Else
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Else
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'check if all mail are read
@@ -275,7 +275,7 @@ Friend Class AU7x4109
                     If oMailInFolderToCheck.UnRead Then
                         result.Score = 0
                         result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed)
+                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             Next
@@ -304,7 +304,7 @@ Friend Class AU7x4109
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
         ' This is reached only when every check passed and the score was set to 100.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -319,7 +319,7 @@ Friend Class AU7x4109
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                 oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Passed Then
+                If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return oReadyState
                 End If
                 ' Restore happens only after CommonTasks passes, so an early return here

@@ -93,17 +93,17 @@ Friend Class AU7x4110
             ' Each check returns its ReadyState as soon as it is not rsrReady. Saving user
             ' parameters and showing the inbox then do not happen, and MyBase.PreInit is not
             ' called.
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             red = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             'Box to choose unit or entire course
             My.Component.PreInit.QuickSearchDialogBox(Me.pioUserParameters)
 
             ' Launch all common tasks for PreInit phase
             red = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             ' These parameters are restored by RestoreParamUser in TestComplete from the same
             ' pioUserParameters field. The same instance must therefore serve all phases.
@@ -257,10 +257,10 @@ Friend Class AU7x4110
             Dim red As ReadyState
 
             red = My.Component.PreTest.CommonTasks(Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             red = My.Component.PreTest.hasExplorer(Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             ' Outlook is brought forward before the folder and inspector checks.
             My.Component.ApplicationManager.Activate()
@@ -270,22 +270,22 @@ Friend Class AU7x4110
             ' Each later check relies on the earlier ones, and the first one not ready is
             ' returned.
             red = My.Component.PreTest.JalralorFolderExists(oJalralorFolder, Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             red = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oJalralorFolder, Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             ' This confirms that the mail-4 item is in the folder before its inspector is
             ' looked up.
             red = My.Component.PreTest.hasCorrectItemInFolder("mail-4", oJalralorFolder, Me.Resources, True)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             oItem = pioCommon.getObjectTaggedFromInspector("mail-4", Microsoft.Office.Interop.Outlook.OlItemType.olMailItem)
 
             ' If mail-4 is not open, PreTest stops here. Test then never reads Subject from a
             ' missing item.
             red = My.Component.PreTest.isObjectOpened(oItem, Me.Resources)
-            If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+            If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
             ' The inspector is maximised only after it is known to be open.
             oItem.GetInspector.WindowState = Microsoft.Office.Interop.Outlook.OlWindowState.olMaximized
@@ -338,11 +338,11 @@ Friend Class AU7x4110
             If lstMailItem.Count = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf lstMailItem.Count > 1 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Exactly one reply is left at this point, so index 0 is the only candidate.
@@ -365,11 +365,11 @@ Friend Class AU7x4110
                     alTo.Contains(Me.Resources.GetStringValue("contact-5_property_name").ToLower.Replace(" ", ""))) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf oItemResponse.CC Is Nothing OrElse oItemResponse.CC.ToLower.Replace(" ", "") <> Me.Resources.GetStringValue("contact-4_property_name").ToLower.Replace(" ", "") Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is reached only when exactly one reply exists and neither recipient check
@@ -394,7 +394,7 @@ Friend Class AU7x4110
         End Try
 
         ' Return no error
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.rsrReady)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     '''<summary>
@@ -419,7 +419,7 @@ Friend Class AU7x4110
                 Dim red As ReadyState
 
                 red = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If red.ReadyState <> ReadyState.EnuReadyState.rsrReady Then Return red
+                If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
 
                 ' Parameters saved in PreInit are restored before reply windows are closed.
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)

@@ -53,13 +53,13 @@ Friend Class AU7x4114
 			Dim rsResult As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
 			' Each check returns its non-READY state at once and skips MyBase.PreInit. The
 			' Finally block still runs, so the trace indent stays balanced.
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
 
 			rsResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
@@ -67,7 +67,7 @@ Friend Class AU7x4114
 
 			'Test si l'application est lancée
 			rsResult = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
@@ -220,13 +220,13 @@ Friend Class AU7x4114
 		Try
 			'Procedures de tests communes a tous les modules.
 			Dim rsResult As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
 			'Vérification de l'existence de la fenetre Explorer
 			rsResult = My.Component.PreTest.hasExplorer(Resources)
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
@@ -238,7 +238,7 @@ Friend Class AU7x4114
 			' Without the practice folder Test cannot be scored, so the step stops here with a
 			' non-READY state.
 			rsResult = My.Component.PreTest.JalralorFolderExists(moFolderRef, Resources)
-			If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+			If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				Return rsResult
 			End If
 
@@ -287,7 +287,7 @@ Friend Class AU7x4114
 				' Item renommï¿½ï¿½ ==> erreur
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_A")
-				Return New ReadyState(ReadyState.EnuReadyState.READY)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			' The seven other messages (mail-1 to mail-8 except mail-3) must all remain. For
@@ -301,7 +301,7 @@ Friend Class AU7x4114
 						'Item ï¿½ï¿½ supprimer ==> erreur
 						result.Score = 0
 						result.Message = Resources.GetStringValue("Html_Response_D")
-						Return New ReadyState(ReadyState.EnuReadyState.READY)
+						Return New ReadyState(ReadyState.EnuReadyState.Ok)
 					End If
 				End If
 			Next i
@@ -315,14 +315,14 @@ Friend Class AU7x4114
 				'Item partiellement supprimï¿½ ==> erreur
 				result.Score = 0
 				result.Message = Resources.GetStringValue("Html_Response_C")
-				Return New ReadyState(ReadyState.EnuReadyState.READY)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			Else
 				' Folder paths are compared case-insensitively. The deletion alone is not
 				' enough: the learner must also be viewing Deleted Items.
 				If Not (My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder.FolderPath.ToLower = moMapiFolder2.FolderPath.ToLower) Then
 					result.Score = 0
 					result.Message = Resources.GetStringValue("Html_Response_B")
-					Return New ReadyState(ReadyState.EnuReadyState.READY)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				Else
 					result.Score = 100
 					result.Message = Resources.HtmlWellDone
@@ -346,7 +346,7 @@ Friend Class AU7x4114
 			Trace.WriteLine("FIN function " + Me.GetType().ToString + ".Test")
 		End Try
 
-		Return New ReadyState(ReadyState.EnuReadyState.READY)
+		Return New ReadyState(ReadyState.EnuReadyState.Ok)
 	End Function
 
 	Public Overrides Function TestComplete() As ReadyState
@@ -362,7 +362,7 @@ Friend Class AU7x4114
 			If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 				'Vï¿½ï¿½rifications communes ï¿½a tous les composants Outlook 2007
 				Dim rsResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-				If rsResult.ReadyState <> ReadyState.EnuReadyState.READY Then
+				If rsResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
 					Return rsResult
 				End If
 

@@ -117,13 +117,13 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             ' Each check returns its non-Ready state straight to the caller. User settings are
             ' saved only after Outlook is open and no dialog box is showing, so an early
             ' return leaves nothing to restore.
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
             'Vérifie qu'un Dialogbox n'est pas en cours
             r = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -133,7 +133,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             'Vérifie les prérequis de la classe
             r = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             ' SaveParamUser below runs only once the common prerequisites are Ready.
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -252,13 +252,13 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             Dim r As AssignedUnit.ReadyState
             'Vérifie les prérequis de la classe
             r = My.Component.PreTest.CommonTasks(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
             'Vérifie l'explorateur
             r = My.Component.PreTest.hasExplorer(Resources)
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
             ' Outlook is brought to the front only after an explorer is confirmed, and before
@@ -268,7 +268,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             'Vérifie la signature
             r = My.Component.PreTest.isValidSignature(Resources)
             ' A non-Ready state from the signature check stops the step before Test runs.
-            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return r
             End If
 
@@ -320,7 +320,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 ' Returning inside Try still runs Finally, so the trace is unindented on this
                 ' path too.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Me.Resources.HtmlWellDone
@@ -339,7 +339,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
         End Try
 
         ' Reached only on the success path, so a score of 100 also ends in Ready.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -358,7 +358,7 @@ Friend Class AU7x4116 : Inherits V1.AssignedUnit.Manager
             If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
 
                 Dim r As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If r.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return r
                 End If
 

@@ -94,7 +94,7 @@ Friend Class AU7x4117
 
             'Vérification de l'application cible !
             State = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If State.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return State
+            If State.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return State
 
             ' This clears the folder returned by FullTemplatePath. The exercise template itself
             ' sits in that folder's parent and is deleted separately in InitComplete and
@@ -102,13 +102,13 @@ Friend Class AU7x4117
             Client.Plugin.Base.Component.FileSystem.EmptyTheFolder(Paths.FullTemplatePath(Me.Resources))
 
             State = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return State
+            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return State
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             'Traitements Communs
             State = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return State
+            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return State
 
             My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
 
@@ -271,10 +271,10 @@ Friend Class AU7x4117
 
             'Traitements Communs
             State = My.Component.PreTest.CommonTasks(Me.Resources)
-            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return State
+            If State.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return State
 
             State = My.Component.PreTest.hasExplorer(Resources)
-            If State.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return State
+            If State.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return State
 
             ' Outlook is activated only after both checks returned Ready.
             My.Component.ApplicationManager.Activate()
@@ -317,14 +317,14 @@ Friend Class AU7x4117
                 ' Message, and the checks stop at the first failure in the order A, B, C, D.
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'TEST B: Verifie que le modèle contient bien un enibookmark
             If Not isCorrectTemplate(sPathTemplate) Then
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'TEST C: Verifie que l'utilisateur a bien enregistre le mail avec le template ouvert
@@ -333,14 +333,14 @@ Friend Class AU7x4117
                 ' matched by creation time, not by Entry ID.
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'TEST D: Verifie que le mail a bien ete cree a partir du template
             If Not isMailFromTemplate() Then
                 result.Score = CInt(Client.Plugin.Interfaces.AssignedUnit.Result.eScoreResult.Failed)
                 result.Message = Resources.GetStringValue("Html_Response_D")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Successful is set only when all four checks passed.
@@ -359,7 +359,7 @@ Friend Class AU7x4117
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -379,7 +379,7 @@ Friend Class AU7x4117
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 'Traitements Communs
                 state = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If state.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return state
+                If state.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return state
 
                 ' Restoring happens only after CommonTasks returned Ready. An early Return leaves
                 ' the settings and the Namespaces value as PreInit changed them.

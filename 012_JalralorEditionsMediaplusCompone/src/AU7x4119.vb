@@ -78,7 +78,7 @@ Friend Class AU7x4119
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each failed check returns its own ready state at once and skips every later
             ' step, including FinalTasks. The Finally block still balances the trace indent.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreInit Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -102,7 +102,7 @@ Friend Class AU7x4119
 
             ' RQM : Assure qu'il n'y aucune fenêtre DialogBox ouverte
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreInit Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -111,7 +111,7 @@ Friend Class AU7x4119
 
             ' RQM Arrêter l'application Outlook et effectuer les tâches communes de pre-initialisation
             oReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreInit Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
@@ -226,7 +226,7 @@ Friend Class AU7x4119
 
             ' RQM Validation du statut de l'application
             Dim oReadystate As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreTest Then
+            If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadystate
             End If
 
@@ -234,7 +234,7 @@ Friend Class AU7x4119
             oReadystate = My.Component.PreTest.hasExplorer(Me.Resources)
             ' Without an explorer window there is nothing to score, so the state from
             ' hasExplorer is returned as is.
-            If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreTest Then
+            If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadystate
             End If
 
@@ -290,13 +290,13 @@ Friend Class AU7x4119
             If hwndWindows.ToInt32() = 0 And hwndVue.ToInt32() = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreTest)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If (hwndWindows.ToInt32() <> 0) Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreTest)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' globalement ok
@@ -319,7 +319,7 @@ Friend Class AU7x4119
         End Try
 
         ' Test always answers ReadyPreTest, whatever the score, and never calls MyBase.Test.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyPreTest)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -336,7 +336,7 @@ Friend Class AU7x4119
 
                 ' RQM Validation du statut de l'application
                 Dim oReadystate As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyTestComplete Then
+                If oReadystate.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return oReadystate
                 End If
 

@@ -56,12 +56,12 @@ Friend Class AU7x4120
             PreInit = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check stops PreInit at the first state that is not Ready and returns that
             ' state. MyBase.PreInit is returned only after every step succeeds.
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
             PreInit = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+            If PreInit.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
             My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
 
             ' The registry value must be saved here, before Test can call findContact, because
@@ -151,9 +151,9 @@ Friend Class AU7x4120
         Trace.Indent()
         Try
             PreTest = My.Component.PreTest.CommonTasks(Me.Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
             PreTest = My.Component.PreTest.hasExplorer(Me.Resources)
-            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+            If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
             My.Component.ApplicationManager.Activate()
 
         Catch eXcept As WindowsApplicationException
@@ -192,13 +192,13 @@ Friend Class AU7x4120
                     'le dossier actif n'est pas le dossier des contacts
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
-                    Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             Else
                 'aucun dossier actif
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             oListContact = getListOfNewContact()
@@ -208,7 +208,7 @@ Friend Class AU7x4120
             If oListContact.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' A new contact with an open window is brought to the front, even if it is not the
@@ -224,7 +224,7 @@ Friend Class AU7x4120
             If contact Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' If the matching contact also has an open window, it ends up in front.
@@ -247,7 +247,7 @@ Friend Class AU7x4120
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -264,7 +264,7 @@ Friend Class AU7x4120
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 TestComplete = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ready Then Exit Function
+                If TestComplete.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)
 

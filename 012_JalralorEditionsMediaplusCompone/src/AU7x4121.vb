@@ -120,13 +120,13 @@ Friend Class AU7x4121
             ' ETAPE 1 - CONTROLES NECESSAIRES POUR VALIDER LA PRESENCE DE L'APPLICATION
             Dim nResult As ReadyState
             nResult = My.Component.PreInit.IsValidApplication(Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
             ' ETAPE 2 - CONTROLES NECESSAIRES POUR VALIDER LA PRESENCE D'UNE BOITE DE DIALOGUE OUVERTE 
             nResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
@@ -135,7 +135,7 @@ Friend Class AU7x4121
 
             ' ETAPE 4 - REALISE LES TACHES COMMUNES (RECHERCHE DE LA PRESENCE DE L'APPLICATION, DEFINIT LE SESSIONID)
             nResult = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
@@ -263,13 +263,13 @@ Friend Class AU7x4121
             ' ETAPE 1 - REALISE LES TACHES COMMUNES
             Dim nResult As ReadyState
             nResult = My.Component.PreTest.CommonTasks(Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
             ' ETAPE 2 - VERIFIE Q, A CE STADE, UN SEUL EXPLORATEUR EST PRESENT
             nResult = My.Component.PreTest.hasExplorer(Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
@@ -281,19 +281,19 @@ Friend Class AU7x4121
 
             ' ETAPE 5- VERIFIE QUE LE DOSSIER DE TRAVAIL JALRALOR A ETE CORRECTEMENT ACTIVE 
             nResult = My.Component.PreTest.JalralorFolderExists(oMapiFolder, Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
             'ETAPE 6 - VERIFIE QUE LE DOSSIER DE TRAVAIL JALRALOR EST BIEN CELUI AFFICHE DANS LA VUE 
             nResult = My.Component.PreTest.isJalralorFolderActive(oMapiFolder, Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
             ' ETAPE 7 - VERIFIE LE NOMBRE D'ITEMS PREVU DANS LE DOSSIER
             nResult = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oMapiFolder, Resources)
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
@@ -301,7 +301,7 @@ Friend Class AU7x4121
             nResult = My.Component.PreTest.hasCorrectItemInFolder("contact-9", oMapiFolder, Resources, True)
             ' The folder must hold the item identified by the "contact-9" resource key before
             ' the learner is tested.
-            If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return nResult
             End If
 
@@ -342,7 +342,7 @@ Friend Class AU7x4121
                 result.Message = pioResources.GetStringValue("Html_Response_A_NotExchange")
                 ' Success here means the phase ran. The learner's outcome is carried by
                 ' result.Score and result.Message.
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE 2 -  RECUPERE LA LISTE DES NOUVEAUX MAİLS
@@ -351,7 +351,7 @@ Friend Class AU7x4121
             If oListMail.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE 3 -  RECUPERE UNE REFERENCE SUR LE NOUVEAU MAIL OUVERT
@@ -388,7 +388,7 @@ Friend Class AU7x4121
                 ' any of the three expected file names.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE 9 - TESTE SI LE MAIL CONTIENT UN CONTACT SOUS FORME VCF (VERSION 2) SANS CONTACT SOUS FORME MSG
@@ -398,7 +398,7 @@ Friend Class AU7x4121
                 oMailToMsg.GetInspector.Activate()
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE 10 - TESTE SI LE MAIL CONTIENT UN CONTACT SOUS FORME VCF SANS CONTACT SOUS FORME MSG
@@ -408,7 +408,7 @@ Friend Class AU7x4121
                 oMailToVcf.GetInspector.Activate()
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Success)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'ETAPE 11 - LE MAIL CONTIENT UN CONTACT SOUS FORME MSG
@@ -429,7 +429,7 @@ Friend Class AU7x4121
             System.Diagnostics.Trace.Unindent()
             System.Diagnostics.Trace.WriteLine("FIN function " & Me.GetType.ToString() & "." & sFctName)
         End Try
-        Return New ReadyState(ReadyState.EnuReadyState.Success)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -448,7 +448,7 @@ Friend Class AU7x4121
                 'ETAPE 1 - EXECUTE UN CERTAIN NOMBRE DE FONCTIONS COMMUNES 
                 Dim nResult As ReadyState
                 nResult = My.Component.TestComplete.CommonTasks(Resources)
-                If nResult.ReadyState <> ReadyState.EnuReadyState.Success Then
+                If nResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     Return nResult
                 End If
 

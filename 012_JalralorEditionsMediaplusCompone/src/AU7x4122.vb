@@ -73,7 +73,7 @@ Class AU7x4122
             '-----------------------------------------------------------------------------
             Dim rs As ReadyState
             rs = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Each failed check returns its own ReadyState at once, so the later steps,
                 ' including saving user settings, do not run.
                 Return rs
@@ -83,7 +83,7 @@ Class AU7x4122
             ' Popup Away
             '-----------------------------------------------------------------------------
             rs = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -97,7 +97,7 @@ Class AU7x4122
             ' Save Paramétre utilisateur Quicksearch, DialogBox
             '-----------------------------------------------------------------------------
             rs = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -245,7 +245,7 @@ Class AU7x4122
         Try
             Dim rs As ReadyState
             rs = My.Component.PreTest.CommonTasks(Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -254,7 +254,7 @@ Class AU7x4122
             '-----------------------------------------------------------------------------
             rs = My.Component.PreTest.hasExplorer(Me.Resources)
             ' An explorer must exist before ApplicationManager.Activate and the folder checks run.
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -273,19 +273,19 @@ Class AU7x4122
             ' Existence is checked before activity, because the activity check reads the folder
             ' object returned above.
             rs = My.Component.PreTest.JalralorFolderExists(oioMapiFolder, Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
             rs = My.Component.PreTest.isJalralorFolderActive(oioMapiFolder, Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
             ' The tag "contact-9" must match the one Test looks up in the open inspector. If the
             ' two differ, PreTest passes but Test can never find the item.
             rs = My.Component.PreTest.hasCorrectItemInFolder("contact-9", oioMapiFolder, Resources, True)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -294,7 +294,7 @@ Class AU7x4122
             ' Confirme la présence d'un categorie de couleur Rouge
             '-----------------------------------------------------------------------------
             rs = My.Component.PreTest.hasStillCategory(Resources.GetStringValue("category_name_1"), Resources)
-            If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+            If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return rs
             End If
 
@@ -342,7 +342,7 @@ Class AU7x4122
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' A wrong answer returns READY with its score and message set. A failed answer is
                 ' a scored outcome, not an error state.
-                Return New ReadyState(ReadyState.EnuReadyState.READY)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '-----------------------------------------------------------------------------
@@ -353,7 +353,7 @@ Class AU7x4122
             If ociTest Is Nothing Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.READY)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' A tagged item can be found while its window is not open. That case also scores 0
@@ -362,7 +362,7 @@ Class AU7x4122
                 If Not pioCommon.isInspectorOpened(ociTest.GetInspector) Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New ReadyState(ReadyState.EnuReadyState.READY)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -381,7 +381,7 @@ Class AU7x4122
                 ' category.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.READY)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The comparison ignores case but covers the whole Categories string, which Outlook
@@ -395,7 +395,7 @@ Class AU7x4122
             Else
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.READY)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -415,7 +415,7 @@ Class AU7x4122
 
         ' This line is reached only on the success path with score 100. Every failing branch has
         ' already returned.
-        Return New ReadyState(ReadyState.EnuReadyState.READY)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -439,7 +439,7 @@ Class AU7x4122
                 ' registered. Without it, nothing is restored or removed, and the base
                 ' TestComplete still runs.
                 rs = My.Component.TestComplete.CommonTasks(Resources)
-                If rs.ReadyState <> ReadyState.EnuReadyState.READY Then
+                If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     Return rs
                 End If
 

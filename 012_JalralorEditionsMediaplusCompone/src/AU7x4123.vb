@@ -53,15 +53,15 @@ Friend Class AU7x4123
             eResultState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Each check returns its non-Ready state at once, skipping the later steps and the
             ' base PreInit.
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             eResultState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             eResultState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
 
@@ -190,10 +190,10 @@ Friend Class AU7x4123
             Dim eResultState As Client.Plugin.Base.AssignedUnit.ReadyState
 
             eResultState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             eResultState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             ' Outlook is brought to the foreground before the folder checks run.
             My.Component.ApplicationManager.Activate()
@@ -203,10 +203,10 @@ Friend Class AU7x4123
             ' The existence check must come first, because isJalralorFolderActive is given the
             ' same folder reference.
             eResultState = My.Component.PreTest.JalralorFolderExists(oContactFolder, Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
             eResultState = My.Component.PreTest.isJalralorFolderActive(oContactFolder, Me.Resources)
-            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+            If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
         Catch MyExc As Exceptions.WindowsApplicationException
             Throw
@@ -246,7 +246,7 @@ Friend Class AU7x4123
             If oListDistlist.Count = 0 Then
                 result.Score = 0 'la liste n'est pas créée
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Every candidate is saved before its name and members are read, including lists
@@ -264,7 +264,7 @@ Friend Class AU7x4123
             If oDistlist Is Nothing Then
                 result.Score = 0 'le nom de la liste n'est pas exact
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If pioCommon.isInspectorOpened(oListDistlist(0).GetInspector) = True Then
@@ -278,7 +278,7 @@ Friend Class AU7x4123
             If oDistlist Is Nothing Then
                 result.Score = 0 'l’adresse du contact n’est pas exacte
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -303,7 +303,7 @@ Friend Class AU7x4123
             Trace.WriteLine("FIN function " + Me.GetType.ToString + ".Test")
         End Try
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -322,7 +322,7 @@ Friend Class AU7x4123
                 Dim eResultState As Client.Plugin.Base.AssignedUnit.ReadyState
 
                 eResultState = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then Return eResultState
+                If eResultState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return eResultState
 
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)
 

@@ -87,12 +87,12 @@ Friend Class AU7x4201
             ' Each failed check returns its own ReadyState at once. The settings are then
             ' never saved and MyBase.PreInit is not called. The Finally block still closes the
             ' trace indent.
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             'Appel de la tâche commmune au PréInit permettant de savoir si une boite de dialogue est affichée
             'si le ReadyState est différent de Initialized, traiter l'erreur
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             ' This runs before SaveParamUser, on the same pioUserParameters instance that
             ' TestComplete later restores.
@@ -101,7 +101,7 @@ Friend Class AU7x4201
             'Appel de la tâche commmune au PréInit permettant de rétablir l'environnement applicatif
             'si le ReadyState est différent de Initialized, traiter l'erreur
             ioReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             'stockage des paramètres systèmes de l'utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -218,10 +218,10 @@ Friend Class AU7x4201
         Dim ioReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
         Try
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             ioReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             'Activer l'application session, si elle n'est pas active
             My.Component.ApplicationManager.Activate()
@@ -277,7 +277,7 @@ Friend Class AU7x4201
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -294,7 +294,7 @@ Friend Class AU7x4201
 
             'Vérification d'erreur dans Outlook, retour en cas d'erreur
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Initialized Then Return ioReadyState
+            If ioReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return ioReadyState
 
             'rétablissement des paramètres de l'utilisateur
             My.Component.TestComplete.RestoreParamUser(pioUserParameters)

@@ -57,13 +57,13 @@ Friend Class AU7x4202
 
             ' Vérification de la version d'OutLook installée
             oPreInitReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreInitReadyState
             End If
 
             ' Vérification que la boite de dialogue est fermée
             oPreInitReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreInitReadyState
             End If
 
@@ -72,7 +72,7 @@ Friend Class AU7x4202
 
             ' Lancement des tâches communes 
             oPreInitReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreInitReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreInitReadyState
             End If
 
@@ -198,13 +198,13 @@ Friend Class AU7x4202
 
             ' Lancement des tâches communes
             oPreTestReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreTestReadyState
             End If
 
             ' Vérification qu'au moins un explorer est ouvert 
             oPreTestReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreTestReadyState
             End If
 
@@ -213,13 +213,13 @@ Friend Class AU7x4202
 
             ' Vérifie que le dossier courant est le bon dossier
             oPreTestReadyState = My.Component.PreTest.hasCorrectExplorer(My.Component.ApplicationManager.Application.ActiveExplorer, OutlookInterop.OlDefaultFolders.olFolderCalendar, Resources)
-            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreTestReadyState
             End If
 
             ' Vérifie que la vue courante soit la bonne
             oPreTestReadyState = My.Component.PreTest.isCurrentViewActive(Resources.GetStringValue("calendarviewname"), My.Component.ApplicationManager.Application.ActiveExplorer.CurrentFolder, Resources)
-            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oPreTestReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oPreTestReadyState
             End If
         Catch oEx As WindowsApplicationException
@@ -264,7 +264,7 @@ Friend Class AU7x4202
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -283,7 +283,7 @@ Friend Class AU7x4202
 
                 ' Lancement des tâches communes 
                 oInitCompleteReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If oInitCompleteReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If oInitCompleteReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return oInitCompleteReadyState
                 End If
 

@@ -35,11 +35,11 @@ Friend Class AU7x4203
 			objReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 			' Each check returns its non-ready state at once, so the later steps and the base
 			' PreInit run only when every check passes.
-			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
 			'Vérif que la boite de dialogue est bien ouverte et sélectionnée 
 			objReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
 			'Taches Spécifiques à l'UE
 			'Saisi automatique du texte dans la boite de dialogue
@@ -47,7 +47,7 @@ Friend Class AU7x4203
 
 			'Taches Communes à toutes les applications
 			objReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+			If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
 			'Sauvegarde des paramétres utilisateurs ainsi que l'état de la fenétre active
 			My.Component.PreInit.SaveParamUser(pioUserParameters, Me.Resources)
@@ -174,17 +174,17 @@ Friend Class AU7x4203
 
                'Taches communes à toutes les applications
                objReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
                objReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
                'L'application est mise au premier plan (utile dans chaque application sauf pour outlook)
                My.Component.ApplicationManager.Activate()
 
                'Recherche si le bon rendez-vous cible existe
                objReadyState = My.Component.PreTest.hasCorrectItemInFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(MsOutlook.OlDefaultFolders.olFolderCalendar), Me.Resources, False)
-               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+               If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
            Catch objException As WindowsApplicationException
                Throw
@@ -216,7 +216,7 @@ Friend Class AU7x4203
                If objAppointmentItem.RecurrenceState = MsOutlook.OlRecurrenceState.olApptNotRecurring Then
                    result.Score = 0
                    result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                'Test 2 : Vérification du modèle de périodicité
@@ -224,7 +224,7 @@ Friend Class AU7x4203
                If strResponse <> Me.Resources.GetStringValue("var_propertyrecurring_value") Then
                    result.Score = 0
                    result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                   Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
                'Tous les tests sont réussis
@@ -242,7 +242,7 @@ Friend Class AU7x4203
                Trace.Unindent()
                Trace.WriteLine("FIN function " + Me.GetType.ToString + ".Test")
            End Try
-           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+           Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
        End Function
 
        Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -258,7 +258,7 @@ Friend Class AU7x4203
                    Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                    'Taches Communes à toutes les applications
                    objReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                   If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+                   If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
                    'Remise à jour des paramétres utilisateurs et de la fenétre active de windows   
                    My.Component.TestComplete.RestoreParamUser(pioUserParameters)

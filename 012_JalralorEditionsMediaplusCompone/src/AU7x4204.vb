@@ -61,12 +61,12 @@ Friend Class AU7x4204
         Try
             Dim result As AssignedUnit.ReadyState
             result = My.Component.PreInit.IsValidApplication(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             result = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
             result = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             ' The user settings captured here are restored by RestoreParamUser in
             ' TestComplete.
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -204,18 +204,18 @@ Friend Class AU7x4204
 
             Dim result As AssignedUnit.ReadyState
             result = My.Component.PreTest.CommonTasks(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             result = My.Component.PreTest.hasExplorer(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             My.Component.ApplicationManager.Activate()
             ' The tagged appointment is taken from an open inspector. isObjectOpened reports
             ' when the learner has closed it.
             pioItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", OutlookInterop.OlItemType.olAppointmentItem)
 
             result = My.Component.PreTest.isObjectOpened(pioItem, Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
             result = My.Component.PreTest.isActiveWindow(Me.hwndTopMost, Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
 
             ' The learner's open edits are saved and resolved here, so the presence check
             ' below reads the stored recipient list. Saving again after ResolveAll keeps the
@@ -227,7 +227,7 @@ Friend Class AU7x4204
             ' An invitee that was removed rather than made optional stops the step here,
             ' before Test can score it.
             result = My.Component.PreTest.hasStillContactInAppointment(pioItem, pioJalralorManager.getUserContactResolveName(pisContactName3, Resources), Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
 
         Catch envex As WindowsApplicationException
             Throw
@@ -260,7 +260,7 @@ Friend Class AU7x4204
             If pioAppointment.MeetingStatus <> OutlookInterop.OlMeetingStatus.olMeeting Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Recipients is a one-based COM collection. If no recipient matches the third
@@ -273,7 +273,7 @@ Friend Class AU7x4204
                     If pioAppointment.Recipients.Item(i).Type <> OutlookInterop.OlMeetingRecipientType.olOptional Then
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
-                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
             Next
@@ -294,7 +294,7 @@ Friend Class AU7x4204
         End Try
         ' Test always returns Ready, even after a wrong answer. Pass or fail travels only
         ' through the ByRef result, which is Score 0 or 100 with its message.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -307,7 +307,7 @@ Friend Class AU7x4204
                 'Code execute uniquement lorsque Office 2007 est détecté sur le poste 
                 Dim result As AssignedUnit.ReadyState
                 result = My.Component.TestComplete.CommonTasks(Resources)
-                If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return result
+                If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return result
                 ' This puts back the user settings saved by SaveParamUser in PreInit. It runs
                 ' before the item lookup, so settings return even if no tagged meeting is
                 ' found.

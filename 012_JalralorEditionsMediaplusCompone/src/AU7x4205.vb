@@ -73,8 +73,8 @@ Friend Class AU7x4205
 
             lioState = My.Component.PreInit.IsValidApplication(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
                 ' "var_dialogboxnames" holds window titles separated by semicolons. Each one that
                 ' is open is closed, so the exercise starts without them.
                 lstrDialogBoxNames = MyBase.Resources.GetStringValue("var_dialogboxnames").Split(";"c)
@@ -90,8 +90,8 @@ Friend Class AU7x4205
 
             lioState = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
@@ -100,16 +100,16 @@ Friend Class AU7x4205
 
             lioState = My.Component.ApplicationManager.IsPrinterExist(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
 
             lioState = My.Component.PreInit.CommonTasks(MyBase.Resources.ApplicationProcessName, MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
@@ -248,24 +248,24 @@ Friend Class AU7x4205
 
             lioState = My.Component.ApplicationManager.IsPrinterExist(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
 
             lioState = My.Component.PreTest.CommonTasks(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
 
             lioState = My.Component.PreTest.hasExplorer(MyBase.Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
@@ -277,8 +277,8 @@ Friend Class AU7x4205
             ' start.
             lioState = My.Component.PreTest.hasCorrectItemInFolder("JALRALOR", My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OlDefaultFolders.olFolderCalendar), MyBase.Resources, False)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If
@@ -318,7 +318,7 @@ Friend Class AU7x4205
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 ' Ready is returned even for a wrong answer. The outcome is carried in result, not
                 ' in the state.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             For Each lstrDialogBoxName As String In Resources.GetStringValue("var_dialogboxnames").Split(";"c)
@@ -330,7 +330,7 @@ Friend Class AU7x4205
             If lioWindows.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             ' Récupération du style sélectionné.
@@ -341,7 +341,7 @@ Friend Class AU7x4205
                 result.Score = 0
                 ' "#1" in the message is replaced with the style the learner actually selected.
                 result.Message = Resources.GetStringValue("Html_Response_A").Replace("#1", lstrPrintSyle)
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -359,7 +359,7 @@ Friend Class AU7x4205
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
 
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
 
     End Function
 
@@ -379,8 +379,8 @@ Friend Class AU7x4205
             Dim lioState As ReadyState
             lioState = My.Component.TestComplete.CommonTasks(Resources)
             ' On teste le statut de 'lioState.ReadyState'.
-            ' Attention, l'enuReadyState.ready == 1.
-            If lioState.ReadyState = enuReadyState.Ready Then
+            ' Attention, l'enuReadyState.Ok == 1.
+            If lioState.ReadyState = enuReadyState.Ok Then
             Else
                 Return lioState
             End If

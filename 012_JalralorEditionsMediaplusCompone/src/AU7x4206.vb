@@ -85,7 +85,7 @@ Class AU7x4206
             oState = My.Component.PreInit.IsValidApplication(Resources)
             ' Any non-Ready state is returned at once, so the later steps are skipped. The
             ' Finally block still runs and keeps the trace indentation balanced.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Recuperation de la liste des boites de dialogues a supprimer
             DialogBox.getResources = Resources
@@ -108,7 +108,7 @@ Class AU7x4206
             oState = My.Component.PreInit.IsDialogBoxClosed(Resources)
             ' Dialogs still open at this point could not be closed by code, so preparation
             ' stops and the user is asked to deal with them.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 2 : paramétrage de la recherche avancee
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
@@ -116,13 +116,13 @@ Class AU7x4206
             'Etape 3 : verification de la pressence d'une imprimante
             oState = My.Component.ApplicationManager.IsPrinterExist(Resources)
             ' A printer is required because the exercise relies on print preview.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 4 : verifie si l'utilisateur a bien ete desinscrit et inscrit de la formation
             oState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             ' The user's settings are saved and the calendar is opened only after this check
             ' passes, so an early return here leaves the settings unsaved.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 5 : Sauvegarde du parametrage utilisateur
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -267,15 +267,15 @@ Class AU7x4206
             'Etape 1 : verifie si une imprimante est installee
             Dim oState As ReadyState = My.Component.ApplicationManager.IsPrinterExist(Resources)
             ' The printer is checked again because it may have been removed after PreInit.
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 2 : verifie si l'utilisateur n'a pas modifie le parametrage
             oState = My.Component.PreTest.CommonTasks(Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 3 : verifie si l'utilisateur n'a pas quitte l'explorer
             oState = My.Component.PreTest.hasExplorer(Resources)
-            If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+            If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
             'Etape 4 : application du focus outlook si la fenetre est ouverte
             My.Component.ApplicationManager.Activate()
@@ -321,7 +321,7 @@ Class AU7x4206
             If hwndPrintView.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The window is open, but the option named by var_checkoption_name is not ticked,
@@ -329,7 +329,7 @@ Class AU7x4206
             If Not pioDialogBox.isCheckedPrintWorkingDays(hwndPrintView, Resources.GetStringValue("var_checkoption_name")) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Full marks are given only when both conditions hold. There is no partial score.
@@ -353,7 +353,7 @@ Class AU7x4206
 
         End Try
 
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -373,7 +373,7 @@ Class AU7x4206
                 Dim oState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' An early return here happens before RestoreParamUser, so the saved settings
                 ' are not put back.
-                If oState.ReadyState <> ReadyState.EnuReadyState.Ready Then Return oState
+                If oState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oState
 
                 'Restaure le parametrage utilisateur
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)

@@ -63,17 +63,17 @@ Friend Class AU7x4207
             ' Each check returns its non-True state at once and skips every later step. The
             ' Finally block still closes the trace indent.
             Dim pioReadyState As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
 
             pioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
 
             ' This runs before SaveParamUser, so the saved settings reflect any change it makes to
             ' pioUserParameters.
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             pioReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
 
             ' Must come after the checks above. An early return means nothing is saved for
             ' TestComplete to restore.
@@ -200,10 +200,10 @@ Friend Class AU7x4207
 
         Try
             Dim pioReadyState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
 
             pioReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+            If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
             My.Component.ApplicationManager.Activate()
 
         Catch ex As WindowsApplicationException
@@ -247,7 +247,7 @@ Friend Class AU7x4207
                 ' the same as an old file.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 oFileInfo = New FileInfo(filePath)
                 ' Both sides are local time. The comparison is strict, so a file written at
@@ -255,7 +255,7 @@ Friend Class AU7x4207
                 If oFileInfo.LastWriteTime < dDateInit Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_A")
-                    Return New ReadyState(ReadyState.EnuReadyState.True)
+                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -272,7 +272,7 @@ Friend Class AU7x4207
             If Not (text.Contains(htmlRender1) Or text.Contains(htmlRender2)) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.True)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -292,7 +292,7 @@ Friend Class AU7x4207
         End Try
 
         ' Reached only after the score is set to 100.
-        Return New ReadyState(ReadyState.EnuReadyState.True)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -306,7 +306,7 @@ Friend Class AU7x4207
             ' user settings are not restored and the base result is returned.
             If Not Tools.ProgIdType.Get("Outlook.Application.12") Is Nothing Then
                 Dim pioReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If pioReadyState.ReadyState <> ReadyState.EnuReadyState.True Then Return pioReadyState
+                If pioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadyState
 
                 ' Restores what SaveParamUser stored in PreInit, using the same pioUserParameters
                 ' instance.

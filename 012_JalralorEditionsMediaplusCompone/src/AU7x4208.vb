@@ -82,18 +82,18 @@ Friend Class AU7x4208
             'Y-a-t-il plusieurs versions d'Office Outlook ?
             result = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' An early return still runs the Finally trace, but MyBase.PreInit is skipped.
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             'Y-a-t-il une boite de dialogue ouverte ?
             result = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             'Display the dialog box
             My.Component.PreInit.QuickSearchDialogBox(Me.pioUserParameters)
 
             'Tasks to do
             result = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             'Save user parameters
             My.Component.PreInit.SaveParamUser(Me.pioUserParameters, Me.Resources)
@@ -204,18 +204,18 @@ Friend Class AU7x4208
         Try
             'Exist-il une boite de dialogue ouverte ?
             result = My.Component.PreTest.CommonTasks(Me.Resources)
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             ' Existe t'-il l'explorer concerné ?
             result = My.Component.PreTest.hasExplorer(Me.Resources)
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
             ' Si Outlook est minimisé le mettre à l'écran
             My.Component.ApplicationManager.Activate()
 
             ' Les fenêtres de l'explorer des tâches existent-elles ?
             result = My.Component.PreTest.hasCorrectExplorer(CType(My.Component.ApplicationManager.Application.ActiveExplorer, Explorer), OlDefaultFolders.olFolderTasks, Me.Resources)
-            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+            If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
         Catch exWindowsApplicationException As WindowsApplicationException
             Throw
@@ -252,7 +252,7 @@ Friend Class AU7x4208
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
                 'Sortie sans erreur
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' On ramène au premier plan la fenêtre dont le titre corresponds à la 1er Tache trouvée
@@ -268,7 +268,7 @@ Friend Class AU7x4208
             If oCurrentOlTask Is Nothing Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Si l'inspecteur de la tâche est ouvert
@@ -291,7 +291,7 @@ Friend Class AU7x4208
             Trace.WriteLine("FIN function " & Me.GetType().ToString() & ".Test")
         End Try
         ' Reached only after the full-score path sets Score to 100.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -313,7 +313,7 @@ Friend Class AU7x4208
 
                 'call the class commontasks.
                 result = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return result
+                If (result.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return result
 
                 'Restore all parameters.
                 My.Component.TestComplete.RestoreParamUser(Me.pioUserParameters)

@@ -124,19 +124,19 @@ Friend Class AU7x4209
             objReady = My.Component.PreInit.IsValidApplication(Resources)
             ' A non-Ready state returns at once and skips MyBase.PreInit. The Finally block still
             ' balances the trace indent.
-            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
             objReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             objReady = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
@@ -296,13 +296,13 @@ Friend Class AU7x4209
 
             '----- Teste if Windows exist
             objReady = My.Component.PreTest.CommonTasks(Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
             '----- Test if a Outlook Explorer is opened
             objReady = My.Component.PreTest.hasExplorer(Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
@@ -313,14 +313,14 @@ Friend Class AU7x4209
             objTemp = CType(pioCommon.getObjectTaggedFromInspector("JALRALOR", Microsoft.Office.Interop.Outlook.OlItemType.olTaskItem), Microsoft.Office.Interop.Outlook.TaskItem)
 
             objReady = My.Component.PreTest.isObjectOpened(objTemp, Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
             ' This runs after Activate above, so Outlook has been brought forward before the
             ' active window is compared with the handle saved in InitComplete.
             objReady = My.Component.PreTest.isActiveWindow(hwndTopMost, Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
@@ -328,13 +328,13 @@ Friend Class AU7x4209
 
             '----- Verify if the JALRALOR contacts folder exists
             objReady = My.Component.PreTest.JalralorFolderExists(objFolderJalralor, Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
             '----- Check if the number expected of Business Card
             objReady = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(objFolderJalralor, Resources)
-            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objReady.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return objReady
             End If
 
@@ -373,7 +373,7 @@ Friend Class AU7x4209
             If CType(pioResources, ResourceManager).DefaultStoreType = enuStoreType.None Then
                 result.Score = 0
                 result.Message = CType(pioResources, ResourceManager).GetStringValue("Html_Response_A_NotExchange")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -388,7 +388,7 @@ Friend Class AU7x4209
             If objTemp.Recipients.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing. This line is reached only with at least one recipient,
@@ -410,7 +410,7 @@ Friend Class AU7x4209
         End Try
 
         ' Returns Ready directly; MyBase.Test is not called.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -430,7 +430,7 @@ Friend Class AU7x4209
             ' not restored and the task stays, but the base TestComplete still runs.
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 objReady = My.Component.TestComplete.CommonTasks(Resources)
-                If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If objReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return objReady
                 End If
 

@@ -114,7 +114,7 @@ Friend Class AU7x4210
 
             ' The early exits return the not-ready state from the failing check. The Finally block
             ' still runs, and the base PreInit is not called.
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Si l'environnement n'est pas conforme, on arrete le testeur
                 Exit Function
             End If
@@ -126,7 +126,7 @@ Friend Class AU7x4210
             PreInit = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
             ' An open dialog box stops set-up here until the user closes it.
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Si l'environnement n'est pas conforme, on arrete le testeur
                 Exit Function
             End If
@@ -142,7 +142,7 @@ Friend Class AU7x4210
 
             ' Only when the common tasks also report Ready are the user settings saved and the
             ' tasks folder shown.
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -312,12 +312,12 @@ Friend Class AU7x4210
             'Traitements post condition du pretest
             PreTest = My.Component.PreTest.CommonTasks(Me.Resources)
             ' The explorer check runs only after the common tasks report Ready.
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
             PreTest = My.Component.PreTest.hasExplorer(Me.Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Exit Function
             End If
 
@@ -369,7 +369,7 @@ Friend Class AU7x4210
                 ' missing-note message.
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 
             End If
@@ -380,7 +380,7 @@ Friend Class AU7x4210
             If oListNote.Count = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Afichage d'une note créée par l'uitlisateur 
@@ -411,7 +411,7 @@ Friend Class AU7x4210
 
         ' Only the scoring path reaches this line. The early returns above also report Ready, with
         ' a score of 0.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -446,7 +446,7 @@ Friend Class AU7x4210
                 ' resolves. Otherwise nothing is restored or deleted, and only the base
                 ' TestComplete runs.
                 ereadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If ereadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If ereadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Return ereadyState
                 End If
 

@@ -52,7 +52,7 @@ Friend Class AU7x4211
         Dim psDialogBoxNames As String()
         Try
             poReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If poReadyState.ReadyState <> EnuReadyState.Ready Then
+            If poReadyState.ReadyState <> EnuReadyState.Ok Then
                 Return poReadyState
             End If
 
@@ -69,14 +69,14 @@ Friend Class AU7x4211
             ' This runs after the close loop, so it checks that the dialogs really went away
             ' before any settings are touched.
             poReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If poReadyState.ReadyState <> EnuReadyState.Ready Then
+            If poReadyState.ReadyState <> EnuReadyState.Ok Then
                 Return poReadyState
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             poReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If poReadyState.ReadyState <> EnuReadyState.Ready Then
+            If poReadyState.ReadyState <> EnuReadyState.Ok Then
                 Return poReadyState
             End If
 
@@ -174,12 +174,12 @@ Friend Class AU7x4211
         Trace.Indent()
         Try
             Dim poReadyState As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If poReadyState.ReadyState <> EnuReadyState.Ready Then
+            If poReadyState.ReadyState <> EnuReadyState.Ok Then
                 Return poReadyState
             End If
 
             poReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If poReadyState.ReadyState <> EnuReadyState.Ready Then
+            If poReadyState.ReadyState <> EnuReadyState.Ok Then
                 Return poReadyState
             End If
 
@@ -224,7 +224,7 @@ Friend Class AU7x4211
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Test returns Ready on both outcomes. Only the score and the message differ.
-                Return New ReadyState(EnuReadyState.Ready)
+                Return New ReadyState(EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -240,7 +240,7 @@ Friend Class AU7x4211
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString() & ".Test")
         End Try
-        Return New ReadyState(EnuReadyState.Ready)
+        Return New ReadyState(EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -262,7 +262,7 @@ Friend Class AU7x4211
             ' runs.
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 poReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If poReadyState.ReadyState <> EnuReadyState.Ready Then
+                If poReadyState.ReadyState <> EnuReadyState.Ok Then
                     Return poReadyState
                 End If
 

@@ -66,19 +66,19 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
             ' Initialisation des variables générales
             Dim oRS As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oRS
             End If
 
             oRS = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oRS
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             oRS = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oRS
             End If
 
@@ -184,12 +184,12 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
             ' A ReadyState other than ReadyOk stops the phase before the application is activated.
             Dim oRS As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oRS
             End If
 
             oRS = My.Component.PreTest.hasExplorer(Resources)
-            If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+            If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oRS
             End If
 
@@ -232,7 +232,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
 
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' ===========================================================
@@ -241,7 +241,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             If oListFinalFolder.Exists(AddressOf findFolder) = False Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -259,7 +259,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             Trace.WriteLine("FIN function " & Me.GetType().ToString() & ".Test")
         End Try
 
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyOk)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As ReadyState
@@ -277,7 +277,7 @@ Friend Class AU7x4301 : Inherits Jalralor.Editions.Mediaplus.Client.Plugin.Base.
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
 
                 Dim oRS As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-                If oRS.ReadyState <> ReadyState.EnuReadyState.ReadyOk Then
+                If oRS.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     Return oRS
                 End If
 

@@ -73,14 +73,14 @@ Friend Class AU7x4302
             oReady = My.Component.PreInit.IsValidApplication(Resources)
             ' The first check that is not ready ends PreInit and is returned as is. Later
             ' checks, saving the settings and MyBase.PreInit are then skipped.
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
             oReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
             'enregistrer les paramètres utilisateurs
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
             ' test les parametres de l'utilisateurs
             oReady = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
             ' Runs only after CommonTasks reports ready, so settings are saved only when the
             ' test can go on.
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -186,13 +186,13 @@ Friend Class AU7x4302
         Try
             Dim oReady As ReadyState
             oReady = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
             oReady = My.Component.PreTest.hasExplorer(Resources)
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
             ' activer la fenètre
             My.Component.ApplicationManager.Activate()
             oReady = My.Component.PreTest.hasStillAttachments(Resources)
-            If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+            If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
         Catch ex As WindowsApplicationException
             Throw
         Catch ex As System.Exception
@@ -223,11 +223,11 @@ Friend Class AU7x4302
             If oListFinalFolder.Count = 0 Then
                 result.Score = 0                    ' si oui => c'est qu'il a rencontrer un pb
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyToExecuteTest)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf Not oListFinalFolder.Exists(AddressOf findAttachments) Then
                 result.Score = 0                    ' si oui => c'est qu'il a rencontrer un pb
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.ReadyToExecuteTest)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -242,7 +242,7 @@ Friend Class AU7x4302
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyToExecuteTest)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
     ''' <summary>
     ''' Test complete
@@ -258,7 +258,7 @@ Friend Class AU7x4302
             If Tools.ProgIdType.Get("Outlook.Application.12") IsNot Nothing Then
                 Dim oReady As ReadyState
                 oReady = My.Component.TestComplete.CommonTasks(Resources)
-                If Not oReady.ReadyState = ReadyState.EnuReadyState.ReadyToExecuteTest Then Return oReady
+                If Not oReady.ReadyState = ReadyState.EnuReadyState.Ok Then Return oReady
                 ' Settings are restored before the folders are deleted, so a later failure
                 ' does not leave the learner's parameters changed.
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)

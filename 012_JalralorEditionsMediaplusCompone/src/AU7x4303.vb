@@ -53,11 +53,11 @@ Friend Class AU7x4303
             Dim loState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its non-Ready state before anything is changed, so an early
             ' exit leaves no user setting saved that would need restoring.
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
             ' Test la présence d'une boite de dialogue.
             loState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
             ' On vérifie la présence d'une fenêtre de recherche et on la ferme 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
@@ -66,7 +66,7 @@ Friend Class AU7x4303
             loState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
             ' SaveParamUser runs only after every readiness check has passed, so the values
             ' TestComplete restores always come from a fully prepared run.
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
             ' Sauvegarde les paramètres applicatifs de l'utilisateur 
             My.Component.PreInit.SaveParamUser(pioUserParameters, Resources)
@@ -212,11 +212,11 @@ Friend Class AU7x4303
         Try
             ' On effectue les taches communes aux Tests
             Dim loState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
             ' On vérifie que Outlook est présent 
             loState = My.Component.PreTest.hasExplorer(Resources)
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
             ' On active Outlook 
             My.Component.ApplicationManager.Activate()
@@ -226,7 +226,7 @@ Friend Class AU7x4303
             poFolder = pioCommon.getFolderByName(My.Component.ApplicationManager.Application.GetNamespace("MAPI").GetDefaultFolder(OutlookInterop.OlDefaultFolders.olFolderInbox), Resources.GetStringValue("var_foldername"))
             ' On test l'existence d'un item Jalralor dans un dossier unique Jalralor 
             loState = My.Component.PreTest.JalralorFolderExists(poFolder, Resources)
-            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+            If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
         Catch pioBaseExcept As WindowsApplicationException
             Throw
@@ -270,7 +270,7 @@ Friend Class AU7x4303
                 ' A failed attempt still returns Ready. The outcome is carried only by
                 ' result.Score and result.Message, and the Finally block runs before this
                 ' return.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
         Catch pioBaseExcept As WindowsApplicationException
             Throw
@@ -283,7 +283,7 @@ Friend Class AU7x4303
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -301,7 +301,7 @@ Friend Class AU7x4303
                 Dim loState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' A non-Ready state returns before any setting is restored or any item is
                 ' deleted.
-                If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return loState
+                If loState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return loState
 
                 'Remet les parametres utilisateur
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)

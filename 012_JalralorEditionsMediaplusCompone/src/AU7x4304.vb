@@ -62,7 +62,7 @@ Friend Class AU7x4304
             ioReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Any state other than Ready is returned as is, and MyBase.PreInit is then
             ' skipped. The Finally block still unindents the trace.
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -71,7 +71,7 @@ Friend Class AU7x4304
             'Verifie si le formulaire a bien été fermé
             ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -83,7 +83,7 @@ Friend Class AU7x4304
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             ioReadyState = My.Component.PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -248,14 +248,14 @@ Friend Class AU7x4304
 
         Try
             ioReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
             End If
 
             ioReadyState = My.Component.PreTest.hasExplorer(Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -268,14 +268,14 @@ Friend Class AU7x4304
             oJalralorFolder = pioJalralorManager.getJalralorFolder(OutlookInterop.OlDefaultFolders.olFolderContacts, Me.Resources)
 
             ioReadyState = My.Component.PreTest.JalralorFolderExists(oJalralorFolder, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
             End If
 
             ioReadyState = My.Component.PreTest.isJalralorFolderActive(oJalralorFolder, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -284,7 +284,7 @@ Friend Class AU7x4304
             ' The name must match the one InitComplete applied, or the check fails even after
             ' a normal Init.
             ioReadyState = My.Component.PreTest.isCurrentViewActive(Me.Resources.GetStringValue("category_viewname"), oJalralorFolder, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -294,7 +294,7 @@ Friend Class AU7x4304
             ' The item count and item checks run before the category checks, so missing or
             ' extra contacts are reported first.
             ioReadyState = My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oJalralorFolder, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -302,7 +302,7 @@ Friend Class AU7x4304
 
 
             ioReadyState = My.Component.PreTest.hasAllCorrectItemsInJalralorFolder(oJalralorFolder, Me.Resources)
-            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 Return ioReadyState
 
@@ -312,7 +312,7 @@ Friend Class AU7x4304
             ' these names, and TestComplete removes them by name.
             For index As Integer = 1 To 3
                 ioReadyState = My.Component.PreTest.hasStillCategory(Me.Resources.GetStringValue("category_name_" & index.ToString), Me.Resources)
-                If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                     Return ioReadyState
 
@@ -367,7 +367,7 @@ Friend Class AU7x4304
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
 
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -383,7 +383,7 @@ Friend Class AU7x4304
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie que la catégorie sélectionnée par l'apprenant est toujours presente sur les objets
@@ -392,7 +392,7 @@ Friend Class AU7x4304
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
 
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -419,7 +419,7 @@ Friend Class AU7x4304
 
         ' Reached only when both target contacts carry category_name_3. Each early return
         ' above also reports Ready, so the score lives only in result.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -439,7 +439,7 @@ Friend Class AU7x4304
 
                 Dim ioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
                 ioReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-                If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                If (ioReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                     Return ioReadyState
 

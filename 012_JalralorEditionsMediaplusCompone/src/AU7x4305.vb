@@ -154,7 +154,7 @@ Friend Class AU7x4305
 
             ' Any non-Completed state ends PreInit at once. SaveParamUser and MyBase.PreInit
             ' are then not reached.
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Interruption du plugin
                 Return objReadyState
             End If
@@ -163,7 +163,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Interruption du plugin
                 Return objReadyState
             End If
@@ -174,7 +174,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -370,7 +370,7 @@ Friend Class AU7x4305
 
             ' Each check returns its own non-Completed state unchanged. The checks run in a
             ' fixed order and stop at the first failure.
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -378,7 +378,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreTest.hasExplorer(Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -393,7 +393,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreTest.JalralorFolderExists(oFld, Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -401,7 +401,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreTest.isJalralorFolderActive(oFld, Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -409,7 +409,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreTest.isCurrentViewActive(Resources.GetStringValue("category_viewname"), oFld, Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -417,7 +417,7 @@ Friend Class AU7x4305
             objReadyState =
                 My.Component.PreTest.isJalralorFolderNumberItemsCorrect(oFld, Resources)
 
-            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+            If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return objReadyState
             End If
 
@@ -426,7 +426,7 @@ Friend Class AU7x4305
                 objReadyState =
                     My.Component.PreTest.hasStillCategory(Resources.GetStringValue("category_name_" & i.ToString), Resources)
 
-                If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+                If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     Return objReadyState
                 End If
             Next
@@ -524,7 +524,7 @@ Friend Class AU7x4305
                 ' Finally, so the trace is unindented.
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Completed)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -546,7 +546,7 @@ Friend Class AU7x4305
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
 
-        Return New ReadyState(ReadyState.EnuReadyState.Completed)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -577,7 +577,7 @@ Friend Class AU7x4305
                     My.Component.TestComplete.CommonTasks(Resources)
 
                 ' ReadyState different from 'Completed'
-                If objReadyState.ReadyState <> ReadyState.EnuReadyState.Completed Then
+                If objReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                     ' On retourne l'état
                     Return objReadyState
                 End If

@@ -69,11 +69,11 @@ Friend Class AU7x4306
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Each check returns its non-Validate state at once. MyBase.PreInit is then
             ' skipped, but Finally still balances the trace indent.
-            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Vérification de la fermeture correcte des dialogBox lors de la précédente exécution
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             'Lancement d'une boite de recherche ciblé sur les objets de l'UA
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
@@ -81,7 +81,7 @@ Friend Class AU7x4306
             'Tâches communes
             '***************************************************************************************
             oReadyState = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
             '***************************************************************************************
 
             'Sauvegarde des parametres utilisateurs
@@ -242,10 +242,10 @@ Friend Class AU7x4306
             '********************************************************************************************
             'Tâches communes PréTest
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             oReadyState = My.Component.PreTest.hasExplorer(Resources)
-            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+            If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
             '********************************************************************************************
 
             'Activer l'application
@@ -292,7 +292,7 @@ Friend Class AU7x4306
             If oListJournalItem.Count = 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This only brings the first open new entry to the front, whether or not it
@@ -309,7 +309,7 @@ Friend Class AU7x4306
                 'Aucun élément du journal correspondant
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If pioCommon.isInspectorOpened(oCurrentJournalItem.GetInspector) Then
@@ -325,7 +325,7 @@ Friend Class AU7x4306
                 'Aucune tâches définie !!!
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' 100 is given only when every check above has passed. There is no partial score.
@@ -349,7 +349,7 @@ Friend Class AU7x4306
         End Try
 
         ' Reached only after the score of 100 has been set.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -372,7 +372,7 @@ Friend Class AU7x4306
                 'Tâches Commune TestComplete
                 oReadyState = My.Component.TestComplete.CommonTasks(Resources)
                 ' An early return here skips the restore of user parameters and all deletions.
-                If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Validate Then Return oReadyState
+                If Not oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                 'Restaure les paramètres utilisateurs
                 My.Component.TestComplete.RestoreParamUser(pioUserParameters)

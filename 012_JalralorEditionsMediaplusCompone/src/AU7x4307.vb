@@ -70,15 +70,15 @@ Friend Class AU7x4307
             rBuffer = My.Component.PreInit.IsValidApplication(Resources)
             ' Any check that is not Ready returns its state at once, and the base PreInit call
             ' at the end is then skipped.
-            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ready Then Return rBuffer
+            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ok Then Return rBuffer
 
             rBuffer = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ready Then Return rBuffer
+            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ok Then Return rBuffer
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             rBuffer = My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources)
-            If rBuffer.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return rBuffer
+            If rBuffer.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rBuffer
 
             ' SaveParamUser runs only after all three ready checks pass. After an early return
             ' above, pioUserParameters is left unsaved, yet TestComplete still passes it to
@@ -187,10 +187,10 @@ Friend Class AU7x4307
             Dim rBuffer As ReadyState
 
             rBuffer = My.Component.PreTest.CommonTasks(Resources)
-            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ready Then Return rBuffer
+            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ok Then Return rBuffer
 
             rBuffer = My.Component.PreTest.hasExplorer(Resources)
-            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ready Then Return rBuffer
+            If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ok Then Return rBuffer
 
             ' Outlook is activated only after both the common tasks and the explorer check
             ' return Ready.
@@ -234,12 +234,12 @@ Friend Class AU7x4307
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Returning inside Try still runs Finally, so the trace indentation stays
                 ' balanced.
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 If roMenuItem.Controls.Count = 0 Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
-                    Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
                 Else
                     result.Score = 100
                     result.Message = Resources.HtmlWellDone
@@ -257,7 +257,7 @@ Friend Class AU7x4307
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".Test")
         End Try
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -278,7 +278,7 @@ Friend Class AU7x4307
                 Dim rBuffer As ReadyState
 
                 rBuffer = My.Component.TestComplete.CommonTasks(Resources)
-                If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ready Then Return rBuffer
+                If rBuffer.ReadyState <> ReadyState.EnuReadyState.Ok Then Return rBuffer
 
                 ' Settings are restored before the menu is deleted. If CommonTasks is not
                 ' ready, the method returns early and neither step happens.

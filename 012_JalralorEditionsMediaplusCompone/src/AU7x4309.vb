@@ -74,14 +74,14 @@ Friend Class AU7x4309
             ' Checked only after the closing loop, so a dialog that the loop closed does not
             ' block the step.
             Dim prd As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsDialogBoxClosed(pioResources)
-            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded Then
+            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return prd
             End If
 
             My.Component.PreInit.QuickSearchDialogBox(pioUserParameters)
 
             prd = My.Component.PreInit.CommonTasks(pioResources.ApplicationProcessName, pioResources)
-            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded Then
+            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return prd
             End If
 
@@ -213,12 +213,12 @@ Friend Class AU7x4309
         Try
             Dim rd As Client.Plugin.Base.AssignedUnit.ReadyState
             rd = My.Component.PreTest.CommonTasks(pioResources)
-            If rd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded Then
+            If rd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return rd
             End If
 
             rd = My.Component.PreTest.hasExplorer(pioResources)
-            If rd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded Then
+            If rd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return rd
             End If
 
@@ -263,7 +263,7 @@ Friend Class AU7x4309
 
                 ' Succeded means the check ran, not that the trainee passed, so a score of 0
                 ' still returns Succeded.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim strDialogBox As String() = pioResources.GetStringValue("var_dialogboxnames").Split(";"c)
@@ -275,7 +275,7 @@ Friend Class AU7x4309
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_A")
 
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' And does not short-circuit, so all three option names are queried. The step
@@ -290,7 +290,7 @@ Friend Class AU7x4309
                 result.Score = 0
                 result.Message = pioResources.GetStringValue("Html_Response_B")
 
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -316,7 +316,7 @@ Friend Class AU7x4309
         End Try
 
         ' Reached only after the score of 100 is set; every failing path returns earlier.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -331,7 +331,7 @@ Friend Class AU7x4309
             ' Runs before the settings are restored, so a failed ready state leaves them as
             ' the trainee left them.
             Dim prd As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(pioResources)
-            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Succeded Then
+            If prd.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return prd
             End If
 

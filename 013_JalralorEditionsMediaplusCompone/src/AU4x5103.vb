@@ -558,7 +558,7 @@ Friend Class AU4x5103
         ' Only NOK leads to closing every file in the exercise folders, and any other state is
         ' returned without closing. If the close itself fails, its result is returned instead of
         ' the original one.
-        If result.ReadyState = ReadyState.EnuReadyState.NOK Then
+        If result.ReadyState = ReadyState.EnuReadyState.None Then
           'FERMER TOUS LES FICHIERS 
           Dim result1 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders( _
           Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -413,7 +413,7 @@ Friend Class AU4x5106
                 ' Only a No state makes this close the files open in the exercise folders.
                 ' Other non-Ok states are returned without closing. If closing fails, its
                 ' state replaces the original one.
-                If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                If oReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
                     ' Ferme tous les fichiers ouverts se trouvant dans les dossiers Jalralor 

@@ -72,7 +72,7 @@ Friend Class AU4x5107
     ''' <summary>
     ''' Phase de préinitialisation (1A) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready si l'UA est prête à passer en phase d'initialisation, un autre état sinon.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok si l'UA est prête à passer en phase d'initialisation, un autre état sinon.</returns>
     ''' <remarks>Si des erreurs sont correctement repérées, il est possible de jouer cette phase sur un nouveau document à partir d'ici</remarks>
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
         ' Every way out of a phase, including early returns and both catch blocks, calls
@@ -86,7 +86,7 @@ Friend Class AU4x5107
             ' SaveParamUser run. pioUserParameters then stays Nothing, and that is the value
             ' TestComplete later passes to RestoreParamUser.
             iocReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, _
                                    "PreInit")
                 Return iocReadyState
@@ -135,7 +135,7 @@ Friend Class AU4x5107
     ''' <summary>
     ''' Phase d'initialisation (1B) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready si l'UA est prête à passer en phase d'initComplete, un autre état sinon.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok si l'UA est prête à passer en phase d'initComplete, un autre état sinon.</returns>
     ''' <remarks>Si des erreurs sont correctement repérées, il est possible de jouer cette phase sur un nouveau document à partir d'ici</remarks>
     Public Overrides Function Init() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, _
@@ -214,7 +214,7 @@ Friend Class AU4x5107
     ''' <summary>
     ''' Phase d'initialisation complete (1C) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready si l'UA est prête à passer en phase de pré-test, un autre état sinon.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok si l'UA est prête à passer en phase de pré-test, un autre état sinon.</returns>
     ''' <remarks></remarks>
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, _
@@ -306,7 +306,7 @@ Friend Class AU4x5107
     ''' <summary>
     ''' Phase de pré-test (2A) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready si l'UA est prête à passer en phase de test, un autre état sinon.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok si l'UA est prête à passer en phase de test, un autre état sinon.</returns>
     ''' <remarks>L'objectif est d'arriver à un état qui permettra de valider les critères de réussite à la phase de test. Dans le cas d'un exercice de copie la mise en place de la copie du document de référence doit être faite ici</remarks>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
@@ -338,7 +338,7 @@ Friend Class AU4x5107
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -350,7 +350,7 @@ Friend Class AU4x5107
             '  L'apprenant est-il en mode édition de texte dans exel ? 
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -365,7 +365,7 @@ Friend Class AU4x5107
             ' The path is built exactly as in Init, from Paths(Me.Resources) and
             ' File_DestinationName_1. Changing the folder or the key in one place only makes
             ' the two stop matching.
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -374,7 +374,7 @@ Friend Class AU4x5107
             ' La feuille de calcul est-elle cachée ?
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -383,7 +383,7 @@ Friend Class AU4x5107
             ' Le bon Work Book est-il toujours actif ? 
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, wbkMe)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -392,7 +392,7 @@ Friend Class AU4x5107
             ' Le workbook a-t-il le bon nombre de SHEET ? Ni plus, ni moins.
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, wbkMe)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -401,7 +401,7 @@ Friend Class AU4x5107
             ' Le nom des SHEET est-il valide ?
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, wbkMe)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -410,7 +410,7 @@ Friend Class AU4x5107
             ' La bonne worksheet est-elle active ? 
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsSheetActive(Me.Resources, CType(wbkMe.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet))
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -433,7 +433,7 @@ Friend Class AU4x5107
             ' Names and texts are matched by position, so the two arrays must have the same
             ' length and the same order.
             iocReadyState = My.Component.PreTest.ModifCells(Me.Resources, CType(wbkMe.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet), iArrayNames, iArrayTextes)
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -445,7 +445,7 @@ Friend Class AU4x5107
             iocReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, wbkMe, 1, "D11")
             ' Both sheets are checked at D11, mirroring the two comments created in
             ' InitComplete. A comment added there needs a matching check here.
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -455,7 +455,7 @@ Friend Class AU4x5107
             ' est-il toujours en place ?
             '-----------------------------------------------------------------------------------
             iocReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, wbkMe, 2, "D11")
-            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return iocReadyState
             End If
@@ -489,7 +489,7 @@ Friend Class AU4x5107
     ''' <summary>
     ''' Phase de test (2B) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready une fois le test réalisé et le résultat renseigné.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok une fois le test réalisé et le résultat renseigné.</returns>
     ''' <remarks>Cette phase est l'endroit où l'on doit vérifier que les critères de réussites sont réalisés</remarks>
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim wbkThis As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -516,7 +516,7 @@ Friend Class AU4x5107
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A failed attempt still returns Ready. A low score is a graded result, not a
                 ' phase error.
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' La largeur de la colonne est suffisante
@@ -552,13 +552,13 @@ Friend Class AU4x5107
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "OK")
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
     ''' Phase de test complete (2C) de l'UA
     ''' </summary>
-    ''' <returns>ReadyState.EnuReadyState.Ready si l'UA est prête à être notée, un autre état sinon.</returns>
+    ''' <returns>ReadyState.EnuReadyState.Ok si l'UA est prête à être notée, un autre état sinon.</returns>
     ''' <remarks>Cette phase permet de rendre le test disponible à tout moment. Elle doit laisser le poste client avec son état initial (à l'état "nouveau document").</remarks>
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
@@ -573,15 +573,15 @@ Friend Class AU4x5107
             ' exercise and template folders are closed first. If that close is not Ready, its
             ' state is returned; otherwise the original Warning is returned. Any other state
             ' is returned straight away.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
                 'Tentative de fermeture de tous les documents de TOUTES les UA
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Warning Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders( _
                                     sJalralorExerciceFolderPath:=Me.Paths(Me.Resources), _
                                     sJalralorTemplateFolderPath:=Me.Paths.TemplateFolder(Me.Resources), _
                                     Resource:=Me.Resources)
-                    If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -600,7 +600,7 @@ Friend Class AU4x5107
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             ' This check comes before anything is closed or restored. An early return here
             ' leaves the workbook open and the user's settings as they are.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -619,7 +619,7 @@ Friend Class AU4x5107
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' RestoreParamUser is only reached when CloseOtherFiles is Ready. Returning here
             ' leaves the settings saved in PreInit unrestored.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -639,7 +639,7 @@ Friend Class AU4x5107
                             Resource:=Me.Resources)
             ' The exercise and template folders are closed once more after the settings are
             ' restored. This call is the last step before the base TestComplete.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -70,7 +70,7 @@ Class AU4x5108
             Dim s = My.Component.PreInit.IsValidApplication(Resources)
             ' On this early return the user settings are not saved, and pioUserParameters keeps
             ' whatever it held before.
-            If s.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If s.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return s
             End If
@@ -218,7 +218,7 @@ Class AU4x5108
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Try
             result = My.Component.PreTest.CommonTasks(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
@@ -228,54 +228,54 @@ Class AU4x5108
 
             'Verrifie si le mode édition est activé
             result = My.Component.PreTest.IsInEditMode(Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
 
             ' vérifie si le classeur de travail existe
             result = GetWorkBook108(Resources, oWorkBook, Resources.GetStringValue("File_DestinationName_1"))
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
 
             'Verifie si le classeur est caché
             result = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
 
             ' vérifie si le classeur de travail est actif
             result = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
 
             ' vérifie si le nombre de feuilles de travail est OK
             result = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
 
             ' vérifie si le nom des feuilles de travail est OK
             result = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
             ' vérifie si la présence d'un commentaire dans la cellule D11 de la 1ère feuille de travail(total)
             result = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D11")
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
             ' vérifie si la présence d'un commentaire dans la cellule D11 de la 2ème feuille de travail(total)
             result = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "D11")
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return result
             End If
@@ -321,7 +321,7 @@ Class AU4x5108
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The comparison is case-insensitive. It uses the same folder and file name that Init
@@ -331,7 +331,7 @@ Class AU4x5108
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             dateTimeTest = FileDateTime(oWorkBook.FullName)
@@ -341,7 +341,7 @@ Class AU4x5108
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -359,7 +359,7 @@ Class AU4x5108
             oWorkBook = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -377,11 +377,11 @@ Class AU4x5108
             ' before its state is returned, and a failure from that close is returned instead. Any
             ' other state that is not ready returns without closing anything.
             Dim state = My.Component.TestComplete.CommonTasks(Resources)
-            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
-                If state.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsReadyWithDetails Then
+            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If state.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme tous les classeurs jalralorApp ouvert si on échoue le pré-test ou si on est sur l'AU
                     Dim resultclose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If resultclose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If resultclose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return resultclose
                     End If
@@ -391,7 +391,7 @@ Class AU4x5108
             End If
             'Verrifie si le mode édition est activé
             state = My.Component.PreTest.IsInEditMode(Resources)
-            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return state
             End If
@@ -401,7 +401,7 @@ Class AU4x5108
             state = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before RestoreParamUser, so on this path the user settings
             ' saved in PreInit are not restored.
-            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return state
             End If
@@ -409,7 +409,7 @@ Class AU4x5108
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
             'Ferme tous les classeurs jalralorApp ouvert si on échoue le pré-test ou si on est sur l'AU
             state = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return state
             End If
@@ -483,7 +483,7 @@ Class AU4x5108
             Throw nouvelleEx
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "GetWorkBook108", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region

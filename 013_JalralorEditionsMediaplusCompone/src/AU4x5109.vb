@@ -453,7 +453,7 @@ Friend Class AU4x5109
                 ' Only a KO state closes the files in the exercise folders before returning.
                 ' Other non-Ok states return at once. If that closing itself fails, its state
                 ' replaces the KO.
-                If lReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If lReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim res As AssignedUnit.ReadyState
                     ' Fermeture de tous les fichiers dans les dossiers Jalralor
                     res = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -68,7 +68,7 @@ Class AU4x5111
             oRetour = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than State_2_OK_GO_ON_PreTest stops here, before the common tasks
             ' run and before the user's settings are saved.
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'end of traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oRetour
@@ -264,7 +264,7 @@ Class AU4x5111
             'V3
             'check of commun conditions
             oRetour = My.Component.PreTest.CommonTasks(Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -275,7 +275,7 @@ Class AU4x5111
 
             'mode edition
             oRetour = My.Component.PreTest.IsInEditMode(Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -283,7 +283,7 @@ Class AU4x5111
 
             'Verification que le classeur affecté existe ( donc que le joueur n'a pas fait de "enregistrer sous")
             oRetour = My.Component.PreTest.GetWorkBook(Resources, oWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -291,7 +291,7 @@ Class AU4x5111
 
             'verification que le workbook n'est pas caché
             oRetour = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -299,7 +299,7 @@ Class AU4x5111
 
             'verification que le workbook est actif
             oRetour = My.Component.PreTest.IsWorkBookActive(Resources, oWorkbook)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -307,7 +307,7 @@ Class AU4x5111
 
             'vérification si on a toujours deux feuilles dans le classeur
             oRetour = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkbook)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -315,7 +315,7 @@ Class AU4x5111
 
             'vérification si on à toujours la feuille d'origine
             oRetour = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkbook)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -323,7 +323,7 @@ Class AU4x5111
 
             'vérification que la bonne feuille est active
             oRetour = My.Component.PreTest.IsSheetActive(Resources, CType(oWorkbook.Sheets(1), Worksheet))
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -334,7 +334,7 @@ Class AU4x5111
             oRange(0, 0) = 1
             oRange(0, 1) = "B5:B10"
             oRetour = My.Component.PreTest.IsValidCell(Resources, oWorkbook, oRange)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -342,14 +342,14 @@ Class AU4x5111
 
             'Verification if the good comment is present in the template: eparse_E32:52
             oRetour = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 1, "D11")
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
             End If
             'Verification if the good comment is present in the template: eparse_E32:52
             oRetour = My.Component.PreTest.IsCommentOK(Resources, oWorkbook, 2, "D11")
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oRetour
@@ -420,7 +420,7 @@ Class AU4x5111
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification that B11 contains a formula
@@ -429,7 +429,7 @@ Class AU4x5111
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification that there are not errors in Formula result
@@ -438,7 +438,7 @@ Class AU4x5111
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Test the result is correct (value and position)
@@ -447,7 +447,7 @@ Class AU4x5111
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Test the result has been not entered manually 
@@ -456,7 +456,7 @@ Class AU4x5111
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'All tests are OK : 100%
@@ -484,7 +484,7 @@ Class AU4x5111
         ' Traces
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -504,16 +504,16 @@ Class AU4x5111
             'V3
             'check of commun conditions
             oRetour = My.Component.TestComplete.CommonTasks(Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' When CommonTasks reports State_0_Uhlala_KO_4, every file in the work and
                 ' template folders is closed before leaving. If that close fails, its own state is
                 ' returned instead of the first one.
-                If oRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.State_0_Uhlala_KO_4 Then
+                If oRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'The file used for the test has been reopened : Its content must be restored and its save date be the original one
                     'Close all files located in work folders (JalralorExercice folder and template folder)
                     Dim oReturn As AssignedUnit.ReadyState
                     oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+                    If oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         ' Traces
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReturn
@@ -526,7 +526,7 @@ Class AU4x5111
 
             'mode edition
             oRetour = My.Component.PreTest.IsInEditMode(Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRetour
@@ -537,7 +537,7 @@ Class AU4x5111
 
             'Close other files (Other files in work folders are not to be deleted or restored)
             oRetour = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRetour
@@ -548,7 +548,7 @@ Class AU4x5111
 
             'Close all files located in work folders (JalralorExercice folder and template folder)
             oRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.State_2_OK_GO_ON_PreTest Then
+            If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Traces
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oRetour

@@ -510,7 +510,7 @@ Friend Class AU4x5112
 
             If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                If ready.ReadyState = ReadyState.EnuReadyState.Mp Then
+                If ready.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' The close result is kept apart, so the Mp state is what is returned below
                     ' unless the close fails.

@@ -467,7 +467,7 @@ Friend Class AU4x5113
             'Si ok on continue
             If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OK Then
                 'Si le testsocreExist n'existe pas
-                If oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NoScoreTestExist Then
+                If oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme tous les fichiers dans le dossier familly et jalralorExercice
                     'Et dans le dossier user\mes documents\jalralor puisque le scoretest est absent, 
                     'donc l'unité à etait lancée dans le but de le générer, par donc le fichier  

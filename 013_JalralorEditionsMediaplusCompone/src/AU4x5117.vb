@@ -45,7 +45,7 @@ Friend Class AU4x5117
             Dim ioReadyState As AssignedUnit.ReadyState
 
             ioReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ioReadyState
             End If
@@ -161,7 +161,7 @@ Friend Class AU4x5117
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreTest")
         Try
             ioReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -169,55 +169,55 @@ Friend Class AU4x5117
             ' Excel rejects automation calls while a cell is being edited, so this runs before
             ' any workbook is read.
             ioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ' ooWorkBook is used only after this reports Ready.
             ioReadyState = My.Component.PreTest.GetWorkBook(Resources, ooWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsWorkBookActive(Resources, ooWorkBook)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, ooWorkBook)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, ooWorkBook)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ' Test reads Worksheets(1) through the active workbook, which these checks make
             ' sure is this exercise file.
             ioReadyState = My.Component.PreTest.IsSheetActive(Resources, CType(ooWorkBook.Sheets(1), ExcelInterop.Worksheet))
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsCommentOK(Resources, ooWorkBook, 1, "D11")
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsCommentOK(Resources, ooWorkBook, 2, "D11")
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.isMedianTheme(Resources, ooWorkBook.Theme)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ioReadyState
             End If
@@ -272,14 +272,14 @@ Friend Class AU4x5117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'de A1 à Z100 la police et la taille, si uniformes, doivent être celles de référence
             If Not CheckFontSize(result, ooWorkSheet, "A1:Z100", "Html_Response_C") Then
                 ' A uniform A1:Z100 that is not the reference means the whole block was
                 ' changed. An untouched sheet passes here and fails at the A1 font check.
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'La police de la cellule A1 doit être différente de la police de référence
@@ -290,21 +290,21 @@ Friend Class AU4x5117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'de A2 à A100 la police et la taille, si uniformes, doivent être celles de référence
             If Not CheckFontSize(result, ooWorkSheet, "A2:A100", "Html_Response_E") Then
                 ' A uniform non-reference A2:A100 means the column was changed along with A1.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'de B1 à Z1 la police et la taille, si uniformes, doivent être celles de référence
             If Not CheckFontSize(result, ooWorkSheet, "B1:Z1", "Html_Response_D") Then
                 ' A uniform non-reference B1:Z1 means the row was changed along with A1.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'de A1 à B1 la police et la taille, si uniformes, doivent être celles de référence
@@ -312,7 +312,7 @@ Friend Class AU4x5117
                 ' This catches A1 and B1 set to the same non-reference format while the rest
                 ' of row 1 is mixed.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -321,7 +321,7 @@ Friend Class AU4x5117
                 ' This catches A1 and A2 set to the same non-reference format while the rest
                 ' of column A is mixed.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'La taille de la police de la cellule A1 doit être différente de la taille de référence
@@ -332,7 +332,7 @@ Friend Class AU4x5117
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_G")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Example with Var_Size "11" when only A1 gets another font at size 14. A1:Z100,
@@ -360,7 +360,7 @@ Friend Class AU4x5117
 
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -373,12 +373,12 @@ Friend Class AU4x5117
         Try
             Dim ioReadyState As ReadyState
             ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On Closing, files in the exercise folders are closed anyway, and Closing is
                 ' still returned unless that close fails.
-                If ioReadyState.ReadyState = ReadyState.EnuReadyState.Closing Then
+                If ioReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ioCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ioCloseState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If ioCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return ioCloseState
                     End If
@@ -387,13 +387,13 @@ Friend Class AU4x5117
                 Return ioReadyState
             End If
             ioReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If
@@ -401,7 +401,7 @@ Friend Class AU4x5117
             ' close of the exercise folders.
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
             ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return ioReadyState
             End If

@@ -55,7 +55,7 @@ Class AU4x5119
             Dim oReadyState As AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
@@ -247,7 +247,7 @@ Class AU4x5119
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Each check returns its own ReadyState on the first failure. The checks after it
             ' are not run, so their order decides which message the learner sees.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -257,7 +257,7 @@ Class AU4x5119
 
             ' Vérifie si on est en Mode Edition.
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -271,7 +271,7 @@ Class AU4x5119
                                    Me.Paths(Me.Resources), _
                                    Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -279,28 +279,28 @@ Class AU4x5119
 
             ' Vérifie que le classeur de travail est masqué.
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le Classeur de travail est Actif.
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que l'on a le bon nombre de feuilles dans le classeur.
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le nom des feuilles est correct.
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -310,28 +310,28 @@ Class AU4x5119
                                   Me.Resources, _
                                   CType(oWorkBook.Sheets.Item(1), Worksheet))
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le commentaire est bien présent.
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "D11")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le commentaire est bien présent.
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "D11")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que le thème M+ est bien utilisé.
             oReadyState = My.Component.PreTest.isMedianTheme(Me.Resources, oWorkBook.Theme)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -491,12 +491,12 @@ Class AU4x5119
             ' la phase de TestComplete.
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' On CLOSED, the files in the exercise folders are still closed. CLOSED is
                 ' returned unless that closing itself reports a non-READY state.
                 ' RestoreParamUser is not called on this path.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CLOSED Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Ferme tous les fichiers déposés dans les dossiers JALRALOR.
                     Dim oReadyStateCAF As AssignedUnit.ReadyState = _
@@ -504,7 +504,7 @@ Class AU4x5119
                                                             Me.Paths(Me.Resources), _
                                                             Me.Paths.TemplateFolder(Me.Resources), _
                                                             Me.Resources)
-                    If oReadyStateCAF.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+                    If oReadyStateCAF.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return oReadyStateCAF
@@ -518,7 +518,7 @@ Class AU4x5119
 
             ' Vérifie si on est en Mode Edition.
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -528,7 +528,7 @@ Class AU4x5119
 
             ' Ferme tous les autres fichiers ouverts sauf ceux de la Track
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -541,7 +541,7 @@ Class AU4x5119
                                                        Me.Paths(Me.Resources), _
                                                        Me.Paths.TemplateFolder(Me.Resources), _
                                                        Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If

@@ -91,7 +91,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function PreInit() As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
@@ -103,7 +103,7 @@ Friend Class AU4x5120
             ' The application check comes first. If it fails, no common tasks run and no user
             ' settings are saved.
             oResultTmp = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oResultTmp
             End If
@@ -146,7 +146,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function Init() As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function Init() As AssignedUnit.ReadyState
@@ -218,7 +218,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function InitComplete() As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
@@ -286,7 +286,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function PreTest() As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
@@ -295,7 +295,7 @@ Friend Class AU4x5120
         Tools.TraceHelp.DebutTrace(Me.GetType().ToString(), "PreTest")
         Try
             oResultTmp = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
@@ -306,40 +306,40 @@ Friend Class AU4x5120
             ' problem at a time. GetWorkBook is the only step that supplies oWorkBook, and every
             ' later check except IsWorkBookHide reads it, so it must stay ahead of them.
             oResultTmp = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp   'Mode mise en forme non activé => Annulation du test avec erreur
             End If
 
             'Vérification de la présence du classeur
             oResultTmp = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             'Vérification de la non présence d'un autre fichier classeur
             oResultTmp = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             'Vérification de la présence du classeur
             oResultTmp = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             oResultTmp = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             oResultTmp = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
@@ -347,26 +347,26 @@ Friend Class AU4x5120
             ' Sheets(1) is the first sheet by position, since Excel collections start at 1. Test
             ' grades this same sheet, so it must be the one showing.
             oResultTmp = My.Component.PreTest.IsSheetActive(Me.Resources, CType(oWorkBook.Sheets(1), Microsoft.Office.Interop.Excel.Worksheet))
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             ' These two pairs mirror avContent in InitComplete.
             oResultTmp = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "D11")
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             oResultTmp = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "D11")
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
 
             oResultTmp = My.Component.PreTest.isMedianTheme(Me.Resources, oWorkBook.Theme)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oResultTmp
             End If
@@ -406,7 +406,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function Test(ByRef Result As AssignedUnit.Result) As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
@@ -433,7 +433,7 @@ Friend Class AU4x5120
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' A failed exercise is still a completed run, so the state is Yes. Pass or fail is
                 ' carried only by result.Score: 0 here, 100 on success, nothing in between.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Colour is checked on A1:C1 only, the range that carries the outline; D1 is not part
@@ -443,7 +443,7 @@ Friend Class AU4x5120
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -464,7 +464,7 @@ Friend Class AU4x5120
             oRange = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     '********************************************************************************************************
@@ -647,7 +647,7 @@ Friend Class AU4x5120
     ''' <remarks></remarks>
     ''' <example>
     ''' Public Overrides Function TestComplete() As AssignedUnit.ReadyState
-    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Yes)
+    '''			Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     ''' End Function
     ''' </example>
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -657,13 +657,13 @@ Friend Class AU4x5120
             ' Cleanup on a failed common step depends on the state. No still clears the Jalralor
             ' folders before returning. Any other non-Yes state returns with nothing closed.
             oResultTmp = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
-                If oResultTmp.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oResultTmp.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Suppression des répertoires et des fichiers créer avec l'applicatif
                     Dim oReadyState As ReadyState
 
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Yes Then
+                    If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState 'Trap general Error
                     End If
@@ -674,7 +674,7 @@ Friend Class AU4x5120
 
             ' Returning here leaves the working file open and the user settings unrestored.
             oResultTmp = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oResultTmp   'Mode mise en forme non activé => Annulation du test avec erreur
             End If
@@ -683,7 +683,7 @@ Friend Class AU4x5120
 
             'Fermeture de tous les autres fichiers
             oResultTmp = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Yes Then
+            If oResultTmp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oResultTmp
             End If
@@ -697,7 +697,7 @@ Friend Class AU4x5120
 
             ' Folder cleanup comes last, after the files inside it have been closed.
             oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState2.ReadyState <> ReadyState.EnuReadyState.Yes Then
+            If oReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState2 'Trap general Error
             End If

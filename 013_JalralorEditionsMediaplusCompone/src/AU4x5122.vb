@@ -390,7 +390,7 @@ Friend Class AU4x5122
             'Si la PRETACHE n'est pas validé, renvoyer ReadyState.No
             If prsReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 'Pour cet exercice, la PRETACHE consiste à fermer tous les classeurs de passation et du template.
-                If prsReadyState.ReadyState = ReadyState.EnuReadyState.No Then
+                If prsReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim prsReadyState2 As ReadyState
                     prsReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If prsReadyState2.ReadyState <> ReadyState.EnuReadyState.Ok Then

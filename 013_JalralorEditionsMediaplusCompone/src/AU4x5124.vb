@@ -69,7 +69,7 @@ Friend Class AU4x5124
             Dim readyStateIsValidApplication As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than True is returned at once. The common tasks and the save of
             ' the user's settings are then not run, and MyBase.PreInit is not reached.
-            If readyStateIsValidApplication.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyStateIsValidApplication.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return readyStateIsValidApplication
             End If
@@ -194,7 +194,7 @@ Friend Class AU4x5124
 
             '//Vérifie
             readyState = My.Component.PreTest.CommonTasks(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readyState
             End If
@@ -205,7 +205,7 @@ Friend Class AU4x5124
             ' A non-True state is handed back unchanged, so the hidden-workbook check and
             ' MyBase.PreTest are not reached.
             readyState = My.Component.PreTest.IsInEditMode(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readyState
             End If
@@ -213,7 +213,7 @@ Friend Class AU4x5124
 
             '//Verification si le classeur est masque ou non
             readyState = My.Component.PreTest.IsWorkBookHide(Resources, String.Empty)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readyState
             End If
@@ -254,7 +254,7 @@ Friend Class AU4x5124
                 ' True. Finally still runs on this early return.
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.True)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' si elle est affichée, alors le score vaut 100
             result.Score = 100
@@ -273,7 +273,7 @@ Friend Class AU4x5124
             oProcesses = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.True)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -286,14 +286,14 @@ Friend Class AU4x5124
 
             '//Vérifie
             readyState = My.Component.TestComplete.CommonTasks(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' An Unknow state from the common tasks triggers a close of every file in the
                 ' Jalralor folders before returning. Any other non-True state is returned as
                 ' it is.
-                If readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Unknow Then
+                If readyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture de tout les fichiers dans les dossiers Jalralor
                     Dim closeState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Me.Resources), Resources)
-                    If closeState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+                    If closeState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return closeState
                     End If
@@ -306,7 +306,7 @@ Friend Class AU4x5124
             End If
 
             readyState = My.Component.PreTest.IsInEditMode(Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readyState
             End If
@@ -317,7 +317,7 @@ Friend Class AU4x5124
             '//Fermes les autres fichiers si existants dans Office JALRALOR ayant le meme nom que le fichier template et si ils ont ete modifies
             readyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A failure here returns before the user's settings are restored.
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readyState
             End If
@@ -327,7 +327,7 @@ Friend Class AU4x5124
 
             '//Fermeture de tout les fichiers dans les dossiers Jalralor
             readyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Me.Resources), Resources)
-            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.True Then
+            If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Alors erreur.
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readyState

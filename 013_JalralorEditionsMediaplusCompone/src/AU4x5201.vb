@@ -88,7 +88,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          PreInit = My.Component.PreInit.IsValidApplication(Resources)
          ' When the application is not valid, the method returns before user parameters are
          ' saved and MyBase.PreInit is not called.
-         If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If PreInit.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
             Exit Function
          End If
@@ -278,56 +278,56 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
 
          ' Tâches communes à tous les points
          sortie = My.Component.PreTest.CommonTasks(Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
          ApplicationManager.Activate()
          ' Vérification du mode Edition et Page Précédente
          sortie = My.Component.PreTest.IsInEditMode(Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Récuperation du handle de l'application sur le livre intermédiaire 
          sortie = My.Component.PreTest.GetWorkBook(Resources, myWorkbook, Path.GetFullPath(System.IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Vérification que le livre intermédiaire est masqué
          sortie = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Vérification que le livre intermédiaire est actif
          sortie = My.Component.PreTest.IsWorkBookActive(Resources, myWorkbook)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Vérification du nombre de feuilles
          sortie = My.Component.PreTest.IsSheetNumberOK(Resources, myWorkbook)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Vérification du nom des feuilles
          sortie = My.Component.PreTest.IsSheetsNameOK(Resources, myWorkbook)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          'Vérification que la bonne feuille est active
          sortie = My.Component.PreTest.IsSheetActive(Resources, myWorkbook.Sheets.Item(1))
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
@@ -335,38 +335,38 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          ' Vérification du format des cellules à vérifier
          myCellArray = New Object(,) {{1, "G6"}, {1, "G9"}, {1, "H12"}}
          sortie = My.Component.PreTest.IsValidCell(Resources, myWorkbook, myCellArray)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          ' Vérification des commentaires
          sortie = My.Component.PreTest.IsCommentOK(Resources, myWorkbook, 1, "E13")
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          sortie = My.Component.PreTest.IsCommentOK(Resources, myWorkbook, 1, "L11")
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          sortie = My.Component.PreTest.IsCommentOK(Resources, myWorkbook, 2, "D11")
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          sortie = My.Component.PreTest.IsCommentOK(Resources, myWorkbook, 3, "D11")
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
 
          sortie = My.Component.PreTest.IsCommentOK(Resources, myWorkbook, 4, "D11")
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
             Return sortie
          End If
@@ -414,7 +414,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
             ' A wrong answer is a normal outcome, so the state stays Valid_Continue. Only
             ' exceptions signal an error.
-            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue)
+            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If
 
          myRange = mySheet.Range("G9")
@@ -422,7 +422,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_A")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue)
+            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If
 
          myRange = mySheet.Range("H12")
@@ -430,7 +430,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_A")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue)
+            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If
 
          ' Toutes les réponses sont bonnes
@@ -452,7 +452,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          myRange = Nothing
       End Try
       TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-      Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue)
+      Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
    End Function
 
    Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -467,12 +467,12 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          ApplicationManager.Application.SpellingOptions.DictLang = userDictLang
 
          sortie = My.Component.TestComplete.CommonTasks(Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             ' For this warning, the exercise folders' files are closed before the state is
             ' returned. A failure while closing takes precedence over the warning.
-            If sortie.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning_Stop_Want_tobe_Continued Then
+            If sortie.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                sortieIntermediary = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-               If sortieIntermediary.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+               If sortieIntermediary.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                   TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                   Return sortieIntermediary
                End If
@@ -490,7 +490,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          End If
          ' Vérification du mode Edition et Page Précédente
          sortie = My.Component.PreTest.IsInEditMode(Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return sortie
          End If
@@ -499,7 +499,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
          My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
          sortie = My.Component.TestComplete.CloseOtherFiles(Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return sortie
          End If
@@ -509,7 +509,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
 
          ' Ferme les fichiers des dossiers utilisés
          sortie = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Valid_Continue Then
+         If sortie.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
             Return sortie
          End If

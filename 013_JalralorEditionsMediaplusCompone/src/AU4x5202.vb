@@ -518,7 +518,7 @@ Friend Class AU4x5202
                 ' With OkWithError, the files in the Jalralor folders are closed before the
                 ' state is returned. If that close fails, its own state is returned in place
                 ' of the original one.
-                If iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OkWithError Then
+                If iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oResultWithError As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If Not oResultWithError.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

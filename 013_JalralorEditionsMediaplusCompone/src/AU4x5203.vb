@@ -60,7 +60,7 @@ Friend Class AU4x5203
 
             ' When the application is not valid, that state is returned as is. CommonTasks,
             ' the parameter save and MyBase.PreInit are all skipped.
-            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInit.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Exit Function
             End If
@@ -223,7 +223,7 @@ Friend Class AU4x5203
             ' learner.
             PreTest = My.Component.PreTest.CommonTasks(Resources)
 
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -234,7 +234,7 @@ Friend Class AU4x5203
 
             PreTest = My.Component.PreTest.IsInEditMode(Resources)
 
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -243,7 +243,7 @@ Friend Class AU4x5203
             ' vérification que le classseur attendu est bien ouverte en mode édition
             PreTest = My.Component.PreTest.GetWorkBook(Resources, mioWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -251,7 +251,7 @@ Friend Class AU4x5203
             ' vérification que le fichier n'est pas masqué
             PreTest = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
 
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -259,19 +259,19 @@ Friend Class AU4x5203
             ' This and the checks below use mioWorkbook, which holds Nothing until
             ' GetWorkBook. Keep them after that call.
             PreTest = My.Component.PreTest.IsWorkBookActive(Resources, mioWorkbook)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
 
 
             PreTest = My.Component.PreTest.IsSheetNumberOK(Resources, mioWorkbook)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsSheetsNameOK(Resources, mioWorkbook)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -279,27 +279,27 @@ Friend Class AU4x5203
             ' These five pairs must match the array built in InitComplete. E13 is checked
             ' before L11 here, the reverse of creation order.
             PreTest = My.Component.PreTest.IsCommentOK(Resources, mioWorkbook, 1, "E13")
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, mioWorkbook, 1, "L11")
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, mioWorkbook, 2, "D11")
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, mioWorkbook, 3, "D11")
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
             PreTest = My.Component.PreTest.IsCommentOK(Resources, mioWorkbook, 4, "D11")
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -308,14 +308,14 @@ Friend Class AU4x5203
             ' comments is reported for those first.
             PreTest = My.Component.PreTest.IsNormalView(Resources)
 
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
 
 
             PreTest = My.Component.PreTest.IsCaptionWindowCorrect(Resources)
-            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreTest.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Exit Function
             End If
@@ -362,7 +362,7 @@ Friend Class AU4x5203
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
                 ' A mismatch is still a completed test. It returns Ready with score 0 rather
                 ' than an error state, and is traced with the response key instead of "Ok".
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
         Catch ex As WindowsApplicationException
@@ -378,7 +378,7 @@ Friend Class AU4x5203
             mioWorkbook = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -388,14 +388,14 @@ Friend Class AU4x5203
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString(), "TestComplete")
         Try
             TestComplete = My.Component.TestComplete.CommonTasks(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Pause, files in the exercise folders are closed. If that fails, its own
                 ' state is returned. Otherwise the Pause state itself is returned and the
                 ' remaining cleanup is skipped.
-                If TestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Pause Then
+                If TestComplete.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyState As AssignedUnit.ReadyState
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return ReadyState
                     End If
@@ -408,7 +408,7 @@ Friend Class AU4x5203
             ' The edit-mode check comes before any file is closed. A non-Ready state leaves
             ' all files open and the user settings unrestored.
             TestComplete = My.Component.PreTest.IsInEditMode(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Exit Function
             End If
@@ -417,7 +417,7 @@ Friend Class AU4x5203
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             TestComplete = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Exit Function
             End If
@@ -427,7 +427,7 @@ Friend Class AU4x5203
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
 
             TestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If TestComplete.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Exit Function
             End If

@@ -469,7 +469,7 @@ Friend Class AU4x5206
                 ' Only a Critical state triggers the extra close of all files in the folders. If
                 ' that close fails, its state is returned; otherwise the original state is. Either
                 ' way, user parameters are not restored on this path.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Critical Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     oReadyStatebis = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(resources), Paths.TemplateFolder(resources), resources)
                     If oReadyStatebis.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

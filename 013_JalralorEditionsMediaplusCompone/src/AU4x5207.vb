@@ -431,7 +431,7 @@ Friend Class AU4x5207
 
                 ' Only Not_Ok triggers closing the folder files before returning. Any other
                 ' state that is not Ok is returned with the files left open.
-                If objReadyStateValue.ReadyState = ReadyState.EnuReadyState.Not_Ok Then
+                If objReadyStateValue.ReadyState = ReadyState.EnuReadyState.None Then
                     'Fermeture de tous les fichiers  
                     Dim objReadyStateValue2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
                     If objReadyStateValue2.ReadyState <> ReadyState.EnuReadyState.Ok Then

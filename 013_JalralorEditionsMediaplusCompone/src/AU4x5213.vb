@@ -387,7 +387,7 @@ Friend Class AU4x5213
             ' Sortie si erreur
             If iRes.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Nettoyage selon erreur
-                If iRes.ReadyState = ReadyState.EnuReadyState.StopError Then
+                If iRes.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim iready As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If iready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -110,7 +110,7 @@ Friend Class AU4x5214
             'Vérifie que c'est la bonne applicaion qui est utilisée
             readystate = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Returns without calling MyBase.PreInit and without saving the user settings.
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return readystate
             End If
@@ -261,7 +261,7 @@ Friend Class AU4x5214
             'Tache commune
             readystate = My.Component.PreTest.CommonTasks(Me.Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -272,7 +272,7 @@ Friend Class AU4x5214
             'Le document doit être en mode édition
             readystate = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -280,7 +280,7 @@ Friend Class AU4x5214
             'Retrouver le classeur
             readystate = My.Component.PreTest.GetWorkBook(Me.Resources, oWb, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -288,7 +288,7 @@ Friend Class AU4x5214
             'Vérif que le fichier de travail est caché
             readystate = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -296,7 +296,7 @@ Friend Class AU4x5214
             'On vérifie que le classeur est l'élément actif de l'utilisateur
             readystate = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWb)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -304,7 +304,7 @@ Friend Class AU4x5214
             'Vérifie le nombre de feuilles dans le classeur
             readystate = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWb)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -312,31 +312,31 @@ Friend Class AU4x5214
             'Vérifie les commentaires sur le classeur
             readystate = My.Component.PreTest.IsCommentOK(Me.Resources, oWb, 1, "E12")
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
             readystate = My.Component.PreTest.IsCommentOK(Me.Resources, oWb, 1, "L11")
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
             readystate = My.Component.PreTest.IsCommentOK(Me.Resources, oWb, 2, "D11")
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
             readystate = My.Component.PreTest.IsCommentOK(Me.Resources, oWb, 3, "D11")
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
             readystate = My.Component.PreTest.IsCommentOK(Me.Resources, oWb, 4, "D11")
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return readystate
             End If
@@ -385,7 +385,7 @@ Friend Class AU4x5214
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still returned as Ready; only the score and the message mark
                 ' it as failed.
-                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not IsSheetsName214OK(Me.Resources, oWorkbook) Then
@@ -393,7 +393,7 @@ Friend Class AU4x5214
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 'Création des log et arrêt de la méthode
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' -4142 is Excel's xlColorIndexNone, meaning the tab has no colour. Any other colour
@@ -403,7 +403,7 @@ Friend Class AU4x5214
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 'Création des log et arrêt de la méthode
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -426,7 +426,7 @@ Friend Class AU4x5214
 
         'Création des log et arrêt de la méthode
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New WinApp.AssignedUnit.ReadyState(WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -441,16 +441,16 @@ Friend Class AU4x5214
             'Tache commune
             readystate = My.Component.TestComplete.CommonTasks(Me.Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady leads to closing the files in the working and template folders.
                 ' Even when that close succeeds, the original not-ready state is still returned,
                 ' so the rest of TestComplete is skipped.
                 Select Case readystate.ReadyState
-                    Case WinApp.AssignedUnit.ReadyState.EnuReadyState.NotReady
+                    Case WinApp.AssignedUnit.ReadyState.EnuReadyState.None
                         'Si le fichier source et un fichier template est en cours d'utilisation.
                         Dim readystate1 As WinApp.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
                         'Retour en cas d'erreur
-                        If readystate1.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                        If readystate1.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                             Return readystate1
                         End If
@@ -462,7 +462,7 @@ Friend Class AU4x5214
             'Le document doit être en mode édition
             readystate = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readystate
             End If
@@ -474,7 +474,7 @@ Friend Class AU4x5214
             'Fermer les autres fichiers
             readystate = My.Component.TestComplete.CloseOtherFiles(Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readystate
             End If
@@ -487,7 +487,7 @@ Friend Class AU4x5214
             'Fermer les fichiers dans le dossier source et destination
             readystate = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
             'Retour en cas d'erreur
-            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return readystate
             End If

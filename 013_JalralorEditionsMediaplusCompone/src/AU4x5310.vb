@@ -84,7 +84,7 @@ Friend Class AU4x5310
             Dim coReadyStateApp As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' A non-Ready state is returned unchanged so the caller sees which check stopped the
             ' setup. FinTrace runs before every early return so each DebutTrace is closed.
-            If coReadyStateApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReadyStateApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return coReadyStateApp
             End If
@@ -94,7 +94,7 @@ Friend Class AU4x5310
 
             'Contrôle de la présence d'une imprimante
             coReadyStateApp = My.Component.ApplicationManager.IsPrinterExist(Me.Resources)
-            If coReadyStateApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReadyStateApp.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return coReadyStateApp
             End If
@@ -234,7 +234,7 @@ Friend Class AU4x5310
         Try
             ' 1) Tâches communes
             Dim ReturnState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
@@ -245,49 +245,49 @@ Friend Class AU4x5310
 
             ' 2) en mode EDITION
             ReturnState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 3) Fichier document
             ReturnState = My.Component.PreTest.GetWorkBook(Me.Resources, classeur, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 4) Fichier HIDE
             ReturnState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 5) Fichier actif
             ReturnState = My.Component.PreTest.IsWorkBookActive(Resources, classeur)
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 6) Nombre De Feuilles
             ReturnState = My.Component.PreTest.IsSheetNumberOK(Resources, classeur)
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 7) Noms et ordre des Feuilles
             ReturnState = My.Component.PreTest.IsSheetsNameOK(Resources, classeur)
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
 
             ' 8)Présence d'un commentaire avec réponse écrite à l'intérieur
             ReturnState = My.Component.PreTest.IsCommentOK(Resources, classeur, 1, "N22")
-            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return ReturnState
             End If
@@ -339,7 +339,7 @@ Friend Class AU4x5310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' This is an exact string match against the absolute reference Excel returns. For
             ' example, "$A:$C" or "$B:$B" both fail.
@@ -347,7 +347,7 @@ Friend Class AU4x5310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Title rows must be empty. Columns A:B together with any repeated rows still scores
@@ -356,14 +356,14 @@ Friend Class AU4x5310
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' aucune zone d'impression n'est définie
             If feuill1.PageSetup.PrintArea <> "" Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is reached only when all four checks pass.
@@ -385,7 +385,7 @@ Friend Class AU4x5310
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -400,12 +400,12 @@ Friend Class AU4x5310
         Try
             ' 1) commune
             coReturnState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A Null state still forces the files in the exercise and template folders to
                 ' close. If that close fails, its own state is returned instead of the Null state.
-                If coReturnState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Null Then
+                If coReturnState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim coReturnCheckCloseFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If coReturnCheckCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If coReturnCheckCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return coReturnCheckCloseFiles
                     End If
@@ -416,7 +416,7 @@ Friend Class AU4x5310
 
             ' 2)  si EDITION Fermeture du fichier document - sauvegarder avant de fermer 
             coReturnState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return coReturnState
             End If
@@ -427,7 +427,7 @@ Friend Class AU4x5310
             coReturnState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' The user's settings are restored only after the other files close. A failure here
             ' returns before the restore, so the settings are not put back.
-            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return coReturnState
             End If
@@ -438,7 +438,7 @@ Friend Class AU4x5310
             coReturnState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
             ' This final sweep runs after the restore and closes any file the earlier steps left
             ' open.
-            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If coReturnState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return coReturnState
             End If

@@ -526,7 +526,7 @@ Friend Class AU4x5312
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 ' An Issue from the common tasks still closes the confirmation, report and result
                 ' files. If that close fails, its state is returned instead of the original one.
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Issue Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     'Ferme tous les fichiers inutiles (Confirmation, rapport et fichier de résultat)
                     Dim ReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' This state replaces the Issue state and goes back to the caller.

@@ -407,7 +407,7 @@ Friend Class AU4x5313 : Inherits AssignedUnitModel
             If (lobjResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Only NotOk still closes the files in the Jalralor folders. Any other non-Ok
                 ' state returns at once with nothing closed.
-                If (lobjResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotOk) Then
+                If (lobjResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     'Fermeture des fichiers de travail
                     Dim lobjResultClose As AssignedUnit.ReadyState
                     lobjResultClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -386,7 +386,7 @@ Friend Class AU4x5403
                 ' Only for FailCode1, files in the exercise and template folders are closed
                 ' before the original state is returned. If that closing itself fails, its
                 ' state is returned instead.
-                If omdlReadyState.ReadyState = ReadyState.EnuReadyState.FailCode1 Then
+                If omdlReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     Dim omdlReadyStateScreenSaver As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If omdlReadyStateScreenSaver.ReadyState <> ReadyState.EnuReadyState.Ok Then

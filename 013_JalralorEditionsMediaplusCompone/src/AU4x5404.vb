@@ -459,7 +459,7 @@ Friend Class AU4x5404
             iooReadyState = My.Component.TestComplete.CommonTasks(resources)
 
             If iooReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If iooReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.UnexpectedError Then
+                If iooReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Files in the exercise folders are closed only when CommonTasks reports
                     ' UnexpectedError. Other non-Ok states return without closing anything.

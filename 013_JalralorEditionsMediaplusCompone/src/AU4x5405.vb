@@ -666,7 +666,7 @@ Friend Class AU4x5405
                 ' Only on KO are the exercise and template folders emptied before returning.
                 ' Other non-OK states are returned without closing anything. If that closing
                 ' itself fails, its state is returned instead of KO.
-                If eReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If eReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim eCloseAllFiles As AssignedUnit.ReadyState
                     eCloseAllFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If eCloseAllFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then

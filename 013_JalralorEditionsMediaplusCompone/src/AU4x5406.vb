@@ -64,7 +64,7 @@ Friend Class AU4x5406
 
             ' When the application is not ready, the state is returned before any settings are
             ' saved and MyBase.PreInit is not called.
-            If objState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If objState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return objState
             End If
@@ -197,7 +197,7 @@ Friend Class AU4x5406
             'Tester quelques éléments sur lesquels on devrait être toujours assuré. 
             oState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
@@ -207,58 +207,58 @@ Friend Class AU4x5406
             'Vérifier que le logiciel soit bien associé à un fichier 
             oState = My.Component.PreTest.IsInEditMode(Me.Resources)
 
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             ' OK ! Classeur existe et bon
             oState = My.Component.PreTest.GetWorkBook(Me.Resources, oWbkCurrentWorkBook, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWbkCurrentWorkBook)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWbkCurrentWorkBook)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWbkCurrentWorkBook)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             ' OK ! Feuille Graphique 1
             oState = My.Component.PreTest.IsCommentOK(Me.Resources, oWbkCurrentWorkBook, 1, "K9")
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
             oState = My.Component.PreTest.IsChartOK(Me.Resources, oWbkCurrentWorkBook, 1)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
 
 
             oState = My.Component.PreTest.SeriesNb4OK(Me.Resources, oWbkCurrentWorkBook, 1)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
@@ -314,7 +314,7 @@ Friend Class AU4x5406
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The primary category axis is the one whose labels are checked in LabelOK and by
@@ -325,7 +325,7 @@ Friend Class AU4x5406
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is an inverted check. If the axis labels use the same font name as the
@@ -335,7 +335,7 @@ Friend Class AU4x5406
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is also inverted. If the label size equals the chart area size, the
@@ -345,7 +345,7 @@ Friend Class AU4x5406
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is reached only when every check has passed.
@@ -371,7 +371,7 @@ Friend Class AU4x5406
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -383,16 +383,16 @@ Friend Class AU4x5406
             Dim oState As Client.Plugin.Base.AssignedUnit.ReadyState
 
             oState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'c'est la seule AU qui ne travaille pas ne dossiers E..i , elle doit donc avoir ses fichiers ouverts
                 'donc on fait cette vérification avant .
-                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Running Then
+                If oState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     Dim objRetour As Client.Plugin.Base.AssignedUnit.ReadyState
                     objRetour = My.Component.TestComplete.CloseAllFilesInJalralorFolders _
                        (Paths(Resources), _
                         Paths.TemplateFolder(Me.Resources), _
                         Me.Resources)
-                    If objRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If objRetour.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objRetour
                     End If
@@ -403,7 +403,7 @@ Friend Class AU4x5406
 
             ' The same edit-mode check as PreTest is repeated before files are closed.
             oState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If
@@ -413,7 +413,7 @@ Friend Class AU4x5406
 
             'Fermer les fichier ouverts automatiquement par l'application utile (genre CSV) 
             oState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If
@@ -427,7 +427,7 @@ Friend Class AU4x5406
              Paths.TemplateFolder(Me.Resources), _
              Me.Resources)
 
-            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If

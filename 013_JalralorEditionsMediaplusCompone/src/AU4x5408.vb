@@ -432,7 +432,7 @@ Friend Class AU4x5408
             If TestCompleteReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Even when this close succeeds, the original non-Ok state is returned and the
                 ' later steps are skipped.
-                If TestCompleteReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KoWithJalralorFilesOpened Then
+                If TestCompleteReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CloseFilesReadyState As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     If CloseFilesReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

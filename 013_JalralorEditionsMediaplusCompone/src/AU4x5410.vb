@@ -84,7 +84,7 @@ Friend Class AU4x5410
 #If Not DEBUG Then
             ' This check is compiled only outside DEBUG. Debug builds go on even when
             ' IsValidApplication reports a non-ready state.
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreInit))
                 Return oReadyState
             End If
@@ -240,7 +240,7 @@ Friend Class AU4x5410
             ' correct.
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
 
                 Return oReadyState
@@ -251,62 +251,62 @@ Friend Class AU4x5410
 
             'test si l'us est en mode edition
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Test si  classeur est accéssible
             oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, pioWorkbook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
             'Test si la classeur est masqué
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Test si le classeur est actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, pioWorkbook)
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Test si le nombre de feuilles est correcte
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, pioWorkbook)
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Tester si les noms des feuilles sont ok
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, pioWorkbook)
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Tester la presence des commentaires en K9
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, pioWorkbook, 1, "K9")
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Test la présence du graphique
             oReadyState = My.Component.PreTest.IsChartOK(Me.Resources, pioWorkbook, 1)
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
 
             'Test la présence des séries
             oReadyState = My.Component.PreTest.SeriesNb5OK(Me.Resources, pioWorkbook, 1)
-            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(PreTest))
                 Return oReadyState
             End If
@@ -368,7 +368,7 @@ Friend Class AU4x5410
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(Test), "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The gap width must be strictly greater than Var_GapWidth. If the resource holds
@@ -378,7 +378,7 @@ Friend Class AU4x5410
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(Test), "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the overlap is negative and the gap width is above the limit.
@@ -400,7 +400,7 @@ Friend Class AU4x5410
             pioObjChartGroup = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(Test), "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -417,15 +417,15 @@ Friend Class AU4x5410
         Try
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' When CommonTasks answers Ignore, the exercise and template folders are still
                 ' closed before returning. If that closing fails, its own state is returned
                 ' instead of Ignore.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ignore Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim oReadyStateResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(
                         Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyStateResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oReadyStateResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(TestComplete))
                         Return oReadyStateResult
                     End If
@@ -436,7 +436,7 @@ Friend Class AU4x5410
 
             'test si l'us est en mode edition
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(TestComplete))
                 Return oReadyState
             End If
@@ -446,7 +446,7 @@ Friend Class AU4x5410
 
             'Fermer les fichiers 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(TestComplete))
                 Return oReadyState
             End If
@@ -456,7 +456,7 @@ Friend Class AU4x5410
 
             'Fermer les fichiers 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), NameOf(TestComplete))
                 Return oReadyState
             End If

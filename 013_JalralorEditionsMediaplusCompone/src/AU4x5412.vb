@@ -72,7 +72,7 @@ Friend Class AU4x5412
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return oReadyState
             End If
@@ -82,7 +82,7 @@ Friend Class AU4x5412
             ' The printer check runs before the user settings are saved, so when no printer is
             ' found nothing is saved for TestComplete to restore.
             oReadyState = ApplicationManager.IsPrinterExist(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return oReadyState
             End If
@@ -266,7 +266,7 @@ Friend Class AU4x5412
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -276,7 +276,7 @@ Friend Class AU4x5412
             ApplicationManager.Activate()
 
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -284,38 +284,38 @@ Friend Class AU4x5412
             ' oWorkBook goes in as Nothing, and every check after this one is given it.
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, _
                                                     IO.Path.GetFullPath(IO.Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' Sheet 1, cell K9: the same place where InitComplete created the comment.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "K9")
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -323,13 +323,13 @@ Friend Class AU4x5412
             ' These chart checks look at sheet 1, the sheet whose first chart object Test
             ' reads without checking it exists.
             oReadyState = My.Component.PreTest.IsChartOK(Resources, oWorkBook, 1)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SeriesNb5OK(Resources, oWorkBook, 1)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return oReadyState
             End If
@@ -409,7 +409,7 @@ Friend Class AU4x5412
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still a completed test. It returns READY with a score of
                 ' 0; it is not reported as an error.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -434,7 +434,7 @@ Friend Class AU4x5412
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -459,13 +459,13 @@ Friend Class AU4x5412
             ' Only a NOT_READY result triggers the cleanup of the exercise folders. Any other
             ' state that is not READY is returned without cleanup.
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NOT_READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyState2 As AssignedUnit.ReadyState
                     ' If the cleanup itself is not READY, its state is returned in place of
                     ' the state from CommonTasks.
                     oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+                    If oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return oReadyState2
                     End If
@@ -476,7 +476,7 @@ Friend Class AU4x5412
 
             ' A cell still in edit mode stops the closing steps below from running.
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -489,7 +489,7 @@ Friend Class AU4x5412
             ' The order matters: the files are closed, the user settings are restored, and
             ' only then are the exercise folders cleaned. Files in those folders must be
             ' closed before they can be cleaned.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -499,7 +499,7 @@ Friend Class AU4x5412
 
             'Supprimme les fichiers crées par les testeurs
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.READY Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -76,7 +76,7 @@ Class AU4x5413
             Dim oReadyStateCommonTasks As ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Returning here skips SaveParamUser, so pioUserParameters is not set for this
             ' run.
-            If oReadyStateCommonTasks.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Valid Then
+            If oReadyStateCommonTasks.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreInit")
                 Return oReadyStateCommonTasks
             End If
@@ -225,7 +225,7 @@ Class AU4x5413
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
             'Test si les conditions pour lancer le module Test sont vérifiées
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -235,49 +235,49 @@ Class AU4x5413
 
             'Vérification que la 1ère application office ouverte est en mode modification
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If                     
 
             'Récupération du classeur de travail
             oReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérification que le classeur est visible
             oReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérification que le classeur de travail est actif
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérification du nombre de feuilles
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Vérification que les noms des feuilles ont été changés
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Sheet 1 and K9 must match the comment created in InitComplete.
             oReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "K9")
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -286,7 +286,7 @@ Class AU4x5413
             ' Values are checked last, after the workbook, sheets and comment are known to be
             ' in place.
             oReadyState = Me.isValuesCorrect(Me.Resources, oWorkBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -344,7 +344,7 @@ Class AU4x5413
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Plus d'un micro graphique dans la plage de cellules
@@ -352,7 +352,7 @@ Class AU4x5413
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Mauvais type de micro graphique
@@ -360,7 +360,7 @@ Class AU4x5413
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Mauvaise plage de cellules source de données
@@ -368,7 +368,7 @@ Class AU4x5413
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -399,7 +399,7 @@ Class AU4x5413
 
         End Try
         TraceHelp.FinTrace(Me.[GetType]().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -418,11 +418,11 @@ Class AU4x5413
             ' is closed first. The original state is still returned, unless that closing
             ' itself fails, in which case its state is returned instead. Any other non-Valid
             ' state is returned without closing anything.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Failed Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReadyState_CloseAllFilesInJalralorFolders As ReadyState
                     oReadyState_CloseAllFilesInJalralorFolders = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If oReadyState_CloseAllFilesInJalralorFolders.ReadyState <> ReadyState.EnuReadyState.Valid Then
+                    If oReadyState_CloseAllFilesInJalralorFolders.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                         Return oReadyState_CloseAllFilesInJalralorFolders
                     End If
@@ -435,7 +435,7 @@ Class AU4x5413
             '2- Test si l'application office est bien ouverte et en mode modification
             '**********************************************************************************************************
             oReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -449,7 +449,7 @@ Class AU4x5413
             '3-2 Fermeture éventuelle des autres classeurs/documents ouverts
             '**********************************************************************************************************
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -465,7 +465,7 @@ Class AU4x5413
             '5- Plus rien ne doit rester ouvert dans les dossiers Jalralor (fichier source/solution)
             '**********************************************************************************************************
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Valid Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.[GetType]().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -521,20 +521,20 @@ Class AU4x5413
                     ' warning.
                     If oCell.Value Is Nothing Then
                         TraceHelp.FinTrace(Me.[GetType]().ToString(), "isValuesCorrect")
-                        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Invalid, oErrorMessage)
+                        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oErrorMessage)
                     End If
                     ' Value.ToString formats numbers in the current culture, so decimal
                     ' entries in Var_CellValues must be written the way that culture writes
                     ' them. The comparison is an exact, case-sensitive string match.
                     If oCell.Value.ToString <> vcellValuesArray(index) Then
                         TraceHelp.FinTrace(Me.[GetType]().ToString(), "isValuesCorrect")
-                        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Invalid, oErrorMessage)
+                        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oErrorMessage)
                     End If
                     index += 1
                 Next
             Next
             TraceHelp.FinTrace(Me.[GetType]().ToString(), "isValuesCorrect", "Ok")
-            Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Valid)
+            Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
         Catch oCommonExceptionLibrary As Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.[GetType]().ToString(), "isValuesCorrect")
             Throw

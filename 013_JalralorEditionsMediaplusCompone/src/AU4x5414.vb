@@ -327,7 +327,7 @@ Class AU4x5414
             If oResultat.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On Retry, every file in the exercise and template folders is closed before Retry
                 ' is returned. Any other non-Ok state is returned without closing anything.
-                If oResultat.ReadyState = ReadyState.EnuReadyState.Retry Then
+                If oResultat.ReadyState = ReadyState.EnuReadyState.None Then
                     'Fermer tous les classeurs
                     Dim oReadyState As AssignedUnit.ReadyState
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -88,7 +88,7 @@ Friend Class AU4x5416
             objResult = My.Component.PreInit.IsValidApplication(Resources)
             ' Any state other than AreReady stops PreInit here, before the ASR preparation and
             ' before the user settings are saved.
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace is called on every exit path so that each DebutTrace entry has a
                 ' matching end in the trace.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -251,7 +251,7 @@ Friend Class AU4x5416
         Try
             ' Vérifie si AU acitve
             objResult = My.Component.PreTest.CommonTasks(Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
@@ -261,7 +261,7 @@ Friend Class AU4x5416
 
             ' Verifier si application pas en mode edition
             objResult = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
@@ -270,7 +270,7 @@ Friend Class AU4x5416
             objResult = My.Component.PreTest.GetWorkBook(Me.Resources, pioWorkbook, _
                 System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), _
                     Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
@@ -278,48 +278,48 @@ Friend Class AU4x5416
             ' Vérifier si les classeurs sont ouverts
             objResult = My.Component.PreTest.IsWorkBookHide(Me.Resources, _
                 Me.Resources.GetStringValue("File_DestinationName_1"))
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             ' Vérifier si Workbook actif
             objResult = My.Component.PreTest.IsWorkBookActive(Me.Resources, pioWorkbook)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             ' Vérifier s'il y a le nombre normal de feuilles
             objResult = My.Component.PreTest.IsSheetNumberOK(Me.Resources, pioWorkbook)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             objResult = My.Component.PreTest.IsSheetsNameOK(Me.Resources, pioWorkbook)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             ' Feuille "InitComplete1"
             objResult = My.Component.PreTest.IsCommentOK(Me.Resources, pioWorkbook, 1, "K9")
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             ' Vérifier si graphique présent
             objResult = My.Component.PreTest.IsChartOK(Me.Resources, pioWorkbook, 1)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
 
             'Verifier si il y a les 5 séries 
             objResult = My.Component.PreTest.SeriesNb5OK(Me.Resources, pioWorkbook, 1)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return objResult
             End If
@@ -376,7 +376,7 @@ Friend Class AU4x5416
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 ' A wrong answer still reports AreReady, because failure is carried by
                 ' result.Score and result.Message, not by the ready state.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AreReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Erreur B
@@ -384,7 +384,7 @@ Friend Class AU4x5416
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AreReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             objTextBox = DirectCast(objSelection, Microsoft.Office.Interop.Excel.TextBox)
@@ -395,7 +395,7 @@ Friend Class AU4x5416
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AreReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Erreur A
@@ -403,7 +403,7 @@ Friend Class AU4x5416
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AreReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Grading is all or nothing: every path sets a score of either 0 or 100.
@@ -432,7 +432,7 @@ Friend Class AU4x5416
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.AreReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 
@@ -444,12 +444,12 @@ Friend Class AU4x5416
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
             objResult = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady leads to closing the exercise files; any other non-ready state is
                 ' returned untouched. If the close succeeds, the original NotReady is returned.
-                If objResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If objResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objCloseResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If objCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+                    If objCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return objCloseResult
                     End If
@@ -461,7 +461,7 @@ Friend Class AU4x5416
 
             ' Verifier si application pas en mode edition
             objResult = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objResult
             End If
@@ -470,7 +470,7 @@ Friend Class AU4x5416
 
             ' Fermer les documents de Excel
             objResult = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objResult
             End If
@@ -481,7 +481,7 @@ Friend Class AU4x5416
             ' This runs after the workbooks are closed and the settings restored. A failure here
             ' is returned as is, but the earlier steps have already taken effect.
             objResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.AreReady Then
+            If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return objResult
             End If

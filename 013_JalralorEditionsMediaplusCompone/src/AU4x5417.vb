@@ -341,7 +341,7 @@ Friend Class AU4x5417
                 ' returning. Any other non-Ok state returns at once and leaves those files
                 ' open. If the closing fails, its state is returned instead of the CommonTasks
                 ' state.
-                If pioRes.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If pioRes.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim pioResult As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -348,7 +348,7 @@ Friend Class AU4x5419
             If iocReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a KO state also closes every file in the exercise folders before
                 ' returning; other non-Ok states are returned as they are.
-                If iocReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If iocReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ioReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' If this cleanup fails, its state is returned instead of the KO state.
                     If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then

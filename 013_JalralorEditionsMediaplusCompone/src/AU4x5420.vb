@@ -349,7 +349,7 @@ Friend Class AU4x5420
                 ' NotReady is the only non-Ok state that closes the exercise files before
                 ' returning. If that close also fails, its state is returned in place of the
                 ' original one. Every other non-Ok state returns with the files left open.
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyStateCloseFiles As Client.Plugin.Base.AssignedUnit.ReadyState
                     objReadyStateCloseFiles = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If objReadyStateCloseFiles.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -469,7 +469,7 @@ Friend Class AU4x5422
             'en cas de problème autre que la présence d'un fichier ouvert sortir de la méthode
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.OK Then
                 'Si msgbox non présent contient la valeur Warning
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Warning Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     'Éliminer tous les fichiers  présent dans les dossiers Jalralor et STDB
                     Dim oReadyStateFolders As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.resources)
                     'Sortir de la méthode en cas de problème

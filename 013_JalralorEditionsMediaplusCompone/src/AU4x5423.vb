@@ -406,7 +406,7 @@ Friend Class AU4x5423
             If ClientApplicationState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the No state closes the open Jalralor files before returning; any other
                 ' non-Ok state returns with the files left open.
-                If ClientApplicationState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+                If ClientApplicationState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'On ferme tous les fichiers ouverts dans le dossier Jalralor
                     Dim ClientApplicationStateTestComplete As AssignedUnit.ReadyState
                     ClientApplicationStateTestComplete = My.Component.TestComplete.CloseAllFilesInJalralorFolders(

@@ -65,7 +65,7 @@ Friend Class AU4x5424
             Dim lrdReadyState As AssignedUnit.ReadyState
             'check OS et Office est ok
             lrdReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace is called on every exit path, so each DebutTrace has a matching end
                 ' entry.
                 FinTrace(Me.GetType.ToString, "PreInit")
@@ -210,7 +210,7 @@ Friend Class AU4x5424
 
             'Do common pretest tasks :
             lrdReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
@@ -220,7 +220,7 @@ Friend Class AU4x5424
 
             'check edit mode
             lrdReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
@@ -228,51 +228,51 @@ Friend Class AU4x5424
             'Get the workbook
             lrdReadyState = My.Component.PreTest.GetWorkBook(Resources, lcwb, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue(EEMCA.enuVariablesName.File_DestinationName_1.ToString))))
 
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
             'check if the file is hide windows
             lrdReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue(EEMCA.enuVariablesName.File_DestinationName_1.ToString))
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
             'check is the file is active
             lrdReadyState = My.Component.PreTest.IsWorkBookActive(Resources, lcwb)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
             'Check the number of the sheet after finish the exercice
             lrdReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, lcwb)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
 
             'Check the sheet name 
             lrdReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, lcwb)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
 
             'Check if the comment has been add in the good cell
             lrdReadyState = My.Component.PreTest.IsCommentOK(Resources, lcwb, 1, "K9")
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
             'Check if the text has been insert in the correct textbutton
             lrdReadyState = My.Component.PreTest.IsTextBoxOK(Resources, lcwb, 1)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
 
             lrdReadyState = My.Component.PreTest.IsPictureOK(Resources, lcwb, 1)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return lrdReadyState
             End If
@@ -330,7 +330,7 @@ Friend Class AU4x5424
                 ' A wrong answer is still a completed test, so IsReady is returned with score
                 ' 0; only exceptions report a failed test. The Finally block still runs on
                 ' this early return.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
 
                 result.Score = 100
@@ -354,7 +354,7 @@ Friend Class AU4x5424
             lcshPicture = Nothing
         End Try
         FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 #End Region
@@ -367,13 +367,13 @@ Friend Class AU4x5424
         Try
             ' Common tasks
             lrdReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
-                If lrdReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.IsActive Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If lrdReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' When the common tasks report IsActive, the exercise-folder files are
                     ' still closed before returning; if that close fails, its state is
                     ' returned instead of IsActive.
                     Dim lrdCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If lrdCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+                    If lrdCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         Return lrdCloseReadyState
                     End If
@@ -386,7 +386,7 @@ Friend Class AU4x5424
             lrdReadyState = My.Component.PreTest.IsInEditMode(Resources)
             ' An early return here or below skips RestoreParamUser, so the settings saved in
             ' PreInit are only restored when every earlier step is ready.
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lrdReadyState
             End If
@@ -395,7 +395,7 @@ Friend Class AU4x5424
 
             'Close all other open files
             lrdReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lrdReadyState
             End If
@@ -404,7 +404,7 @@ Friend Class AU4x5424
             My.Component.TestComplete.RestoreParamUser(Resources, Paths.SourceFilePath, pioUserParameters)
             'close all files in the exercise folders
             lrdReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsReady Then
+            If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return lrdReadyState
             End If

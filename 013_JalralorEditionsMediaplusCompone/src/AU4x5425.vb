@@ -361,7 +361,7 @@ Friend Class AU4x5425
             If objReturnCheck.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only a KO state closes every file in the folders before returning. Any other
                 ' non-Ok state returns with the files left open.
-                If objReturnCheck.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If objReturnCheck.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CloseReturnCheck As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If CloseReturnCheck.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")

@@ -58,8 +58,8 @@ Class AU4x5502
     ''' Operations to do just before the beginning of the test
     ''' </summary>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks>
     ''' Checks the application process and then create an instance for component classes<br/>
@@ -77,7 +77,7 @@ Class AU4x5502
             ' Nothing is copied or saved when the application check fails. The non-Ready state
             ' goes back to the caller as it is.
             oReadState = My.Component.PreInit.IsValidApplication(Resources)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
@@ -115,8 +115,8 @@ Class AU4x5502
     ''' Operations to do during the initialization of the assigned unit evaluation
     ''' </summary>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks>
     ''' Copy file from template folder to Jalralor Document Folder<br/>
@@ -181,8 +181,8 @@ Class AU4x5502
     ''' Operations to do once the initialisation of the assigned unit evaluation is done
     ''' </summary>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks>
     ''' Inform the user of developer actions<br/>
@@ -260,8 +260,8 @@ Class AU4x5502
     ''' Operations to do just before the beginning of the test
     ''' </summary>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks>
     '''Checks the IsInEditModewhich ask sto close the dialog 
@@ -278,7 +278,7 @@ Class AU4x5502
         Try
             'Checks the file existence, opened state,...
             oReadState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
@@ -287,35 +287,35 @@ Class AU4x5502
             My.Component.ApplicationManager.Activate()
             'Checks the IsInEditModewhich used to close the dialog 
             oReadState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
 
             'Test le bon fichier Excel
             oReadState = My.Component.PreTest.GetWorkBook(Resources, workBook, Path.GetFullPath(Path.Combine(Paths.Item(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
 
             'test que le bon fichier est HideState
             oReadState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
 
             'test if its the active window
             oReadState = My.Component.PreTest.IsWorkBookActive(Resources, workBook)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
 
             'Vérifie le bon nombre de feuilles
             oReadState = My.Component.PreTest.IsSheetNumberOK(Resources, workBook)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
@@ -323,7 +323,7 @@ Class AU4x5502
 
             'Vérifie les noms de feuille
             oReadState = My.Component.PreTest.IsSheetsNameOK(Resources, workBook)
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
@@ -331,7 +331,7 @@ Class AU4x5502
 
             'Vérifie si le commentaire existe en H24
             oReadState = My.Component.PreTest.IsCommentOK(Resources, workBook, 1, "H24")
-            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadState
             End If
@@ -362,8 +362,8 @@ Class AU4x5502
     ''' </summary>
     ''' <param name="result">Test Result </param>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks></remarks>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -399,14 +399,14 @@ Class AU4x5502
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name, "Html_Response_A")
                 ' The returned ReadyState reports that the unit ran normally, not the score. A
                 ' failed attempt still returns Ready, and the score travels in result.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             Else
 
                 If iRes2 <> 0 And iRes1 = 0 Then
                     result.Score = Score.Failure
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name, "Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
                 Else
                     result.Score = Score.Success
                     result.Message = Resources.HtmlWellDone
@@ -430,15 +430,15 @@ Class AU4x5502
         End Try
 
         Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name, "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
     ''' Operations to do once the assigned unit evluation is done
     ''' </summary>
     ''' <returns>
-    ''' <em>ReadyState.EnuReadyState.Ready</em> if the assigned unit is in a ready state <br/>
-    ''' <em>ReadyState.EnuReadyState.NotReady</em> if an error occurs 
+    ''' <em>ReadyState.EnuReadyState.Ok</em> if the assigned unit is in a ready state <br/>
+    ''' <em>ReadyState.EnuReadyState.None</em> if an error occurs 
     ''' </returns>
     ''' <remarks> Close add Files ,file in a jalralor folder , working file ,</remarks>
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -450,11 +450,11 @@ Class AU4x5502
             ' When CommonTasks reports NotReady, the files in the exercise folders are closed
             ' first. The original state is returned unless that closing fails. Any other non-Ready
             ' state is returned at once, without closing anything.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReturnReadyState As ReadyState
                     oReturnReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oReturnReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If oReturnReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                         Return oReturnReadyState
                     End If
@@ -465,7 +465,7 @@ Class AU4x5502
 
             'Test if the application is in edit mode
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadyState
             End If
@@ -490,7 +490,7 @@ Class AU4x5502
 
             'Close others files
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadyState
             End If
@@ -502,7 +502,7 @@ Class AU4x5502
 
             'Close files in jalralor folders
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType.ToString, Reflection.MethodBase.GetCurrentMethod.Name)
                 Return oReadyState
             End If

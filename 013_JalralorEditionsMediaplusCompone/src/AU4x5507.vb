@@ -365,7 +365,7 @@ Friend Class AU4x5507
             ' fails, in which case the close state is returned instead.
             If Not (oObjReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Si les traitements habituels du test complete ont déjà été effectué, inutile de recommencer
-                If (oObjReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko_ContinueTest) Then
+                If (oObjReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim oObjCloseReturn As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If (Not oObjCloseReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -374,7 +374,7 @@ Class AU4x5508
 
                 ' Only an Abort closes every file in the exercise and template folders before
                 ' returning. Other non-Ok states return without this cleanup.
-                If reponse.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Abort Then
+                If reponse.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     readyStateReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(pioResources), _
                         Paths.TemplateFolder(pioResources), pioResources)
                     If Not readyStateReturn.ReadyState = BASE.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -119,7 +119,7 @@ End Property
             preInitState = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             '------ On continue seulement si tout est ok
-            If preInitState.ReadyState <> enuReadyState.Ready Then
+            If preInitState.ReadyState <> enuReadyState.Ok Then
                 ' Returning here skips CommonTasks and SaveParamUser. pioUserParameters then
                 ' stays unset, and RestoreParamUser in TestComplete gets nothing saved by this
                 ' run.
@@ -309,7 +309,7 @@ End Property
 
             ' Checks run in a fixed order, and the first state that is not Ready goes back to
             ' the host. Later checks and MyBase.PreTest are then skipped.
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
@@ -318,7 +318,7 @@ End Property
             ApplicationManager.Activate()
 
             preTestState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
@@ -326,32 +326,32 @@ End Property
             ' GetWorkBook fills wbTravail ByRef. Every check below reads it, so this call must
             ' stay ahead of them.
             preTestState = My.Component.PreTest.GetWorkBook(Me.Resources, wbTravail, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
 
             preTestState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
 
             preTestState = My.Component.PreTest.IsWorkBookActive(Me.Resources, wbTravail)
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
 
             preTestState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, wbTravail)
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
 
 
             preTestState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, wbTravail)
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
@@ -359,7 +359,7 @@ End Property
             ' Sheet 1 is the sheet Test grades, so this check and Test must name the same
             ' sheet.
             preTestState = My.Component.PreTest.IsSheetActive(Me.Resources, wbTravail.Sheets(1))
-            If preTestState.ReadyState <> enuReadyState.Ready Then
+            If preTestState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "PreTest")
                 Return preTestState
             End If
@@ -420,7 +420,7 @@ End Property
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             ' RecupNiv fills both arrays only when B4 and B22 hold the two region labels.
@@ -433,7 +433,7 @@ End Property
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
 
             End If
 
@@ -442,7 +442,7 @@ End Property
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             ' The total label must appear in column B of the level-1 row, for example B24 when
@@ -453,7 +453,7 @@ End Property
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing: 100 here, 0 on every failed check above.
@@ -482,7 +482,7 @@ End Property
 
         ' Ready is returned whether the learner passed or not. The score carries the outcome,
         ' and only exceptions signal a failure to grade.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(enuReadyState.Ok)
 
     End Function
 
@@ -508,17 +508,17 @@ End Property
             ' When CommonTasks reports error, open files in the work and template folders are
             ' closed first. If closing also fails, its state is returned instead of the
             ' original one.
-            If testCompleteState.ReadyState <> enuReadyState.Ready Then
+            If testCompleteState.ReadyState <> enuReadyState.Ok Then
 
                 ' COMMENTS:
                 '
                 '---- La méthode TestComplete.CommonTasks a retournée la valeur error -> 
                 '---- on essaye de fermer tous les fichiers qui pourraient être présent dans 
                 '---- les dossiers de travail et de template
-                If testCompleteState.ReadyState = enuReadyState.error Then
+                If testCompleteState.ReadyState = enuReadyState.None Then
                     Dim closeAllFilesInJalralorFolderReadyState As ReadyState
                     closeAllFilesInJalralorFolderReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If closeAllFilesInJalralorFolderReadyState.ReadyState <> enuReadyState.Ready Then
+                    If closeAllFilesInJalralorFolderReadyState.ReadyState <> enuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return closeAllFilesInJalralorFolderReadyState
                     End If
@@ -541,7 +541,7 @@ End Property
             testCompleteState = My.Component.PreTest.IsInEditMode(Me.Resources)
             ' The steps below run only when the state is Ready, that is, the application is
             ' not in edit mode.
-            If testCompleteState.ReadyState <> enuReadyState.Ready Then
+            If testCompleteState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return testCompleteState
             End If
@@ -562,7 +562,7 @@ End Property
             testCompleteState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             ' Returning here skips RestoreParamUser below, so the Office settings saved in
             ' PreInit stay unrestored.
-            If testCompleteState.ReadyState <> enuReadyState.Ready Then
+            If testCompleteState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return testCompleteState
             End If
@@ -580,7 +580,7 @@ End Property
             testCompleteState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             ' This runs after RestoreParamUser. A failure here returns without reaching
             ' MyBase.TestComplete, but the settings are already restored.
-            If testCompleteState.ReadyState <> enuReadyState.Ready Then
+            If testCompleteState.ReadyState <> enuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return testCompleteState
             End If

@@ -439,7 +439,7 @@ Friend Class AU4x5602
 				' When the previous step was faulty, the files in the working and template
 				' folders are closed. The original OkPreviousFaulty state is still returned if
 				' that close succeeds. Only a failed close replaces it.
-				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OkPreviousFaulty Then
+				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
 					If oReadyStateTemp.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						' Trace de fin de la prise du test

@@ -398,7 +398,7 @@ Friend Class AU4x5604
                 ' When the common tasks report edit mode or unsaved files, this tries to close
                 ' all exercise files. The original failure state is still returned when that
                 ' close succeeds.
-                If objReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Test_is_in_Edit_Mode_or_files_are_unsaved Then
+                If objReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objReadyState2 As Plugin.Base.AssignedUnit.ReadyState
                     objReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Resources)
                     If objReadyState2.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -55,7 +55,7 @@ Friend Class AU4x5607
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
         Try
             Dim rsReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return rsReadyState
             End If
@@ -184,7 +184,7 @@ Friend Class AU4x5607
 
         Try
             rsReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
@@ -192,7 +192,7 @@ Friend Class AU4x5607
             My.Component.ApplicationManager.Activate()
 
             rsReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
@@ -200,31 +200,31 @@ Friend Class AU4x5607
             ' book is Nothing until GetWorkBook fills it. The checks after this line use it only
             ' once GetWorkBook has returned Ready. The path must match the one Init opened.
             rsReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, book, System.IO.Path.GetFullPath(IO.Path.Combine(Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
 
             rsReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
 
             rsReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, book)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
 
             rsReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, book)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
 
             rsReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, book)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
@@ -232,14 +232,14 @@ Friend Class AU4x5607
             ' Test also uses the first sheet and its first ListObject, so the exercise table must
             ' stay on sheet 1.
             rsReadyState = My.Component.PreTest.IsListObjectsNumberOk(Me.Resources, book.Sheets(1))
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
 
             ' Test reads filters 1 to 4 of the active sheet, so keep this 4 in step with them.
             rsReadyState = My.Component.PreTest.CountFilterOk(Me.Resources, book.Sheets(1), 4)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rsReadyState
             End If
@@ -294,7 +294,7 @@ Friend Class AU4x5607
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' AndAlso skips the filter reads when the active sheet is not in filter mode. Once it
@@ -309,7 +309,7 @@ Friend Class AU4x5607
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -322,7 +322,7 @@ Friend Class AU4x5607
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' A hidden totals row gives Response C, the same message as a wrong range.
@@ -332,7 +332,7 @@ Friend Class AU4x5607
                 result.Message = Resources.GetStringValue("Html_Response_C")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' DataBodyRange excludes the header and totals rows. With the expected body A2:D87,
@@ -352,14 +352,14 @@ Friend Class AU4x5607
                 result.Message = Resources.GetStringValue("Html_Response_B")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf CType(My.Component.ApplicationManager.Application.Selection, Range).Address <> "$A$2:$D$87" Then
                 sheet.Range(strActiveCellAdress).Select()
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf sheet.Range("A87").Text.ToString.ToLower() <> Resources.GetStringValue("Var_CellA87Value").ToLower() _
             Or sheet.Range("A86").Text.ToString.ToLower() <> Resources.GetStringValue("Var_CellA86Value").ToLower() _
             Or sheet.Range("A85").Text.ToString.ToLower() <> Resources.GetStringValue("Var_CellA85Value").ToLower() _
@@ -371,7 +371,7 @@ Friend Class AU4x5607
                 result.Message = Resources.GetStringValue("Html_Response_C")
 
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Score 100 is reached only when every check above has passed. Each failure returns
@@ -397,7 +397,7 @@ Friend Class AU4x5607
         End Try
 
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -416,10 +416,10 @@ Friend Class AU4x5607
             ' Only NotReady triggers the attempt to close every file in the exercise folders. If
             ' that attempt fails, its state is returned; otherwise the original NotReady state is
             ' returned. Other non-Ready states return at once.
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If rsReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If rsReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rsReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-                    If rsReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If rsReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return rsReadyState2
                     End If
@@ -429,7 +429,7 @@ Friend Class AU4x5607
             End If
 
             rsReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rsReadyState
             End If
@@ -438,7 +438,7 @@ Friend Class AU4x5607
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             rsReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rsReadyState
             End If
@@ -449,7 +449,7 @@ Friend Class AU4x5607
             My.Component.TestComplete.RestoreParamUser(Me.Resources, Paths.SourceFilePath, Me.pioUserParameters)
 
             rsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rsReadyState
             End If

@@ -128,7 +128,7 @@ Friend Class AU4x5610
             'Vérifie si l'application active est la bonne
             moReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             'Test si on peut continuer
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 ' Returning here skips SaveParamUser, so pioUserParameters stays Nothing.
@@ -320,7 +320,7 @@ Friend Class AU4x5610
             moReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
             'Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -333,7 +333,7 @@ Friend Class AU4x5610
             ' Edit mode is checked after the application has been brought to the front.
             moReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -346,7 +346,7 @@ Friend Class AU4x5610
                 moWorkBook, _
                 Path.GetFullPath(Path.Combine(Me.Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
             'Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -354,7 +354,7 @@ Friend Class AU4x5610
 
             'Vérifie que le fichier est masqué (il peut avoir été démasqué en mode debug)
             moReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -362,7 +362,7 @@ Friend Class AU4x5610
 
             'Vérifie que le bitmap est toujours actif et réactive la feuille si nécessaire
             moReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, moWorkBook)
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -370,7 +370,7 @@ Friend Class AU4x5610
 
             'Check le nombre de feuille
             moReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, moWorkBook)
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -378,7 +378,7 @@ Friend Class AU4x5610
 
             'Vérifie le nom des feuilles
             moReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, moWorkBook)
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -387,7 +387,7 @@ Friend Class AU4x5610
             'Check que les commentaires n'ont pas été modifié dans le workbook
             moReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, moWorkBook, 1, "K79")
             ' Must match the comment pair (1, "K79") created in InitComplete.
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return moReadyState
@@ -467,7 +467,7 @@ Friend Class AU4x5610
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_A"))
-                Return New ReadyState(EnuReadyState.Ready)
+                Return New ReadyState(EnuReadyState.Ok)
 
             Else
 
@@ -490,7 +490,7 @@ Friend Class AU4x5610
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
                     'Trace
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_B"))
-                    Return New ReadyState(EnuReadyState.Ready)
+                    Return New ReadyState(EnuReadyState.Ok)
 
                 Else
 
@@ -502,7 +502,7 @@ Friend Class AU4x5610
                         result.Message = Me.Resources.GetStringValue("Html_Response_B")
                         'Trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_B"))
-                        Return New ReadyState(EnuReadyState.Ready)
+                        Return New ReadyState(EnuReadyState.Ok)
 
                     Else
 
@@ -517,7 +517,7 @@ Friend Class AU4x5610
                             result.Message = Me.Resources.GetStringValue("Html_Response_C")
                             'Trace
                             TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_C"))
-                            Return New ReadyState(EnuReadyState.Ready)
+                            Return New ReadyState(EnuReadyState.Ok)
 
                         Else
 
@@ -530,7 +530,7 @@ Friend Class AU4x5610
                                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                                 'Trace
                                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_D"))
-                                Return New ReadyState(EnuReadyState.Ready)
+                                Return New ReadyState(EnuReadyState.Ok)
 
                             Else
 
@@ -558,7 +558,7 @@ Friend Class AU4x5610
                                     result.Message = Me.Resources.GetStringValue("Html_Response_D")
                                     'Trace
                                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", Me.Resources.GetStringValue("Html_Response_D"))
-                                    Return New ReadyState(EnuReadyState.Ready)
+                                    Return New ReadyState(EnuReadyState.Ok)
 
                                 End If
 
@@ -600,7 +600,7 @@ Friend Class AU4x5610
         'Trace
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         'Renvoi le résultat
-        Return New ReadyState(EnuReadyState.Ready)
+        Return New ReadyState(EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -619,16 +619,16 @@ Friend Class AU4x5610
             Dim moReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             'Teste la réussite de l'action si erreur alors trace et renvoie le résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
 
                 ' Si erreurs critiques
-                If moReadyState.ReadyState = EnuReadyState.CriticalError Then
+                If moReadyState.ReadyState = EnuReadyState.None Then
                     ' Ferme et efface les fichiers
                     Dim moCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
 
                     ' On a critical error the files are closed first. If that close fails, its
                     ' state is returned instead of the original error.
-                    If moCloseReadyState.ReadyState <> EnuReadyState.Ready Then
+                    If moCloseReadyState.ReadyState <> EnuReadyState.Ok Then
                         'Trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return moCloseReadyState
@@ -647,7 +647,7 @@ Friend Class AU4x5610
             'Vérifie que le composant est éditable
             moReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             'Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return moReadyState
@@ -659,7 +659,7 @@ Friend Class AU4x5610
             'Ferme les autres fichiers souvent crées par l'exercice
             moReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
             'Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return moReadyState
@@ -673,7 +673,7 @@ Friend Class AU4x5610
             ' Pour toute erreur critique
             moReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
             ' Test la réussite de l'action et agit en fonction du résultat
-            If moReadyState.ReadyState <> EnuReadyState.Ready Then
+            If moReadyState.ReadyState <> EnuReadyState.Ok Then
                 'Trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 ' This final check runs after the settings are restored, so a failure here

@@ -100,7 +100,7 @@ Friend Class AU4x5615
             Dim PreInitStatus As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
 
             ' Si l'application n'est pas valide, le composant n'est pas actif
-            If PreInitStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If PreInitStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -328,7 +328,7 @@ Friend Class AU4x5615
             Dim CommonTasksPreTestStatus As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
             ' Si CommonTasksPreTestStatus n'est pas OK on ne continue pas
-            If CommonTasksPreTestStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CommonTasksPreTestStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -343,7 +343,7 @@ Friend Class AU4x5615
             Dim IsInEditModeStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
 
             ' Si le mode édition n'est pas terminée, on envoi un message d'erreur dans le bandeau au lieu de passer automatiquement au test qui lui est correct
-            If IsInEditModeStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If IsInEditModeStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return IsInEditModeStatus
@@ -354,7 +354,7 @@ Friend Class AU4x5615
             Dim GetWorkBookStatus As AssignedUnit.ReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBook, Path.GetFullPath(Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
             ' Si le status de l'objet WorkBook n'est pas correct, on ne continue pas
-            If GetWorkBookStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If GetWorkBookStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 ' oWorkBook starts as Nothing and is only given to this call before the checks
@@ -364,7 +364,7 @@ Friend Class AU4x5615
 
             ' Le workbook "Statistiques N-1 N" est visible (et n'est pas masqué)
             Dim IsFileHideStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If IsFileHideStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If IsFileHideStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return IsFileHideStatus
@@ -374,7 +374,7 @@ Friend Class AU4x5615
             Dim IsWorkBookActiveStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBook)
 
             ' Si ca ne correspond pas au fichier <Statistiques N-1 N.xlsx>, on n'arrive pas à continuer le processus
-            If IsWorkBookActiveStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If IsWorkBookActiveStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return IsWorkBookActiveStatus
@@ -382,7 +382,7 @@ Friend Class AU4x5615
 
             ' Le workbook compte 2 feuilles (ni plus ni moins)
             Dim SheetNumberStatut As AssignedUnit.ReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBook)
-            If SheetNumberStatut.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If SheetNumberStatut.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Writing the file on the TraceLog
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return SheetNumberStatut
@@ -390,7 +390,7 @@ Friend Class AU4x5615
 
             ' Le nom des feuilles du workbook est conforme
             Dim SheetNameStatut As AssignedUnit.ReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBook)
-            If SheetNameStatut.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If SheetNameStatut.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Writing the file on the TraceLog
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return SheetNameStatut
@@ -400,7 +400,7 @@ Friend Class AU4x5615
             Dim CommentData1 As AssignedUnit.ReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 1, "K79")
             ' The sheet index and cell address checked here and below must match the pairs
             ' written by CreateComment in InitComplete (sheet 1 K79, sheet 2 K13).
-            If CommentData1.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CommentData1.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Writing the file on the TraceLog
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return CommentData1
@@ -408,7 +408,7 @@ Friend Class AU4x5615
 
             '' Le workbook compte 1commentaire dans le range K13 de la feuille "Attributions 20xx"
             Dim CommentData2 As AssignedUnit.ReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBook, 2, "K13")
-            If CommentData2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CommentData2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Writing the file on the TraceLog
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return CommentData2
@@ -418,7 +418,7 @@ Friend Class AU4x5615
 
             ' Test reads PivotTables().Item(1) on sheet 2 with no guard of its own. It depends
             ' on this check passing first.
-            If PivotTableNumberStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If PivotTableNumberStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return PivotTableNumberStatus
@@ -490,7 +490,7 @@ Friend Class AU4x5615
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 If oPt.Slicers.Count <> 2 Then
                     result.Score = 0
@@ -498,7 +498,7 @@ Friend Class AU4x5615
                     ' actual slicer count. For example, 3 slicers give "3".
                     result.Message = Resources.GetStringValue("Html_Response_B").Replace("#1", oPt.Slicers.Count.ToString)
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -514,7 +514,7 @@ Friend Class AU4x5615
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -538,7 +538,7 @@ Friend Class AU4x5615
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Vérifier que le mois coché du filtre <Mois> est bien celui attendu
@@ -549,7 +549,7 @@ Friend Class AU4x5615
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Full marks are given only when every check passes. There is no partial score:
             ' every other exit sets 0.
@@ -586,7 +586,7 @@ Friend Class AU4x5615
         ' This is reached only after the full-score path. Each early return traces its own
         ' response key instead.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IsOK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -607,16 +607,16 @@ Friend Class AU4x5615
             Dim CommonTasksTestCompleteStatus As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             ' Si CommonTasksTestCompleteStatus n'est pas OK on teste si l'application est sans assignation avec la méthode CloseAllFileInJalralorFolders
-            If CommonTasksTestCompleteStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CommonTasksTestCompleteStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Si l'application active Excel a été supprimée et qu'il y a un dossier de travail, on essaye de fermer le fichier
                 '     ==> si aucun fichier ouvert, pas d'erreur et ok pour continuer
-                If CommonTasksTestCompleteStatus.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NoCurrentAssignment Then
+                If CommonTasksTestCompleteStatus.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Verifier si le fichier a été fermé par l'apprenant
                     Dim CloseAllFileInJalralorFolderStatus As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' Closing files is attempted only when there is no current assignment. A
                     ' failure to close takes priority over the common-tasks status.
-                    If CloseAllFileInJalralorFolderStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+                    If CloseAllFileInJalralorFolderStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                         'Ecriture dans le fichier de trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -635,7 +635,7 @@ Friend Class AU4x5615
             Dim IsInEditModeStatus As AssignedUnit.ReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
 
             ' Si le mode édition n'est pas terminée, on envoi un message d'erreur dans le bandeau au lieu de passer automatiquement au test qui lui est correct
-            If IsInEditModeStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If IsInEditModeStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return IsInEditModeStatus
@@ -647,7 +647,7 @@ Friend Class AU4x5615
 
             ' Fermeture tous fichier non attendu
             Dim CloseOtherFilesStatus As AssignedUnit.ReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If CloseOtherFilesStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CloseOtherFilesStatus.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 
@@ -664,7 +664,7 @@ Friend Class AU4x5615
             Dim CloseAllFileInJalralorFolderStatus2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
             ' The user settings have already been restored at this point, even if this last
             ' check fails.
-            If CloseAllFileInJalralorFolderStatus2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.IsOK Then
+            If CloseAllFileInJalralorFolderStatus2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Ecriture dans le fichier de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 

@@ -471,7 +471,7 @@ Friend Class AU4x5617
                 ' On a file error, the open files in the exercise folders are closed before
                 ' the error is returned. If that closing fails, its own state is returned in
                 ' place of the file error.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.FileError Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If ioCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -70,7 +70,7 @@ Friend Class AU4x5703
             oReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
             ' Returning here comes before SaveParamUser, so no user settings are saved for
             ' this run.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -250,7 +250,7 @@ Friend Class AU4x5703
 
             ' Vérifie les tâches communes
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -263,7 +263,7 @@ Friend Class AU4x5703
 
             ' Vérifie si on est en mode édition
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -271,7 +271,7 @@ Friend Class AU4x5703
 
             ' Variable d'instance : wkbBook
             oReadyState = My.Component.PreTest.GetWorkBook(Resources, wkbBook, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -279,34 +279,34 @@ Friend Class AU4x5703
 
             ' Vérifie que le document soit en affichage normal
             oReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que c'est bien le document en cours
             oReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, wkbBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie le nombre de feuilles - Ajout de n'importe qu'elle feuille
             oReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, wkbBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, wkbBook)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' Vérifie que la feuille soit active
             oReadyState = My.Component.PreTest.IsSheetActive(Resources, CType(wkbBook.Sheets(1), Worksheet))
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -316,7 +316,7 @@ Friend Class AU4x5703
             oCell(0, 0) = 1
             oCell(0, 1) = "B2"
             oReadyState = My.Component.PreTest.IsValidCell(Me.Resources, wkbBook, oCell)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -325,19 +325,19 @@ Friend Class AU4x5703
             ' InitComplete. Changing a pair there without changing it here makes PreTest fail
             ' on the learner's workbook.
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, wkbBook, 1, "D8")
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, wkbBook, 2, "K84")
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsCommentOK(Resources, wkbBook, 3, "G21")
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -396,25 +396,25 @@ Friend Class AU4x5703
                 ' Ready means only that grading finished. The grade itself is carried by
                 ' result.Score, which is 0 on every early return and 100 only in the final
                 ' branch.
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf oRangeCell.Value.ToString = "" Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf Convert.ToBoolean(oRangeCell.HasFormula) = False Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf TypeOf oRangeCell.Value Is DateTime = False Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             ElseIf DateAndTime.Year(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Year") _
                     Or DateAndTime.Month(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Month") _
                     Or DateAndTime.Day(Convert.ToDateTime(oRangeCell.Value)).ToString <> Resources.GetStringValue("Var_Day") Then
@@ -422,7 +422,7 @@ Friend Class AU4x5703
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 ' Fin de l'étape
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone
@@ -447,7 +447,7 @@ Friend Class AU4x5703
 
         ' Fin de l'étape
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -460,13 +460,13 @@ Friend Class AU4x5703
         Try
             ' Tâche communes pour l'assigned Unit
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady makes the working folders get closed before returning. Any
                 ' other non-Ready state is returned with the files left as they are.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' This is the same close call made at the very end of a normal run.
                     oCloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If oCloseState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If oCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
                     End If
@@ -478,7 +478,7 @@ Friend Class AU4x5703
 
             ' Vérifie que l'application n'est pas en mode édition
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -493,7 +493,7 @@ Friend Class AU4x5703
             ' **************************************
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Returning here skips RestoreParamUser and the final folder close.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -507,7 +507,7 @@ Friend Class AU4x5703
             ' Fermer tous les documents Jalralor non fermés
             ' **************************************
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -59,7 +59,7 @@ Friend Class AU4x5704
             ' pioUserParameters then stays Nothing, and that is the value TestComplete later
             ' hands to RestoreParamUser.
             eEtatATester = My.Component.PreInit.IsValidApplication(Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return eEtatATester
             End If
@@ -187,7 +187,7 @@ Friend Class AU4x5704
             ' Every check returns the first state that is not Cool and runs nothing after it.
             ' The order of the checks therefore decides which message the learner sees when
             ' several problems exist at once.
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
@@ -197,21 +197,21 @@ Friend Class AU4x5704
 
             'Vérifie si l'utilisateur est en mode édition
             eEtatATester = My.Component.PreTest.IsInEditMode(Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie si le fichier est ouvert
             eEtatATester = My.Component.PreTest.GetWorkBook(Resources, oWorkBook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie si le fichier excel (le classeur) est visible
             eEtatATester = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
@@ -219,47 +219,47 @@ Friend Class AU4x5704
             'Vérifie si le fichier sur lequel l'utilisateur travail est actif
             eEtatATester = My.Component.PreTest.IsWorkBookActive(Resources, oWorkBook)
 
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie que le nombre de feuilles correspond au nombre de feuilles de l'unité de départ
             eEtatATester = My.Component.PreTest.IsSheetNumberOK(Resources, oWorkBook)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie que les feuilles n'ont pas été renommées
             eEtatATester = My.Component.PreTest.IsSheetsNameOK(Resources, oWorkBook)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie que la feuille sur laquelle travail l'utilisateur est active'
             eEtatATester = My.Component.PreTest.IsSheetActive(Resources, CType(oWorkBook.Sheets(2), Microsoft.Office.Interop.Excel.Worksheet))
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             'Vérifie si les commentaires, formules n'ont pas été modfiés
             eEtatATester = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 1, "D8")
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             eEtatATester = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 2, "K84")
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
 
             eEtatATester = My.Component.PreTest.IsCommentOK(Resources, oWorkBook, 3, "G21")
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return eEtatATester
             End If
@@ -308,7 +308,7 @@ Friend Class AU4x5704
             ' result.Message.
             If Not CheckRangeContent(result, oRange) Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", result.Message)
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Cool)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Scoring is all or nothing: 100 when every cell passes, 0 on the first failure.
@@ -332,7 +332,7 @@ Friend Class AU4x5704
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
 
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Cool)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Base.AssignedUnit.ReadyState
@@ -342,15 +342,15 @@ Friend Class AU4x5704
             Dim eEtatATester As Base.AssignedUnit.ReadyState
 
             eEtatATester = My.Component.TestComplete.CommonTasks(Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the Cold state closes the files in the exercise folders before
                 ' returning. Any other state that is not Cool returns without closing
                 ' anything.
-                If eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cold Then
+                If eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim eEtatFermeture As Base.AssignedUnit.ReadyState
                     eEtatFermeture = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If Not eEtatFermeture.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+                    If Not eEtatFermeture.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return eEtatFermeture
                     End If
@@ -361,7 +361,7 @@ Friend Class AU4x5704
 
             'Vérifie si l'utilisateur est en mode édition
             eEtatATester = My.Component.PreTest.IsInEditMode(Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return eEtatATester
             End If
@@ -372,7 +372,7 @@ Friend Class AU4x5704
 
             'Fermes tous les fichiers qui peuvent rester ouverts
             eEtatATester = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return eEtatATester
             End If
@@ -382,7 +382,7 @@ Friend Class AU4x5704
 
             'Supprime les fichiers copiés
             eEtatATester = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Cool Then
+            If Not eEtatATester.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return eEtatATester
             End If

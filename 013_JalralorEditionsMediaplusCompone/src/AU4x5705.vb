@@ -494,7 +494,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
             If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' KoEndAu still closes every file in the exercise folders before that state is
                 ' returned. Other non-Ok states are returned with the files left as they are.
-                If oResult.ReadyState = ReadyState.EnuReadyState.KoEndAu Then
+                If oResult.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseResult As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If Not oCloseResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -552,7 +552,7 @@ Finally_Return:
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 ' If the common tasks returned Break, try to find and close any file in jalralor folders
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Break Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
 
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Paths.TemplateFolder(Me.Resources), Me.Resources)
 

@@ -498,7 +498,7 @@ Friend Class AU4x5709
                 ' No means no student file is open but at least one template is. The files from
                 ' the training and template folders are then closed. No is still returned, unless
                 ' the closing itself fails, in which case that state is returned.
-                If pResult.ReadyState = ReadyState.EnuReadyState.No Then
+                If pResult.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Tous les fichiers ne sont pas ouverts : aucun fichier étudiant et un template au moins est ouvert.
                     ' Il faut fermer tous les documents ouverts à partir du dossier JalralorTraining et du dossier Template
                     Dim pResult1 As ReadyState

@@ -535,7 +535,7 @@ Friend Class AU4x5710
                ' Effectue les tâches TestComplete communes à tous les UAE
                ioREady = My.Component.TestComplete.CommonTasks(Resources)
                If ioREady.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                   If ioREady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.No Then
+                   If ioREady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                        ' Files in the exercise folders are closed only when the common tasks
                        ' answer No. Any other non-Ok state is returned with the files left open.
                        Dim ioCloseReady As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -76,7 +76,7 @@ Friend Class AU4x5711
             ' The application check comes first. An early non-ready return skips the process
             ' cleanup, the saving of user settings and the base PreInit.
             olReadyState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return olReadyState
             End If
@@ -277,7 +277,7 @@ Friend Class AU4x5711
             olReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
             ' Checks run in a fixed order, and the first non-ready state is returned as is, so
             ' later checks never run on a workbook that failed an earlier one.
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -287,21 +287,21 @@ Friend Class AU4x5711
 
             'Vérifie que l'élève est bien passsé en mode Edition
             olReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Contrôle la présence du classeur
             olReadyState = My.Component.PreTest.GetWorkBook(Me.Resources, oExcelWorkBook, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.Item(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             'Vérifie que le classeur est pas caché
             olReadyState = My.Component.PreTest.IsWorkBookHide(Me.Resources, Me.Resources.GetStringValue("File_DestinationName_1"))
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -309,7 +309,7 @@ Friend Class AU4x5711
             'Verifie si le classeur actif est bien le classeur à manipuler
             olReadyState = My.Component.PreTest.IsWorkBookActive(Me.Resources, oExcelWorkBook)
 
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -317,14 +317,14 @@ Friend Class AU4x5711
             'Verifie si le feuille est bien la feuille à manipuler
             olReadyState = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oExcelWorkBook)
 
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
 
             olReadyState = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oExcelWorkBook)
 
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -340,7 +340,7 @@ Friend Class AU4x5711
             oCellsRanges(1, 1) = "C9"
 
             olReadyState = My.Component.PreTest.IsValidCell(Me.Resources, oExcelWorkBook, oCellsRanges)
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -348,7 +348,7 @@ Friend Class AU4x5711
             'Controle la présence du commentaire sur la cellule
             olReadyState = My.Component.PreTest.IsCommentOK(Me.Resources, oExcelWorkBook, 1, "L20")
             ' This pairs with the comment created on L20 of sheet 1 in InitComplete.
-            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return olReadyState
             End If
@@ -426,7 +426,7 @@ Friend Class AU4x5711
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 ' This early return still passes through the Finally block, which clears the
                 ' local COM references.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'verifie si la valeur presente est correcte
@@ -470,7 +470,7 @@ Friend Class AU4x5711
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
 
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 Else
                     If oRangeH4.Formula.ToString() <> oCommon.convertListSeparator(strFormulaNoAbs) Then
@@ -478,7 +478,7 @@ Friend Class AU4x5711
                         result.Message = Me.Resources.GetStringValue("Html_Response_D")
 
                         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     End If
                 End If
 
@@ -491,7 +491,7 @@ Friend Class AU4x5711
                     result.Message = Me.Resources.GetStringValue("Html_Response_C")
 
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -506,7 +506,7 @@ Friend Class AU4x5711
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not Convert.ToBoolean(oRangeC9.HasFormula) Then
@@ -514,7 +514,7 @@ Friend Class AU4x5711
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Compares a slice of the C9 formula with Var_FirstCondition. The slice starts one
@@ -529,7 +529,7 @@ Friend Class AU4x5711
                 result.Message = Me.Resources.GetStringValue("Html_Response_F")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             If Not oRangeC9.Formula.ToString().EndsWith(Me.Resources.GetStringValue("Var_SecondCondition")) Then
@@ -537,7 +537,7 @@ Friend Class AU4x5711
                 result.Message = Me.Resources.GetStringValue("Html_Response_G")
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Score 100 is reached only when none of the checks above has returned.
@@ -575,7 +575,7 @@ Friend Class AU4x5711
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' This is reached only after the full score was set, because every rejection returns
         ' earlier.
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -591,16 +591,16 @@ Friend Class AU4x5711
             Dim olReadyState As ReadyState
             'on regarde si l'élève a passer le point avec l'assistant
             olReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a blocking state causes every file in the exercise and template folders
                 ' to be closed first. If that closing is itself not Ready, its state is
                 ' returned in place of the original one. Any other non-ready state returns
                 ' without closing anything.
-                If olReadyState.ReadyState = ReadyState.EnuReadyState.NotReadyToLeaveThisPoint Then 'si c'est une erreur bloquante
+                If olReadyState.ReadyState = ReadyState.EnuReadyState.None Then 'si c'est une erreur bloquante
                     Dim olCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
                     olCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
 
-                    If olCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If olCloseReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return olCloseReadyState
                     End If
@@ -613,7 +613,7 @@ Friend Class AU4x5711
             olReadyState = My.Component.PreTest.IsInEditMode(Me.Resources)
             ' A non-ready state here returns before any workbook is closed or any user setting
             ' is restored.
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return olReadyState
             End If
@@ -625,7 +625,7 @@ Friend Class AU4x5711
             olReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
             'si aucun fichier ouvert une erreur ce produit
-            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return olReadyState
             End If
@@ -638,7 +638,7 @@ Friend Class AU4x5711
             ' when it was passed.
             olReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Resources)
 
-            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If olReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return olReadyState
             End If

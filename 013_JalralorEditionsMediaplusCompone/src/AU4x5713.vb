@@ -426,7 +426,7 @@ Friend Class AU4x5713
          If pioReadyState.ReadyState <> (AssignedUnit.ReadyState.EnuReadyState.Ok) Then
             ' Only a Failed state still closes the files in the working and template folders
             ' before returning. Other non-Ok states return without doing so.
-            If pioReadyState.ReadyState = (AssignedUnit.ReadyState.EnuReadyState.Failed) Then
+            If pioReadyState.ReadyState = (AssignedUnit.ReadyState.EnuReadyState.None) Then
                Dim pioReadState As ReadyState
                pioReadState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                If pioReadState.ReadyState <> (AssignedUnit.ReadyState.EnuReadyState.Ok) Then

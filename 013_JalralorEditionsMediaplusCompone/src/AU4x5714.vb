@@ -774,7 +774,7 @@ Friend Class AU4x5714
 
                 ' A Critical state still closes every file in the exercise folders before it is
                 ' returned. A failure during that close takes priority and is returned instead.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Critical Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim ioCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Resources), Me.Resources)
 
@@ -921,7 +921,7 @@ Friend Class AU4x5714
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "IsCellsOK", "ShowDialogAndStartAgain#1")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
             Else 'Partie test dans la cellule D8
 
@@ -953,7 +953,7 @@ Friend Class AU4x5714
 
                     TraceHelp.FinTrace(Me.GetType.ToString, "IsCellsOK", "ShowDialogAndStartAgain#2")
 
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
                 End If
 
@@ -1032,7 +1032,7 @@ Friend Class AU4x5714
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "IsScenarioOK", "ShowDialogAndStartAgain#1")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
             Else
 
@@ -1057,7 +1057,7 @@ Friend Class AU4x5714
 
                     TraceHelp.FinTrace(Me.GetType.ToString, "IsScenarioOK", "ShowDialogAndStartAgain#2")
 
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
                 Else
 
@@ -1076,7 +1076,7 @@ Friend Class AU4x5714
 
                         TraceHelp.FinTrace(Me.GetType.ToString, "IsScenarioOK", "ShowDialogAndStartAgain#3")
 
-                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
                     Else
 
@@ -1096,7 +1096,7 @@ Friend Class AU4x5714
 
                             TraceHelp.FinTrace(Me.GetType.ToString, "IsScenarioOK", "ShowDialogAndStartAgain#4")
 
-                            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.IncorrectResolution, io_MessageBoxContent)
+                            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, io_MessageBoxContent)
 
                         End If
 

@@ -80,7 +80,7 @@ Friend Class AU4x5806
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.IsValidApplication(Resources)
             ' This early return skips SaveParamUser, so pioUserParameters is left unset for
             ' the RestoreParamUser call in TestComplete.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -272,7 +272,7 @@ Friend Class AU4x5806
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' A non-Ready state from the common tasks ends the stage before Excel is activated
             ' or the edit mode is checked.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -283,7 +283,7 @@ Friend Class AU4x5806
             ' Contrôler que l'utilisateur soit bien en mode edition
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
             ' The edit-mode check runs only after Excel has been activated.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -338,7 +338,7 @@ Friend Class AU4x5806
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             Dim iIndex As Integer
@@ -372,7 +372,7 @@ Friend Class AU4x5806
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Enregistrement du résultat du test
             result.Score = 100
@@ -398,7 +398,7 @@ Friend Class AU4x5806
 
         ' Message fin de fonction
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -419,17 +419,17 @@ Friend Class AU4x5806
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' ** En cas d'assistance
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' ** Nettoyer les dossiers de travail
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Error Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' ** Ferme les fichiers ESEC-AE
                     Dim oTempsReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     ' This point is reached only when the common tasks report Error. If
                     ' closing the files also fails, its own state is returned in place of the
                     ' original one.
-                    If oTempsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oTempsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oTempsReadyState
                     End If
@@ -444,7 +444,7 @@ Friend Class AU4x5806
             oReadyState = My.Component.PreTest.IsInEditMode(Resources)
             ' The same edit-mode check as PreTest runs before any workbook is closed. A
             ' non-Ready result leaves every file open.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -455,7 +455,7 @@ Friend Class AU4x5806
             ' ** Ferme les autres classeurs ouverts
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' A non-Ready state here returns before the user parameters are restored.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -466,7 +466,7 @@ Friend Class AU4x5806
             ' ** Ferme les fichiers ESEC-AE
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
             ' This final close runs only after the user parameters have been restored.
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

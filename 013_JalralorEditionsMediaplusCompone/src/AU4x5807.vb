@@ -406,7 +406,7 @@ Public Overrides Function TestComplete() As ReadyState
         oInitInfoReady = My.Component.TestComplete.CommonTasks(Resources)
         If oInitInfoReady.ReadyState <> ReadyState.enuReadyState.OK Then
             'ATTENTION : Ne pas tester le fichier si il n'a pas été ouvert !!!
-            If oInitInfoReady.ReadyState = ReadyState.enuReadyState.KO Then
+            If oInitInfoReady.ReadyState = ReadyState.enuReadyState.None Then
                 Dim oCloseInfoReady As ReadyState
                 oCloseInfoReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                 If oCloseInfoReady.ReadyState <> ReadyState.enuReadyState.OK Then

@@ -256,7 +256,7 @@ Friend Class AU4x5810
 
             'Common tasks
             olRet = My.Component.PreTest.CommonTasks(Me.Resources)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -268,7 +268,7 @@ Friend Class AU4x5810
 
             'Check make sure application is in edit mode
             olRet = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -277,7 +277,7 @@ Friend Class AU4x5810
 
             'Check if the workbook exists
             olRet = My.Component.PreTest.GetWorkBook(Me.Resources, oWorkBk, System.IO.Path.GetFullPath(System.IO.Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -286,7 +286,7 @@ Friend Class AU4x5810
 
             'Check if workbook is an hide window
             olRet = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -295,7 +295,7 @@ Friend Class AU4x5810
 
             'Check if the workbook is active
             olRet = My.Component.PreTest.IsWorkBookActive(Me.Resources, oWorkBk)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -304,7 +304,7 @@ Friend Class AU4x5810
 
             'Check the sheet number
             olRet = My.Component.PreTest.IsSheetNumberOK(Me.Resources, oWorkBk)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -313,7 +313,7 @@ Friend Class AU4x5810
 
             'Check the name of the sheet
             olRet = My.Component.PreTest.IsSheetsNameOK(Me.Resources, oWorkBk)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -323,7 +323,7 @@ Friend Class AU4x5810
             'Check the comment of the workflow
             ' Rule 1
             olRet = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBk, 1, "L13")
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 'End of Pre-Test part 
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
@@ -332,7 +332,7 @@ Friend Class AU4x5810
 
             ' Rule 2
             olRet = My.Component.PreTest.IsCommentOK(Me.Resources, oWorkBk, 2, "J16")
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return olRet
@@ -389,7 +389,7 @@ Friend Class AU4x5810
 
                 ' Returns directly and skips the success lines below, so the score stays 0
                 ' with the Html_Response_A message.
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -417,7 +417,7 @@ Friend Class AU4x5810
         'Trace Help end
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
         ' Returns a new ReadyStateTrue instead of MyBase.Test().
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -431,16 +431,16 @@ Friend Class AU4x5810
             olRet = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             'Si olRet n'est pas réussit on vérifie si l'erreur est "all files closed"
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyStateFalse triggers the cleanup of exercise and template files.
                 ' Other failing states are returned without it. Even after a successful
                 ' cleanup, the original failing olRet is still returned.
-                If olRet.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateFalse Then
+                If olRet.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     'Close all excel files in Jalralor’s exercises folder in all working documents comes from templates
                     Dim olRetClose As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     ' A failed cleanup takes precedence over the CommonTasks state.
-                    If olRetClose.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+                    If olRetClose.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Trace Help end
                         Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return olRetClose
@@ -454,7 +454,7 @@ Friend Class AU4x5810
 
             'Check make sure application is in edit mode
             olRet = My.Component.PreTest.IsInEditMode(Me.Resources)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return olRet
@@ -465,7 +465,7 @@ Friend Class AU4x5810
 
             'Close others working files if needed
             olRet = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return olRet
@@ -477,7 +477,7 @@ Friend Class AU4x5810
 
             'Close all excel files in Jalralor’s exercises folder in all working documents comes from templates
             olRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
-            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateTrue Then
+            If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Trace Help end
                 Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return olRet

@@ -69,7 +69,7 @@ Friend Class AU4x5812
             retReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
             ' A non-OK state is returned as is, and MyBase.PreInit is skipped.
-            If Not (retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK) Then
+            If Not (retReadyState.ReadyState = ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return retReadyState
             End If
@@ -228,7 +228,7 @@ Friend Class AU4x5812
             ' Checks run in a fixed order, and the first non-OK state is returned without running
             ' the rest.
             retReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
@@ -238,7 +238,7 @@ Friend Class AU4x5812
 
             ' Vérifie si on est en mode création de document
             retReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
@@ -246,31 +246,31 @@ Friend Class AU4x5812
             ' Récupère le contexte
             ' récupère l'objet Workbook
             retReadyState = My.Component.PreTest.GetWorkBook(Resources, objWorkbook, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
 
             retReadyState = My.Component.PreTest.IsWorkBookHide(Resources, Resources.GetStringValue("File_DestinationName_1"))
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
 
             retReadyState = My.Component.PreTest.IsWorkBookActive(Resources, objWorkbook)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
 
             retReadyState = My.Component.PreTest.IsSheetNumberOK(Resources, objWorkbook)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
 
             retReadyState = My.Component.PreTest.IsSheetsNameOK(Resources, objWorkbook)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
@@ -278,13 +278,13 @@ Friend Class AU4x5812
             ' If the learner removed or changed either comment added in InitComplete, the test
             ' does not run and this state is returned instead.
             retReadyState = My.Component.PreTest.IsCommentOK(Resources, objWorkbook, 1, "L13")
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
 
             retReadyState = My.Component.PreTest.IsCommentOK(Resources, objWorkbook, 2, "J16")
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return retReadyState
             End If
@@ -336,7 +336,7 @@ Friend Class AU4x5812
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' This return skips the final "Ok" trace. The failing path logs Html_Response_A
                 ' instead.
-                Return New ReadyState(ReadyState.EnuReadyState.StateOK)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             Else
                 result.score = 100
                 result.Message = Resources.HtmlWellDone
@@ -355,7 +355,7 @@ Friend Class AU4x5812
             objWorkbook = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.StateOK)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -373,12 +373,12 @@ Friend Class AU4x5812
             ' On Cancel, the files in the exercise folders are still closed before returning. Any
             ' other non-OK state returns without closing anything.
             retReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
-                If retReadyState.ReadyState = ReadyState.EnuReadyState.StateCancel Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
+                If retReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim ReadyStateClose As ReadyState
                     ReadyStateClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     ' If closing fails, its state is returned in place of the Cancel state.
-                    If Not ReadyStateClose.ReadyState = ReadyState.EnuReadyState.StateOK Then
+                    If Not ReadyStateClose.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return ReadyStateClose
                     End If
@@ -392,7 +392,7 @@ Friend Class AU4x5812
             ' Dans tous les composants testcomplete sauf pour le AU4x5812 on vérifie si le document affiché 
             ' est bien le document de l'exercice avant de le fermer
             retReadyState = My.Component.PreTest.IsInEditMode(Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return retReadyState
             End If
@@ -402,7 +402,7 @@ Friend Class AU4x5812
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             retReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return retReadyState
             End If
@@ -414,7 +414,7 @@ Friend Class AU4x5812
             ' There is no Finally in this method. An exception thrown before this line leaves the
             ' exercise folder files open.
             retReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.StateOK Then
+            If Not retReadyState.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return retReadyState
             End If

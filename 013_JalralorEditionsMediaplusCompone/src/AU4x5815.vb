@@ -308,7 +308,7 @@ Friend Class AU4x5815
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.KO Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadystateForClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
 
                     If oReadystateForClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

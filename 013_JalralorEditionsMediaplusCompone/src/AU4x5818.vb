@@ -80,7 +80,7 @@ Friend Class AU4x5818
 
             ' Program vérification Work Pc
             Dim roResult As ReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return roResult
             End If
@@ -181,7 +181,7 @@ Friend Class AU4x5818
         Try
 
             Dim roResult As ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return roResult
             End If
@@ -189,13 +189,13 @@ Friend Class AU4x5818
             My.Component.ApplicationManager.Activate()
 
             roResult = My.Component.PreTest.IsInEditMode(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return roResult
             End If
 
             roResult = My.Component.PreTest.IsWorkBookHide(Resources, "")
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return roResult
             End If
@@ -232,7 +232,7 @@ Friend Class AU4x5818
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             '  Vérification de la temporisation
@@ -241,7 +241,7 @@ Friend Class AU4x5818
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
 
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -261,7 +261,7 @@ Friend Class AU4x5818
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -274,12 +274,12 @@ Friend Class AU4x5818
         Try
             ' Fermeture des fichiers
             Dim roResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On ResetRequired the exercise folders are still emptied before returning. A
                 ' failure there takes precedence over the original result.
-                If roResult.ReadyState = ReadyState.EnuReadyState.ResetRequired Then
+                If roResult.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim roResultDeux As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-                    If roResultDeux.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If roResultDeux.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return roResultDeux
                     End If
@@ -291,14 +291,14 @@ Friend Class AU4x5818
             End If
 
             roResult = My.Component.PreTest.IsInEditMode(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return roResult
             End If
 
             My.Component.TestComplete.CloseNewFiles()
             roResult = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return roResult
             End If
@@ -315,7 +315,7 @@ Friend Class AU4x5818
 
             ' fermer tous les fichiers ouverts dans les dossiers d'exercices.
             roResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
-            If roResult.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return roResult
             End If

@@ -65,20 +65,20 @@ Friend Class AU2x5101
             Dim oResult As ReadyState = My.Component.PreInit.initAU(Resources)
             ' The first state that is not Launch is returned as it is, and the later checks
             ' are skipped.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 Return oResult
             End If
 
             ' Verif la présence de PowerPoint
             oResult = My.Component.PreInit.isApplicationInstalled(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oResult
             End If
 
             ' Verif si la boite de dialogue est fermée
             oResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oResult
             End If
@@ -243,7 +243,7 @@ Friend Class AU2x5101
             Dim oResult As ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             ' A state other than Launch from FinalTasks is returned without calling the base
             ' InitComplete.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oResult
             End If
@@ -291,7 +291,7 @@ Friend Class AU2x5101
 
             Dim oResult As ReadyState = My.Component.PreTest.CommonTasks(Resources)
             ' A state other than Launch is returned before the application is activated.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oResult
             End If
@@ -349,7 +349,7 @@ Friend Class AU2x5101
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Launch)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             oPresentation = ApplicationManager.Application.ActivePresentation
@@ -360,7 +360,7 @@ Friend Class AU2x5101
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Launch)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Tag de la présentation
@@ -372,7 +372,7 @@ Friend Class AU2x5101
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Launch)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' The Windows collection of PowerPoint is indexed from 1.
@@ -398,7 +398,7 @@ Friend Class AU2x5101
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Launch)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' This is reached only when the presentation name, the tags and the split checks
@@ -431,7 +431,7 @@ Friend Class AU2x5101
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Launch)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -449,15 +449,15 @@ Friend Class AU2x5101
             Dim oResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             ' Any state other than Launch ends TestComplete here, without restoring the user's
             ' settings. Only an Error state also empties the Jalralor folders.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
 
                 ' si c'est une erreur on nettoie, sinon on sort
-                If oResult.ReadyState = ReadyState.EnuReadyState.Error Then
+                If oResult.ReadyState = ReadyState.EnuReadyState.None Then
 
                     ' If the cleanup itself fails, its state is returned instead of the
                     ' original error state.
                     Dim oResultClean As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not oResultClean.ReadyState = ReadyState.EnuReadyState.Launch Then
+                    If Not oResultClean.ReadyState = ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oResultClean
                     End If
@@ -478,7 +478,7 @@ Friend Class AU2x5101
             oResult = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' When closing the other files fails, the method returns here.
             ' RestoreParamApplication and the folder cleanup after it are then skipped.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If
@@ -490,7 +490,7 @@ Friend Class AU2x5101
             oResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A failed folder cleanup is returned before FinalTasks, so files are not moved or
             ' deleted in that case.
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If
@@ -498,7 +498,7 @@ Friend Class AU2x5101
             ' Taches finales
             ' deplace et supprime les fichiers
             oResult = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If Not oResult.ReadyState = ReadyState.EnuReadyState.Launch Then
+            If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oResult
             End If

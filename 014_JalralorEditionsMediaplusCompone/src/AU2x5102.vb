@@ -365,7 +365,7 @@ Friend Class AU2x5102
                 ' OkPages closes the files in the working and template folders, then returns
                 ' early. The parameter restores and other closing steps below are skipped on
                 ' this path.
-                If resultCommonTasks.ReadyState = AssignedUnit.ReadyState.EnuReadyState.OkPages Then
+                If resultCommonTasks.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     'execute specific code here
                     Dim resultCloseFiles As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), _
                                                                                                                                Me.Paths.FullTemplatePath(Me.Resources), _

@@ -453,7 +453,7 @@ Friend Class AU2x5103
             If iieReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only Cancel still closes the files in the folders before returning. Any
                 ' other non-Ok state returns with nothing closed or restored.
-                If iieReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Cancel Then
+                If iieReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' If this cleanup itself fails, its state is returned instead of the
                     ' Cancel state.
                     Dim iieCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -353,7 +353,7 @@ Friend Class AU2x5104
                 ' On Fini, the files in the working folders are closed and Fini is returned. A
                 ' close failure takes precedence over Fini. User parameters are not restored on
                 ' this path.
-                If verifReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Fini Then
+                If verifReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim verifCloseState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If verifCloseState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -349,7 +349,7 @@ Friend Class AU2x5105
         Try
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Error] Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -386,7 +386,7 @@ Friend Class AU2x5106
             ' close fails.
             If (state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
-                If state.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NotOk Then
+                If state.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim subState As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (subState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then

@@ -83,16 +83,16 @@ Class AU2x5107
         Try
 
             enuResult = My.Component.PreInit.initAU(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return enuResult
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return enuResult
 
             enuResult = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return enuResult
             End If
 
             enuResult = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return enuResult
             End If
@@ -222,7 +222,7 @@ Class AU2x5107
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             enuResult = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return enuResult
             End If
@@ -259,7 +259,7 @@ Class AU2x5107
         Try
 
             enuResult = My.Component.PreTest.CommonTasks(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuResult
             End If
@@ -271,19 +271,19 @@ Class AU2x5107
             ' The path must be built exactly as in Init, from the destination folder and
             ' File_DestinationName_1. Otherwise GetPresentation looks for a different file.
             enuResult = My.Component.PreTest.GetPresentation(Me.Resources, PowerPointDoc, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuResult
             End If
 
             enuResult = My.Component.PreTest.IsPresentationActive(Me.Resources, PowerPointDoc)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuResult
             End If
 
             enuResult = My.Component.PreTest.TagOk(Me.Resources, PowerPointDoc)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return enuResult
             End If
@@ -340,7 +340,7 @@ Class AU2x5107
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' compter le nombre de slides JALRALOR2_1, JALRALOR2_2, JALRALOR2_3                             
@@ -348,7 +348,7 @@ Class AU2x5107
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' 4 slides
@@ -358,7 +358,7 @@ Class AU2x5107
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' Plus de 4 slides
@@ -366,7 +366,7 @@ Class AU2x5107
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+                Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
             End If
 
             ' il ne doit plus y avoir de tag de type JALRALOR4
@@ -377,7 +377,7 @@ Class AU2x5107
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+                    Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
                 End If
             Next
 
@@ -407,7 +407,7 @@ Class AU2x5107
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Reached only on full success. Every failing check has already returned with Score 0.
-        Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready))
+        Return (New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok))
 
     End Function
 
@@ -423,12 +423,12 @@ Class AU2x5107
 
         Try
             enuResult = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' An Inhibit result still closes the files in the exercise folders. If that
                 ' close fails, its state is returned instead of Inhibit.
-                If enuResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Inhibit Then
+                If enuResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim enuCloseResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If enuCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If enuCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return enuCloseResult
                     End If
@@ -446,7 +446,7 @@ Class AU2x5107
 
             ' Ferme tout les fichiers chargés non initialisés
             enuResult = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return enuResult
             End If
@@ -458,13 +458,13 @@ Class AU2x5107
             ' open.
             enuResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return enuResult
             End If
 
             enuResult = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
-            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If enuResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return enuResult
             End If

@@ -281,7 +281,7 @@ Friend Class AU2x5108 : Inherits AssignedUnitModel
             ' before returning. Any other non-Ok state returns with no cleanup. In both cases
             ' the saved settings are not restored.
             If retState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If retState.ReadyState = ReadyState.EnuReadyState.Ko Then
+                If retState.ReadyState = ReadyState.EnuReadyState.None Then
                     'Suppression dans le dossier JalralorTraces des fichiers utilisateur. 
                     Dim res As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If res.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -99,20 +99,20 @@ Friend Class AU2x5109
         Try
             ' On verifie que toutes les ressources sont integrer
             oAUResult = My.Component.PreInit.initAU(MyBase.Resources)
-            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oAUResult
             End If
 
             ' On verifie que l'application est installe
             oAUResult = My.Component.PreInit.isApplicationInstalled(MyBase.Resources)
-            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oAUResult
             End If
 
             ' On verifie que l'application est pas en cours d'execution
             oAUResult = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oAUResult
             End If
@@ -237,7 +237,7 @@ Friend Class AU2x5109
             'Parametre finaux
             oARS = My.Component.InitComplete.FinalTasks(MyBase.Resources, Me.Paths)
             ' A state other than Ready is returned without calling MyBase.InitComplete.
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oARS
             End If
@@ -274,7 +274,7 @@ Friend Class AU2x5109
         Try
             ' Prétraitement avant le test
             oARS = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
@@ -286,20 +286,20 @@ Friend Class AU2x5109
             oARS = My.Component.PreTest.GetPresentation(MyBase.Resources, oPres, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
             ' GetPresentation fills oPres from the same folder and file name used in Init. Every
             ' later check needs oPres, so when it fails none of them runs.
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
 
             oARS = My.Component.PreTest.IsPresentationActive(MyBase.Resources, oPres)
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
 
             'On vérifie le tag de l'unité
             oARS = My.Component.PreTest.TagOk(MyBase.Resources, oPres)
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
@@ -307,14 +307,14 @@ Friend Class AU2x5109
             'On vérifie que la diapositive est présente
             oARS = My.Component.PreTest.SlidesOk(MyBase.Resources, oPres, 3)
             ' Slide 3 must exist before its layout and tagged shapes are looked at below.
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
 
             'On vérifie que la disposition est bonne (Layout : ppLayoutCustom)
             oARS = My.Component.PreTest.SlideLayoutOk(MyBase.Resources, oPres, 3, Microsoft.Office.Interop.PowerPoint.PpSlideLayout.ppLayoutCustom)
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
@@ -323,14 +323,14 @@ Friend Class AU2x5109
             oARS = My.Component.PreTest.TagShapeOk(MyBase.Resources, oPres, 3, "JALRALOR1", Me.oReturn1)
             ' The state stored in oReturn1 here is what Test uses to find the first text block;
             ' oReturn2 plays the same part for the second block.
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
 
             'On vérifie que la shape est présente
             oARS = My.Component.PreTest.TagShapeOk(MyBase.Resources, oPres, 3, "JALRALOR2", Me.oReturn2)
-            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oARS.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oARS
             End If
@@ -392,7 +392,7 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'check vérifier s'il existe une espace proportionnelle '" "' au début ou à la fin au debut ou à la fin
             If sCaractereInterdit.Substring(0, 1) = " " Or sCaractereInterdit.Substring(0, 1) = vbTab Or sCaractereInterdit.Substring(Len(sCaractereInterdit) - 1, 1) = " " Or sCaractereInterdit.Substring(Len(sCaractereInterdit) - 1, 1) = vbTab Then
@@ -402,7 +402,7 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'check si le nombre de paragraphe est superieur à 1 ou qu'il existe un caractére de retour à la ligne à la fin du bloc
             If oPres.Slides(3).Shapes(bCountPar).TextFrame.TextRange.Lines(-1, -1).Count > 1 Or sCaractereInterdit.Substring(Len(sCaractereInterdit) - 1, 1) = vbVerticalTab Then
@@ -413,7 +413,7 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'check si le bloc d'écriture est valide
@@ -425,7 +425,7 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' CountPar adds one when the last paragraph still ends in a paragraph mark, so a
             ' trailing empty paragraph counts and makes the total 3.
@@ -436,7 +436,7 @@ Friend Class AU2x5109
                 ' "#1" in the message is replaced by the count found; three paragraphs give "3".
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_E").Replace("#1", iCountPar.ToString())
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'check si le premier ou le second paragraphe est vide
             If oTextFrame.TextRange.Paragraphs(1, -1).Text = vbCr Or oTextFrame.TextRange.Paragraphs(2, -1).Text = "" Then
@@ -446,7 +446,7 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_F")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'check s'il n'existe pas d'espace proportionnel au debut ou à la fin du premier et du second paragraphe
             olCarSpeciaux.Add(" ")
@@ -460,7 +460,7 @@ Friend Class AU2x5109
                     result.Score = 0
                     result.Message = MyBase.Resources.GetStringValue("Html_Response_G")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_G")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             Next
 
@@ -469,14 +469,14 @@ Friend Class AU2x5109
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_H")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_H")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             'check si le second paragraphe est de niveau 2
             If oTextFrame.TextRange.Paragraphs(2, -1).IndentLevel <> 2 Then
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_I")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_I")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Everything is good, well done !!
@@ -501,7 +501,7 @@ Friend Class AU2x5109
             olCarSpeciaux = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     '********************************************************************************************
@@ -523,10 +523,10 @@ Friend Class AU2x5109
             ' When CommonTasks is not Ready, the restore steps below are skipped. Files in the
             ' Jalralor folders are still closed unless the state is SkipTestComplete, and the
             ' CommonTasks state is returned if that close succeeds.
-            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
-                If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SkipTestComplete Then
+            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then
                     Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-                    If oCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseState
                     End If
@@ -544,7 +544,7 @@ Friend Class AU2x5109
             ' Fermeture de tout les documents autres que ceux ouvert par les AssignedUnits 
             ' Si dirty : on sauvegarde.
             oAUReadyState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oAUReadyState
             End If
@@ -555,7 +555,7 @@ Friend Class AU2x5109
 
             ' RULES-JALRALOR : Fermeture des documents restant ouvert, présent dans les répertoires Jalralor
             oAUReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(MyBase.Resources), Me.Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oAUReadyState
             End If
@@ -563,7 +563,7 @@ Friend Class AU2x5109
 
             'Parametre finaux
             oAUReadyState = My.Component.TestComplete.FinalTasks(MyBase.Resources, Me.Paths)
-            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oAUReadyState
             End If

@@ -90,20 +90,20 @@ Friend Class AU2x5110
             'Création du dossier Si nécessaire et ajout des appli dans lesquelles on trouve le embedded object
             rds = My.Component.PreInit.initAU(Resources)
             ' Each check returns its non-Ok state directly, and the later steps do not run.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return rds
             End If
 
             rds = My.Component.PreInit.isApplicationInstalled(Resources)
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return rds
             End If
 
             'Test if Word or Excel or PPT dialog open 
             rds = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return rds
             End If
@@ -267,7 +267,7 @@ Friend Class AU2x5110
             rds = My.Component.InitComplete.FinalTasks(Resources, Paths)
             ' A non-Ok state from FinalTasks is returned as is, and the base InitComplete is
             ' skipped.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
                 Return rds
             End If
@@ -316,7 +316,7 @@ Friend Class AU2x5110
         Try
             'Verification de la présence du fichier de réponse
             rds = My.Component.PreTest.CommonTasks(Resources)
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rds
             End If
@@ -327,7 +327,7 @@ Friend Class AU2x5110
             rds = My.Component.PreTest.GetPresentation(Resources, pp, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
             ' The path rebuilt here must match the file copied and opened in Init.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rds
             End If
@@ -335,7 +335,7 @@ Friend Class AU2x5110
             'Is Presentation still open
             rds = My.Component.PreTest.IsPresentationActive(Resources, pp)
 
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rds
             End If
@@ -343,7 +343,7 @@ Friend Class AU2x5110
             'Check if tag is OK
             rds = My.Component.PreTest.TagOk(Resources, pp)
 
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return rds
             End If
@@ -421,7 +421,7 @@ Friend Class AU2x5110
                 'Fin de Trace
                 TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
 
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Example: with 4 slides, if only slide 2 carries the tag, the loop stops at 2 and
@@ -453,7 +453,7 @@ Friend Class AU2x5110
 
         'Fin de Trace
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -471,13 +471,13 @@ Friend Class AU2x5110
         Try
             ' When CommonTasks is not Ok, none of the restore or close steps below run.
             rds = My.Component.TestComplete.CommonTasks(Resources)
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only the Ko state closes the files in the working and template folders
                 ' before leaving. If that close fails, its own state is returned instead.
-                If rds.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateKo Then
+                If rds.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rdsClose As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' Other non-Ok states from CommonTasks skip this close entirely.
-                    If rdsClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+                    If rdsClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return rdsClose
                     End If
@@ -497,7 +497,7 @@ Friend Class AU2x5110
             rds = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If CloseOtherFiles fails, the application settings are not restored and the
             ' folder files stay open.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rds
             End If
@@ -508,7 +508,7 @@ Friend Class AU2x5110
             rds = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' The folder files are closed only after the application settings have been
             ' restored.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rds
             End If
@@ -517,7 +517,7 @@ Friend Class AU2x5110
             rds = My.Component.TestComplete.FinalTasks(Resources, Paths)
             ' A non-Ok state from FinalTasks is returned as is, and the base TestComplete is
             ' skipped.
-            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReadyStateOk Then
+            If rds.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return rds
             End If

@@ -511,7 +511,7 @@ Friend Class AU2x5112
                 ' the CommonTasks state is returned. Parameter restoration and the other
                 ' closing steps below are skipped on this path. A failed close returns its own
                 ' state instead.
-                If tmpReturn.ReadyState = ReadyState.EnuReadyState.Restarted Then
+                If tmpReturn.ReadyState = ReadyState.EnuReadyState.None Then
                     '*************************************************************************************'
                     '                       FERMETURE DES FICHIERS OUVERTS DANS LES DOSSIERS EN COURS     '
                     '*************************************************************************************'

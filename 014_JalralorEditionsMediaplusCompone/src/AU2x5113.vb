@@ -65,13 +65,13 @@ Class AU2x5113
         Try
 
             objReadyState = _PreInit.initAU(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return objReadyState
 
             objReadyState = _PreInit.isApplicationInstalled(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit") : Return objReadyState
 
             objReadyState = _PreInit.IsDialogBoxClosed(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit") : Return objReadyState
 
             ' Runs only after the three readiness checks above have all returned IsReady. A
             ' non-ready state is returned to the caller instead of throwing.
@@ -176,7 +176,7 @@ Class AU2x5113
             CType(My.Component.ApplicationManager.Application.CommandBars, Microsoft.Office.Core._CommandBars).ExecuteMso("FileSave")
 
             objReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete") : Return objReadyState
 
 
         Catch ex As WindowsApplicationException
@@ -210,21 +210,21 @@ Class AU2x5113
         Try
 
             objReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             My.Component.ApplicationManager.Activate(False)
 
             objReadyState = My.Component.PreTest.GetPresentation(Me.Resources, objPresentation, IO.Path.GetFullPath(IO.Path.Combine(Me.Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             objReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, objPresentation)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             objReadyState = My.Component.PreTest.TagOk(Me.Resources, objPresentation)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
             objReadyState = My.Component.PreTest.SlidesOk(Me.Resources, objPresentation, 5)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest") : Return objReadyState
 
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
@@ -272,7 +272,7 @@ Class AU2x5113
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Every shape on slide 3's notes page is scanned, and the first one carrying the
@@ -288,7 +288,7 @@ Class AU2x5113
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' This check must stay before the whitespace check, because the Substring calls
@@ -297,7 +297,7 @@ Class AU2x5113
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Only the first and last characters of the whole note text are checked, for a
             ' space or a tab. For example, "  Note" and "Note" followed by a tab both fail,
@@ -308,7 +308,7 @@ Class AU2x5113
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -334,7 +334,7 @@ Class AU2x5113
         End Try
 
         Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -352,10 +352,10 @@ Class AU2x5113
 
         Try
             objReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then
-                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.InitImpossible Then
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
+                If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
+                    If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
                 End If
                 Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return objReadyState
@@ -369,17 +369,17 @@ Class AU2x5113
             ' Closes working file 1, the one copied and opened in Init.
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
             objReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             ' The last closing pass covers files still open from the member and template
             ' folders.
             objReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
 
             objReadyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
-            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.IsReady Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
+            If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete") : Return objReadyState
 
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

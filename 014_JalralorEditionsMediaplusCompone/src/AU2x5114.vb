@@ -339,7 +339,7 @@ Friend Class AU2x5114
 
                 ' On Fatal, all files in the working folders are closed before returning. If
                 ' closing them fails, that state is returned instead of the Fatal one.
-                If FuncReturnReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Fatal Then
+                If FuncReturnReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim retfunc As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = _
                         My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -367,7 +367,7 @@ Friend Class AU2x5115
                 ' InProgress is handled apart from other failures. All presentations in the
                 ' Jalralor folders are closed, then the original state is still returned
                 ' unless that closing fails.
-                If (oReturn.ReadyState = ReadyState.EnuReadyState.InProgress) Then
+                If (oReturn.ReadyState = ReadyState.EnuReadyState.None) Then
                     'Dans le cas ou la référence n'est pas trouvée, ot=Dû encore une fois à BUG Office, on ferme toutes les présentation JALRALOR
                     Dim oReturn2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If (oReturn2.ReadyState <> ReadyState.EnuReadyState.Ok) Then

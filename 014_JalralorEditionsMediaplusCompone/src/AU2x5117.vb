@@ -347,7 +347,7 @@ Friend Class AU2x5117
                 ' Only Nok triggers the long close of every file in the Jalralor folders. Any
                 ' other non-Ok state is returned as is. If that close fails, its state is returned
                 ' instead of rs.
-                If rs.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Nok Then
+                If rs.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'les fichiers dans les dossiers Jalralor appartiennent à l'eleve : longue fermeture
                     Dim rsClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rsClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -58,13 +58,13 @@ Friend Class AU2x5118
         TraceHelp.DebutTrace(Me.GetType.ToString, NameOf(PreInit))
         Try
             oUrState = My.Component.PreInit.initAU(Resources)
-            If oUrState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If oUrState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return oUrState
             End If
 
             oUrState = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If oUrState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If oUrState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreInit))
                 Return oUrState
             End If
@@ -72,7 +72,7 @@ Friend Class AU2x5118
             ' Vérifions si il n'y a aucun boite modale d'Office d'ouverte 
             oUrState = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If oUrState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If oUrState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreInit))
                 Return oUrState
             End If
@@ -173,7 +173,7 @@ Friend Class AU2x5118
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             oUrState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If oUrState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If oUrState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(InitComplete))
                 Return oUrState
             End If
@@ -202,7 +202,7 @@ Friend Class AU2x5118
         TraceHelp.DebutTrace(Me.GetType.ToString, NameOf(PreTest))
         Try
             Dim osuState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreTest))
                 Return osuState
             End If
@@ -212,7 +212,7 @@ Friend Class AU2x5118
             ' Récupère la présentation
             osuState = My.Component.PreTest.GetPresentation(Resources, osPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreTest))
                 Return osuState
             End If
@@ -220,7 +220,7 @@ Friend Class AU2x5118
             ' Vérifie que la présentation est bien ouverte
             osuState = My.Component.PreTest.IsPresentationActive(Resources, osPresentation)
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreTest))
                 Return osuState
             End If
@@ -228,7 +228,7 @@ Friend Class AU2x5118
             ' Vérifie que le fichier possède le tag du projet
             osuState = My.Component.PreTest.TagOk(Resources, osPresentation)
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreTest))
                 Return osuState
             End If
@@ -236,7 +236,7 @@ Friend Class AU2x5118
             ' La présentation doit avoir 5 diapositives
             osuState = My.Component.PreTest.SlidesOk(Resources, osPresentation, 5)
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(PreTest))
                 Return osuState
             End If
@@ -280,7 +280,7 @@ Friend Class AU2x5118
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(Test), "Html_Response_B")
                 ' The step returns URSuccess even for a wrong answer. Only Score and Message
                 ' tell the outcomes apart.
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.URSuccess)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Only ppSlideSizeOnScreen16x9 reaches the score of 100. Every other non-custom
             ' size, including the start state set in InitComplete, scores 0 with response A.
@@ -288,7 +288,7 @@ Friend Class AU2x5118
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(Test), "Html_Response_A")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.URSuccess)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -306,7 +306,7 @@ Friend Class AU2x5118
             osPresentation = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, NameOf(Test), "Ok")
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.URSuccess)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 #Region "TestComplete"
@@ -322,14 +322,14 @@ Friend Class AU2x5118
             ' Vérifions si il n'y a aucun boite modale d'Office d'ouverte 
             Dim osuState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' URTrue is handled apart from other non-success states: files in the working
                 ' and template folders are closed first. The original state is still returned
                 ' unless that closing fails.
-                If osuState.ReadyState = ReadyState.EnuReadyState.URTrue Then
+                If osuState.ReadyState = ReadyState.EnuReadyState.Ok Then
                     Dim osuCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If osuCloseState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+                    If osuCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
                         Return osuCloseState
                     End If
@@ -344,7 +344,7 @@ Friend Class AU2x5118
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             osuState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
                 Return osuState
             End If
@@ -354,13 +354,13 @@ Friend Class AU2x5118
             ' Runs on the success path too, after the application settings have been restored.
             osuState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
                 Return osuState
             End If
 
             osuState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If osuState.ReadyState <> ReadyState.EnuReadyState.URSuccess Then
+            If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(TestComplete))
                 Return osuState
             End If

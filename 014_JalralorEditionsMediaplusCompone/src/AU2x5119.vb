@@ -448,7 +448,7 @@ Friend Class AU2x5119
 
                 'si La TestComplete est partiellement prêt a etre invalidé
                 '(application fermée par Exemple)
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.ReadyToBeInvalidated Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     'fermeture de tout fichier resté ouvert dans les dossiers JALRALOR
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -59,19 +59,19 @@ Friend Class AU2x5120
 
 
             oState = My.Component.PreInit.initAU(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 Return oState
             End If
 
 
             oState = My.Component.PreInit.isApplicationInstalled(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oState
             End If
 
             oState = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oState
             End If
@@ -188,7 +188,7 @@ Friend Class AU2x5120
 
             'Validation finale
             Dim oState As WindowsReadyState = My.Component.InitComplete.FinalTasks(MyBase.Resources, Paths)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oState
             End If
@@ -228,7 +228,7 @@ Friend Class AU2x5120
             Dim oState As WindowsReadyState
 
             oState = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oState
             End If
@@ -266,7 +266,7 @@ Friend Class AU2x5120
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ready)
+                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ok)
             End If
 
             'Le document ne doit pas avoir été enregistré
@@ -274,7 +274,7 @@ Friend Class AU2x5120
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ready)
+                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ok)
             End If
             ' The presentation must be newer than the start of the exercise. The date read from
             ' built-in property 11 must be strictly later than dDate, so a value equal to it also
@@ -283,7 +283,7 @@ Friend Class AU2x5120
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ready)
+                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ok)
             End If
 
             'Theme par defaut
@@ -293,7 +293,7 @@ Friend Class AU2x5120
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ready)
+                Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -313,7 +313,7 @@ Friend Class AU2x5120
             Throw LocalEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ready)
+        Return New WindowsReadyState(WindowsReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -331,14 +331,14 @@ Friend Class AU2x5120
             Dim oState As WindowsReadyState
 
             oState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 ' On NotReady, the files in the user and template folders are closed first, and a
                 ' failure there is returned instead of oState. On any non-Ready state, neither the
                 ' presentation settings nor the application settings are restored.
-                If oState.ReadyState = WindowsReadyState.EnuReadyState.NotReady Then
+                If oState.ReadyState = WindowsReadyState.EnuReadyState.None Then
 
                     Dim state As WindowsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-                    If state.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+                    If state.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return state
                     End If
@@ -358,7 +358,7 @@ Friend Class AU2x5120
             ' If this is not Ready, the method returns before RestoreParamApplication runs, so the
             ' application settings stay as the exercise left them.
             oState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If
@@ -367,13 +367,13 @@ Friend Class AU2x5120
 
             'fermeture des fichiers ouvert depuis le dossier user
             oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If
 
             oState = My.Component.TestComplete.FinalTasks(MyBase.Resources, Paths)
-            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ready Then
+            If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oState
             End If

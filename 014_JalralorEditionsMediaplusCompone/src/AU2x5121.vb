@@ -59,12 +59,12 @@ Class AU2x5121
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreInit.initAU(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -73,7 +73,7 @@ Class AU2x5121
             ' SaveParamApplication run only when all three checks return Ready, so
             ' pioUserParameters stays Nothing on any early return.
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -208,7 +208,7 @@ Class AU2x5121
             My.Component.InitComplete.testSave = False
 
             oReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                 Return oReadyState
             End If
@@ -250,7 +250,7 @@ Class AU2x5121
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -262,7 +262,7 @@ Class AU2x5121
             ' On a Ready result pptPresentation holds the matched presentation. SlidesOk is
             ' reached only on Ready, so it never receives Nothing from this call.
             oReadyState = Me.IsPresentationActive(pptPresentation)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -270,7 +270,7 @@ Class AU2x5121
             ' Receives the presentation matched by IsPresentationActive, not necessarily the
             ' one created in Init.
             oReadyState = My.Component.PreTest.SlidesOk(Resources, pptPresentation, 1)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -318,7 +318,7 @@ Class AU2x5121
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -340,7 +340,7 @@ Class AU2x5121
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
     ''' <summary>
@@ -396,16 +396,16 @@ Class AU2x5121
                 End With
                 If Not bSaved Then
                     TraceHelp.FinTrace(Me.GetType().ToString(), "IsPresentationActive", "General_Message_C")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.PreRequisiteError, mcMessageBoxContent)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, mcMessageBoxContent)
                 Else
                     TraceHelp.FinTrace(Me.GetType().ToString(), "IsPresentationActive", "General_Message_A")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.PreconditionError, mcMessageBoxContent)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, mcMessageBoxContent)
                 End If
             End If
 
             TraceHelp.FinTrace(Me.GetType().ToString(), "IsPresentationActive", "Ok")
 
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
         Catch ex As Common.Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType().ToString(), "IsPresentationActive")
@@ -433,16 +433,16 @@ Class AU2x5121
 
             'Tâches communes finales
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
                 ' Folder files are closed here only for an Error state. Other non-Ready states
                 ' return without closing anything. If the close also fails, its state is
                 ' returned instead of the original one.
-                If (oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Error) Then
+                If (oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
 
                     'On ferme tous les fichiers des répertoires Jalralor
                     Dim oReadyState2 As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                    If (oReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return oReadyState2
                     End If
@@ -460,7 +460,7 @@ Class AU2x5121
 
             'On ferme toutes les autres présentations ouvertes
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -470,14 +470,14 @@ Class AU2x5121
 
             'On ferme tous les fichiers des répertoires Jalralor
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If
 
             ' FinalTasks runs last, after every close step has returned Ready.
             oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return oReadyState
             End If

@@ -566,7 +566,7 @@ Friend Class AU2x5201
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Etape 2) Fermeture du fichier en cours de travail sans sauvegarde
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -718,7 +718,7 @@ Friend Class AU2x5201
             If oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Underline = MsoTriState.msoTrue Or oCustomLayout.Shapes(2).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Or oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).TextFrame.TextRange.Paragraphs(1, -1).Font.Color.RGB <> 0 Then
                 ' Tracing
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Worning, oDialogBox)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oDialogBox)
             Else
                 ' Tracing
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "OK")

@@ -651,7 +651,7 @@ Friend Class AU2x5202
                 ' cleanup fails, its result replaces the original one; otherwise the
                 ' RetryOnError result is returned. On this path the presentation and
                 ' application settings are not restored.
-                If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.RetryOnError Then
+                If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oResult2 As AssignedUnit.ReadyState
 
                     oResult2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -406,7 +406,7 @@ Class AU2x5203
             If Not Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' When the common tasks answer No, files in both folders are still closed
                 ' before that answer is returned. Any other non-Ok answer is returned at once.
-                If Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.No Then
+                If Check.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CheckJalralorFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If Not CheckJalralorFiles.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -568,7 +568,7 @@ Class AU2x5203
             'CHECK SLIDEMASTER TEXT 
             If oCustomLayout.Shapes.Item(2).TextFrame.TextRange.Paragraphs(2, -1).Text <> sInitText Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialog_StartAgain, MBC)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, MBC)
             End If
 
             TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "OK")

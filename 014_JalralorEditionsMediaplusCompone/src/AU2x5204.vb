@@ -625,7 +625,7 @@ Friend Class AU2x5204
             If oReadyState.ReadyState <> Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Close All Files in Jalralor Folders on Error Trap
-                If oReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReadyState.ReadyState = Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Close All Files in Jalralor Folders
                     Dim oReadyStateJALRALORCloseFiles As Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -47,14 +47,14 @@ Friend Class AU2x5205
             Dim rdState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
             rdState = MC.PreInit.initAU(Me.Resources)
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 rdState = MC.PreInit.isApplicationInstalled(Me.Resources)
-                If Not rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If Not rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return rdState
                 End If
                 rdState = MC.PreInit.IsDialogBoxClosed(Me.Resources)
-                If Not rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If Not rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return rdState
                 End If
@@ -196,7 +196,7 @@ Friend Class AU2x5205
             MC.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             rdState = MC.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -237,7 +237,7 @@ Friend Class AU2x5205
 
             ' Commun à toutes les unités assignées
             ereadyState = MC.PreTest.CommonTasks(Me.Resources)
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -253,7 +253,7 @@ Friend Class AU2x5205
                 Path.GetFullPath(Path.Combine( _
                 Me.Paths(Me.Resources), _
                 Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -261,7 +261,7 @@ Friend Class AU2x5205
             End If
 
             ereadyState = MC.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -269,7 +269,7 @@ Friend Class AU2x5205
             End If
 
             ereadyState = MC.PreTest.TagOk(Me.Resources, oPresentation)
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -277,7 +277,7 @@ Friend Class AU2x5205
             End If
 
             ereadyState = MC.PreTest.SlidesOk(Me.Resources, oPresentation, 5)
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -286,7 +286,7 @@ Friend Class AU2x5205
             ' Création de la référence aux shapes
             ereadyState = MC.PreTest.TagShapeOk(Me.Resources, oPresentation, 3, "JALRALOR2", Me.oShapeStateJALRALOR2_3, False)
 
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -298,7 +298,7 @@ Friend Class AU2x5205
             ' must have returned Ready before either runs.
             ereadyState = MC.PreTest.IsNumberparagraphOK(Me.Resources, oPresentation, 3, Me.oShapeStateJALRALOR2_3.ShapeIndex, Me.pioUserParameters.NumberParagraph)
 
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -311,7 +311,7 @@ Friend Class AU2x5205
             ereadyState = MC.PreTest.IsSlideMasterOK(Me.Resources, oPresentation, iShapeCount, 3, 5, oCustomlayout, iShapeLayout)
 
 
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -322,7 +322,7 @@ Friend Class AU2x5205
             ' CheckLayout must stay after it. If the field is still Nothing, the shape access in
             ' CheckLayout throws and is reported with the CheckLayout error number.
             ereadyState = CheckLayout(Me.Resources, oPresentation, oCustomlayout)
-            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ereadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
@@ -376,12 +376,12 @@ Friend Class AU2x5205
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready is returned even with a score of 0. A wrong answer is a result of the
                 ' step, not a failure of it, so only Score and Message tell a pass from a fail.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf Not (oTextFrame.TextRange.Paragraphs(9).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignRight) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 For ixparagraph = 1 To 7
                     If oTextFrame.TextRange.Paragraphs(ixparagraph).ParagraphFormat.Alignment = Ppt.PpParagraphAlignment.ppAlignLeft Then
@@ -397,7 +397,7 @@ Friend Class AU2x5205
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_C")
                     MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
             ' Reached only when paragraphs 8 and 9 are right-aligned and 1 to 7 are left-aligned.
@@ -424,7 +424,7 @@ Friend Class AU2x5205
 
         'exo bon
         MICO.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -437,18 +437,18 @@ Friend Class AU2x5205
         Try
 
             rdState = MC.TestComplete.CommonTasks(Resources)
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 ' An Unknown state from CommonTasks first closes every file in the working
                 ' folders. If that succeeds, the original Unknown state is still returned. Any
                 ' other non-Ready state is returned as is. Both paths return before the user
                 ' parameters are restored below.
-                If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Unknown Then
+                If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim rdState2 As Client.Plugin.Base.AssignedUnit.ReadyState
 
                     rdState2 = MC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If rdState2.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If rdState2.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         ' Ok
                     Else
                         MICO.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -467,7 +467,7 @@ Friend Class AU2x5205
 
             rdState = MC.TestComplete.CloseOtherFiles(Resources)
 
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -477,7 +477,7 @@ Friend Class AU2x5205
             MC.TestComplete.RestoreParamApplication(Me.pioUserParameters)
 
             rdState = MC.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -485,7 +485,7 @@ Friend Class AU2x5205
             End If
 
             rdState = MC.TestComplete.FinalTasks(Me.Resources, Me.Paths)
-            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rdState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' OK
             Else
                 MICO.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -553,7 +553,7 @@ Friend Class AU2x5205
             MICO.TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "OK")
             ' messageBoxContent is also attached to the Ready state, so the caller gets the same
             ' content on both outcomes.
-            rdState = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready, messageBoxContent)
+            rdState = New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok, messageBoxContent)
             Return rdState
 
         Catch itfex As Jalralor.Editions.Common.Exceptions.WindowsApplicationException

@@ -561,7 +561,7 @@ Class AU2x5206
 
             oReturn = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
-                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.RedoTest Then
+                If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On RedoTest, files in the work and template folders are closed first. If
                     ' that fails, its result is returned instead of RedoTest. Any other non-OK
                     ' state is returned without closing anything.

@@ -633,7 +633,7 @@ Friend Class AU2x5207
                 ' Only the Reset state closes the files in the working folders before
                 ' returning. Other non-OK states return without closing files or restoring
                 ' settings.
-                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Reset Then
+                If ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oAr As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oAr.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -724,7 +724,7 @@ Friend Class AU2x5207
                 ' or master instead ends up here. The Error state carries the warning box
                 ' built above.
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "ShowDialogAndStartAgain")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Error, oMsgBoxContent)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.None, oMsgBoxContent)
             Else
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckLayout", "OK")
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.OK, oMsgBoxContent)

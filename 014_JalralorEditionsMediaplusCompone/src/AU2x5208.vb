@@ -106,20 +106,20 @@ Friend Class AU2x5208
             ' Each check below stops at the first non-ready state. The application options are
             ' only saved once every check has passed.
             ePreInitReady = My.Component.PreInit.initAU(Resources)
-            If ePreInitReady.ReadyState <> state.Ready Then
+            If ePreInitReady.ReadyState <> state.Ok Then
                 Return ePreInitReady
             End If
 
             ' Is Application Present ?
             ePreInitReady = My.Component.PreInit.isApplicationInstalled(Resources)
-            If ePreInitReady.ReadyState <> state.Ready Then
+            If ePreInitReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ePreInitReady
             End If
 
             ' Is Dialog Closed ?
             ePreInitReady = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If ePreInitReady.ReadyState <> state.Ready Then
+            If ePreInitReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return ePreInitReady
             End If
@@ -266,7 +266,7 @@ Friend Class AU2x5208
 
             ' get ready state and check it
             Dim eReady As ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return eReady
             End If
@@ -310,7 +310,7 @@ Friend Class AU2x5208
             ' full path, then whether it is the active presentation, its tag, and its slides.
             ' The first non-ready state is returned and the rest are skipped.
             eReady = My.Component.PreTest.CommonTasks(Resources)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReady
             End If
@@ -319,28 +319,28 @@ Friend Class AU2x5208
             ' Presentation Item :
             ' This section is common to some assigned units
             eReady = My.Component.PreTest.GetPresentation(Resources, fioPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReady
             End If
 
             ' Active Presentation is OK ?
             eReady = My.Component.PreTest.IsPresentationActive(Resources, fioPresentation)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReady
             End If
 
             ' Tag is OK
             eReady = My.Component.PreTest.TagOk(Resources, fioPresentation)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReady
             End If
 
             ' Working File(s) Item
             eReady = My.Component.PreTest.SlidesOk(Resources, fioPresentation, 5)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return eReady
             End If
@@ -399,7 +399,7 @@ Friend Class AU2x5208
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(state.Ready)
+                Return New ReadyState(state.Ok)
             End If
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -419,7 +419,7 @@ Friend Class AU2x5208
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(state.Ready)
+        Return New ReadyState(state.Ok)
 
     End Function
 
@@ -445,13 +445,13 @@ Friend Class AU2x5208
             ' common checks
             eReady = My.Component.TestComplete.CommonTasks(Resources)
             ' if not ready, then try to close all related files
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 ' Only NotReady triggers the sweep of files in the working and template
                 ' folders. Any other non-ready state is returned unchanged. In every non-ready
                 ' case the method leaves here, before the user parameters are restored.
-                If eReady.ReadyState = state.NotReady Then
+                If eReady.ReadyState = state.None Then
                     eReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If eReady.ReadyState <> state.Ready Then
+                    If eReady.ReadyState <> state.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return eReady
                     End If
@@ -468,7 +468,7 @@ Friend Class AU2x5208
 
             ' Try to close all other files
             eReady = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReady
             End If
@@ -480,14 +480,14 @@ Friend Class AU2x5208
             eReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' A last sweep of both folders catches any file the learner opened that the
             ' earlier closes did not reach. A failure here returns before FinalTasks runs.
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReady
             End If
 
             ' final tasks
             eReady = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If eReady.ReadyState <> state.Ready Then
+            If eReady.ReadyState <> state.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return eReady
             End If

@@ -454,7 +454,7 @@ Friend Class AU2x5209
                 ' Only an Abort still closes the files in the exercise folders before
                 ' returning. Other non-Ok states return at once and skip the restore and close
                 ' steps below.
-                If (ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Abort) Then
+                If (ReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     'close all files in jalralor folders
                     Dim CloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If (CloseState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then

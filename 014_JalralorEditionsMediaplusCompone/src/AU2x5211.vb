@@ -101,20 +101,20 @@ Friend Class AU2x5211
         Try
 
             oReadyState = My.Component.PreInit.initAU(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             ' Is the application installed ?
             oReadyState = My.Component.PreInit.isApplicationInstalled(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
             End If
 
             ' Isn't there any dialog box opened ?
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
                 Return oReadyState
             End If
@@ -285,7 +285,7 @@ Friend Class AU2x5211
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             oReadyState = My.Component.InitComplete.FinalTasks(MyBase.Resources, Paths)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "InitComplete")
                 Return oReadyState
             End If
@@ -333,7 +333,7 @@ Friend Class AU2x5211
         Try
 
             oReadyState = My.Component.PreTest.CommonTasks(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -343,104 +343,104 @@ Friend Class AU2x5211
 
             ' Check presentation is open
             oReadyState = My.Component.PreTest.GetPresentation(MyBase.Resources, oPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(MyBase.Resources), MyBase.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check if presentation is active
             oReadyState = My.Component.PreTest.IsPresentationActive(MyBase.Resources, oPres)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
             ' Check that current presentation contains JALRALOR Tag
             oReadyState = My.Component.PreTest.TagOk(MyBase.Resources, oPres)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check if presentation contains x slides
             oReadyState = My.Component.PreTest.SlidesOk(MyBase.Resources, oPres, 5)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check shape 2 exists on slide 3 and is the shape from tag JALRALOR2
             oReadyState = My.Component.PreTest.TagShapeOk(MyBase.Resources, oPres, 3, "JALRALOR2", oShapeStateJALRALOR2_3, False)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check shape 2 exists on slide 4 and is the shape from tag JALRALOR2
             oReadyState = My.Component.PreTest.TagShapeOk(MyBase.Resources, oPres, 4, "JALRALOR2", oShapeStateJALRALOR2_4, False)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check shape 2 exists on slide 5 and is the shape from tag JALRALOR2
             oReadyState = My.Component.PreTest.TagShapeOk(MyBase.Resources, oPres, 5, "JALRALOR2", oShapeStateJALRALOR2_5, False)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check that the number of paragraph hasn't changed on slide 3
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(MyBase.Resources, oPres, 3, oShapeStateJALRALOR2_3.ShapeIndex, iNumberParagraph3)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check that the number of paragraph hasn't changed on slide 4
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(MyBase.Resources, oPres, 4, oShapeStateJALRALOR2_4.ShapeIndex, iNumberParagraph4)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' Check that the number of paragraph hasn't changed on slide 5
             oReadyState = My.Component.PreTest.IsNumberparagraphOK(MyBase.Resources, oPres, 5, oShapeStateJALRALOR2_5.ShapeIndex, iNumberParagraph5)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' check word not deleted on slide 3
             oReadyState = My.Component.PreTest.IsWordOK(MyBase.Resources, oPres, 3, 2, 3, MyBase.Resources.GetStringValue("Var_WordCopy1"), iWordPos1)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' check word not deleted on slide 4
             oReadyState = My.Component.PreTest.IsWordOK(MyBase.Resources, oPres, 4, 2, 3, MyBase.Resources.GetStringValue("Var_WordCopy1"), iWordPos2)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             ' check word not deleted on slide 5
             oReadyState = My.Component.PreTest.IsWordOK(MyBase.Resources, oPres, 5, 2, 3, MyBase.Resources.GetStringValue("Var_WordCopy2"), iWordPos3)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check the presence of shape of the slide master on the current slide
             oReadyState = My.Component.PreTest.IsSlideMasterOK(MyBase.Resources, oPres, iShapeCount, 3, 5, oCustomLayout, iShapeLayout)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
 
             'Check the font size was not changed on the layout or the slide master
             oReadyState = CheckMask(MyBase.Resources, oPres, oCustomLayout)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "PreTest")
                 Return oReadyState
             End If
@@ -510,7 +510,7 @@ Friend Class AU2x5211
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The shape is found through the tagged index from PreTest, not a fixed index.
@@ -520,7 +520,7 @@ Friend Class AU2x5211
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             oTextFrame23 = oPres.Slides.Item(5).Shapes(oShapeStateJALRALOR2_5.ShapeIndex).TextFrame2
@@ -529,7 +529,7 @@ Friend Class AU2x5211
                 result.Score = 0
                 result.Message = MyBase.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The score is all or nothing, either 0 or 100.
@@ -560,7 +560,7 @@ Friend Class AU2x5211
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -575,12 +575,12 @@ Friend Class AU2x5211
         TraceHelp.DebutTrace(Me.GetType.ToString(), "TestComplete")
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Files in the Jalralor folders are closed only when CommonTasks reports an
                 ' error. Any other non-OK state is returned as it came.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateError Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim ReadyStateCloseFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-                    If ReadyStateCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+                    If ReadyStateCloseFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                         Return ReadyStateCloseFiles
                     End If
@@ -593,18 +593,18 @@ Friend Class AU2x5211
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(MyBase.Resources, 1)
             oReadyState = My.Component.TestComplete.CloseOtherFiles(MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(MyBase.Resources), Paths.FullTemplatePath(MyBase.Resources), MyBase.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
             oReadyState = My.Component.TestComplete.FinalTasks(MyBase.Resources, Paths)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString(), "TestComplete")
                 Return oReadyState
             End If
@@ -710,12 +710,12 @@ Friend Class AU2x5211
                     oPresentation.SlideMaster.TextStyles(Microsoft.Office.Interop.PowerPoint.PpTextStyleType.ppBodyStyle).Levels(2).Font.Size = CSng(MyBase.Resources.GetStringValue("Var_NewSize")) Then
 
                 TraceHelp.FinTrace(Me.GetType.ToString(), "CheckMask", "ShowDialogAndStartAgain")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateInformAndBreak, oMessageBoxContent)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMessageBoxContent)
 
             End If
 
             TraceHelp.FinTrace(Me.GetType.ToString(), "CheckMask", "OK")
-            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.SEnuReadyStateOK, oMessageBoxContent)
+            Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok, oMessageBoxContent)
 
         Catch oEx As WindowsApplicationException
 

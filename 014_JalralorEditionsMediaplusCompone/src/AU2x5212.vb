@@ -415,7 +415,7 @@ Friend Class AU2x5212
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
                 ' A Retry state gets one attempt to close the files in the Jalralor folders. If
                 ' that attempt succeeds, Retry is still returned to the caller.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Retry Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' tentative de fermer le fichier qui est ouvert par le passage du clientTest
                     ' à la place du Player normal => pas de génération de log de test
                     ' concerne tous les assigned units qui ouvrent un fichier Jalralor.

@@ -590,7 +590,7 @@ Friend Class AU2x5213
                 ' Even with no editor, the temporary files in the working folders are still
                 ' cleared. If that clean-up fails, its state is returned instead of the original
                 ' one.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.ErrorNoEditor Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
 
                     'To delete the temporary file used by an other application: we kill the file of .log
                     If Not My.Component.TestComplete.CloseAllFilesInJalralorFolders _

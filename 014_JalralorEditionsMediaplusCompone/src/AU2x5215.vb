@@ -73,13 +73,13 @@ Friend Class AU2x5215
             Dim rsReadyStatereadyState As Base.AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
             ' Each check returns its own non-Ready state straight to the caller, and later checks
             ' are skipped.
-            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return rsReadyStatereadyState
             End If
 
             '-- Check if the application is installed
             rsReadyStatereadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rsReadyStatereadyState
@@ -87,7 +87,7 @@ Friend Class AU2x5215
 
             '-- Check if a manual actions is waiting (dialog box opened) or not
             rsReadyStatereadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return rsReadyStatereadyState
@@ -226,7 +226,7 @@ Friend Class AU2x5215
             ' A non-Ready result from FinalTasks is returned as it is, and MyBase.InitComplete is
             ' then not called.
             rsReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return rsReadyState
@@ -263,7 +263,7 @@ Friend Class AU2x5215
         Dim pioPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
         Try
             rsReadyStatereadyState = My.Component.PreTest.CommonTasks(Resources)
-            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyStatereadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return rsReadyStatereadyState
@@ -314,7 +314,7 @@ Friend Class AU2x5215
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 '-- Close trace component 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifier si le PowerPoint est resté ouvert
@@ -323,7 +323,7 @@ Friend Class AU2x5215
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 '-- Close trace component 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -333,7 +333,7 @@ Friend Class AU2x5215
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifier si les 2 présentations sont ouvertes
@@ -345,7 +345,7 @@ Friend Class AU2x5215
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -370,7 +370,7 @@ Friend Class AU2x5215
 
         '-- Close trace component
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -388,14 +388,14 @@ Friend Class AU2x5215
             '-- Actions that must be made in every testcomplete
             rsReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' In the Running state, files in the working folders are closed first. If that
                 ' closing is not Ready its state is returned. Otherwise the original Running state
                 ' is still returned, so the steps below are skipped.
-                If rsReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Running Then
+                If rsReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     'Fermeture des éventuels classeurs ouverts
                     Dim rsReadyStateRunning = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If rsReadyStateRunning.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If rsReadyStateRunning.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         '-- Close trace component
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return rsReadyStateRunning
@@ -415,7 +415,7 @@ Friend Class AU2x5215
             'Fermeture de fichiers ouverts par l'utilisateur
             rsReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsReadyState
@@ -423,7 +423,7 @@ Friend Class AU2x5215
 
             'Fermeture current Word Document et pas de réouverture
             rsReadyState = CheckWordDocument()
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsReadyState
@@ -436,7 +436,7 @@ Friend Class AU2x5215
             ' Runs again on the normal path, after parameters are restored, and also in the
             ' Running branch above.
             rsReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsReadyState
@@ -444,7 +444,7 @@ Friend Class AU2x5215
 
             '-- Do final tasks
             rsReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If rsReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 '-- Close trace component
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return rsReadyState
@@ -568,10 +568,10 @@ Friend Class AU2x5215
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckWordDocument", "ShowDialogAndWaitForManualAction")
                 ' The message box settings travel with the WaitingForManualAction state rather
                 ' than being shown here.
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.WaitingForManualAction, dialogBoxWarning)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, dialogBoxWarning)
             Else
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckWordDocument", "Ok")
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
         Catch exp As WindowsApplicationException

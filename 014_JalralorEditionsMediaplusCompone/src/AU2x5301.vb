@@ -414,7 +414,7 @@ Friend Class AU2x5301 : Inherits AssignedUnitModel
                 ' Only a Ko state still triggers deletion of the working files before
                 ' returning. Any other non-Ok state returns with the files and settings left
                 ' as they are.
-                If (oReadyState.ReadyState = ReadyState.EnuReadyState.Ko) Then
+                If (oReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     ' This local shadows the oReturn field for this block only.
                     Dim oReturn As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If (oReturn.ReadyState <> ReadyState.EnuReadyState.Ok) Then

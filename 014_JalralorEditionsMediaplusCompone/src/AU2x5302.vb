@@ -100,11 +100,11 @@ Friend Class AU2x5302
             ' This oReturn is a local ReadyState that hides the ShapeState field; PreInit never
             ' touches the field. Each check returns its non-Ready state unchanged, and the steps
             ' after it do not run.
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then Return oReturn
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return oReturn
 
             'Component suite au changement d'interface PowerPoint 2010
             oReturn = My.Component.PreInit.isApplicationInstalled(Resources)
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreInit")
                 Return oReturn
@@ -112,7 +112,7 @@ Friend Class AU2x5302
 
             'Component controlant la fermeture de fenêtres de dialogues et centrage de l'interface sur l'écran
             oReturn = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreInit")
                 Return oReturn
@@ -272,7 +272,7 @@ Friend Class AU2x5302
             ' The FileSave just above runs before FinalTasks closes the presentation. This stores
             ' the tags written by TagShapes in the working file, and PreTest and Test later find
             ' the triangle by those tags.
-            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "InitComplete")
                 Return oReadyState
@@ -322,7 +322,7 @@ Friend Class AU2x5302
             ' Begin 
             'Component permtet de réaliser les taches PreTest communes à toutes les UA
             Return2 = My.Component.PreTest.CommonTasks(Resources)
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -335,7 +335,7 @@ Friend Class AU2x5302
             Return2 = My.Component.PreTest.GetPresentation(Resources, oActivePresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The same destination path built in Init is used here, so the learner's saved working
             ' file is the one checked.
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -343,7 +343,7 @@ Friend Class AU2x5302
 
             'Component si la présentation de travail est bien active
             Return2 = My.Component.PreTest.IsPresentationActive(Resources, oActivePresentation)
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -352,7 +352,7 @@ Friend Class AU2x5302
 
             'Component qui verifie les Tags de la présentation
             Return2 = My.Component.PreTest.TagOk(Resources, oActivePresentation)
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -360,7 +360,7 @@ Friend Class AU2x5302
 
             'Configuration de la slidebasse
             Return2 = My.Component.PreTest.SlidesOk(Resources, oActivePresentation, 4)
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -375,7 +375,7 @@ Friend Class AU2x5302
 
             'Component qui teste si le Shape 1 du Slide 1 existe et si le nom et le type de celui-ci sont cohérent
             Return2 = My.Component.PreTest.IsFormDeleted(Resources, oActivePresentation, 1, oReturn, oAutoShape)
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -386,7 +386,7 @@ Friend Class AU2x5302
             Return2 = My.Component.PreTest.IsFormGrouped(Resources, oActivePresentation, 1, oReturn)
             ' A triangle that has been grouped stops PreTest here, before Test reads its size and
             ' position.
-            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace 
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "PreTest")
                 Return Return2
@@ -473,7 +473,7 @@ Friend Class AU2x5302
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer is still a scored result, so Ready is returned, not an error
                 ' state.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'Verification de la valeur de la position gauche de l'objet Triangle 
@@ -484,7 +484,7 @@ Friend Class AU2x5302
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -495,7 +495,7 @@ Friend Class AU2x5302
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -527,7 +527,7 @@ Friend Class AU2x5302
 
         'Traces
         TraceHelp.FinTrace(MyBase.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -551,15 +551,15 @@ Friend Class AU2x5302
 
             ' Inside this Try, oReturn is the local ReadyState declared above, which hides the
             ' ShapeState field of the same name.
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' When CommonTasks reports AirbagExecuted, the files in the folders are closed and
                 ' then the airbag state itself is returned. Restoring the presentation and
                 ' application parameters is skipped on that path.
-                If (oReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.AirbagExecuted) Then
+                If (oReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
 
                     'Component permet de fermer tous les fichiers dans tels ou tels dossiers
                     Dim Return2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                    If (Return2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         ' Trace
                         TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                         Return Return2
@@ -585,7 +585,7 @@ Friend Class AU2x5302
             ' files are closed. Application parameters are restored only after CloseOtherFiles
             ' returns Ready.
             oReturn = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                 Return oReturn
@@ -598,7 +598,7 @@ Friend Class AU2x5302
             oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
             ' FinalTasks, which sets the end-of-processing flag, is reached only when all files in
             ' the folders are closed.
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                 Return oReturn
@@ -606,7 +606,7 @@ Friend Class AU2x5302
 
             'EndTreatment: permet de poser le flag de fin de traitement qui empêche toutes exécutions ultérieures systématiquement suivies par le "TestComplete"
             oReturn = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 ' Trace
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "TestComplete")
                 Return oReturn

@@ -72,7 +72,7 @@ Friend Class AU2x5303
 
             'inits
             PreInitResult = My.Component.PreInit.initAU(Resources)
-            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'on sort et on retourne le réultat négatif
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PreInitResult
@@ -80,14 +80,14 @@ Friend Class AU2x5303
 
             'Test partie bloquante - installation du logiciel ?
             PreInitResult = My.Component.PreInit.isApplicationInstalled(Resources)
-            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PreInitResult
             End If
 
             'test partie bloquante - présence de fenêtre modale ?
             PreInitResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If PreInitResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PreInitResult
             End If
@@ -219,7 +219,7 @@ Friend Class AU2x5303
 
             'Tâches finales : Sauvegardes du fichier, des variables globales, des paramètres applicatifs.
             asResult = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return asResult
             End If
@@ -267,7 +267,7 @@ Friend Class AU2x5303
 
             'Tâches communes
             asResult = My.Component.PreTest.CommonTasks(Resources)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return asResult
             End If
@@ -280,28 +280,28 @@ Friend Class AU2x5303
             ' Same folder and destination name as in Init. If either changes, PreTest looks for a
             ' file that was never copied.
             asResult = My.Component.PreTest.GetPresentation(Resources, pioPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return asResult
             End If
 
             'sur la bonne présentation ?
             asResult = My.Component.PreTest.IsPresentationActive(Resources, pioPres)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return asResult
             End If
 
             'tag déjà supprimé ?
             asResult = My.Component.PreTest.TagOk(Resources, pioPres)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return asResult
             End If
 
             'présence du diaporama en mode saisie ?
             asResult = My.Component.PreTest.SlidesOk(Resources, pioPres, 4)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return asResult
             End If
@@ -357,7 +357,7 @@ Friend Class AU2x5303
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 'pas de passage à l'AU suivante (cas identique avec les pptx)
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone()
@@ -379,7 +379,7 @@ Friend Class AU2x5303
         'trace de fin
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -402,13 +402,13 @@ Friend Class AU2x5303
 
             'Tâches en commun
             asResult = My.Component.TestComplete.CommonTasks(Resources)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' On Inactive, files in the working and template folders are still closed. The
                 ' Inactive result is then returned unless that closing fails.
-                If asResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Inactive Then
+                If asResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     asResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return asResult
                     End If
@@ -428,7 +428,7 @@ Friend Class AU2x5303
             'on ferme tout fichier
             asResult = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Returning here leaves the application settings saved in PreInit unrestored.
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return asResult
             End If
@@ -438,14 +438,14 @@ Friend Class AU2x5303
 
             'on ferme tous les fichiers des dossiers de travail
             asResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return asResult
             End If
 
             'tâches finales communes
             asResult = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If asResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return asResult
             End If

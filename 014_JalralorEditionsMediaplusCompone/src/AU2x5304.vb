@@ -390,7 +390,7 @@ Friend Class AU2x5304
             If oReturn.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' In this state the work files are closed, but the original not-Ok state is still
                 ' returned, even when closing succeeds. Only a failure to close replaces it.
-                If oReturn.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.NotOkWithTestContinue Then
+                If oReturn.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReturn.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -106,13 +106,13 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreInit.initAU(Resources)
             '-------------------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             '-------------------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -121,7 +121,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
             '-------------------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
@@ -291,7 +291,7 @@ Friend Class AU2x5305
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             '-------------------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oReadyState
@@ -347,7 +347,7 @@ Friend Class AU2x5305
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -361,7 +361,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreTest.GetPresentation(Resources, objPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -370,7 +370,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, objPresentation)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -381,7 +381,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreTest.TagOk(Resources, objPresentation)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -393,7 +393,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreTest.SlidesOk(Resources, objPresentation, 4)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -409,7 +409,7 @@ Friend Class AU2x5305
 
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -422,7 +422,7 @@ Friend Class AU2x5305
 
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -435,7 +435,7 @@ Friend Class AU2x5305
 
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -448,7 +448,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.PreTest.IsSlideMasterOK(Resources, objPresentation, iShapeDM, 1, oCustomlayout, 0, 1)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
@@ -520,7 +520,7 @@ Friend Class AU2x5305
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Returning here skips the "Ok" trace at the end of the method.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             End If
 
@@ -550,7 +550,7 @@ Friend Class AU2x5305
         'Trace
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 #Region "Complete test"
@@ -568,16 +568,16 @@ Friend Class AU2x5305
             'Lance les vérifications globales de fin de test
 
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Reinit the working folders are closed before Reinit is passed back; if
                 ' closing fails, that state is returned instead. Any other non-Ready state is
                 ' returned without closing anything, and the user's settings are not restored.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Reinit Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Reached only on Reinit, closing the working and template folders before
                     ' Reinit is returned.
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         'Fin de trace
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyState
@@ -600,7 +600,7 @@ Friend Class AU2x5305
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
             '-------------------------------------------------------
             'Evaluation du retour
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -614,7 +614,7 @@ Friend Class AU2x5305
             '------------------------------------------------------
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -625,7 +625,7 @@ Friend Class AU2x5305
             '-------------------------------------------------------
             oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
 
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Fin de trace
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
@@ -707,7 +707,7 @@ Friend Class AU2x5305
 
             'Trace
             TraceHelp.FinTrace(Me.GetType.ToString, "IsFormDeleted305", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
         Catch Exp As WindowsApplicationException
             'Trace

@@ -443,7 +443,7 @@ Friend Class AU2x5306
             If rReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only on UnExpectedError are the files in the folders closed before
                 ' returning. Any other non-Ok state is returned as is.
-                If rReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.UnExpectedError Then
+                If rReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Ferme tous les documents de tous les dossier présents dans Eden ou contenant "JALRALOR" dans l'arborescence du dossier parent Eden.
                     Dim rReadyStateFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rReadyStateFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

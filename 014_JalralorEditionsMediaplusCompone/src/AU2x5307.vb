@@ -59,18 +59,18 @@ Friend Class AU2x5307
 
         Try
             oReadyState = My.Component.PreInit.initAU(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.isDialogBoxClosed(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -172,7 +172,7 @@ Friend Class AU2x5307
             My.Component.applicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             oReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -200,7 +200,7 @@ Friend Class AU2x5307
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, PROC_NAME)
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -209,25 +209,25 @@ Friend Class AU2x5307
             ' Each PreTest check returns the first state that is not READY_GO_ON. The later
             ' checks use oPres, so GetPresentation must succeed first.
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.isPresentationActive(Me.Resources, oPres)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.tagOk(Me.Resources, oPres)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPres, 4)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -237,7 +237,7 @@ Friend Class AU2x5307
             ' PreTest must run before Test.
             oReturn = oTag.CheckPresentationShape(My.Component.applicationManager.Application.ActivePresentation, 1, Resources.GetStringValue("Var_TagTriangle"), True)
             oReadyState = IsFormDeleted307(Resources, oPres, 1, oReturn, Resources.GetStringValue("Var_NameShape"))
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -245,7 +245,7 @@ Friend Class AU2x5307
             ' The group check runs only after IsFormDeleted307 has confirmed that the tagged
             ' shape is still present.
             oReadyState = My.Component.PreTest.IsFormGrouped(Resources, oPres, 1, oReturn)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -303,29 +303,29 @@ Friend Class AU2x5307
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf Not Math.Round(oPres.Slides(1).Shapes(i).Width, 3) = fWidth Or
                 Not Math.Round(oPres.Slides(1).Shapes(i).Height, 3) = fHeight Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf Not Math.Round(oPres.Slides(1).Shapes(i).Top, 3) = fTop Or
                 Not Math.Round(oPres.Slides(1).Shapes(i).Left, 3) = fLeft Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf oPres.Slides(1).Shapes(i).Rotation <> 0 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf oPres.Slides(1).Shapes(i).Adjustments.Item(1) = fAdjustment Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_E")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Me.Resources.HtmlWellDone
@@ -345,7 +345,7 @@ Friend Class AU2x5307
             oCommon = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 
@@ -357,12 +357,12 @@ Friend Class AU2x5307
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, PROC_NAME)
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Files in the working folders are closed only when CommonTasks reports
                 ' NOT_READY. Any other non-go-on state returns without closing them.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NOT_READY Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     oRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If Not oRet.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+                    If Not oRet.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                         Return oRet
                     End If
@@ -376,7 +376,7 @@ Friend Class AU2x5307
 
             My.Component.testComplete.CloseWorkingFile(Resources, 1)
             oReadyState = My.Component.testComplete.CloseOtherFiles(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -385,12 +385,12 @@ Friend Class AU2x5307
             ' have been closed.
             My.Component.testComplete.RestoreParamApplication(pioUserParameters)
             oReadyState = My.Component.testComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
             oReadyState = My.Component.testComplete.FinalTasks(Resources, Paths)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
                 Return oReadyState
             End If
@@ -438,9 +438,9 @@ Friend Class AU2x5307
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "ShowDialogAndStartAgain")
             Else
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME, "Ok")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_GO_ON)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.READY_TO_TEST, oMsgBoxContent)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMsgBoxContent)
         Catch ex As WindowsApplicationException
             Tools.TraceHelp.FinTrace(Me.GetType.ToString, PROC_NAME)
             Throw

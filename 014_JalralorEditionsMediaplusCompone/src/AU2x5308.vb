@@ -353,7 +353,7 @@ Friend Class AU2x5308
                 ' On FailIgnore, files in the working and template folders are still closed
                 ' before returning. If closing fails, that state is returned instead of the
                 ' original one.
-                If readyState.ReadyState = ReadyState.EnuReadyState.FailIgnore Then
+                If readyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim readyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If readyStateClose.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -378,7 +378,7 @@ Class AU2x5309
 
                 ' Only the Progress state closes the files in the working folders before
                 ' returning. Other non-Ok states return and leave the files as they are.
-                If oRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Progress Then
+                If oRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oRetourClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     If Not oRetourClose.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

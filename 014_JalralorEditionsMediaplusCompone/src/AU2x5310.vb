@@ -439,7 +439,7 @@ Friend Class AU2x5310
                 ' closed, then TestOk itself is returned and every restore and close step
                 ' below is skipped. Any other non-Ok state is returned as it is, with nothing
                 ' closed.
-                If oReadyState.ReadyState = MpClientPG.AssignedUnit.ReadyState.EnuReadyState.TestOk Then
+                If oReadyState.ReadyState = MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     'Fermeture de tous les fichiers ouverts présents dans les dossiers GTi
                     Dim oReadyState_IsAllFilesClosed As MpClientPG.AssignedUnit.ReadyState = MpClientPGP.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not oReadyState_IsAllFilesClosed.ReadyState = MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then

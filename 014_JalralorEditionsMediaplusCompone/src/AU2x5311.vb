@@ -463,7 +463,7 @@ Friend Class AU2x5311
                 ' Files left open in the two folders are closed only when the state is Ko. Any
                 ' other non-Ok state is returned as is without closing anything. If the
                 ' closing itself fails, its state is returned in place of the Ko.
-                If myreadystate.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If myreadystate.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Fermeture des documents possiblement ouverts dans les répertoires JalralorTemplates et JalralorFiles
                     Dim myCloseReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not myCloseReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -81,18 +81,18 @@ Friend Class AU2x5312
             ' Each check returns at its first state other than AllReady, and MyBase.PreInit is
             ' reached only when all of them pass.
             oReadyState = My.Component.PreInit.initAU(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -238,7 +238,7 @@ Friend Class AU2x5312
 
             ' A state other than AllReady is returned without calling MyBase.InitComplete.
             oReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oReadyState
             End If
@@ -284,7 +284,7 @@ Friend Class AU2x5312
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -294,27 +294,27 @@ Friend Class AU2x5312
             ' Finds the presentation by the exact path Init copied to. A renamed or moved copy
             ' fails here instead of being graded.
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
 
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 4)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -322,7 +322,7 @@ Friend Class AU2x5312
             ' The tag name comes from Var_TagTitle, and the result is kept in oShapeStateTitle
             ' for Test.
             oReadyState = My.Component.PreTest.TagShapeOk(Resources, oPresentation, 1, Resources.GetStringValue("Var_TagTitle"), oShapeStateTitle, True)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -332,14 +332,14 @@ Friend Class AU2x5312
             ' so InitComplete must run before PreTest in the same instance. oCustomlayout
             ' passed here is the layout CheckMask reads next.
             oReadyState = My.Component.PreTest.IsSlideMasterOK(Resources, oPresentation, iShapeCount, 1, oCustomlayout, 0, 1)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             ' Runs after IsSlideMasterOK because it reads oCustomlayout from that call.
             oReadyState = CheckMask(Resources, oPresentation, oCustomlayout)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -396,7 +396,7 @@ Friend Class AU2x5312
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer still returns AllReady, because readiness and the score are
                 ' separate. The score goes back through result.
-                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.AllReady)
+                Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             result.Score = 100
@@ -420,7 +420,7 @@ Friend Class AU2x5312
             oPresentation = Nothing
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.AllReady)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     #End Region
 
@@ -443,15 +443,15 @@ Friend Class AU2x5312
             Dim oReadyState As Base.AssignedUnit.ReadyState
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' AllReadyParialFailed is the only state that triggers the extra folder
                 ' cleanup.
-                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.AllReadyParialFailed Then
+                If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On a partial failure, files in the working and template folders are
                     ' still closed before returning. If that cleanup fails, its state is
                     ' returned instead of the original one.
                     Dim oReadyStateBis As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If oReadyStateBis.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+                    If oReadyStateBis.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oReadyStateBis
                     End If
@@ -468,7 +468,7 @@ Friend Class AU2x5312
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -478,13 +478,13 @@ Friend Class AU2x5312
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.AllReady Then
+            If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -544,7 +544,7 @@ Friend Class AU2x5312
                 oReadyState = New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndStartAgain, messageReadyState)
             Else
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "CheckMask", "OK")
-                oReadyState = New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.AllReady, messageReadyState)
+                oReadyState = New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok, messageReadyState)
             End If
 
         Catch oEx As WindowsApplicationException

@@ -82,16 +82,16 @@ Class AU2x5313
             Dim oResultInit As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
             ' Each check returns the first non-ready state it meets, and later checks are skipped.
             ' pioUserParameters is only captured once all of them pass.
-            If oResultInit.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If oResultInit.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Installation du logiciel Office
                 Dim ostate As AssignedUnit.ReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-                If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+                If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString, "PreInit")
                     Return ostate
                 End If
                 'Vérification d'une boite de dialogue active
                 ostate = My.Component.PreInit.IsDialogBoxClosed(Resources)
-                If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+                If Not ostate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     FinTrace(Me.GetType.ToString, "PreInit")
                     Return ostate
                 End If
@@ -202,7 +202,7 @@ Class AU2x5313
             ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
             'Finalisation de la phase d'initialisation
             Dim oState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oState
             End If
@@ -238,7 +238,7 @@ Class AU2x5313
             'Execution des vérifications communes
             Dim oReadystate As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Resources)
             'les conditions ne sont pas réunies pour exécuter le test
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
@@ -246,43 +246,43 @@ Class AU2x5313
             ApplicationManager.Activate(False)
             'Vérification ou récupération présentation Powerpoint
             oReadystate = My.Component.PreTest.GetPresentation(Resources, oPresentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification si la presentation est active
             oReadystate = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification si au moins un shape est taggé 
             oReadystate = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             ' Verification qu'il existe 4 diapos
             oReadystate = My.Component.PreTest.SlidesOk(Resources, oPresentation, 4)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Vérification que ll'objet premier titre est bien taggé sur la diapo 1
             oReadystate = My.Component.PreTest.TagShapeOk(Resources, oPresentation, 1, Resources.GetStringValue("Var_TagTitle"), oShapeStateTitle, True)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'premier objet produit par un master et sans ombre portee
             oReadystate = My.Component.PreTest.IsSlideMasterOK(Resources, oPresentation, iShapeCount, 1, oCustomlayout, 0, 1)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
             'Controle Shape layout, shape master et confirmation prise en compte layout
             oReadystate = Me.CheckMask(Resources, oPresentation, oCustomlayout)
-            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadystate.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadystate
             End If
@@ -326,14 +326,14 @@ Class AU2x5313
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Contrôle que l'objet ait le même style d'ombre que la corrigée"
             If Me.ShapeSameStyle(oShape) = False Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' Contrôle que l' ombre portée ait bien subi la modification de décalage
             If oShape.TextFrame2.TextRange.Font.Shadow.Style <> Microsoft.Office.Core.MsoShadowStyle.msoShadowStyleOuterShadow Or _
@@ -342,7 +342,7 @@ Class AU2x5313
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError)
+                Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
             ' All three checks passed: full score with the standard congratulation message.
             result.Score = 100
@@ -363,7 +363,7 @@ Class AU2x5313
             oCommon = Nothing
         End Try
         FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError)
+        Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     ''' <summary>
     '''   Etape propre à la fin du test
@@ -377,13 +377,13 @@ Class AU2x5313
             'Met l'application en premier plan
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Only ReadyWithError closes the files in the working folders. Other non-ready
                 ' states return at once and leave them open.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithError Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'close tous les fichiers 
                     Dim oReadystate2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not oReadystate2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+                    If Not oReadystate2.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")
                         ' A failure while closing is returned in place of the original state.
                         Return oReadystate2
@@ -397,7 +397,7 @@ Class AU2x5313
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             ' Fermer les fichiers qui ne sont pas dans le dossier de travail
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -405,13 +405,13 @@ Class AU2x5313
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             ' Fermer les fichiers qui sont dans le dossier JALRALOR/Fichiers MAXI/Formation/Dossier formation/Dossier action/etudiant
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
             'Finalisation de la phase d'initialisation
             oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -507,10 +507,10 @@ Class AU2x5313
                 FinTrace(Me.GetType.ToString, "CheckMask", "ShowDialogAndStartAgain")
                 ' ReadyButWaitingAdjustment carries the warning box back through PreTest, so Test
                 ' is not reached while the master or layout holds the answer.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyButWaitingAdjustment, oMessageBox)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMessageBox)
             End If
             FinTrace(Me.GetType.ToString, "CheckMask", "OK")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyWithoutError, oMessageBox)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok, oMessageBox)
         Catch exc As WindowsApplicationException
             FinTrace(Me.GetType.ToString, "CheckMask")
             Throw

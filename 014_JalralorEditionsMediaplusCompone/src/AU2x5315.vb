@@ -478,7 +478,7 @@ Friend Class AU2x5315
                 ' closed before Ko is returned. The presentation and application settings are
                 ' then not restored. Any other non-Ok state is returned with no cleanup at
                 ' all.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Ferme uniquement les fichiers JalralorFolders
                     Dim oCloseAllFilesInJalralorFoldersReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseAllFilesInJalralorFoldersReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -525,7 +525,7 @@ Friend Class AU2x5316
             If res.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' On Reset, files in the working and template folders are closed and Reset is
                 ' still returned. If closing fails, the close state is returned instead.
-                If res.ReadyState = ReadyState.EnuReadyState.Reset Then
+                If res.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Cas où l'utilisateur n'a pas sauvegardé ou enregistré
                     ' ===> On ferme tous les fichiers et on recommence, 
                     Dim resClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Resources)

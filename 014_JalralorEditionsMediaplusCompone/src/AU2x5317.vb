@@ -451,7 +451,7 @@ Friend Class AU2x5317
                 ' Only a KO result triggers closing the files in the working folders. Other
                 ' non-OK states are returned as they are. If the closing step fails, its state
                 ' replaces the original KO.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     oCloseReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -92,14 +92,14 @@ Friend Class AU2x5318
         Try
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.initAU(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oReadyState
 
             ' Check if dialogbox are opened
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreInit") : Return oReadyState
 
             My.Component.PreInit.CommonTasks(Resources.ApplicationProcessName, Resources, Paths)
 
@@ -182,7 +182,7 @@ Friend Class AU2x5318
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             Dim initCompleteState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If Not initCompleteState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete") : Return initCompleteState
+            If Not initCompleteState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete") : Return initCompleteState
 
         Catch ex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -213,20 +213,20 @@ Friend Class AU2x5318
 
         Try
             oReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
             My.Component.ApplicationManager.Activate(False)
 
             oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 4)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
 
             ' These six tag names (Var_TagSquare1 to Var_TagSquare6) must match the ones built in
             ' CubesinGroup and compared in IsFormDeleted318.
@@ -241,7 +241,7 @@ Friend Class AU2x5318
                 ' The first square that is missing or no longer a rectangle stops the loop and
                 ' returns the warning dialog state. The remaining squares are not checked.
                 oReadyState = IsFormDeleted318(Resources, oPresentation, 1, current, oAutoShapeType)
-                If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
+                If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "PreTest") : Return oReadyState
             Next current
 
         Catch ex As Exceptions.WindowsApplicationException
@@ -285,13 +285,13 @@ Friend Class AU2x5318
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf iCount > 1 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' The group exists but does not contain all six tagged squares, which also gives
@@ -300,7 +300,7 @@ Friend Class AU2x5318
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' If one group holds the six squares plus one extra shape, GroupItems.Count is 7 and
@@ -309,7 +309,7 @@ Friend Class AU2x5318
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' Ungroup only splits the top level, while GroupItems also lists the shapes inside
                 ' nested groups. Six items that come back as fewer than six shapes mean some
@@ -320,7 +320,7 @@ Friend Class AU2x5318
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     ' Regroup puts the six shapes back into one group, so a passing slide is left
                     ' grouped as the learner made it.
@@ -345,7 +345,7 @@ Friend Class AU2x5318
             oShapeRange = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -354,13 +354,13 @@ Friend Class AU2x5318
 
         Try
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' On Fault, the work folders are still cleaned up before returning. If that
                 ' cleanup itself fails, its state is returned instead of the original Fault.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Fault Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReadyStep As AssignedUnit.ReadyState
                     oReadyStep = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If Not oReadyStep.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyStep
+                    If Not oReadyStep.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyStep
                 End If
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
             End If
@@ -370,14 +370,14 @@ Friend Class AU2x5318
             My.Component.TestComplete.RestoreParamPresentation(pioUserParameters)
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
             oReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ready Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
+            If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete") : Return oReadyState
 
         Catch ex As Exceptions.WindowsApplicationException
             TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
@@ -563,7 +563,7 @@ Friend Class AU2x5318
             oShape = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "IsFormDeleted318", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
 

@@ -365,7 +365,7 @@ Class AU2x5320
             state = My.Component.TestComplete.CommonTasks(Me.Resources)
             If state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' gestion particulière de fermeture
-                If state.ReadyState = ReadyState.EnuReadyState.TestCompleteKo Then
+                If state.ReadyState = ReadyState.EnuReadyState.None Then
                     ' State is overwritten by the close result, so a successful close makes
                     ' the method return Ok instead of TestCompleteKo.
                     state = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Resources), Me.Resources)

@@ -393,7 +393,7 @@ Friend Class AU2x5321
                ' A state of Error from CommonTasks first closes every file in the product folders
                ' and then returns. Any other state that is not Ok returns at once.
                If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                   If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.[Error] Then
+                   If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                        Dim oCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                        If Not oCloseState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                            ' trace

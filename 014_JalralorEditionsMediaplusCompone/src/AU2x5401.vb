@@ -63,14 +63,14 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
         Try
             currentST = My.Component.PreInit.initAU(Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return currentST
             End If
 
             'test application name
             currentST = My.Component.PreInit.isApplicationInstalled(Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace runs before each early return so every DebutTrace is closed by
                 ' exactly one FinTrace.
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
@@ -79,7 +79,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
             'test dialog box
             currentST = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return currentST
             End If
@@ -197,7 +197,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             currentST = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return currentST
             End If
@@ -231,7 +231,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
             'resolved test 99
             currentST = My.Component.PreTest.CommonTasks(Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
@@ -241,35 +241,35 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
             'open file
             currentST = My.Component.PreTest.GetPresentation(Resources, currentPres, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
 
             'resolved test 247
             currentST = My.Component.PreTest.IsPresentationActive(Resources, currentPres)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
 
             'test tag
             currentST = My.Component.PreTest.TagOk(Resources, currentPres)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
 
             'test slide
             currentST = My.Component.PreTest.SlidesOk(Resources, currentPres, 5)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
 
             'test shape tag
             currentST = My.Component.PreTest.NewShapeInMask(Resources, 1, currentPres, 4, 0, 0)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return currentST
             End If
@@ -319,13 +319,13 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
                 ' Every graded outcome returns ReadyToTest; pass or fail travels only in
                 ' result.Score (0 or 100) and result.Message.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf listRes.Count > 1 Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
 
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToTest)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' With exactly one chart, it passes only if it is not tagged; a lone tagged
                 ' chart scores the same as no chart, with Html_Response_A.
@@ -341,7 +341,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
                     result.Message = Resources.GetStringValue("Html_Response_A")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToTest)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
                 End If
             End If
 
@@ -364,7 +364,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ReadyToTest)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
@@ -374,13 +374,13 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
         Try
             currentST = My.Component.TestComplete.CommonTasks(Resources)
 
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' A ReadyToInit state forces the Jalralor folders closed first; if that fails,
                 ' its state is returned instead of the original one.
-                If currentST.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyToInit Then
+                If currentST.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     'force close file
                     Dim closeST As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If closeST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+                    If closeST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return closeST
                     End If
@@ -398,7 +398,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
             'close other files
             currentST = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return currentST
             End If
@@ -408,14 +408,14 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
 
             'close other files except template file
             currentST = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return currentST
             End If
 
             'remove directory
             currentST = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyToTest Then
+            If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return currentST
             End If

@@ -509,7 +509,7 @@ Friend Class AU2x5402
                 '-----------------------------------------------------------
                 ' Fermeture de tous les fichiers ouverts par Jalralor
                 ' -----------------------------------------------------------
-                If loResultatModel.ReadyState = ReadyState.EnuReadyState.Nok Then
+                If loResultatModel.ReadyState = ReadyState.EnuReadyState.None Then
                     '---------------------------
                     ' TestComplete.Action2 : Etape 3 - Fermeture de tout fichier ouvert par JALRALOR
                     '           Module TestComplete.CloseAllFilesInJalralorFolders

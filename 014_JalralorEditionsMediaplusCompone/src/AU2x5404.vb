@@ -532,7 +532,7 @@ Friend Class AU2x5404
             If rs.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' When CommonTasks reports Err, files in the working folders are still closed.
                 ' If that close also fails, its state is returned in place of rs.
-                If rs.ReadyState = ReadyState.EnuReadyState.Err Then
+                If rs.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim rs2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rs2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         ' ----------

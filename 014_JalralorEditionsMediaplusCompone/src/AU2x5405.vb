@@ -366,7 +366,7 @@ Friend Class AU2x5405
             ' returning. Any other non-Ok state returns at once with nothing closed. If that
             ' closing fails, its own state is returned instead of the Nok.
             If Not (enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                If enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Nok Then
+                If enuReadyState_P.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' The working folder and the template folder are both passed, so files
                     ' left open from either are closed.
                     Dim enuCloseState_P As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Resources)

@@ -356,7 +356,7 @@ Class AU2x5406 : Inherits AssignedUnitModel
             colRS = My.Component.TestComplete.CommonTasks(Resources)
             If colRS.ReadyState <> ReadyState.enuReadyState.Ok Then
 
-                If colRS.ReadyState = ReadyState.enuReadyState.NotOk Then
+                If colRS.ReadyState = ReadyState.enuReadyState.None Then
                     colRS = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If colRS.ReadyState <> ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -82,7 +82,7 @@ Friend Class AU2x5407
         Try
             ' PreInit de l'AU
             Dim oAUReadyState As AU.ReadyState = My.Component.PreInit.initAU(Resources)
-            If oAUReadyState.ReadyState <> AU.ReadyState.EnuReadyState.Ready Then
+            If oAUReadyState.ReadyState <> AU.ReadyState.EnuReadyState.Ok Then
                 Return oAUReadyState
             End If
 
@@ -223,7 +223,7 @@ Friend Class AU2x5407
 
             'Tache de fin d'AU Initial 
             Dim InitCompleteResult As AU.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If Not InitCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not InitCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return InitCompleteResult
             End If
@@ -261,7 +261,7 @@ Friend Class AU2x5407
         Try
             'Tache de début d'AU PreTest
             Dim oPreTestResult As AU.ReadyState = My.Component.PreTest.CommonTasks(Resources)
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
@@ -270,35 +270,35 @@ Friend Class AU2x5407
 
             'Récupération de la presentation
             oPreTestResult = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
 
             'Vérifie si la presentation données est la presentation active
             oPreTestResult = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
 
             'Vérifie les Tag de la Presentation.
             oPreTestResult = My.Component.PreTest.TagOk(Resources, oPresentation)
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
 
             'Vérifie les pages de la presentation
             oPreTestResult = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
 
             'Vérifie si un SM (mise en page) est créé
             oPreTestResult = My.Component.PreTest.NewShapeInMask(Resources, 1, oPresentation, 1, 0, 0)
-            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not oPreTestResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oPreTestResult
             End If
@@ -364,13 +364,13 @@ Friend Class AU2x5407
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ready)
+                Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ok)
             Else
                 If iCount > 1 Then
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                    Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ready)
+                    Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ok)
                 Else
                     ' The success case falls through to the final trace, which records "Ok"
                     ' instead of a response key.
@@ -393,7 +393,7 @@ Friend Class AU2x5407
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ready)
+        Return New AU.ReadyState(AU.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -408,11 +408,11 @@ Friend Class AU2x5407
         Try
             'Tache de début d'AU TestComplete
             Dim TestCompleteResult As AU.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 ' Fermer tous les fichiers AU
-                If TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Failed Then
+                If TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.None Then
                     Dim CloseAllFilesResult As AU.ReadyState = CType(My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources), AU.ReadyState)
-                    If Not CloseAllFilesResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+                    If Not CloseAllFilesResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseAllFilesResult
                     End If
@@ -432,7 +432,7 @@ Friend Class AU2x5407
             TestCompleteResult = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' If CloseOtherFiles is not Ready, the method returns here, so the application
             ' settings are not restored and the remaining files stay open.
-            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteResult
             End If
@@ -442,14 +442,14 @@ Friend Class AU2x5407
 
             'Ferme tous les fichiers excepté les modèles
             TestCompleteResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteResult
             End If
 
             'Tache de fin d'AU TestComplete
             TestCompleteResult = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ready Then
+            If Not TestCompleteResult.ReadyState = AU.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return TestCompleteResult
             End If

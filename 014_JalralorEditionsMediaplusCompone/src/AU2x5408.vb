@@ -70,21 +70,21 @@ Friend Class AU2x5408
             ' The first check that does not succeed ends the phase and its ReadyState is
             ' returned as is, so later checks and the settings save are skipped.
             CurrentResult = My.Component.PreInit.initAU(Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return CurrentResult
             End If
 
             '1) Vérifier que PowerPoint est installé
             CurrentResult = My.Component.PreInit.isApplicationInstalled(Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return CurrentResult
             End If
 
 
             CurrentResult = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return CurrentResult
             End If
@@ -220,7 +220,7 @@ Friend Class AU2x5408
 
             ' 4/ Tache commune
             CurrentResult = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                 Return CurrentResult
             End If
@@ -263,7 +263,7 @@ Friend Class AU2x5408
 
             '1) Tache commune
             CurrentResult = My.Component.PreTest.CommonTasks(Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
@@ -273,7 +273,7 @@ Friend Class AU2x5408
 
             '3 Ouverture de la présentation
             CurrentResult = My.Component.PreTest.GetPresentation(Resources, CurrentPres, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
@@ -282,27 +282,27 @@ Friend Class AU2x5408
             CurrentResult = My.Component.PreTest.IsPresentationActive(Resources, CurrentPres)
             ' This check and the ones below take CurrentPres, so they must run after
             ' GetPresentation.
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
 
             '5 Tag Ok sur la layout du masque des diapos
             CurrentResult = My.Component.PreTest.TagOk(Resources, CurrentPres)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
 
 
             CurrentResult = My.Component.PreTest.SlidesOk(Resources, CurrentPres, 5)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
 
             CurrentResult = My.Component.PreTest.NewShapeInMask(Resources, 1, CurrentPres, 2)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return CurrentResult
             End If
@@ -355,7 +355,7 @@ Friend Class AU2x5408
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
                 ' A wrong answer still returns Success: the phase itself ran, and the outcome
                 ' is carried by result.Score and result.Message.
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 ' 2-1
                 ' Détection des nombres de tables contenues dans la présentation.
@@ -363,7 +363,7 @@ Friend Class AU2x5408
                     result.Score = 0
                     result.Message = Resources.GetStringValue("Html_Response_B")
                     TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                 Else
                     '2-2 
                     ' Contrôle du Tag, on verifie que la forme qui a été créée n'était pas déjà taguée.
@@ -385,7 +385,7 @@ Friend Class AU2x5408
                         result.Score = 0
                         result.Message = Resources.GetStringValue("Html_Response_A")
                         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                     Else
 
 
@@ -397,7 +397,7 @@ Friend Class AU2x5408
                             ' of 5 rows shows 5.
                             result.Message = Resources.GetStringValue("Html_Response_C").Replace("#1", CType(Pres.Slides(2), Microsoft.Office.Interop.PowerPoint.Slide).Shapes(i).Table.Rows.Count.ToString())
                             TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                         Else
                             '5-2
                             ' on verifie que le nombre de colonne est correct
@@ -407,7 +407,7 @@ Friend Class AU2x5408
                                 ' table of 2 columns shows 2.
                                 result.Message = Resources.GetStringValue("Html_Response_D").Replace("#1", CType(Pres.Slides(2), Microsoft.Office.Interop.PowerPoint.Slide).Shapes(i).Table.Columns.Count.ToString())
                                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+                                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                             Else
                                 '6) Notation
                                 result.Score = 100
@@ -437,7 +437,7 @@ Friend Class AU2x5408
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
         ' Reached only after the score of 100 was set; every other outcome has already
         ' returned.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -452,14 +452,14 @@ Friend Class AU2x5408
 
             '1) Tache commune
             CurrentResult = My.Component.TestComplete.CommonTasks(Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' CommonTasks did not succeed. On Warning the working folders are still
                 ' cleaned up, and the Warning is returned unless that cleanup fails, in which
                 ' case the cleanup's own result is returned instead.
-                If CurrentResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If CurrentResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim CurrentResult2 As Client.Plugin.Base.AssignedUnit.ReadyState
                     CurrentResult2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If CurrentResult2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+                    If CurrentResult2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return CurrentResult2
                     End If
@@ -478,7 +478,7 @@ Friend Class AU2x5408
             CurrentResult = My.Component.TestComplete.CloseOtherFiles(Resources)
             ' Files are closed before the application settings are restored and before the
             ' working folders are cleaned up below.
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return CurrentResult
             End If
@@ -488,14 +488,14 @@ Friend Class AU2x5408
 
             '4) Nettoyage des répertoires de travail
             CurrentResult = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return CurrentResult
             End If
 
             '5) Tache Final commune
             CurrentResult = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Success Then
+            If CurrentResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return CurrentResult
             End If

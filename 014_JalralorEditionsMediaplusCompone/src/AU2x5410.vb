@@ -422,7 +422,7 @@ Friend Class AU2x5410
             Dim kReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(resources)
             If kReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'My.Component.TestComplete.CommonTasks(resources) peut retourner un ReadyState à "Ok" ou à "Reinit"
-                If kReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Reinit Then
+                If kReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Tentative de fermeture de tous les fichiers si l'AU a détecté l'annulation de l'utilisateur
                     Dim kCloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(paths.FullPersonalPath(resources), paths.FullTemplatePath(resources), resources)
                     If kCloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -432,7 +432,7 @@ Friend Class AU2x5411
                 ' When the common tasks report an Error, the files in the working folders are
                 ' closed before returning. A failure while closing takes priority over the
                 ' original state.
-                If udtReadyState.ReadyState = ReadyState.EnuReadyState.Error Then
+                If udtReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim udtCloseState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(CType(Resources, ResourceManager)), Paths.FullTemplatePath(CType(Resources, ResourceManager)), CType(Resources, ResourceManager))
                     If udtCloseState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

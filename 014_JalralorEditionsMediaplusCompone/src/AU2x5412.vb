@@ -478,7 +478,7 @@ Friend Class AU2x5412
             'Tâches communes de fin de testcomplete.
             loReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (loReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                If (loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.[Error]) Then
+                If (loReadyState.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     ' Only an Error state from CommonTasks triggers closing the files in the
                     ' destination and template folders. If that also fails, its state is
                     ' returned in place of the original one. Any other non-Ok state is

@@ -378,7 +378,7 @@ Friend Class AU2x5413
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
                 ' On NOK the temp and template files are closed before returning; if that
                 ' closing fails, its state is returned instead of the NOK.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.NOK Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyState2.ReadyState <> ReadyState.EnuReadyState.OK Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")

@@ -367,7 +367,7 @@ Class AU2x5414
                 ' working and template folders. The Warning is returned if the sweep succeeds,
                 ' and the sweep's own state if it fails. Any other state that is not Ok
                 ' returns at once, without restoring the user's settings.
-                If ret.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If ret.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     ret2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     If ret2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")

@@ -389,7 +389,7 @@ Friend Class AU2x5415
                 ' A Warning closes the files in the working and template folders before the
                 ' warning is returned. Any other non-Ok state returns without closing
                 ' anything.
-                If oReturn.ReadyState = ReadyState.EnuReadyState.Warning Then
+                If oReturn.ReadyState = ReadyState.EnuReadyState.None Then
 
                     oReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then

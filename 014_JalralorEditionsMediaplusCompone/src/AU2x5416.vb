@@ -518,7 +518,7 @@ Friend Class AU2x5416
                 ' Only a FatalError triggers closing all files in the folders, and other
                 ' non-Ok states are returned without it. If that closing also fails, its state
                 ' is returned instead of the fatal one.
-                If cmpState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.FatalError Then
+                If cmpState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Close all files in the workspace or downloads folders of Mediaplus
                     Dim cmpState2 As Base.AssignedUnit.ReadyState
                     cmpState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)

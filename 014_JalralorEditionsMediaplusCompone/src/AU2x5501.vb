@@ -365,7 +365,7 @@ Friend Class AU2x5501
             If loRet.ReadyState <> ReadyState.EnuReadyState.OK Then
                 ' On ERR_KO the files in the working folders are closed before returning. If
                 ' that close fails, its state is returned instead of loRet.
-                If loRet.ReadyState = ReadyState.EnuReadyState.ERR_KO Then
+                If loRet.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim loRetError As ReadyState
                     loRetError = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If loRetError.ReadyState <> ReadyState.EnuReadyState.OK Then
@@ -447,7 +447,7 @@ Friend Class AU2x5501
             If (oPresentation.SlideMaster.Background.Fill.Type = Microsoft.Office.Core.MsoFillType.msoFillSolid AndAlso oPresentation.SlideMaster.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Or _
                 (oCustomLayout.Background.Fill.Type = Microsoft.Office.Core.MsoFillType.msoFillSolid AndAlso oCustomLayout.Background.Fill.ForeColor.RGB.ToString = Resources.GetStringValue("Var_EndColor")) Then
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "CheckMask", "ShowDialogAndStartAgain")
-                Return New ReadyState(ReadyState.EnuReadyState.Exclam_ShowDialogAndStartAgain, moMessageBoxContent)
+                Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndStartAgain, moMessageBoxContent)
             Else
                 TraceHelp.FinTrace(MyBase.GetType.ToString, "CheckMask", "OK")
                 Return New ReadyState(ReadyState.EnuReadyState.OK, moMessageBoxContent)

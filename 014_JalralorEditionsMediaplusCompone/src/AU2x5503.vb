@@ -77,14 +77,14 @@ Friend Class AU2x5503
 
             ' Each check returns its own non-Ready state straight away, so later checks and the
             ' saving of the user parameters do not run.
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
             'Vérifie si l'application est installé
             result = My.Component.[PreInit].isApplicationInstalled(Resources)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return result
             End If
@@ -92,7 +92,7 @@ Friend Class AU2x5503
             'Vérifie que toutes les boites de dialogues ont été fermé 
             result = My.Component.[PreInit].IsDialogBoxClosed(Resources)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return result
             End If
@@ -230,7 +230,7 @@ Friend Class AU2x5503
             'Taches de fin
             Dim result As ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return result
             End If
@@ -268,7 +268,7 @@ Friend Class AU2x5503
 
             'Vérifie si le fichier a été modifié si contrainte 1
             result = My.Component.PreTest.CommonTasks(Resources)
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -279,7 +279,7 @@ Friend Class AU2x5503
             'Tentative de récupèration de la présentation active
             result = My.Component.PreTest.GetPresentation(Resources, presentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -287,7 +287,7 @@ Friend Class AU2x5503
             'Vérification de la si la présentation est active
             result = My.Component.PreTest.IsPresentationActive(Resources, presentation)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -295,7 +295,7 @@ Friend Class AU2x5503
             'Vérification si toutes les images et rubans sont conformes
             result = My.Component.PreTest.TagOk(Resources, presentation)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -303,7 +303,7 @@ Friend Class AU2x5503
             'Vérification si toutes les images et rubans sont conformes
             result = My.Component.PreTest.SlidesOk(Resources, presentation, 5)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return result
             End If
@@ -363,7 +363,7 @@ Friend Class AU2x5503
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'La présentation doit avoir un modèle DIP pour réussir
@@ -371,7 +371,7 @@ Friend Class AU2x5503
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Crée une nouvelle présentation
@@ -390,7 +390,7 @@ Friend Class AU2x5503
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
                 presentationComparaison.Close()
                 presentationComparaison = Nothing
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Vérifie les polices 
@@ -400,7 +400,7 @@ Friend Class AU2x5503
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
                 presentationComparaison.Close()
                 presentationComparaison = Nothing
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'Fermeture du document en mémoire
@@ -435,7 +435,7 @@ Friend Class AU2x5503
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -453,13 +453,13 @@ Friend Class AU2x5503
 
             'Taches communes
             Dim result As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only a Failed state closes the files in the working and template folders before
                 ' returning. Any other non-Ready state is returned as is, and no cleanup is done.
-                If result.ReadyState = ReadyState.EnuReadyState.Failed Then
+                If result.ReadyState = ReadyState.EnuReadyState.None Then
 
                     Dim result2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If result2.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If result2.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return result2
                     End If
@@ -486,7 +486,7 @@ Friend Class AU2x5503
 
             'Ferme les fichiers éventuels de l'élève
             result = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return result
             End If
@@ -497,14 +497,14 @@ Friend Class AU2x5503
             'Supprime les fichiers du dossier jalralor des documents
             result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return result
             End If
 
             'Taches de fin
             result = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If result.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return result
             End If

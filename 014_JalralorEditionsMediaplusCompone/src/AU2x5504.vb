@@ -419,7 +419,7 @@ Friend Class AU2x5504
             ' returned; otherwise the CommonTasks state is.
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.KO Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

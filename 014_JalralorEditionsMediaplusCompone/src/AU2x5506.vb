@@ -419,7 +419,7 @@ Friend Class AU2x5506
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' After a critical error, every file in the candidate and template folders is
                 ' closed. The CommonTasks status is still returned unless that closing fails.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ErrorCritique Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

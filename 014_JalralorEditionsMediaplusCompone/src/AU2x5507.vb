@@ -72,20 +72,20 @@ Friend Class AU2x5507
             ' settings save succeed.
             Result = My.Component.PreInit.initAU(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return Result
             End If
 
             Result = My.Component.PreInit.isApplicationInstalled(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return Result
             End If
 
             Result = My.Component.PreInit.IsDialogBoxClosed(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return Result
             End If
@@ -226,7 +226,7 @@ Friend Class AU2x5507
 
                 Result = My.Component.InitComplete.FinalTasks(Resources, Paths)
 
-                If Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                     Return Result
                 End If
@@ -277,7 +277,7 @@ Friend Class AU2x5507
             ' first failure. MyBase.PreTest is reached only when all pass.
             Result = My.Component.PreTest.CommonTasks(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
@@ -288,21 +288,21 @@ Friend Class AU2x5507
             'Ouverture du fichier de travail :
             Result = My.Component.PreTest.GetPresentation(Resources, objPresentation, Path.GetFullPath(Path.Combine(Paths.FullTemplatePath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
 
             Result = My.Component.PreTest.IsPresentationActive(Resources, objPresentation)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
 
             Result = My.Component.PreTest.TagOk(Resources, objPresentation)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
@@ -312,14 +312,14 @@ Friend Class AU2x5507
             ' the generic catch wraps as Test_Error.
             Result = My.Component.PreTest.SlidesOk(Resources, objPresentation, 5)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
 
             Result = My.Component.PreTest.NumberDesignsOk(Resources, objPresentation, 2)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
@@ -328,7 +328,7 @@ Friend Class AU2x5507
             ' instance, it is still 0.
             Result = My.Component.PreTest.TagShapesDesignsOk(Resources, objPresentation, iShapecount)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return Result
             End If
@@ -383,27 +383,27 @@ Friend Class AU2x5507
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 'vérification  de l'arrière-plan image; il est composé d'une photo.
             ElseIf objPresentation.Designs.Item(2).SlideMaster.Background.Fill.Type <> Microsoft.Office.Core.MsoFillType.msoFillPicture And objPresentation.Designs.Item(2).SlideMaster.Background.Fill.Type <> Microsoft.Office.Core.MsoFillType.msoFillTextured Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
                 'vérification du pourcentage de transparence entré, similaire à celui défini dans les parametres.
             ElseIf Math.Round(objPresentation.Designs.Item(2).SlideMaster.Background.Fill.Transparency, 2) <> Math.Round(CDbl(objCommon.convertDecimalSeparator(Resources.GetStringValue("Var_TransparencyPicture"))), 2) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
             ElseIf objPresentation.Designs.Item(1).SlideMaster.background.fill.type <> Microsoft.Office.Core.MsoFillType.msoFillSolid Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 'ok
                 result.Score = 100
@@ -437,7 +437,7 @@ Friend Class AU2x5507
 
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -453,15 +453,15 @@ Friend Class AU2x5507
             ' folders here. Any other not-Ready state is returned as is.
             Result = My.Component.TestComplete.CommonTasks(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 
-                If Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NeedForClose Then
+                If Result.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' When this close succeeds, Result becomes Ready and the return below
                     ' hands back Ready, skipping the restores and the base call further down.
                     Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceAssignedUnitTempPath(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-                    If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+                    If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return Result
                     End If
@@ -481,7 +481,7 @@ Friend Class AU2x5507
 
             Result = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return Result
             End If
@@ -491,14 +491,14 @@ Friend Class AU2x5507
             ' A close failure returns its result before FinalTasks and the base call.
             Result = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.SourceAssignedUnitTempPath(Resources), Paths.FullTemplatePath(Resources), Resources)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return Result
             End If
 
             Result = My.Component.TestComplete.FinalTasks(Resources, Paths)
 
-            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready) Then
+            If (Result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return Result
             End If

@@ -73,20 +73,20 @@ Friend Class AU2x5508
 
 			'Récupération de la version de l'application ciblée
 			ioReadyState = My.Component.PreInit.initAU(Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Return ioReadyState
 			End If
 			'Fin récupération de la version
 
 			ioReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return ioReadyState
 			End If
 
 			ioReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 				Return ioReadyState
@@ -223,7 +223,7 @@ Friend Class AU2x5508
 			' A non-Ready result from the final tasks returns without calling the base
 			' InitComplete.
 			ioReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
 				Return ioReadyState
 			End If
@@ -270,7 +270,7 @@ Friend Class AU2x5508
 			oReadyState = My.Component.PreTest.CommonTasks(Resources)
 			' Each check returns its own non-Ready state at once, so only the first failing
 			' check is reported.
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -281,21 +281,21 @@ Friend Class AU2x5508
 
 			oReadyState = My.Component.PreTest.GetPresentation(Resources, oPresentation, System.IO.Path.GetFullPath(System.IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
 			End If
 
 			oReadyState = My.Component.PreTest.IsPresentationActive(Resources, oPresentation)
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
 			End If
 
 			oReadyState = My.Component.PreTest.TagOk(Resources, oPresentation)
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -304,14 +304,14 @@ Friend Class AU2x5508
 			' Test reads slides 1 to 5 by index, so this value and those indices have to
 			' change together.
 			oReadyState = My.Component.PreTest.SlidesOk(Resources, oPresentation, 5)
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
 			End If
 
 			oReadyState = My.Component.PreTest.NumberDesignsOk(Resources, oPresentation, 2)
-			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -320,7 +320,7 @@ Friend Class AU2x5508
 			' iShapeCount is set only by InitComplete on this same instance. If PreTest runs
 			' without it, the count compared here is 0.
 			oReadyState = My.Component.PreTest.TagShapesDesignsOk(Resources, oPresentation, iShapeCount)
-			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -328,7 +328,7 @@ Friend Class AU2x5508
 
 			' The 0 matches the argument given to TagDesignLayoutSM in InitComplete.
 			oReadyState = My.Component.PreTest.TagDesignsLayoutSMOk(Resources, oPresentation, 0)
-			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+			If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 				Return oReadyState
@@ -397,7 +397,7 @@ Friend Class AU2x5508
 					Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 					' Checks run in the order A, B, C. The first failure sets the message and
 					' ends grading, so there is no partial score.
-					Return New ReadyState(ReadyState.EnuReadyState.Ready)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 			Next lNumSlide
 
@@ -410,7 +410,7 @@ Friend Class AU2x5508
 				' title layout, fails with response B.
 				result.Message = Resources.GetStringValue("Html_Response_B")
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-				Return New ReadyState(ReadyState.EnuReadyState.Ready)
+				Return New ReadyState(ReadyState.EnuReadyState.Ok)
 			End If
 
 			'On teste que le layout des slides 2,3,4,5 = ppLayoutObject
@@ -424,7 +424,7 @@ Friend Class AU2x5508
 					result.Score = 0
 					result.Message = Resources.GetStringValue("Html_Response_C")
 					Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-					Return New ReadyState(ReadyState.EnuReadyState.Ready)
+					Return New ReadyState(ReadyState.EnuReadyState.Ok)
 				End If
 			Next ISlideLayout
 
@@ -453,7 +453,7 @@ Friend Class AU2x5508
 		' Affichage de la trace de fin de la méthode 
 		Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 		' Initialisation Objet pour renvoyer l'information du bon déroulement du test
-		Return New ReadyState(ReadyState.EnuReadyState.Ready)
+		Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
 	End Function
 
@@ -470,13 +470,13 @@ Friend Class AU2x5508
 			'Tache commune
 			Dim ioReadyState As ReadyState
 			ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Files in the working folders are closed only when common tasks report
 				' CannotContinueTest or TestSuccess. Any other non-Ready state returns without
 				' closing them.
-				If (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CannotContinueTest Or ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.TestSuccess) Then
+				If (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Or ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 					ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-					If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+					If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 						' Affichage de la trace de fin de la méthode 
 						Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 						Return ioReadyState
@@ -498,7 +498,7 @@ Friend Class AU2x5508
 
 			'Fermeture des fichiers pioWorkingFiles ouvert par l'invite durant le test (nom_de_fichier_A)
 			ioReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return ioReadyState
@@ -510,7 +510,7 @@ Friend Class AU2x5508
 			' This runs after the application settings are restored. Returning early at the
 			' previous check skips both steps.
 			ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return ioReadyState
@@ -518,7 +518,7 @@ Friend Class AU2x5508
 
 			' Tâches commune de fin de test
 			ioReadyState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-			If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+			If ioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
 				' Affichage de la trace de fin de la méthode 
 				Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 				Return ioReadyState

@@ -75,15 +75,15 @@ Class AU2x5509
             pioReadiness = My.Component.PreInit.initAU(Resources)
             ' Any non-Ready state is returned to the caller unchanged. The checks run in
             ' order: unit setup, application installed, no dialog box open.
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then Return pioReadiness
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then Return pioReadiness
 
             pioReadiness = My.Component.PreInit.isApplicationInstalled(Resources)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return pioReadiness
             End If
             pioReadiness = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return pioReadiness
             End If
@@ -200,7 +200,7 @@ Class AU2x5509
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             pioReadiness = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
                 Return pioReadiness
             End If
@@ -230,7 +230,7 @@ Class AU2x5509
 
             '--- Initialisation du test
             pioReadiness = My.Component.PreTest.CommonTasks(Resources)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioReadiness
             End If
@@ -240,21 +240,21 @@ Class AU2x5509
             '--- Récupération de la présentation
             pioReadiness = My.Component.PreTest.GetPresentation(Resources, pioActivePresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             ' The path is built as in Init, so it points to the copied exercise file.
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioReadiness
             End If
 
             '--- Vérifie que la présentation est active
             pioReadiness = My.Component.PreTest.IsPresentationActive(Resources, pioActivePresentation)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioReadiness
             End If
 
             '--- Check de la balise
             pioReadiness = My.Component.PreTest.TagOk(Resources, pioActivePresentation)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioReadiness
             End If
@@ -262,7 +262,7 @@ Class AU2x5509
             '--- Check du nombre de slides obtenu
             pioReadiness = My.Component.PreTest.SlidesOk(Resources, pioActivePresentation, 5)
             ' SlidesOk receives 5 as the expected number of slides.
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreTest")
                 Return pioReadiness
             End If
@@ -310,7 +310,7 @@ Class AU2x5509
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' Ready means the check ran. The verdict is carried by result.Score and
                 ' result.Message, so failed answers also return Ready.
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End Try
 
             ' Vérifie que le mode masque des pages de notes est actif
@@ -319,7 +319,7 @@ Class AU2x5509
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Vérifie le format du slide est paysage
             If oActivePresentation.PageSetup.SlideOrientation <> MsoOrientation.msoOrientationHorizontal Then
@@ -327,7 +327,7 @@ Class AU2x5509
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
             ' Vérifie l'orientation des notes en portrait
             If oActivePresentation.PageSetup.NotesOrientation <> MsoOrientation.msoOrientationVertical Then
@@ -335,7 +335,7 @@ Class AU2x5509
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New ReadyState(ReadyState.EnuReadyState.Ready)
+                Return New ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             ' Reached only when the view, slide orientation and notes orientation are all
@@ -358,7 +358,7 @@ Class AU2x5509
 
         ' Only the success path gets here. Failed answers already returned inside the Try.
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>
@@ -371,13 +371,13 @@ Class AU2x5509
         Try
 
             pioReadiness = My.Component.TestComplete.CommonTasks(Resources)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 ' Only NotReady triggers closing the files in the Jalralor folders before
                 ' returning. Other non-Ready states are returned as they are. If that closing
                 ' fails, its state is returned instead of the original one.
-                If pioReadiness.ReadyState = ReadyState.EnuReadyState.NotReady Then
+                If pioReadiness.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim pioReadinessAU As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If pioReadinessAU.ReadyState <> ReadyState.EnuReadyState.Ready Then
+                    If pioReadinessAU.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                         Return pioReadinessAU
                     End If
@@ -396,7 +396,7 @@ Class AU2x5509
             ' the sequence here. When it fails, application settings are not restored and the
             ' Jalralor folders are not cleaned.
             pioReadiness = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If pioReadiness.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioReadiness
             End If
@@ -406,14 +406,14 @@ Class AU2x5509
 
             '--- Close All Files that belongs to the Jalralor directories
             pioReadiness = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioReadiness
             End If
 
             ' FinalTasks runs last, after files are closed and settings restored.
             pioReadiness = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
                 Return pioReadiness
             End If

@@ -72,18 +72,18 @@ Friend Class AU2x5510
 
             ' The checks run in order, and the first state that is not Ready is returned to
             ' the caller as is.
-            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then Return targetReady
+            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return targetReady
 
             targetReady = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 
-            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return targetReady
             End If
 
             targetReady = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
-            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If targetReady.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return targetReady
             End If
@@ -211,7 +211,7 @@ Friend Class AU2x5510
 
                 LeReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
 
-                If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                     Return LeReadyState
                 End If
@@ -243,7 +243,7 @@ Friend Class AU2x5510
 
 
             LeReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LeReadyState
             End If
@@ -254,27 +254,27 @@ Friend Class AU2x5510
             ' another presentation.
             LeReadyState = My.Component.PreTest.GetPresentation(Me.Resources, presentation, Path.GetFullPath(Path.Combine(Me.Paths(Me.Resources), Resources.GetStringValue("File_DestinationName_1"))))
 
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LeReadyState
             End If
 
             LeReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, presentation)
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LeReadyState
             End If
 
             LeReadyState = My.Component.PreTest.TagOk(Me.Resources, presentation)
 
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LeReadyState
             End If
 
             LeReadyState = My.Component.PreTest.SlidesOk(Me.Resources, presentation, 5)
 
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LeReadyState
             End If
@@ -326,7 +326,7 @@ Friend Class AU2x5510
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                 ' A wrong answer still returns Ready. A low score is a normal result of this
                 ' phase, not a failure.
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End Try
 
             ' Any view other than handout master fails here, including normal view and slide
@@ -336,7 +336,7 @@ Friend Class AU2x5510
 
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             ' Shapes is 1-based. If the handout master has no shapes, the loop never runs, all
@@ -374,7 +374,7 @@ Friend Class AU2x5510
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
 
@@ -385,7 +385,7 @@ Friend Class AU2x5510
 
                 result.Message = Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
             'si on arrive ici c'est bon !!!
@@ -416,7 +416,7 @@ Friend Class AU2x5510
         ' This is reached only after score 100. Every failing outcome has already returned
         ' with its own trace label.
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 
@@ -431,12 +431,12 @@ Friend Class AU2x5510
             ' Any non-Ready state ends the phase here without restoring settings. For
             ' NotReady, the files in the working folders are closed first, and the state of
             ' that call is returned instead.
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 'Si le fichier source est en cours d'utilisation
-                If LeReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotReady Then
+                If LeReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     LeReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                    If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return LeReadyState
                     End If
@@ -456,7 +456,7 @@ Friend Class AU2x5510
 
             LeReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
 
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LeReadyState
             End If
@@ -467,14 +467,14 @@ Friend Class AU2x5510
             ' Files left open in the working and template folders are closed again after the
             ' application settings are restored.
             LeReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LeReadyState
             End If
 
             LeReadyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
 
-            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LeReadyState
             End If

@@ -87,21 +87,21 @@ Friend Class AU2x5512
             'init AU
             ReadySub = My.Component.PreInit.initAU(Me.Resources)
 
-            If ReadySub.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadySub.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ReadySub
             End If
 
             'Check the existence of the Application
             ReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return ReadyState
             End If
@@ -220,7 +220,7 @@ Friend Class AU2x5512
 
             ReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                 Return ReadyState
             End If
@@ -259,7 +259,7 @@ Friend Class AU2x5512
 
             ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -270,21 +270,21 @@ Friend Class AU2x5512
             'Get Presentation
             ReadyState = My.Component.PreTest.GetPresentation(Me.Resources, BuffPresentation, Path.GetFullPath(Path.Combine(Paths(Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, BuffPresentation)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.PreTest.TagOk(Me.Resources, BuffPresentation)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -293,7 +293,7 @@ Friend Class AU2x5512
             ' Gate on the slides of the presentation; a failure stops the test before any scoring.
             ReadyState = My.Component.PreTest.SlidesOk(Me.Resources, BuffPresentation, 7)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreTest")
                 Return ReadyState
             End If
@@ -345,7 +345,7 @@ Friend Class AU2x5512
                 Result.Score = 0
                 Result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'chacking number of sections is correct
@@ -353,7 +353,7 @@ Friend Class AU2x5512
                 Result.Score = 0
                 Result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'checking position is correct
@@ -364,7 +364,7 @@ Friend Class AU2x5512
                 Result.Score = 0
                 Result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             'checking name is correct
@@ -374,7 +374,7 @@ Friend Class AU2x5512
                 Result.Score = 0
                 Result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ReadyTrue)
+                Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
 
             Result.Score = 100
@@ -395,7 +395,7 @@ Friend Class AU2x5512
 
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
-        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.ReadyTrue)
+        Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region
@@ -415,15 +415,15 @@ Friend Class AU2x5512
 
             ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' Files are closed only on ReadyFalse; any other non-ready state is passed back at
                 ' once.
-                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.ReadyFalse Then
+                If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     Dim CloseState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-                    If CloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+                    If CloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                         Return CloseState
                     End If
@@ -443,7 +443,7 @@ Friend Class AU2x5512
             'close other presentation
             ReadyState = My.Component.TestComplete.CloseOtherFiles(Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ReadyState
             End If
@@ -454,14 +454,14 @@ Friend Class AU2x5512
 
             ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ReadyState
             End If
 
             ReadyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
 
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ReadyTrue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "TestComplete")
                 Return ReadyState
             End If

@@ -500,7 +500,7 @@ Friend Class AU2x5513
             'Vérification de la bonne installation des ressources et génération d'erreur si besoin
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Restart Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oState As Client.Plugin.Base.AssignedUnit.ReadyState
                     oState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

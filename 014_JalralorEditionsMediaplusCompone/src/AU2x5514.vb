@@ -378,7 +378,7 @@ Friend Class AU2x5514
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Only a Failed state cleans the working folders before returning; any other
 				' non-Ok state returns without that cleanup.
-				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Failed Then
+				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					' Récupération d'un plan de travail propre, avec le seul et unique fichier de l'exercice tout juste ouvert
 					Dim oReadyStateClose As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 					If oReadyStateClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -44,13 +44,13 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             'Lancement des premiers contrôles liés à l'environnement du poste (trop de fichiers, contrôle sur des fichiers/dossiers ...)
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 Return oReadyState
             End If
 
             'Lancement du premier controle pour voir si le produit lié à l'unité peut être lancé
             oReadyState = My.Component.PreInit.isApplicationInstalled(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -61,7 +61,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
             '------------ C'est l'utilisateur ou bien l'unité de la session précédente qui est dans l'attente d'une action ----------
             'Pour contrôler si le produit n'est pas en train d'attendre de l'utilisateur d'effectuer une action ou de clore une fenêtre lancée par l'application
             oReadyState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -193,7 +193,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             '----------------------------- Appel des tâches communes spécifique à l'unité  -----------------------------------
             oReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oReadyState
             End If
@@ -243,7 +243,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             '----------------------------- Appel des contrôles d'environnement au PreTest -----------------------------------
             Dim oReadyState As AssignedUnit.ReadyState = My.Component.PreTest.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -252,31 +252,31 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             'Récupération de la Présentation
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPresentation, IO.Path.GetFullPath(System.IO.Path.Combine(Paths.FullPersonalPath(Me.Resources), Me.Resources.GetStringValue("File_DestinationName_1"))))
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.IsPresentationActive(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.TagOk(Me.Resources, oPresentation)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.SlidesOk(Me.Resources, oPresentation, 8)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
 
             oReadyState = My.Component.PreTest.NewShapeInMask(Me.Resources, 2, oPresentation, 1, 0, 0)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return oReadyState
             End If
@@ -341,12 +341,12 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             ElseIf iNbButton > 1 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
 
             End If
             'On vérifie ensuite que c'est le bon bouton (sinon il a mis un bouton web, home, etc.)
@@ -354,14 +354,14 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_C")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
             'Troisième test: sur le paramètre son
             If oShape.ActionSettings(Microsoft.Office.Interop.PowerPoint.PpMouseActivation.ppMouseOver).SoundEffect.Type <> Microsoft.Office.Interop.PowerPoint.PpSoundEffectType.ppSoundFile Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_D")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_D")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             Else
                 ' The sound must carry exactly the name the second copied file is given in Init
                 ' (File_DestinationName_2).
@@ -369,7 +369,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
                     result.Score = 0
                     result.Message = Me.Resources.GetStringValue("Html_Response_F")
                     TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_F")
-                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                    Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
                 End If
                 'Quatrième test: si le bouton n'active pas de lien logique
             End If
@@ -380,7 +380,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_E")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_E")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
             End If
 
             ' Full score only when all checks pass: one action button, of the sound kind, with a
@@ -406,7 +406,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.enuReadyState.Ok)
 
     End Function
 
@@ -424,14 +424,14 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
 
             '----------------------------- Appel des contrôles d'environnement à la fin complète du test-----------------------------------
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
 
                 ' Only a Failed state triggers the folder-wide close before returning; other
                 ' non-Ready states return at once. If that close is itself not Ready, its state is
                 ' returned instead of the original one.
-                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.Failed Then
+                If oReadyState.ReadyState = AssignedUnit.ReadyState.enuReadyState.None Then
                     Dim oCloseReadyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+                    If oCloseReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return oCloseReadyState
                     End If
@@ -445,7 +445,7 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
             My.Component.TestComplete.CloseWorkingFile(Me.Resources, 1)
 
             oReadyState = My.Component.TestComplete.CloseOtherFiles(Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
@@ -453,14 +453,14 @@ Friend Class AU2x5515 : Inherits AssignedUnitModel
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If
 
             '----------------------------- Appel des tâches communes à la fin de l'unité ----------------------------------- 
             oReadyState = My.Component.TestComplete.FinalTasks(Me.Resources, Me.Paths)
-            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ready Then
+            If oReadyState.ReadyState <> AssignedUnit.ReadyState.enuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return oReadyState
             End If

@@ -577,7 +577,7 @@ Friend Class AU2x5516
 
                 Case AssignedUnit.ReadyState.EnuReadyState.Ok
 
-                Case AssignedUnit.ReadyState.EnuReadyState.Critical
+                Case AssignedUnit.ReadyState.EnuReadyState.None
                     ' On Critical every file in the JALRALOR folders is closed, then Critical
                     ' is returned. A failed close returns its own state instead.
                     Dim oCloseReadyState As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -413,7 +413,7 @@ Friend Class AU2x5517
                 ' Only an Error state triggers closing the files in the working folders before
                 ' returning. If that cleanup itself fails, its state is returned instead of
                 ' the original one. Other non-Ok states return without cleanup.
-                If oReadyState.ReadyState = ReadyState.EnuReadyState.Error Then
+                If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oReadyState1 As ReadyState
 
                     oReadyState1 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

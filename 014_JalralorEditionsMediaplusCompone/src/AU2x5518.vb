@@ -521,7 +521,7 @@ Friend Class AU2x5518
                 ' Ko is treated as the first-run case described below: files are still closed,
                 ' and the close result is returned. On both the Ko path and the other non-Ok
                 ' paths, the parameter restores and MyBase.TestComplete are skipped.
-                If oReady.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReady.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'on continue quand même meme si l'id existe pas
                     'la premiere fois l'id n'existe pas
                     oReady = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -554,7 +554,7 @@ Friend Class AU2x5519 : Inherits AssignedUnitModel
                 ' On Ko, files in the Jalralor folders are closed before returning, and a
                 ' non-Ok result from that cleanup is returned instead. Any other non-Ok state
                 ' from CommonTasks is returned without the cleanup.
-                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     oReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Paths.FullTemplatePath(Resources), Resources)
                     If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         ' Trace

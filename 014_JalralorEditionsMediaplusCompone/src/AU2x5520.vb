@@ -371,7 +371,7 @@ Friend Class AU2x5520
             ' fails, the close result is returned instead of the original one. Any other non-Ok
             ' state returns without closing anything.
             If rdsResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If rdsResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ContinueOnKo Then
+                If rdsResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Répertoire source et depot de la planche
                     Dim rdsCloseResult As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If rdsCloseResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

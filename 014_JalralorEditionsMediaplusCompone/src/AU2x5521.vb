@@ -362,7 +362,7 @@ Friend Class AU2x5521
             ' Only a NotOk state triggers closing the files in the working folders before the
             ' original state is returned. Other non-Ok states are returned directly.
             If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.NotOk Then
+                If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim readyState As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If readyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

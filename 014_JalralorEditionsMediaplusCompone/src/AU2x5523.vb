@@ -361,7 +361,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
                 ' that succeeds, its Ok state is what gets returned and the restore steps
                 ' below are skipped. Other non-Ok states are returned unchanged, with no
                 ' cleanup.
-                If loReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ManagedError Then
+                If loReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     loReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
 

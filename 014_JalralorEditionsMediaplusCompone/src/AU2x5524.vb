@@ -89,13 +89,13 @@ Public Overrides Function PreInit() As Client.Plugin.Base.AssignedUnit.ReadyStat
         ' Initialize task
         Dim pioResult As Client.Plugin.Base.AssignedUnit.ReadyState = clt.Component.PreInit.initAU(Resources)
         ' This early return does not write the closing trace, unlike the other exits.
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then Return pioResult
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return pioResult
 
         ' check if application powerpoint is installed on the workstation
         pioResult = clt.Component.PreInit.isApplicationInstalled(Resources)
         ' PowerPoint must be installed and no dialog box may be open before CommonTasks starts
         ' or reuses the application.
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 #End If
@@ -104,7 +104,7 @@ Public Overrides Function PreInit() As Client.Plugin.Base.AssignedUnit.ReadyStat
 
         ' check if dialog box is closed
         pioResult = clt.Component.PreInit.IsDialogBoxClosed(Resources)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 #End If
@@ -258,7 +258,7 @@ Public Overrides Function InitComplete() As Client.Plugin.Base.AssignedUnit.Read
         ' display text and replay sound for instruction
         Dim pioResult As Client.Plugin.Base.AssignedUnit.ReadyState = clt.Component.InitComplete.FinalTasks(Resources, Paths)
 
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
 #End If
@@ -308,7 +308,7 @@ Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyStat
 
         ' check parameters for the current training unit
         Dim pioResult As Client.Plugin.Base.AssignedUnit.ReadyState = clt.Component.PreTest.CommonTasks(Resources)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 #End If
@@ -321,7 +321,7 @@ Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyStat
 
         ' check if file used by the user is good
         pioResult = clt.Component.PreTest.GetPresentation(Resources, pioPresentation, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 #End If
@@ -330,7 +330,7 @@ Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyStat
         pioResult = clt.Component.PreTest.IsPresentationActive(Resources, pioPresentation)
         ' Each failed check returns its own ReadyState to the caller instead of throwing, so
         ' the learner can be told what to correct.
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 #End If
@@ -339,7 +339,7 @@ Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyStat
 
         'check if the tag is initialized in the file
         pioResult = clt.Component.PreTest.TagOk(Resources, pioPresentation)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 #End If
@@ -348,7 +348,7 @@ Public Overrides Function PreTest() As Client.Plugin.Base.AssignedUnit.ReadyStat
 
         'check the slides of the presentation
         pioResult = clt.Component.PreTest.SlidesOk(Resources, pioPresentation, 8)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
 #End If
@@ -415,7 +415,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
                 cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_C")
 #End If
             ' This early return skips the final "Ok" trace, but the Finally block still runs.
-            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk)
+            Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
         Else
             result.Score = 100
             result.Message = Resources.HtmlWellDone
@@ -444,7 +444,7 @@ Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Clien
         cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 #End If
 
-    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk)
+    Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
 End Function
 
@@ -468,14 +468,14 @@ Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.Read
         Dim pioResult As Client.Plugin.Base.AssignedUnit.ReadyState = clt.Component.TestComplete.CommonTasks(Resources)
         ' Every non-OK result from CommonTasks ends TestComplete here, before any cleanup
         ' below runs.
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
             ' When CommonTasks asks for the application to be killed, every file in the
             ' working and template folders is closed first. If that close fails, its result
             ' replaces the original one. In every non-OK case, the saved presentation and
             ' application settings are not restored.
-            If pioResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.KillApplication Then
+            If pioResult.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                 Dim pioResultClose As Client.Plugin.Base.AssignedUnit.ReadyState = clt.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                If pioResultClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+                If pioResultClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
                     cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 #End If
@@ -498,7 +498,7 @@ Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.Read
 
         'close all other files passed
         pioResult = clt.Component.TestComplete.CloseOtherFiles(Resources)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 #End If
@@ -511,7 +511,7 @@ Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.Read
         ' This closes everything left in the working and template folders, including files the
         ' learner may have opened there, before FinalTasks runs.
         pioResult = clt.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 #End If
@@ -520,7 +520,7 @@ Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.Read
 
         ' FinalTasks runs only after every close above returned ReturnOk.
         pioResult = clt.Component.TestComplete.FinalTasks(Resources, Paths)
-        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ReturnOk Then
+        If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then
             cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
 #End If

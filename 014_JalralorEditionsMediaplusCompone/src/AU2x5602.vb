@@ -338,7 +338,7 @@ Friend Class AU2x5602
                 ' On ProblemDetected, only files in the exercise folders are closed. The
                 ' restore steps below are skipped, and res is returned unless the close itself
                 ' fails.
-                If res.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ProblemDetected Then
+                If res.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' Gestion des fichiers ouverts
                     Dim resClose As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                 If resClose.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

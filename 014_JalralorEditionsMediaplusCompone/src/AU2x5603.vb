@@ -364,7 +364,7 @@ Friend Class AU2x5603
             ' returning. Any other non-Ok result returns at once, leaving files open and the saved
             ' user settings unrestored.
             If L_rdyReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                If L_rdyReturn.ReadyState = ReadyState.EnuReadyState.Skipped Then
+                If L_rdyReturn.ReadyState = ReadyState.EnuReadyState.None Then
                     L_rdyCloseReturn = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' If closing fails, its state is returned instead of Skipped.
                     If L_rdyCloseReturn.ReadyState <> ReadyState.EnuReadyState.Ok Then

@@ -42,16 +42,16 @@ Inherits AssignedUnitModel
             Dim LoadState As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
             ' Each check returns its state as soon as it is not CanContinue, so the later steps,
             ' including saving the user settings, are skipped.
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then Return LoadState
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return LoadState
 
             LoadState = My.Component.PreInit.isApplicationInstalled(Resources)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return LoadState
             End If
 
             LoadState = My.Component.PreInit.IsDialogBoxClosed(Resources)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return LoadState
             End If
@@ -141,7 +141,7 @@ Inherits AssignedUnitModel
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             ' A non-CanContinue state from FinalTasks is returned as is and MyBase.InitComplete is
             ' skipped.
-            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return ReadyState
             End If
@@ -168,7 +168,7 @@ Inherits AssignedUnitModel
             ' Testing goes on only while PowerPoint is still running with a visible main window;
             ' otherwise the state from IsPowerPointOpened is returned unchanged.
             Dim LoadState As AssignedUnit.ReadyState = IsPowerPointOpened()
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                 Return LoadState
             End If
@@ -204,7 +204,7 @@ Inherits AssignedUnitModel
                 ' This early return skips the "Ok" trace at the end of the method; the failure is
                 ' traced with the response key instead.
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CanContinue)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Else
                 result.Score = 100
                 result.Message = Resources.HtmlWellDone()
@@ -222,7 +222,7 @@ Inherits AssignedUnitModel
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CanContinue)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
@@ -240,12 +240,12 @@ Inherits AssignedUnitModel
             pioDialogBox.CloseAllPowerPointWindows(My.Component.ApplicationManager.getProcess.MainWindowHandle)
 
             LoadState = My.Component.TestComplete.CommonTasks(Resources)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' CanContinueAndTestComplete still needs the working folders emptied before
                 ' returning. A failure while closing them is returned instead of LoadState.
-                If LoadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.CanContinueAndTestComplete Then
+                If LoadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-                    If CloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+                    If CloseState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                         Return CloseState
                     End If
@@ -261,7 +261,7 @@ Inherits AssignedUnitModel
             My.Component.TestComplete.CloseWorkingFile(Resources, 1)
 
             LoadState = My.Component.TestComplete.CloseOtherFiles(Resources)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LoadState
             End If
@@ -271,13 +271,13 @@ Inherits AssignedUnitModel
             My.Component.TestComplete.RestoreParamApplication(pioUserParameters)
 
             LoadState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LoadState
             End If
 
             LoadState = My.Component.TestComplete.FinalTasks(Resources, Paths)
-            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.CanContinue Then
+            If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                 Return LoadState
             End If
@@ -339,7 +339,7 @@ Inherits AssignedUnitModel
             End If
 
             TraceHelp.FinTrace(Me.GetType.ToString, "IsPowerPointOpened", "Ok")
-            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.CanContinue)
+            Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
         Catch ex As Exception
             Dim excep As New WindowsApplicationException("Une erreur est survenue lors de la fonction IsPowerPointOpened", ex)
             excep.ErrorNumber = AU2x5604.enuExceptionNumber.AU2x5604_IsPowerPointOpened_Error

@@ -380,7 +380,7 @@ Friend Class AU2x5605
             ' returning. Every other non-Ok state returns at once without that cleanup.
             If MyReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'Close all files in Jalralor folders
-                If MyReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ko Then
+                If MyReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim MyReadyState2 As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If MyReadyState2.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -339,7 +339,7 @@ Friend Class AU2x5606
             ' a failed close is returned in place of Aborted. Other non-Ok states return with
             ' files and settings left as they are.
             If oReadyState.ReadyState <> PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                If oReadyState.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.Aborted Then
+                If oReadyState.ReadyState = PluginBase.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oCloseReadyState As PluginBase.AssignedUnit.ReadyState
 
                     ' The same folder cleanup runs on the normal path below, after the application

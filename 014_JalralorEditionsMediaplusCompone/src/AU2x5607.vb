@@ -451,7 +451,7 @@ Friend Class AU2x5607
                 ' The original non-Ok status is then returned unless that close fails, in
                 ' which case its own status is returned. Either way, parameters are not
                 ' restored on this path.
-                If ReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.ErrorNoFilesToClose Then
+                If ReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     'Appel systématique car aucun fichier ouvert
                     Dim ReadyState2 As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     If ReadyState2.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

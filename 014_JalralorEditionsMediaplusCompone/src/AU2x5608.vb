@@ -313,7 +313,7 @@ Friend Class AU2x5608
                 ' A Warning gets a cleanup pass over the working folders. If that pass
                 ' succeeds, the original Warning is still returned. Settings are not restored
                 ' on this path.
-                If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Warning Then
+                If oReady.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oReady2 As Client.Plugin.Base.AssignedUnit.ReadyState
                     oReady2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReady2.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -62,18 +62,18 @@ Friend Class AU2x5609
                ' The checks run in order: unit set up, application installed, no dialog box open.
                ' The first state that is not ReadyMaterial ends PreInit.
                ready = My.Component.PreInit.initAU(Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    Return ready
                End If
 
                ready = My.Component.PreInit.isApplicationInstalled(Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                    Return ready
                End If
 
                ready = My.Component.PreInit.IsDialogBoxClosed(Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                    Return ready
                End If
@@ -170,7 +170,7 @@ Friend Class AU2x5609
 
                'Final tasks
                ready = My.Component.InitComplete.FinalTasks(Resources, Paths)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                    Return ready
                End If
@@ -199,7 +199,7 @@ Friend Class AU2x5609
                ready = My.Component.PreTest.CommonTasks(Resources)
                ' Checks run in order and the first non-ready state is returned. Later checks
                ' assume a presentation was obtained.
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                    Return ready
                End If
@@ -208,28 +208,28 @@ Friend Class AU2x5609
 
                'Récupération de la présentation
                ready = My.Component.PreTest.GetPresentation(Resources, pre, IO.Path.GetFullPath(IO.Path.Combine(Paths(Resources), Resources.GetStringValue("File_DestinationName_1"))))
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                    Return ready
                End If
 
                'On vérifie que la présentation est créée
                ready = My.Component.PreTest.IsPresentationActive(Resources, pre)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                    Return ready
                End If
 
                'Vérification du tag
                ready = My.Component.PreTest.TagOk(Resources, pre)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                    Return ready
                End If
 
                'Vérification du nombre de slides
                ready = My.Component.PreTest.SlidesOk(Resources, pre, 4)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
                    Return ready
                End If
@@ -267,7 +267,7 @@ Friend Class AU2x5609
                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
                    ' A missing password is a valid wrong answer, not an error, so ReadyMaterial
                    ' is still returned along with the failure message.
-                   Return New ReadyState(ReadyState.EnuReadyState.ReadyMaterial)
+                   Return New ReadyState(ReadyState.EnuReadyState.Ok)
                Else
                    result.Score = 100
                    result.Message = Resources.HtmlWellDone
@@ -286,18 +286,18 @@ Friend Class AU2x5609
            End Try
 
            TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-           Return New ReadyState(ReadyState.EnuReadyState.ReadyMaterial)
+           Return New ReadyState(ReadyState.EnuReadyState.Ok)
        End Function
 
        Public Overrides Function TestComplete() As AssignedUnit.ReadyState
            TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
            Try
                Dim ready As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    'supprimer les fichiers inutiles
-                   If ready.ReadyState = ReadyState.EnuReadyState.NoReadyMaterial Then
+                   If ready.ReadyState = ReadyState.EnuReadyState.None Then
                        Dim completeResulMsg As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-                       If completeResulMsg.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+                       If completeResulMsg.ReadyState <> ReadyState.EnuReadyState.Ok Then
                            TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                            Return completeResulMsg
                        End If
@@ -317,7 +317,7 @@ Friend Class AU2x5609
 
                'Fermeture des autres documents
                ready = My.Component.TestComplete.CloseOtherFiles(Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                    Return ready
                End If
@@ -329,14 +329,14 @@ Friend Class AU2x5609
 
                'supprimer les fichiers inutiles
                ready = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                    Return ready
                End If
 
                'Final tasks
                ready = My.Component.TestComplete.FinalTasks(Resources, Paths)
-               If ready.ReadyState <> ReadyState.EnuReadyState.ReadyMaterial Then
+               If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")
                    Return ready
                End If

@@ -405,7 +405,7 @@ Friend Class AU2x5610
             If Not res.ReadyState = ReadyState.EnuReadyState.Ok Then
                 ' Only a Ko state closes the files in the Jalralor folders (working folder and
                 ' template folder). Any other non-Ok state returns res and leaves them open.
-                If res.ReadyState = ReadyState.EnuReadyState.Ko Then
+                If res.ReadyState = ReadyState.EnuReadyState.None Then
                     ' Ferme les fichiers dans les dossiers Jalralor
                     Dim endComplete As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)
                     ' A failed close is returned in place of the Ko from CommonTasks.

@@ -501,7 +501,7 @@ Friend Class AU2x5611
                 ' puis on sort.
                 '-------------------------------------------------------------------------------------
 
-                If general.ReadyState = __AssignedUnit_.ReadyState.EnuReadyState.Cancel Then
+                If general.ReadyState = __AssignedUnit_.ReadyState.EnuReadyState.None Then
                     ' fermeture de tous fichiers dans les dossiers CLIENT et FORMATION
                     Dim generalSub As __AssignedUnit_.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     ' If the closing fails, its own state is returned instead of the Cancel

@@ -66,7 +66,7 @@ Friend Class AU2x588002
             Dim ret As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
             ' When the component is not ready, its state is passed back unchanged and neither
             ' the file check nor the container runs.
-            If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return ret
             Else
                 'initialisation de l'ausUri
@@ -75,7 +75,7 @@ Friend Class AU2x588002
                 'Vérification que le fichier existe
                 rep = My.Component.PreInit.IsHtmlFileExist(LstrHtmlActivityAbsoluteUri, Resources)
                 ' A missing file ends PreInit here, before the HTML container is created.
-                If rep.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+                If rep.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return rep
                 End If
@@ -154,7 +154,7 @@ Friend Class AU2x588002
             'Appel a la class de finalisation du component
             Dim ret As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             ' A non-ready state from FinalTasks replaces the base class result.
-            If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If ret.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return ret
             End If
@@ -231,7 +231,7 @@ Friend Class AU2x588002
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Ready is returned whatever the score. A failed exercise is reported through result,
         ' not through the ready state.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' =================================================================================

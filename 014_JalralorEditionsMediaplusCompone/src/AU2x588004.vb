@@ -71,7 +71,7 @@ Friend Class AU2x588004 : Inherits AssignedUnitModel
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim PioReadyState As ReadyState = My.Component.PreInit.initAU(Me.Resources)
-            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PioReadyState
             End If
@@ -81,7 +81,7 @@ Friend Class AU2x588004 : Inherits AssignedUnitModel
             ' Checked before the container is created, so a missing page returns its ReadyState
             ' and no container is opened.
             PioReadyState = My.Component.PreInit.IsHtmlFileExist(afile, Me.Resources)
-            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return PioReadyState
             End If
@@ -151,7 +151,7 @@ Friend Class AU2x588004 : Inherits AssignedUnitModel
             My.Component.InitComplete.testSave = False
             PioReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
             ' A non-Ready state from FinalTasks skips MyBase.InitComplete.
-            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ready Then
+            If PioReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return PioReadyState
             End If
@@ -232,7 +232,7 @@ Friend Class AU2x588004 : Inherits AssignedUnitModel
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Returns Ready directly rather than calling MyBase.Test.
-        Return New ReadyState(ReadyState.EnuReadyState.Ready)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>

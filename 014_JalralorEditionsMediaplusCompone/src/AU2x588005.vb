@@ -65,7 +65,7 @@ Friend Class AU2x588005 : Inherits AssignedUnitModel
             oReadyState = My.Component.PreInit.initAU(Resources)
 
             'Test de retour de PreInit 
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '#sortie anticipée
                 Return oReadyState
             End If
@@ -79,7 +79,7 @@ Friend Class AU2x588005 : Inherits AssignedUnitModel
             oReadyState = My.Component.PreInit.IsHtmlFileExist(strHtmlPath, Resources)
             ' If the HTML files are missing, the container is never initialised and MyBase.PreInit
             ' is never reached.
-            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                 Return oReadyState
             End If
@@ -172,7 +172,7 @@ Friend Class AU2x588005 : Inherits AssignedUnitModel
             ' is returned as it is, and MyBase.InitComplete is skipped.
             Dim oDr As ReadyState = My.Component.InitComplete.FinalTasks(Resources, _
                                                                          Paths)
-            If oDr.ReadyState <> ReadyState.EnuReadyState.Success Then
+            If oDr.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 '#Sortie anticipée
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return oDr
@@ -265,7 +265,7 @@ Friend Class AU2x588005 : Inherits AssignedUnitModel
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
 
         ' This returns Success directly rather than calling MyBase.Test, unlike the other phases.
-        Return New ReadyState(ReadyState.EnuReadyState.Success)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
     End Function
 

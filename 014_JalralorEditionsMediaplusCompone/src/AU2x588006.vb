@@ -72,7 +72,7 @@ Class AU2x588006
         'ªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªªª
         Try
             Dim ready As ReadyState = My.Component.PreInit.initAU(Me.Resources)
-            If ready.ReadyState <> ReadyState.EnuReadyState.ReadyForNextTask Then
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 Return ready
             End If
 
@@ -87,7 +87,7 @@ Class AU2x588006
             ' The page file is checked before any browser setup, so a missing file stops the unit
             ' at PreInit with the state from the check.
             ready = My.Component.PreInit.IsHtmlFileExist(fichier_html, Me.Resources)
-            If ready.ReadyState <> ReadyState.EnuReadyState.ReadyForNextTask Then
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "PreInit")
                 Return ready
             End If
@@ -173,7 +173,7 @@ Class AU2x588006
             ' A state other than ready is returned as is, and the base InitComplete is then
             ' skipped.
             Dim ready As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
-            If ready.ReadyState <> ReadyState.EnuReadyState.ReadyForNextTask Then
+            If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString, "InitComplete")
                 Return ready
 
@@ -252,7 +252,7 @@ Class AU2x588006
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
         ' Test returns ready itself instead of calling the base Test.
-        Return New ReadyState(ReadyState.EnuReadyState.ReadyForNextTask)
+        Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState

@@ -59,7 +59,7 @@ Friend Class AU2x588008
             Dim lioReadyState As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
             ' If the base resource setup is not ready, the file check and the container creation
             ' are skipped.
-            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.readystate_ok) Then
+            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return lioReadyState
             End If
 
@@ -69,7 +69,7 @@ Friend Class AU2x588008
 
             lioReadyState = My.Component.PreInit.IsHtmlFileExist(lsFileName, Resources)
 
-            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.readystate_ok) Then
+            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return lioReadyState
             End If
@@ -125,7 +125,7 @@ Friend Class AU2x588008
             My.Component.InitComplete.testSave = False
             Dim lioReadyState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
 
-            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.readystate_ok) Then
+            If (lioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                 Return lioReadyState
             End If
@@ -193,7 +193,7 @@ Friend Class AU2x588008
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
         ' Test does not call the base Test. It reports readystate_ok whenever scoring completes
         ' without an exception.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.readystate_ok)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState

@@ -79,7 +79,7 @@ Friend Class AU2x588009
             iraReadyState = My.Component.PreInit.initAU(MyBase.Resources)
             ' When initAU does not succeed, its state is returned as is and the file check and
             ' the base PreInit do not run.
-            If iraReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.COM_SUCCESS Then
+            If iraReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return iraReadyState
             End If
@@ -92,7 +92,7 @@ Friend Class AU2x588009
             ' The file is checked before the viewer is created, so a missing exercise returns
             ' its failing state and InitHtmlContainer is never called.
             iraReadyState = My.Component.PreInit.IsHtmlFileExist(strAnimatedPath, MyBase.Resources)
-            If iraReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.COM_SUCCESS Then
+            If iraReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
                 Return iraReadyState
             End If
@@ -179,7 +179,7 @@ Friend Class AU2x588009
             retReadyState = My.Component.InitComplete.FinalTasks(MyBase.Resources, Me.Paths)
             ' When FinalTasks fails, its state is returned and the base InitComplete is
             ' skipped.
-            If retReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.COM_SUCCESS Then
+            If retReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType().ToString(), "InitComplete")
                 Return retReadyState
             End If
@@ -275,7 +275,7 @@ Friend Class AU2x588009
         ' Success is returned directly instead of calling the base Test. A learner who fails
         ' still gets COM_SUCCESS here, because failure is carried only by the score and
         ' message.
-        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.COM_SUCCESS)
+        Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>

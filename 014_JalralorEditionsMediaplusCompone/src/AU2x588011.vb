@@ -76,7 +76,7 @@ Friend Class AU2x588011
             Dim lenuReadyState As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
             ' Any state other than running from the shared initialization is returned
             ' unchanged.
-            If lenuReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.running Then
+            If lenuReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
                 ' This URL must match the one Init passes to SetContentPath. Both join the
                 ' animated base URI, the reference and the container file name, so a change to
@@ -89,7 +89,7 @@ Friend Class AU2x588011
                 ' When the exercise file is not found, its state is returned at once and the
                 ' viewer is never created.
                 Dim lenuReadyState3 As AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(strPath, Resources)
-                If lenuReadyState3.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.running Then
+                If lenuReadyState3.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
                     Return lenuReadyState3
                 End If
@@ -175,7 +175,7 @@ Friend Class AU2x588011
 
             ' A non-running state from FinalTasks stops the phase and is returned instead of
             ' the base result.
-            If lenuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.running Then
+            If lenuReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return lenuReadyState
             End If
@@ -264,7 +264,7 @@ Friend Class AU2x588011
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' On success Test always reports running, whatever the score. Pass or fail is carried
         ' only by result.Score.
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.running)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function
 #End Region

@@ -70,7 +70,7 @@ Friend Class AU2x599001
         Try
             result = My.Component.PreInit.initAU(Resources)
 
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
 
@@ -78,7 +78,7 @@ Friend Class AU2x599001
             ' path.
             psMESPath = pioCommon.CombineUrl(Paths.BaseAnimatedAusUri, Resources.GetStringValue("Var_MES_Reference"), Resources.GetStringValue("HtmlContainer_FileName_MES"))
             result = My.Component.PreInit.IsHtmlFileExist(psMESPath, Resources)
-            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If result.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
             End If
             ' Reached only when both checks returned Ready.
@@ -159,7 +159,7 @@ Friend Class AU2x599001
 
             ' A non-Ready state is returned directly, and MyBase.InitComplete is then skipped.
             state = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(InitComplete))
                 Return state
             End If
@@ -251,7 +251,7 @@ Friend Class AU2x599001
         End Try
 
         TraceHelp.FinTrace(Me.GetType.ToString, NameOf(Test), "Ok")
-        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ready)
+        Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
     ''' <summary>

@@ -37,7 +37,7 @@ Friend Class AU2x599003
             Dim monInitAuReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
             ' Any state other than READY_FOR_NEXT_STEP stops the step here, before the page
             ' path is built.
-            If monInitAuReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.READY_FOR_NEXT_STEP Then
+            If monInitAuReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return monInitAuReadyState
             End If
 
@@ -47,7 +47,7 @@ Friend Class AU2x599003
             ' The HTML container is created only after the exercise page is confirmed to
             ' exist. A missing page returns that ready state instead.
             Dim monReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.IsHtmlFileExist(strHtmlFile, Me.Resources)
-            If monReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.READY_FOR_NEXT_STEP Then
+            If monReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return monReadyState
             End If
             My.Component.ApplicationManager.InitHtmlContainer(Me.Resources.Title)
@@ -120,7 +120,7 @@ Friend Class AU2x599003
             Dim monFinalTasksReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Me.Resources, Me.Paths)
             ' The trace is closed here because this return skips the FinTrace at the end of
             ' the method.
-            If monFinalTasksReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.READY_FOR_NEXT_STEP Then
+            If monFinalTasksReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
                 Return monFinalTasksReadyState
             End If
@@ -199,7 +199,7 @@ Friend Class AU2x599003
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
         ' Test always returns READY_FOR_NEXT_STEP when no exception occurs, whatever the
         ' score.
-        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.READY_FOR_NEXT_STEP)
+        Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 #End Region
 #Region "TestComplete"
@@ -221,7 +221,7 @@ Friend Class AU2x599003
                 End With
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete", "ShowDialogAndWaitForManualAction")
-                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ACTION_NEEDED, objMessageBoxContent)
+                Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, objMessageBoxContent)
             Else
                 ' The container is closed only after all the unit's files have been deleted.
                 My.Component.ApplicationManager.CloseHtmlContainer()

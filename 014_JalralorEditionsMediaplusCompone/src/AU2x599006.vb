@@ -76,7 +76,7 @@ Friend Class AU2x599006
                Dim oState As ReadyState = My.Component.PreInit.initAU(Resources)
                ' Returning early here skips the HTML file check, InitHtmlContainer and
                ' MyBase.PreInit, so the container is only set up when the resource reports Yes.
-               If oState.ReadyState <> enuReadyState.Yes Then
+               If oState.ReadyState <> enuReadyState.Ok Then
                    Return oState
                End If
 
@@ -87,7 +87,7 @@ Friend Class AU2x599006
                oState = My.Component.PreInit.IsHtmlFileExist(pathfile, Resources)
                ' A missing HTML file stops PreInit here and returns its state, and
                ' InitHtmlContainer is not reached.
-               If oState.ReadyState <> enuReadyState.Yes Then
+               If oState.ReadyState <> enuReadyState.Ok Then
                    Return oState
                End If
                '--------------------------------------------------------------------------------
@@ -185,7 +185,7 @@ Friend Class AU2x599006
 
                Dim oState As ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
                ' A state other than Yes is returned as is, and MyBase.InitComplete is not called.
-               If oState.ReadyState <> enuReadyState.Yes Then
+               If oState.ReadyState <> enuReadyState.Ok Then
                    TraceHelp.FinTrace(Me.GetType.ToString(), "InitComplete")
                    Return oState
                End If
@@ -298,7 +298,7 @@ Friend Class AU2x599006
            '-------------------------------------------------------------------
            TraceHelp.FinTrace(Me.GetType.ToString(), "Test", "Ok")
            ' Test returns Yes directly and does not call MyBase.Test, unlike the other phases.
-           Return New ReadyState(ReadyState.EnuReadyState.Yes)
+           Return New ReadyState(ReadyState.EnuReadyState.Ok)
 
 
        End Function

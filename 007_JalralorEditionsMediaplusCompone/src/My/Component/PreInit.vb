@@ -172,7 +172,7 @@ Namespace My.Component
                     _PathCurrentUserInfo.Close()
                 End If
                 TraceHelp.FinTrace("PreInit", "IsValidApplication", "Ok")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StartUp)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Catch ex As WindowsApplicationException
                 TraceHelp.FinTrace("PreInit", "IsValidApplication")
                 Throw
@@ -240,7 +240,7 @@ Namespace My.Component
                     End If
                 End If
                 TraceHelp.FinTrace("PreInit", "IsHtmlFileExist", "Ok")
-                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.StartUp)
+                Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             Catch ex As WindowsApplicationException
                 TraceHelp.FinTrace("PreInit", "IsHtmlFileExist")
                 Throw

@@ -82,7 +82,7 @@ Namespace My.Component
                         .Icon = MessageBoxIcon.Exclamation
                     End With
                     System.Diagnostics.Trace.TraceInformation("Retour : ShowDialogAndExit")
-                    Return New ReadyState(ReadyState.EnuReadyState.DialogBoxWithExit, messageContent)
+                    Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndExit, messageContent)
                 End If
 
                 ' IsNotInstalled has already returned above, so every remaining state other than
@@ -145,7 +145,7 @@ Namespace My.Component
                             .Icon = MessageBoxIcon.Exclamation
                         End With
                         System.Diagnostics.Trace.TraceInformation("Retour : ShowDialogAndExit")
-                        Return New ReadyState(ReadyState.EnuReadyState.DialogBoxWithExit, messageContent)
+                        Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndExit, messageContent)
                     End If
                 End If
 
@@ -380,7 +380,7 @@ Namespace My.Component
                     End With
                     System.Diagnostics.Trace.TraceInformation("Retour : ShowDialogAndExit")
 
-                    Return New ReadyState(ReadyState.EnuReadyState.DialogBoxWithExit, messageContent)
+                    Return New ReadyState(ReadyState.EnuReadyState.ShowDialogAndExit, messageContent)
 
                 End If
 

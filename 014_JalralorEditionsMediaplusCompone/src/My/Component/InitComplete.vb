@@ -80,7 +80,7 @@ Namespace My.Component
 				ApplicationManager.deleteJALRALORTempFile(Paths.FullTemplatePath(resources))
 				TraceHelp.FinTrace("InitComplete", "FinalTasks", "Ok")
                 ' Reaching this line means both deletions returned without error.
-                Return New jalralor.editions.mediaplus.client.plugin.base.AssignedUnit.ReadyState(jalralor.editions.mediaplus.client.plugin.base.AssignedUnit.ReadyState.EnuReadyState.InitCompletefinish)
+                Return New jalralor.editions.mediaplus.client.plugin.base.AssignedUnit.ReadyState(jalralor.editions.mediaplus.client.plugin.base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             Catch ex As Common.Exceptions.WindowsApplicationException
                 ' Already-wrapped exceptions keep their own error number; others are wrapped with
                 ' InitComplete_FinalTasks_Error. The trace is closed on every exit.

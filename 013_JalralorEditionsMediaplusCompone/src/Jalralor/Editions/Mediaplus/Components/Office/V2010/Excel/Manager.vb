@@ -110,7 +110,7 @@ Namespace Global.Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel
             readyState = My.Component.PreTest.IsInEditMode(Resources)
             ' Any state other than Ready blocks the quit, and the warning text is the same as for
             ' the busy case.
-            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ready Then
+            If readyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 msgboxContent = New Client.Plugin.Base.V1.Forms.MessageBoxContent()
                 With msgboxContent
                     .Buttons = MessageBoxButtons.OK
