@@ -376,7 +376,7 @@ Friend Class AU1x5105
 		' Html_Response_D.
 		booIsOk = True
 		' A fresh Result is created for every call, so each early return below leaves Score at its
-		' default and only the final path sets it to 100. Those returns still report state_ok: the
+		' default and only the final path sets it to 100. Those returns still report Ok: the
 		' check ran, and the grade is carried in result.
 		result = New AssignedUnit.Result()
 		TraceHelp.DebutTrace(Me.GetType.ToString, "Test")

@@ -233,7 +233,7 @@ Friend Class AU1x5111
 #Region "PreTest"
 
     ''' <summary>
-    ''' Checks run in a fixed order and the first non-ReadyOK status is returned unchanged. Later
+    ''' Checks run in a fixed order and the first non-Ok status is returned unchanged. Later
     ''' checks may therefore assume the earlier ones passed: database open, table present, open,
     ''' active and in datasheet view. The empty-date scan runs last, after the field list and record
     ''' count have been compared with the values taken in InitComplete.
@@ -340,7 +340,7 @@ Friend Class AU1x5111
     ''' <summary>
     ''' Grades the active datasheet. A hidden date column gives Html_Response_A, a missing
     ''' descending date sort gives B, and a sort with anything besides it gives C. Otherwise the
-    ''' score is 100. Every graded outcome returns ReadyOK, and the score is set explicitly only on
+    ''' score is 100. Every graded outcome returns Ok, and the score is set explicitly only on
     ''' success.
     ''' </summary>
     Public Overrides Function [Test](ByRef result As Interfaces.AssignedUnit.Result) As Base.AssignedUnit.ReadyState
@@ -407,7 +407,7 @@ Friend Class AU1x5111
     ''' <summary>
     ''' Walks the table and stops at the first record whose date column is Null. In that case it
     ''' returns ShowDialogAndStartAgain with a warning box, so the learner must fill the dates
-    ''' before grading. Otherwise it returns ReadyOK. It depends on InitComplete having filled
+    ''' before grading. Otherwise it returns Ok. It depends on InitComplete having filled
     ''' tInitFieldTable.
     ''' </summary>
     Private Function DateEmpty(ByVal oResources As Base.V1.ResourceManager, ByVal oApplication As Microsoft.Office.Interop.Access.Application) As Base.AssignedUnit.ReadyState
@@ -495,7 +495,7 @@ Friend Class AU1x5111
 
         Try
 
-            ' A non-ReadyOK status here skips closing, restoring and cleanup altogether.
+            ' A non-Ok status here skips closing, restoring and cleanup altogether.
             Dim ReadyStatus As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not ReadyStatus.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

@@ -191,7 +191,7 @@ Friend Class AU1x5206
         Dim Rstate As ReadyState
 
         Try
-            ' The checks run in a fixed order and the first state that is not ErrNoError is
+            ' The checks run in a fixed order and the first state that is not Ok is
             ' returned. This order decides which condition the trainee is told about.
             Rstate = My.Component.PreTest.CommonTasks(Resources)
             If Rstate.ReadyState <> ReadyState.EnuReadyState.Ok Then
@@ -313,7 +313,7 @@ Friend Class AU1x5206
                 End If
             Next
 
-            ' Each failed check still returns ErrNoError and leaves Score unset. The outcome
+            ' Each failed check still returns Ok and leaves Score unset. The outcome
             ' lives only in result.Message: A means no value list, B means a missing or wrong
             ' row source, and C means a wrong column count or visible column heads. The first
             ' failing check sets the message.

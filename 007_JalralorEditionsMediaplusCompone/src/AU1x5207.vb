@@ -189,7 +189,7 @@ Friend Class AU1x5207
             'Common Test 
             '----------------------
             Dim readyState As Base.AssignedUnit.ReadyState
-            ' Each check returns the first state that is not ReadyToStart. The order matters:
+            ' Each check returns the first state that is not Ok. The order matters:
             ' the database must be the working copy before the table is looked up, and the
             ' table must exist before the open, active and mode checks mean anything.
             readyState = My.Component.PreTest.CommonTasks(resources)
@@ -387,7 +387,7 @@ Friend Class AU1x5207
             ' before the user settings are restored and the final tasks run on that file name.
             My.Component.TestComplete.CloseWorkingFile(resources, Path.Combine(Paths.FullPersonalPath(resources), resources.GetStringValue("File_DestinationName_1")))
             My.Component.TestComplete.RestoreParamUser(resources, pioUserParameters)
-            ' Runs only after the common tasks have returned ReadyToStart.
+            ' Runs only after the common tasks have returned Ok.
             My.Component.TestComplete.finalTasks(Paths, resources, resources.GetStringValue("File_DestinationName_1"))
 
         Catch ex As WindowsApplicationException

@@ -304,7 +304,7 @@ Friend Class AU1x5415
                 Resources),
                 Resources.GetStringValue(
                 "File_DestinationName_1"))))
-            ' The prerequisite checks run in this order, and the first one that is not ReadyOK
+            ' The prerequisite checks run in this order, and the first one that is not Ok
             ' is returned as is. Later checks assume earlier ones passed; for example, the
             ' label check needs the header section, which needs the report.
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -487,7 +487,7 @@ Friend Class AU1x5415
             wolabel = section.Controls(
                 Resources.GetStringValue("Var_LabelName"))
             ' Each property check below ends the test as soon as the label still matches its
-            ' resource value. It returns ReadyOK with that check's message and leaves Score
+            ' resource value. It returns Ok with that check's message and leaves Score
             ' unassigned. The font name is compared after ToLower on both sides, so "Arial"
             ' and "ARIAL" count as equal.
             If wolabel.FontName.ToLower() =

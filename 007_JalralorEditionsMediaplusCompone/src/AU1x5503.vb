@@ -370,7 +370,7 @@ Friend Class AU1x5503
                 ' Fin Trace 
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
                 FinTrace(Me.GetType().ToString, "Test", "Html_Response_A")
-                ' Every outcome of Test returns C_State_Ok. A wrong answer shows only in
+                ' Every outcome of Test returns Ok. A wrong answer shows only in
                 ' result.Message, and result.Score is set only on the success path below.
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If

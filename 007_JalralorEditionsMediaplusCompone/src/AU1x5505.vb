@@ -308,7 +308,7 @@ Friend Class AU1x5505
         Dim loSectionTarget2 As Microsoft.Office.Interop.Access.Section
         Dim licnt As Integer
 
-        ' Each failing check returns IsReady with only a message set, so a wrong answer is a
+        ' Each failing check returns Ok with only a message set, so a wrong answer is a
         ' graded result, not an error. The checks run in order F, A, B, C, D, E, and the first
         ' failure decides the message. The score is set to 100 only when every check passes.
         result = New AssignedUnit.Result

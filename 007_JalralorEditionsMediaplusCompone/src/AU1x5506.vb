@@ -276,7 +276,7 @@ Friend Class AU1x5506
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            ' Score is set only on this path. Every other message returns IsReady with the
+            ' Score is set only on this path. Every other message returns Ok with the
             ' fresh result's default score.
             result.Score = 100
             result.Message = Resources.HtmlWellDone

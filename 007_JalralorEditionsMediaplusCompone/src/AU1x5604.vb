@@ -239,7 +239,7 @@ Friend Class AU1x5604
             'Test de pre test
             Dim results As AssignedUnit.ReadyState
 
-            ' The remaining checks stop at the first one that is not ReadyTrue and return it,
+            ' The remaining checks stop at the first one that is not Ok and return it,
             ' so the learner meets one problem at a time.
             results = My.Component.PreTest.CommonTasks(Me.Resources) ' Employer dans tous les cas
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -335,7 +335,7 @@ Friend Class AU1x5604
     End Function
 
     ''' <summary>
-    ''' Every answer path returns ReadyTrue, which means the test ran; whether the answer passed
+    ''' Every answer path returns Ok, which means the test ran; whether the answer passed
     ''' shows only in result.Score and result.Message.
     ''' </summary>
     Public Overrides Function Test(ByRef result As AssignedUnit.Result) As AssignedUnit.ReadyState
@@ -405,7 +405,7 @@ Friend Class AU1x5604
         Try
 
             Dim results As AssignedUnit.ReadyState
-            ' When CommonTasks does not return ReadyTrue, the file is left open and the user
+            ' When CommonTasks does not return Ok, the file is left open and the user
             ' settings are not restored.
             results = My.Component.TestComplete.CommonTasks(Me.Resources)
             If results.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

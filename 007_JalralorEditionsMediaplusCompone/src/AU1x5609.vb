@@ -369,7 +369,7 @@ Friend Class AU1x5609
 			'Response A check
 			Dim vstFieldsList As List(Of String) = pioQuery.getFields(vioMyQueryDef)
 			' Checks run in a fixed order, and the first one that matches returns its feedback
-			' with a ReadyStateOk state. Reordering them changes which message the learner
+			' with an Ok state. Reordering them changes which message the learner
 			' sees. More than two output fields gives A, and none gives B.
 			If vstFieldsList.Count > 2 Then
 				result.Message = Resources.GetStringValue("Html_Response_A")

@@ -274,7 +274,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
                 Return ioResult
             End If
 
-            ' The checks run in a fixed order, and the first one that is not ReadyOK is
+            ' The checks run in a fixed order, and the first one that is not Ok is
             ' returned unchanged, so the learner sees that check's state. Later checks assume
             ' the earlier ones passed. For example, the field snapshots are compared only
             ' after every table has been found and its mode accepted.
@@ -448,7 +448,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
                 End If
             Next iCounter
 
-            ' A wrong answer still returns ReadyOK. The grading outcome travels in result,
+            ' A wrong answer still returns Ok. The grading outcome travels in result,
             ' which gets the Html_Response_A message and no score assignment here, while the
             ' returned ReadyState only reports that the check itself could run.
             If Not bTotalSomme Then
@@ -492,7 +492,7 @@ Friend Class AU1x5621 : Inherits AssignedUnitModel
 
             Dim ioReadyState As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
-            ' When the common tasks do not return ReadyOK, this returns before the working
+            ' When the common tasks do not return Ok, this returns before the working
             ' file is closed or the user settings are restored.
             ioReadyState = My.Component.TestComplete.CommonTasks(resources)
 

@@ -200,7 +200,7 @@ Friend Class AU7x5106
             My.Component.ApplicationManager.Activate(False)
             vioMailItem = pioCommon.getObjectTaggedFromInspector("JALRALOR", O.OlItemType.olMailItem)
             ' vioMailItem may be Nothing if no tagged message is open. It is dereferenced only
-            ' after this check returns Is_OK.
+            ' after this check returns Ok.
             ioReadyState = My.Component.PreTest.isObjectOpened(vioMailItem, Me.Resources)
 
             If Not (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then Return ioReadyState
@@ -261,7 +261,7 @@ Friend Class AU7x5106
             Throw WException
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        ' Every scored outcome reports Is_OK. Only an exception signals that the answer could
+        ' Every scored outcome reports Ok. Only an exception signals that the answer could
         ' not be checked.
         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function 'Test

@@ -115,7 +115,7 @@ Friend Class AU7x5109
         'Arret du trace
         TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit")
 
-        ' This is reached only when every check returned eReady. An earlier return hands back
+        ' This is reached only when every check returned Ok. An earlier return hands back
         ' the failing state instead.
         Return MyBase.PreInit()
     End Function

@@ -38,7 +38,7 @@ Friend Class AU7x5114
         TraceHelp.DebutTrace(Me.GetType().ToString(), "PreInit")
         Try
             rsState = My.Component.PreInit.IsValidApplication(Me.Resources)
-            ' Each readiness check hands back its own non-TaskDone state straight away. In that
+            ' Each readiness check hands back its own non-Ok state straight away. In that
             ' case the user's settings are not saved and the inbox is not shown.
             If rsState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rsState
             rsState = My.Component.PreInit.IsDialogBoxClosed(Me.Resources)
@@ -175,7 +175,7 @@ Friend Class AU7x5114
             hwnd = Me.hwndReminderWindowOpened
 
             ' A missing window is a wrong answer, not an error. The score is 0 and the phase still
-            ' returns TaskDone.
+            ' returns Ok.
             If hwnd.ToInt32 = 0 Then
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
@@ -209,7 +209,7 @@ Friend Class AU7x5114
         Try
             Dim rdstate As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             ' The user's settings and reminder value are restored only when CommonTasks reports
-            ' TaskDone.
+            ' Ok.
             If rdstate.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return rdstate
 
             ' Restauration de la configuration utilisateur

@@ -333,7 +333,7 @@ Friend Class AU7x5117
             Throw specificException
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test")
-        ' Every completed test returns UAReady. Success or failure is carried only by
+        ' Every completed test returns Ok. Success or failure is carried only by
         ' result.Score and result.Message.
         Return (New Base.AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok))
     End Function

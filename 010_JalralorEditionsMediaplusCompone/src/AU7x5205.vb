@@ -199,7 +199,7 @@ Friend Class AU7x5205
         
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString() , "Test")
         ' The caller's result object is always replaced here. Every scored outcome, 0 or 100,
-        ' returns IsReady, so a failed check reports through Score and Message and not through
+        ' returns Ok, so a failed check reports through Score and Message and not through
         ' the ready state.
         result = New Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result
 

@@ -254,7 +254,7 @@ Class AU7x5208
             If oMail.Importance <> Microsoft.Office.Interop.Outlook.OlImportance.olImportanceHigh Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
-                ' A wrong answer still returns ReadySuccess, because the test itself ran. The
+                ' A wrong answer still returns Ok, because the test itself ran. The
                 ' outcome is carried only by result.Score and result.Message.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -276,7 +276,7 @@ Class AU7x5208
             oMail = Nothing
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "Test")
-        ' Unlike the other stages, Test returns its own ReadySuccess and does not call
+        ' Unlike the other stages, Test returns its own Ok and does not call
         ' MyBase.Test.
         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function

@@ -75,7 +75,7 @@ Class AU7x5210
             Dim state As AssignedUnit.ReadyState
 
             state = My.Component.PreInit.IsValidApplication(Resources)
-            ' Each check stops PreInit at the first state other than ReadyToInit and hands that
+            ' Each check stops PreInit at the first state other than Ok and hands that
             ' state back unchanged, so later steps only run on a ready application.
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
@@ -250,7 +250,7 @@ Class AU7x5210
             ' --------------------------------------
             ' Execute les tâches courantes
             state = My.Component.PreTest.CommonTasks(Resources)
-            ' Same early-return rule as PreInit: the first state other than ReadyToInit is
+            ' Same early-return rule as PreInit: the first state other than Ok is
             ' returned and the later checks are skipped.
             If (state.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return state
@@ -351,7 +351,7 @@ Class AU7x5210
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
 
-                ' A failed answer is still a completed test, so it returns ReadyToInit rather than
+                ' A failed answer is still a completed test, so it returns Ok rather than
                 ' an error state.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
 

@@ -53,7 +53,7 @@ Partial Friend Class AU7x5212
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
 
-            ' Any status other than StatusIsOK is returned at once, skipping the remaining
+            ' Any status other than Ok is returned at once, skipping the remaining
             ' steps and MyBase.PreInit.
             If (oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
@@ -336,7 +336,7 @@ Partial Friend Class AU7x5212
             sTempFile = System.IO.Path.Combine(di.Parent.FullName, Resources.GetStringValue("var_templatefilename"))
             ' The checks run in a fixed order and stop at the first failure, each with its own
             ' response message. A failed check is a score of 0, not an error, so the state
-            ' returned is still StatusIsOK.
+            ' returned is still Ok.
             If (Not File.Exists(sTempFile)) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")

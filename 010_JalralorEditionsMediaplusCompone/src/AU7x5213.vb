@@ -64,7 +64,7 @@ Friend Class AU7x5213
 
             'Is valid application ?
             oReadyState = My.Component.PreInit.IsValidApplication(Resources)
-            ' Any state other than ReadyToGoToNextStep is handed back at once and the later steps
+            ' Any state other than Ok is handed back at once and the later steps
             ' of this phase are skipped.
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then Return oReadyState
 
@@ -246,7 +246,7 @@ Friend Class AU7x5213
             If hWnd_ENIMAIL_CLIENT_VIEW.ToInt32 = 0 And hWnd_ENIMAIL_CLIENT_WRITE.ToInt32 = 0 Then
                 Result.Score = 0
                 Result.Message = Resources.GetStringValue("Html_Response_A")
-                ' Every outcome, pass or fail, returns ReadyToGoToNextStep. The score in Result
+                ' Every outcome, pass or fail, returns Ok. The score in Result
                 ' carries the verdict, not the ready state.
                 Return New ReadyState(ReadyState.EnuReadyState.Ok)    'on repart au debut du test
             ElseIf Not (hWnd_ENIMAIL_CLIENT_VIEW.ToInt32 = 0) And hWnd_ENIMAIL_CLIENT_WRITE.ToInt32 = 0 Then

@@ -273,7 +273,7 @@ Friend Class AU7x5311
             pintHwnd = pioDialogBox.getHwndWindow(dialogBoxNames(0))
 
             ' A zero handle means the dialog window was not found. The learner scores 0, but
-            ' the phase still reports IsReady so that grading completes.
+            ' the phase still reports Ok so that grading completes.
             If pintHwnd.ToInt32 = 0 Then
                 ' Modification du score
                 result.Score = 0

@@ -17,7 +17,7 @@ Friend Class AU7x5403
             ' On vérifie que l'application est valide
             result = My.Component.PreInit.isValidApplication(Me.Resources)
 
-            ' Any state other than ReadyToGo is returned at once and skips the remaining
+            ' Any state other than Ok is returned at once and skips the remaining
             ' PreInit steps.
             If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result
@@ -111,7 +111,7 @@ Friend Class AU7x5403
         ' Déclenchement de la trace finTrace
         TraceHelp.finTrace(Me.GetType.ToString, "PreInit")
 
-        ' The base PreInit runs only after every check above has returned ReadyToGo.
+        ' The base PreInit runs only after every check above has returned Ok.
         Return MyBase.PreInit()
     End Function
     Public Overrides Function Init() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -211,7 +211,7 @@ Friend Class AU7x5403
 
         Try
 
-            ' Any state other than ReadyToGo is returned at once and the application is not
+            ' Any state other than Ok is returned at once and the application is not
             ' activated.
             result = My.Component.PreTest.commonTasks(Me.Resources)
 
@@ -219,7 +219,7 @@ Friend Class AU7x5403
                 Return result
             End If
 
-            ' PreTest stops here unless hasExplorer returns ReadyToGo; the application is
+            ' PreTest stops here unless hasExplorer returns Ok; the application is
             ' activated only after both checks pass.
             result = My.Component.PreTest.hasExplorer(Me.Resources)
 
@@ -277,7 +277,7 @@ Friend Class AU7x5403
                 result.Score = 0
                 result.Message = Me.pioResources.GetStringValue("Html_Response_A_NotExchange")
 
-                ' A zero score still returns ReadyToGo; the outcome is carried by result, not
+                ' A zero score still returns Ok; the outcome is carried by result, not
                 ' by the ready state.
                 Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -322,7 +322,7 @@ Friend Class AU7x5403
 
         ' Déclenchement de la trace finTrace
         TraceHelp.finTrace(Me.GetType.ToString, "Test")
-        ' Test returns ReadyToGo itself and does not call the base Test.
+        ' Test returns Ok itself and does not call the base Test.
         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
     Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.ReadyState
@@ -337,7 +337,7 @@ Friend Class AU7x5403
             '  TestComplete -- CommonTasks
             result = My.Component.TestComplete.commonTasks(Me.Resources)
 
-            ' When common tasks do not return ReadyToGo, the user settings are not restored
+            ' When common tasks do not return Ok, the user settings are not restored
             ' and no sharing window is closed.
             If result.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return result

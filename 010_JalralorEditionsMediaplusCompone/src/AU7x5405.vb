@@ -98,7 +98,7 @@ Friend Class AU7x5405
             Throw newEx
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString(), "PreInit")
-        ' The base call is reached only when every check above returned NO_ERROR.
+        ' The base call is reached only when every check above returned Ok.
         Return MyBase.PreInit()
     End Function
 

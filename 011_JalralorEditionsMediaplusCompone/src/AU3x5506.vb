@@ -307,7 +307,7 @@ Friend Class AU3x5506
             ' as Test_Error.
             oRow = oDocument.Tables(1).Rows(1)
 
-            'Verification si bordure du bas NOK
+            'Verification si bordure du bas None
             If Not BottomBorder(oRow) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -317,7 +317,7 @@ Friend Class AU3x5506
                 Return New PluginBase.AssignedUnit.ReadyState(PluginBase.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
 
-            'Verification si autres bordures NOK
+            'Verification si autres bordures None
             If OtherBorder(oRow) Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")

@@ -92,7 +92,7 @@ Friend Class AU3x5713
 
             Dim oReadyState As ReadyState
             ' Returns before the template folder is emptied when the application check is not
-            ' RS_OK, so nothing on disk is touched in that case.
+            ' Ok, so nothing on disk is touched in that case.
             oReadyState = My.Component.PreInit.isApplicationInstalled(Resources)
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 Return oReadyState
@@ -386,7 +386,7 @@ Friend Class AU3x5713
             If (oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok) Then
                 ' When the test is unavailable, the files are still closed so the copied
                 ' documents are not left open. A failed close returns its own state instead of
-                ' RS_UnvailableTest.
+                ' None.
                 If (oReadyState.ReadyState = ReadyState.EnuReadyState.None) Then
                     ' Si le test n'est pas applicable, on s'assure de la fermeture des fichiers
                     Dim oCloseState As ReadyState

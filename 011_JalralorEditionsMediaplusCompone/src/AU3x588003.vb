@@ -187,7 +187,7 @@ Friend Class AU3x588003
             Throw newEx
         End Try
         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        ' The ready state is AllFilesExist whatever the score; success or failure is carried
+        ' The ready state is Ok whatever the score; success or failure is carried
         ' only by result.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function

@@ -86,7 +86,7 @@ Friend Class AU7x4107
 			' 1ere étape => vérifie la version d'Outlook
 			oReadyState = My.Component.PreInit.IsValidApplication(Resources)
 			' An early Return skips MyBase.PreInit. The base call is reached only when every
-			' check reports IsReady, while Finally still balances the trace indent.
+			' check reports Ok, while Finally still balances the trace indent.
 			If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Return oReadyState
 
                oReadyState = My.Component.PreInit.IsDialogBoxClosed(Resources)
@@ -447,7 +447,7 @@ Friend Class AU7x4107
 
                ' The score is 0 if any country paragraph is still identical to its baseline from
                ' InitComplete. Each of the three must differ. The checks run in a fixed order and
-               ' the first failing one sets the message. Each failure still returns IsReady,
+               ' the first failing one sets the message. Each failure still returns Ok,
                ' because a low score is a result, not an error.
                If sInitCountry1 = sGetCountry1 Or sInitCountry2 = sGetCountry2 Or sInitCountry3 = sGetCountry3 Then
                    result.Score = 0

@@ -226,7 +226,7 @@ Friend Class AU7x4108
 
             PreTest = My.Component.PreTest.CommonTasks(Resources)
             ' Each check assigns PreTest and exits on failure, so later checks, including the
-            ' maximize below, run only when all earlier ones gave ReadyOK.
+            ' maximize below, run only when all earlier ones gave Ok.
             If PreTest.ReadyState <> ReadyState.EnuReadyState.Ok Then Exit Function
 
             'Test si un explorateur existe
@@ -327,7 +327,7 @@ Friend Class AU7x4108
             Trace.WriteLine("FIN function " & Me.GetType.ToString & ".Test")
         End Try
 
-        ' Test returns ReadyOK itself and never calls MyBase.Test; a wrong answer is reported
+        ' Test returns Ok itself and never calls MyBase.Test; a wrong answer is reported
         ' through result.Score, not through the ReadyState.
         Return New ReadyState(ReadyState.EnuReadyState.Ok)
     End Function

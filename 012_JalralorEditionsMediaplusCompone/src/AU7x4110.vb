@@ -90,7 +90,7 @@ Friend Class AU7x4110
             Dim red As ReadyState
 
             red = My.Component.PreInit.IsValidApplication(Me.Resources)
-            ' Each check returns its ReadyState as soon as it is not rsrReady. Saving user
+            ' Each check returns its ReadyState as soon as it is not Ok. Saving user
             ' parameters and showing the inbox then do not happen, and MyBase.PreInit is not
             ' called.
             If red.ReadyState <> ReadyState.EnuReadyState.Ok Then Return red
@@ -129,7 +129,7 @@ Friend Class AU7x4110
             Trace.WriteLine("FIN function " & Me.GetType().ToString() & ".PreInit")
         End Try
 
-        ' This is reached only when every check above returned rsrReady.
+        ' This is reached only when every check above returned Ok.
         Return MyBase.PreInit()
 
     End Function
@@ -333,7 +333,7 @@ Friend Class AU7x4110
             lstMailItem = getResponseMailFromInspector(oItem.Subject)
 
             ' Zero replies gives Html_Response_A and several replies give Html_Response_C.
-            ' Both score 0 but still return rsrReady, because a wrong answer is a result, not
+            ' Both score 0 but still return Ok, because a wrong answer is a result, not
             ' a plug-in failure.
             If lstMailItem.Count = 0 Then
                 result.Score = 0

@@ -318,7 +318,7 @@ Friend Class AU7x4119
 
         End Try
 
-        ' Test always answers ReadyPreTest, whatever the score, and never calls MyBase.Test.
+        ' Test always answers Ok, whatever the score, and never calls MyBase.Test.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
 
     End Function

@@ -100,7 +100,7 @@ Friend Class AU7x4302
             Trace.Unindent()
             Trace.WriteLine("FIN function " & Me.GetType().ToString & ".PreInit")
         End Try
-        ' Reached only when every check above reported ReadyToExecuteTest.
+        ' Reached only when every check above reported Ok.
         Return MyBase.PreInit
     End Function
     ''' <summary>
@@ -219,7 +219,7 @@ Friend Class AU7x4302
         Try
             oListFinalFolder = getListOfNewFolder()
             ' No new search folder gives response A. New folders that all fail the attachment
-            ' check give response B. Both score 0 and still return ReadyToExecuteTest.
+            ' check give response B. Both score 0 and still return Ok.
             If oListFinalFolder.Count = 0 Then
                 result.Score = 0                    ' si oui => c'est qu'il a rencontrer un pb
                 result.Message = Resources.GetStringValue("Html_Response_A")

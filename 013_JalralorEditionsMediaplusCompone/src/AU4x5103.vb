@@ -555,7 +555,7 @@ Friend Class AU4x5103
       '------------------------------------------------------
       Dim result As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
       If result.ReadyState <> ReadyState.EnuReadyState.OK Then
-        ' Only NOK leads to closing every file in the exercise folders, and any other state is
+        ' Only None leads to closing every file in the exercise folders, and any other state is
         ' returned without closing. If the close itself fails, its result is returned instead of
         ' the original one.
         If result.ReadyState = ReadyState.EnuReadyState.None Then

@@ -312,7 +312,7 @@ Class AU4x5108
         ' écriture dans les fichiers de trace du début d'exécution du code de la méthode
         TraceHelp.DebutTrace(Me.GetType().ToString(), "Test")
         ' Three checks in a row: unsaved changes, wrong path, no save since the start. Any failure
-        ' gives score 0 but still returns IsReady, so a failed attempt is a result, not an error.
+        ' gives score 0 but still returns Ok, so a failed attempt is a result, not an error.
         ' If no workbook is active, reading Saved throws and surfaces as AU4x5108_Test_Error.
         Try
 
@@ -373,7 +373,7 @@ Class AU4x5108
         TraceHelp.DebutTrace(Me.GetType().ToString(), "TestComplete")
         Try
 
-            ' When CommonTasks reports IsReadyWithDetails, the exercise workbooks are closed
+            ' When CommonTasks reports None, the exercise workbooks are closed
             ' before its state is returned, and a failure from that close is returned instead. Any
             ' other state that is not ready returns without closing anything.
             Dim state = My.Component.TestComplete.CommonTasks(Resources)

@@ -66,7 +66,7 @@ Class AU4x5111
             'V2
             'Verification que l'on est bien dans l'application demandée : Excel
             oRetour = My.Component.PreInit.IsValidApplication(Resources)
-            ' Any state other than State_2_OK_GO_ON_PreTest stops here, before the common tasks
+            ' Any state other than Ok stops here, before the common tasks
             ' run and before the user's settings are saved.
             If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 'end of traces
@@ -402,7 +402,7 @@ Class AU4x5111
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
 
         ' Checks run from A to E, and the first one that fails decides the message. Every failure
-        ' still returns State_2_OK_GO_ON_PreTest with a score of 0, so a wrong answer is a graded
+        ' still returns Ok with a score of 0, so a wrong answer is a graded
         ' result, not an error. oWorkbook relies on PreTest having found the exercise workbook
         ' active with its first sheet active.
         Try
@@ -505,7 +505,7 @@ Class AU4x5111
             'check of commun conditions
             oRetour = My.Component.TestComplete.CommonTasks(Resources)
             If oRetour.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' When CommonTasks reports State_0_Uhlala_KO_4, every file in the work and
+                ' When CommonTasks reports None, every file in the work and
                 ' template folders is closed before leaving. If that close fails, its own state is
                 ' returned instead of the first one.
                 If oRetour.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -479,7 +479,7 @@ Friend Class AU4x5113
                         Return oStateClose
                     End If
                 End If
-                ' Any non-OK state from CommonTasks ends here. For NoScoreTestExist, the Jalralor
+                ' Any non-OK state from CommonTasks ends here. For None, the Jalralor
                 ' folders are closed first and the original state is returned. If that closing
                 ' fails, its state is returned instead.
                 TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

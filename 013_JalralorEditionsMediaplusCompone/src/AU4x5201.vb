@@ -412,7 +412,7 @@ Friend Class AU4x5201 : Inherits AssignedUnitModel
             result.Score = 0
             result.Message = Resources.GetStringValue("Html_Response_A")
             TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-            ' A wrong answer is a normal outcome, so the state stays Valid_Continue. Only
+            ' A wrong answer is a normal outcome, so the state stays Ok. Only
             ' exceptions signal an error.
             Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
          End If

@@ -515,7 +515,7 @@ Friend Class AU4x5202
             'AU7x3301 Tester si les fichiers de travail sont  fermés
             Dim iostReadState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' With OkWithError, the files in the Jalralor folders are closed before the
+                ' With None, the files in the Jalralor folders are closed before the
                 ' state is returned. If that close fails, its own state is returned in place
                 ' of the original one.
                 If iostReadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

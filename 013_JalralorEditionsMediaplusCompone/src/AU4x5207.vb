@@ -429,7 +429,7 @@ Friend Class AU4x5207
             'Pas de fichier User alors on arque le repertoire
             If objReadyStateValue.ReadyState <> ReadyState.EnuReadyState.Ok Then
 
-                ' Only Not_Ok triggers closing the folder files before returning. Any other
+                ' Only None triggers closing the folder files before returning. Any other
                 ' state that is not Ok is returned with the files left open.
                 If objReadyStateValue.ReadyState = ReadyState.EnuReadyState.None Then
                     'Fermeture de tous les fichiers  

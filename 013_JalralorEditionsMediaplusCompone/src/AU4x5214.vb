@@ -442,7 +442,7 @@ Friend Class AU4x5214
             readystate = My.Component.TestComplete.CommonTasks(Me.Resources)
             'Retour en cas d'erreur
             If readystate.ReadyState <> WinApp.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady leads to closing the files in the working and template folders.
+                ' Only None leads to closing the files in the working and template folders.
                 ' Even when that close succeeds, the original not-ready state is still returned,
                 ' so the rest of TestComplete is skipped.
                 Select Case readystate.ReadyState

@@ -405,7 +405,7 @@ Friend Class AU4x5313 : Inherits AssignedUnitModel
             lobjResult = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             If (lobjResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                ' Only NotOk still closes the files in the Jalralor folders. Any other non-Ok
+                ' Only None still closes the files in the Jalralor folders. Any other non-Ok
                 ' state returns at once with nothing closed.
                 If (lobjResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then
                     'Fermeture des fichiers de travail
@@ -413,7 +413,7 @@ Friend Class AU4x5313 : Inherits AssignedUnitModel
                     lobjResultClose = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If (lobjResultClose.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
                         Call FinTrace(Me.GetType().ToString, "TestComplete")
-                        ' If closing fails, that failure is returned instead of the NotOk from
+                        ' If closing fails, that failure is returned instead of the None from
                         ' CommonTasks.
                         Return lobjResultClose
                     End If

@@ -383,7 +383,7 @@ Friend Class AU4x5403
 
             Dim omdlReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If omdlReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' Only for FailCode1, files in the exercise and template folders are closed
+                ' Only for None, files in the exercise and template folders are closed
                 ' before the original state is returned. If that closing itself fails, its
                 ' state is returned instead.
                 If omdlReadyState.ReadyState = ReadyState.EnuReadyState.None Then

@@ -462,7 +462,7 @@ Friend Class AU4x5404
                 If iooReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 
                     ' Files in the exercise folders are closed only when CommonTasks reports
-                    ' UnexpectedError. Other non-Ok states return without closing anything.
+                    ' None. Other non-Ok states return without closing anything.
                     Dim iooFiles As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(resources), Paths.TemplateFolder(resources), resources)
 
                     If iooFiles.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -456,7 +456,7 @@ Friend Class AU4x5412
 
             Dim oReadyState As AssignedUnit.ReadyState
 
-            ' Only a NOT_READY result triggers the cleanup of the exercise folders. Any other
+            ' Only a None result triggers the cleanup of the exercise folders. Any other
             ' state that is not READY is returned without cleanup.
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

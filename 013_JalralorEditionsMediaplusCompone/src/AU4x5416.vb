@@ -86,7 +86,7 @@ Friend Class AU4x5416
         Try
             ' Vérifier si l'application est présente
             objResult = My.Component.PreInit.IsValidApplication(Resources)
-            ' Any state other than AreReady stops PreInit here, before the ASR preparation and
+            ' Any state other than Ok stops PreInit here, before the ASR preparation and
             ' before the user settings are saved.
             If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' FinTrace is called on every exit path so that each DebutTrace entry has a
@@ -374,7 +374,7 @@ Friend Class AU4x5416
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_B")
-                ' A wrong answer still reports AreReady, because failure is carried by
+                ' A wrong answer still reports Ok, because failure is carried by
                 ' result.Score and result.Message, not by the ready state.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -445,8 +445,8 @@ Friend Class AU4x5416
         Try
             objResult = My.Component.TestComplete.CommonTasks(Me.Resources)
             If objResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady leads to closing the exercise files; any other non-ready state is
-                ' returned untouched. If the close succeeds, the original NotReady is returned.
+                ' Only None leads to closing the exercise files; any other non-ready state is
+                ' returned untouched. If the close succeeds, the original None is returned.
                 If objResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim objCloseResult As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)
                     If objCloseResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then

@@ -337,7 +337,7 @@ Friend Class AU4x5417
             ' Traitement realise systematiquement 
             pioRes = My.Component.TestComplete.CommonTasks(Resources)
             If pioRes.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady still closes every file in the working folders before
+                ' Only None still closes every file in the working folders before
                 ' returning. Any other non-Ok state returns at once and leaves those files
                 ' open. If the closing fails, its state is returned instead of the CommonTasks
                 ' state.

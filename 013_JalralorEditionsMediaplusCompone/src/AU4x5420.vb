@@ -346,7 +346,7 @@ Friend Class AU4x5420
             Dim objReadyState As Client.Plugin.Base.AssignedUnit.ReadyState
             objReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If objReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' NotReady is the only non-Ok state that closes the exercise files before
+                ' None is the only non-Ok state that closes the exercise files before
                 ' returning. If that close also fails, its state is returned in place of the
                 ' original one. Every other non-Ok state returns with the files left open.
                 If objReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

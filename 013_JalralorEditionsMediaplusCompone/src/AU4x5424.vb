@@ -327,7 +327,7 @@ Friend Class AU4x5424
                 result.Message = Resources.GetStringValue(AssignedUnits.enuHtmlResponse.Html_Response_A.ToString)
                 FinTrace(Me.GetType.ToString, "Test", AssignedUnits.enuHtmlResponse.Html_Response_A.ToString)
 
-                ' A wrong answer is still a completed test, so IsReady is returned with score
+                ' A wrong answer is still a completed test, so Ok is returned with score
                 ' 0; only exceptions report a failed test. The Finally block still runs on
                 ' this early return.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
@@ -369,9 +369,9 @@ Friend Class AU4x5424
             lrdReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If lrdReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If lrdReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' When the common tasks report IsActive, the exercise-folder files are
+                    ' When the common tasks report None, the exercise-folder files are
                     ' still closed before returning; if that close fails, its state is
-                    ' returned instead of IsActive.
+                    ' returned instead of None.
                     Dim lrdCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)
                     If lrdCloseReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                         FinTrace(Me.GetType.ToString, "TestComplete")

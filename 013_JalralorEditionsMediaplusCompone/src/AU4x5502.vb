@@ -447,7 +447,7 @@ Class AU4x5502
         Try
             'Close working files and read the DataUserFile file, returning a ReadyState
             Dim oReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' When CommonTasks reports NotReady, the files in the exercise folders are closed
+            ' When CommonTasks reports None, the files in the exercise folders are closed
             ' first. The original state is returned unless that closing fails. Any other non-Ready
             ' state is returned at once, without closing anything.
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then

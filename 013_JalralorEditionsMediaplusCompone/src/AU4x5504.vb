@@ -360,7 +360,7 @@ Friend Class AU4x5504
 
             Dim oReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If (oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                ' With NoReadyWithDialog, the files in the exercise folders are closed first. If
+                ' With None, the files in the exercise folders are closed first. If
                 ' that close is not Ready, its state is returned in place of the original one.
                 If (oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None) Then
                     Dim oCloseReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -360,7 +360,7 @@ Friend Class AU4x5507
             ' Réactivation de Excel .....
 
             oObjReturn = My.Component.TestComplete.CommonTasks(Resources)
-            ' A non-Ok result from CommonTasks ends the phase. For Ko_ContinueTest the Jalralor
+            ' A non-Ok result from CommonTasks ends the phase. For None the Jalralor
             ' files are still closed first, and the original state is returned unless that close
             ' fails, in which case the close state is returned instead.
             If Not (oObjReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then

@@ -437,7 +437,7 @@ Friend Class AU4x5602
 			' Controle si la tache s'est déroulée correctement
 			If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' When the previous step was faulty, the files in the working and template
-				' folders are closed. The original OkPreviousFaulty state is still returned if
+				' folders are closed. The original None state is still returned if
 				' that close succeeds. Only a failed close replaces it.
 				If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
 					oReadyStateTemp = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)

@@ -413,8 +413,8 @@ Friend Class AU4x5607
             Dim rsReadyState As AssignedUnit.ReadyState
 
             rsReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
-            ' Only NotReady triggers the attempt to close every file in the exercise folders. If
-            ' that attempt fails, its state is returned; otherwise the original NotReady state is
+            ' Only None triggers the attempt to close every file in the exercise folders. If
+            ' that attempt fails, its state is returned; otherwise the original None state is
             ' returned. Other non-Ready states return at once.
             If rsReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If rsReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -445,7 +445,7 @@ Friend Class AU4x5615
 
         'Ecriture dans le fichier de trace
         TraceHelp.FinTrace(Me.GetType.ToString, "PreTest")
-        ' The base PreTest is reached only when every check above returned IsOK.
+        ' The base PreTest is reached only when every check above returned Ok.
         Return MyBase.PreTest()
 
     End Function
@@ -481,7 +481,7 @@ Friend Class AU4x5615
 
         'Ecriture dans le fichier de trace
         TraceHelp.DebutTrace(Me.GetType.ToString, "Test")
-        ' A wrong answer still returns IsOK, with Score 0 and a message. The ReadyState only
+        ' A wrong answer still returns Ok, with Score 0 and a message. The ReadyState only
         ' reports that the test ran, not that the answer was right.
         Try
 

@@ -461,7 +461,7 @@ Friend Class AU4x5703
             ' Tâche communes pour l'assigned Unit
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady makes the working folders get closed before returning. Any
+                ' Only None makes the working folders get closed before returning. Any
                 ' other non-Ready state is returned with the files left as they are.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     ' This is the same close call made at the very end of a normal run.

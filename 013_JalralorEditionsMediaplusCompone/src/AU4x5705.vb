@@ -492,7 +492,7 @@ Friend Class AU4x5705 : Inherits AssignedUnitModel
 
             oResult = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not oResult.ReadyState = ReadyState.EnuReadyState.Ok Then
-                ' KoEndAu still closes every file in the exercise folders before that state is
+                ' None still closes every file in the exercise folders before that state is
                 ' returned. Other non-Ok states are returned with the files left as they are.
                 If oResult.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim oCloseResult As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.Item(Me.Resources), Me.Paths.TemplateFolder(Me.Resources), Me.Resources)

@@ -900,7 +900,7 @@ Friend Class AU4x5714
         Try
 
             ' D4, D6 and D8 on the first sheet must still hold the starting inputs and the
-            ' formula. IncorrectResolution is returned otherwise.
+            ' formula. ShowDialogAndWaitForManualAction is returned otherwise.
             objWorksheet = CType(oWorkbook.Sheets(1), Xl.Worksheet)
             oRange1 = CType(objWorksheet.Range("D4"), Xl.Range)
             oRange2 = CType(objWorksheet.Range("D6"), Xl.Range)

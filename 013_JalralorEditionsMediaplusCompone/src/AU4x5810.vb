@@ -250,7 +250,7 @@ Friend Class AU4x5810
         Dim oWorkBk As Microsoft.Office.Interop.Excel.Workbook = Nothing
 
         Try
-            ' The checks run in a fixed order. The first state that is not ReadyStateTrue is
+            ' The checks run in a fixed order. The first state that is not Ok is
             ' returned and the remaining checks are skipped.
             Dim olRet As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
@@ -378,7 +378,7 @@ Friend Class AU4x5810
 
         Try
             ' Scoring is all or nothing: 0 without a password, 100 with one. Both paths return
-            ' ReadyStateTrue, so a missing password is a scored answer, not an error.
+            ' Ok, so a missing password is a scored answer, not an error.
             If oWorkBk.HasPassword = False Then
                 'The user has not password protected the file
                 result.Score = 0
@@ -416,7 +416,7 @@ Friend Class AU4x5810
 
         'Trace Help end
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "Test", "Ok")
-        ' Returns a new ReadyStateTrue instead of MyBase.Test().
+        ' Returns a new Ok instead of MyBase.Test().
         Return New Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState(Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
 
@@ -432,7 +432,7 @@ Friend Class AU4x5810
 
             'Si olRet n'est pas réussit on vérifie si l'erreur est "all files closed"
             If olRet.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only ReadyStateFalse triggers the cleanup of exercise and template files.
+                ' Only None triggers the cleanup of exercise and template files.
                 ' Other failing states are returned without it. Even after a successful
                 ' cleanup, the original failing olRet is still returned.
                 If olRet.ReadyState = Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
@@ -500,7 +500,7 @@ Friend Class AU4x5810
         'Trace Help end
         Jalralor.Editions.Mediaplus.Components.Office.V2010.Excel.AssignedUnits.Tools.TraceHelp.FinTrace(Me.GetType().ToString, "TestComplete")
 
-        ' Reached only when every close step reported ReadyStateTrue.
+        ' Reached only when every close step reported Ok.
         Return MyBase.TestComplete()
     End Function
 

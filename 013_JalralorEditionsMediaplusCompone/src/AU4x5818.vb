@@ -275,7 +275,7 @@ Friend Class AU4x5818
             ' Fermeture des fichiers
             Dim roResult As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If roResult.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' On ResetRequired the exercise folders are still emptied before returning. A
+                ' On None the exercise folders are still emptied before returning. A
                 ' failure there takes precedence over the original result.
                 If roResult.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim roResultDeux As ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.TemplateFolder(Resources), Resources)

@@ -362,7 +362,7 @@ Friend Class AU2x5102
             'We execute some general tasks relative to the class AssignedUnitModel.ts
             resultCommonTasks = My.Component.TestComplete.CommonTasks(Me.Resources)
             If resultCommonTasks.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' OkPages closes the files in the working and template folders, then returns
+                ' Ok closes the files in the working and template folders, then returns
                 ' early. The parameter restores and other closing steps below are skipped on
                 ' this path.
                 If resultCommonTasks.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then

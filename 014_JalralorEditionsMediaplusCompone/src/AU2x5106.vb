@@ -381,7 +381,7 @@ Friend Class AU2x5106
         Try
 
             Dim state As Base.AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' Any state other than Ok ends the cleanup here. Only NotOk first closes the files in
+            ' Any state other than Ok ends the cleanup here. Only None first closes the files in
             ' the working and template folders, and it returns that close state instead if the
             ' close fails.
             If (state.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok) Then

@@ -521,7 +521,7 @@ Friend Class AU2x5109
             oAUReadyState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
 
             ' When CommonTasks is not Ready, the restore steps below are skipped. Files in the
-            ' Jalralor folders are still closed unless the state is SkipTestComplete, and the
+            ' Jalralor folders are still closed unless the state is ShowDialogAndWaitForManualAction, and the
             ' CommonTasks state is returned if that close succeeds.
             If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oAUReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction Then

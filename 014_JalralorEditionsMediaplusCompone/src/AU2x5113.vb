@@ -73,7 +73,7 @@ Class AU2x5113
             objReadyState = _PreInit.IsDialogBoxClosed(Me.Resources)
             If objReadyState.ReadyState <> Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then Tools.TraceHelp.FinTrace(Me.GetType().ToString(), "PreInit") : Return objReadyState
 
-            ' Runs only after the three readiness checks above have all returned IsReady. A
+            ' Runs only after the three readiness checks above have all returned Ok. A
             ' non-ready state is returned to the caller instead of throwing.
             _PreInit.CommonTasks(Me.Resources.ApplicationProcessName, Me.Resources, Me.Paths)
             pioUserParameters = _PreInit.SaveParamApplication(Me.Resources)
@@ -248,7 +248,7 @@ Class AU2x5113
     ''' <summary>
     ''' Grades the working presentation. A failed rule sets Score to 0 with message A, B, C or
     ''' D, and 100 is given only when every rule passes. In both cases the method returns
-    ''' IsReady, so a low score is a result and not an error.
+    ''' Ok, so a low score is a result and not an error.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Jalralor.Editions.Mediaplus.Client.Plugin.Interfaces.AssignedUnit.Result) As Jalralor.Editions.Mediaplus.Client.Plugin.Base.AssignedUnit.ReadyState
 
@@ -340,7 +340,7 @@ Class AU2x5113
 
 
     ''' <summary>
-    ''' Cleans up after grading. If CommonTasks reports InitImpossible, only the files in the
+    ''' Cleans up after grading. If CommonTasks reports None, only the files in the
     ''' member and template folders are closed, and that state is returned. Any other non-ready
     ''' state is returned with no cleanup.
     ''' </summary>

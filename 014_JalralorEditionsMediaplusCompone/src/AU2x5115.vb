@@ -364,7 +364,7 @@ Friend Class AU2x5115
             'Effectue les tâches communes du TestComplete
             Dim oReturn As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If (oReturn.ReadyState <> ReadyState.EnuReadyState.Ok) Then
-                ' InProgress is handled apart from other failures. All presentations in the
+                ' None is handled apart from other failures. All presentations in the
                 ' Jalralor folders are closed, then the original state is still returned
                 ' unless that closing fails.
                 If (oReturn.ReadyState = ReadyState.EnuReadyState.None) Then

@@ -51,7 +51,7 @@ Friend Class AU2x5118
     ''' <summary>
     ''' PreInit
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Initialisation du composant</remarks>
     Public Overrides Function PreInit() As AssignedUnit.ReadyState
         Dim oUrState As AssignedUnit.ReadyState
@@ -102,7 +102,7 @@ Friend Class AU2x5118
     ''' <summary> 
     ''' Init
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Initialisation de l'exercice</remarks>
     Public Overrides Function Init() As AssignedUnit.ReadyState
         Dim osFileinfos As Base.Component.FileInfos
@@ -156,7 +156,7 @@ Friend Class AU2x5118
     ''' <summary>
     ''' InitComplete
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Déplacement des fichiers, mise à jour des objets de substitution</remarks>
     Public Overrides Function InitComplete() As AssignedUnit.ReadyState
         Dim oUrState As AssignedUnit.ReadyState
@@ -195,7 +195,7 @@ Friend Class AU2x5118
     ''' <summary>
     ''' PreTest
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Vérifie que le fichier est bien modifié par le stagiaire</remarks>
     Public Overrides Function PreTest() As AssignedUnit.ReadyState
         Dim osPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
@@ -261,7 +261,7 @@ Friend Class AU2x5118
     ''' <summary>
     ''' Test
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Le test vérifie que le format de page est en plein Ã©cran</remarks>
     Public Overrides Function Test(ByRef result As Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
         Dim osPresentation As Microsoft.Office.Interop.PowerPoint.Presentation = Nothing
@@ -278,7 +278,7 @@ Friend Class AU2x5118
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 TraceHelp.FinTrace(Me.GetType.ToString, NameOf(Test), "Html_Response_B")
-                ' The step returns URSuccess even for a wrong answer. Only Score and Message
+                ' The step returns Ok even for a wrong answer. Only Score and Message
                 ' tell the outcomes apart.
                 Return New AssignedUnit.ReadyState(ReadyState.EnuReadyState.Ok)
             End If
@@ -313,7 +313,7 @@ Friend Class AU2x5118
     ''' <summary>
     ''' TestComplete
     ''' </summary>
-    ''' <returns>URSuccess</returns>
+    ''' <returns>Ok</returns>
     ''' <remarks>Réinitialisation des paramètres de PowerPoint</remarks>
     Public Overrides Function TestComplete() As AssignedUnit.ReadyState
         TraceHelp.DebutTrace(Me.GetType.ToString, NameOf(TestComplete))
@@ -323,7 +323,7 @@ Friend Class AU2x5118
             Dim osuState As AssignedUnit.ReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             If osuState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' URTrue is handled apart from other non-success states: files in the working
+                ' Ok is handled apart from other non-success states: files in the working
                 ' and template folders are closed first. The original state is still returned
                 ' unless that closing fails.
                 If osuState.ReadyState = ReadyState.EnuReadyState.Ok Then

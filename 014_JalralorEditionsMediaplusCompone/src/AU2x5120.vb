@@ -332,7 +332,7 @@ Friend Class AU2x5120
 
             oState = My.Component.TestComplete.CommonTasks(MyBase.Resources)
             If oState.ReadyState <> WindowsReadyState.EnuReadyState.Ok Then
-                ' On NotReady, the files in the user and template folders are closed first, and a
+                ' On None, the files in the user and template folders are closed first, and a
                 ' failure there is returned instead of oState. On any non-Ready state, neither the
                 ' presentation settings nor the application settings are restored.
                 If oState.ReadyState = WindowsReadyState.EnuReadyState.None Then

@@ -647,9 +647,9 @@ Friend Class AU2x5202
 
             oResult = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oResult.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.OK Then
-                ' Only RetryOnError triggers the extra cleanup of the copied files. If that
+                ' Only None triggers the extra cleanup of the copied files. If that
                 ' cleanup fails, its result replaces the original one; otherwise the
-                ' RetryOnError result is returned. On this path the presentation and
+                ' None result is returned. On this path the presentation and
                 ' application settings are not restored.
                 If oResult.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     Dim oResult2 As AssignedUnit.ReadyState

@@ -562,8 +562,8 @@ Class AU2x5206
             oReturn = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReturn.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then
                 If oReturn.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then
-                    ' On RedoTest, files in the work and template folders are closed first. If
-                    ' that fails, its result is returned instead of RedoTest. Any other non-OK
+                    ' On None, files in the work and template folders are closed first. If
+                    ' that fails, its result is returned instead of None. Any other non-OK
                     ' state is returned without closing anything.
                     Dim oReturnClose As AssignedUnit.ReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths(Resources), Me.Paths.FullTemplatePath(Resources), Me.Resources)
                     If oReturnClose.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.OK Then

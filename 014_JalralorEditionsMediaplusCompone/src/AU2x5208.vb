@@ -446,7 +446,7 @@ Friend Class AU2x5208
             eReady = My.Component.TestComplete.CommonTasks(Resources)
             ' if not ready, then try to close all related files
             If eReady.ReadyState <> state.Ok Then
-                ' Only NotReady triggers the sweep of files in the working and template
+                ' Only None triggers the sweep of files in the working and template
                 ' folders. Any other non-ready state is returned unchanged. In every non-ready
                 ' case the method leaves here, before the user parameters are restored.
                 If eReady.ReadyState = state.None Then

@@ -566,7 +566,7 @@ Friend Class AU2x5215
                 End With
 
                 TraceHelp.FinTrace(Me.GetType.ToString, "CheckWordDocument", "ShowDialogAndWaitForManualAction")
-                ' The message box settings travel with the WaitingForManualAction state rather
+                ' The message box settings travel with the ShowDialogAndWaitForManualAction state rather
                 ' than being shown here.
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, dialogBoxWarning)
             Else

@@ -552,7 +552,7 @@ Friend Class AU2x5302
             ' Inside this Try, oReturn is the local ReadyState declared above, which hides the
             ' ShapeState field of the same name.
             If (oReturn.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok) Then
-                ' When CommonTasks reports AirbagExecuted, the files in the folders are closed and
+                ' When CommonTasks reports None, the files in the folders are closed and
                 ' then the airbag state itself is returned. Restoring the presentation and
                 ' application parameters is skipped on that path.
                 If (oReturn.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None) Then

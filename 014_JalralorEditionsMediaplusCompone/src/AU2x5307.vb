@@ -206,7 +206,7 @@ Friend Class AU2x5307
             End If
 
             My.Component.applicationManager.Activate(False)
-            ' Each PreTest check returns the first state that is not READY_GO_ON. The later
+            ' Each PreTest check returns the first state that is not Ok. The later
             ' checks use oPres, so GetPresentation must succeed first.
             oReadyState = My.Component.PreTest.GetPresentation(Me.Resources, oPres, Path.GetFullPath(Path.Combine(Paths.FullPersonalPath(Resources), Resources.GetStringValue("File_DestinationName_1"))))
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -359,7 +359,7 @@ Friend Class AU2x5307
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 ' Files in the working folders are closed only when CommonTasks reports
-                ' NOT_READY. Any other non-go-on state returns without closing them.
+                ' None. Any other non-go-on state returns without closing them.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     oRet = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Me.Resources), Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If Not oRet.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -414,9 +414,9 @@ Friend Class AU2x5307
 
 #Region " IsFormDeleted307 "
     ''' <summary>
-    ''' Returns READY_TO_TEST with the warning box when the tagged shape is missing (LessShape).
+    ''' Returns ShowDialogAndWaitForManualAction with the warning box when the tagged shape is missing (LessShape).
     ''' It does the same when the shape at the tagged index is an isosceles triangle whose name
-    ''' differs from sNameForm, ignoring case. In every other case it returns READY_GO_ON.
+    ''' differs from sNameForm, ignoring case. In every other case it returns Ok.
     ''' </summary>
     Private Function IsFormDeleted307(ByVal resources As V1.ResourceManager, ByVal oPresentation As Microsoft.Office.Interop.PowerPoint.Presentation, ByVal iSlide As Integer, ByVal oReturn As Tag.ShapeState, ByVal sNameForm As String) As AssignedUnit.ReadyState
         Const PROC_NAME As String = "IsFormDeleted307"
@@ -425,7 +425,7 @@ Friend Class AU2x5307
         Tools.TraceHelp.DebutTrace(Me.GetType.ToString, PROC_NAME)
         Try
             ' The warning content is built before the checks but is returned only on the
-            ' READY_TO_TEST paths.
+            ' ShowDialogAndWaitForManualAction paths.
             With oMsgBoxContent
                 .Message = resources.GetStringValue("General_Message_D")
                 .Title = resources.GetStringValue("MessageBox_Title_Warning")

@@ -350,7 +350,7 @@ Friend Class AU2x5308
         Try
             Dim readyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If readyState.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' On FailIgnore, files in the working and template folders are still closed
+                ' On None, files in the working and template folders are still closed
                 ' before returning. If closing fails, that state is returned instead of the
                 ' original one.
                 If readyState.ReadyState = ReadyState.EnuReadyState.None Then

@@ -435,8 +435,8 @@ Friend Class AU2x5310
             If oReadyState.ReadyState = MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
             Else
-                ' TestOk takes a short path. Files in the working and template folders are
-                ' closed, then TestOk itself is returned and every restore and close step
+                ' Ok takes a short path. Files in the working and template folders are
+                ' closed, then Ok itself is returned and every restore and close step
                 ' below is skipped. Any other non-Ok state is returned as it is, with nothing
                 ' closed.
                 If oReadyState.ReadyState = MpClientPG.AssignedUnit.ReadyState.EnuReadyState.Ok Then

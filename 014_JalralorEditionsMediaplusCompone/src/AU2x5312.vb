@@ -78,7 +78,7 @@ Friend Class AU2x5312
 
         Try
 
-            ' Each check returns at its first state other than AllReady, and MyBase.PreInit is
+            ' Each check returns at its first state other than Ok, and MyBase.PreInit is
             ' reached only when all of them pass.
             oReadyState = My.Component.PreInit.initAU(Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
@@ -236,7 +236,7 @@ Friend Class AU2x5312
             ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
 
-            ' A state other than AllReady is returned without calling MyBase.InitComplete.
+            ' A state other than Ok is returned without calling MyBase.InitComplete.
             oReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -394,7 +394,7 @@ Friend Class AU2x5312
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 Tools.TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                ' A wrong answer still returns AllReady, because readiness and the score are
+                ' A wrong answer still returns Ok, because readiness and the score are
                 ' separate. The score goes back through result.
                 Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
             End If
@@ -444,7 +444,7 @@ Friend Class AU2x5312
 
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If oReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' AllReadyParialFailed is the only state that triggers the extra folder
+                ' None is the only state that triggers the extra folder
                 ' cleanup.
                 If oReadyState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then
                     ' On a partial failure, files in the working and template folders are

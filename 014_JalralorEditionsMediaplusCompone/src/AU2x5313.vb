@@ -321,7 +321,7 @@ Class AU2x5313
             oShape = oPresentation.Slides(1).Shapes(oShapeStateTitle.ShapeIndex)
             ' Verifier que l'objet a l'ombre portee visible'
             If oShape.TextFrame2.TextRange.Font.Shadow.Visible = Microsoft.Office.Core.MsoTriState.msoFalse Then
-                ' A failed check still returns ReadyWithoutError. The outcome is carried by Score
+                ' A failed check still returns Ok. The outcome is carried by Score
                 ' and Message, not by the ready state.
                 result.Score = 0
                 result.Message = Me.Resources.GetStringValue("Html_Response_A")
@@ -378,7 +378,7 @@ Class AU2x5313
             Dim oReadyState As AssignedUnit.ReadyState
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If Not oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only ReadyWithError closes the files in the working folders. Other non-ready
+                ' Only None closes the files in the working folders. Other non-ready
                 ' states return at once and leave them open.
                 If oReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     'close tous les fichiers 
@@ -505,7 +505,7 @@ Class AU2x5313
                Math.Round(oCustomLayout.Shapes(1).TextFrame2.TextRange.Font.Shadow.OffsetX, 4) = oCommon.convertDecimalSeparator(Me.Resources.GetStringValue("Var_ShadowX")) And _
                Math.Round(oCustomLayout.Shapes(1).TextFrame2.TextRange.Font.Shadow.OffsetY, 5) = oCommon.convertDecimalSeparator(Me.Resources.GetStringValue("Var_ShadowY"))) Then
                 FinTrace(Me.GetType.ToString, "CheckMask", "ShowDialogAndStartAgain")
-                ' ReadyButWaitingAdjustment carries the warning box back through PreTest, so Test
+                ' ShowDialogAndWaitForManualAction carries the warning box back through PreTest, so Test
                 ' is not reached while the master or layout holds the answer.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.ShowDialogAndWaitForManualAction, oMessageBox)
             End If

@@ -428,7 +428,7 @@ Friend Class AU2x5314
             oReadyState = My.Component.TestComplete.CommonTasks(Resources)
 
             ' When CommonTasks is not Ready, the files in the course folders are closed only for
-            ' NotReady. If that close also fails, its state replaces the original one. Otherwise
+            ' None. If that close also fails, its state replaces the original one. Otherwise
             ' the original state is returned.
             If oReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If oReadyState.ReadyState = Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.None Then

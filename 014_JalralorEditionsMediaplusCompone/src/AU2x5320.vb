@@ -367,7 +367,7 @@ Class AU2x5320
                 ' gestion particulière de fermeture
                 If state.ReadyState = ReadyState.EnuReadyState.None Then
                     ' State is overwritten by the close result, so a successful close makes
-                    ' the method return Ok instead of TestCompleteKo.
+                    ' the method return Ok instead of None.
                     state = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Me.Resources), Paths.FullTemplatePath(Resources), Me.Resources)
                     If state.ReadyState <> ReadyState.EnuReadyState.Ok Then
                         Tools.TraceHelp.FinTrace(Me.GetType.ToString, "TestComplete")

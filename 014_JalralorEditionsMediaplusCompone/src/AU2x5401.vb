@@ -103,7 +103,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 
-        ' The base PreInit is reached only when every check above returned ReadyToTest.
+        ' The base PreInit is reached only when every check above returned Ok.
         Return MyBase.PreInit()
     End Function
 
@@ -317,7 +317,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
                 result.Message = Resources.GetStringValue("Html_Response_A")
                 TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
 
-                ' Every graded outcome returns ReadyToTest; pass or fail travels only in
+                ' Every graded outcome returns Ok; pass or fail travels only in
                 ' result.Score (0 or 100) and result.Message.
                 Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
             ElseIf listRes.Count > 1 Then
@@ -375,7 +375,7 @@ Private pioUserParameters As Tools.UserParameters 'values subject to change
             currentST = My.Component.TestComplete.CommonTasks(Resources)
 
             If currentST.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' A ReadyToInit state forces the Jalralor folders closed first; if that fails,
+                ' A Ok state forces the Jalralor folders closed first; if that fails,
                 ' its state is returned instead of the original one.
                 If currentST.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok Then
                     'force close file

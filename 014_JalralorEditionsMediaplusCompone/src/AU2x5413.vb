@@ -376,8 +376,8 @@ Friend Class AU2x5413
 
             oReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If oReadyState.ReadyState <> ReadyState.EnuReadyState.OK Then
-                ' On NOK the temp and template files are closed before returning; if that
-                ' closing fails, its state is returned instead of the NOK.
+                ' On None the temp and template files are closed before returning; if that
+                ' closing fails, its state is returned instead of the None.
                 If oReadyState.ReadyState = ReadyState.EnuReadyState.None Then
                     oReadyState2 = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Me.Paths.FullPersonalPath(Me.Resources), Me.Paths.FullTemplatePath(Me.Resources), Me.Resources)
                     If oReadyState2.ReadyState <> ReadyState.EnuReadyState.OK Then

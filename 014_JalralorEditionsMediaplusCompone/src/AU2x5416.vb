@@ -515,7 +515,7 @@ Friend Class AU2x5416
             Dim cmpState As Base.AssignedUnit.ReadyState
             cmpState = My.Component.TestComplete.CommonTasks(Me.Resources)
             If cmpState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' Only a FatalError triggers closing all files in the folders, and other
+                ' Only a None triggers closing all files in the folders, and other
                 ' non-Ok states are returned without it. If that closing also fails, its state
                 ' is returned instead of the fatal one.
                 If cmpState.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then

@@ -363,7 +363,7 @@ Friend Class AU2x5501
             Dim loRet As ReadyState
             loRet = My.Component.TestComplete.CommonTasks(Resources)
             If loRet.ReadyState <> ReadyState.EnuReadyState.OK Then
-                ' On ERR_KO the files in the working folders are closed before returning. If
+                ' On None the files in the working folders are closed before returning. If
                 ' that close fails, its state is returned instead of loRet.
                 If loRet.ReadyState = ReadyState.EnuReadyState.None Then
                     Dim loRetError As ReadyState

@@ -449,7 +449,7 @@ Friend Class AU2x5507
 
         Try
 
-            ' NeedForClose is the only not-Ready state that triggers a close of the working
+            ' None is the only not-Ready state that triggers a close of the working
             ' folders here. Any other not-Ready state is returned as is.
             Result = My.Component.TestComplete.CommonTasks(Resources)
 

@@ -472,7 +472,7 @@ Friend Class AU2x5508
 			ioReadyState = My.Component.TestComplete.CommonTasks(Resources)
 			If ioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 				' Files in the working folders are closed only when common tasks report
-				' CannotContinueTest or TestSuccess. Any other non-Ready state returns without
+				' None or Ok. Any other non-Ready state returns without
 				' closing them.
 				If (ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Or ioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.Ok) Then
 					ioReadyState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths(Resources), Paths.FullTemplatePath(Resources), Resources)

@@ -372,7 +372,7 @@ Class AU2x5509
 
             pioReadiness = My.Component.TestComplete.CommonTasks(Resources)
             If pioReadiness.ReadyState <> ReadyState.EnuReadyState.Ok Then
-                ' Only NotReady triggers closing the files in the Jalralor folders before
+                ' Only None triggers closing the files in the Jalralor folders before
                 ' returning. Other non-Ready states are returned as they are. If that closing
                 ' fails, its state is returned instead of the original one.
                 If pioReadiness.ReadyState = ReadyState.EnuReadyState.None Then

@@ -429,7 +429,7 @@ Friend Class AU2x5510
             LeReadyState = My.Component.TestComplete.CommonTasks(Me.Resources)
 
             ' Any non-Ready state ends the phase here without restoring settings. For
-            ' NotReady, the files in the working folders are closed first, and the state of
+            ' None, the files in the working folders are closed first, and the state of
             ' that call is returned instead.
             If LeReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 

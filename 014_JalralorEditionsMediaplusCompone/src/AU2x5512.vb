@@ -320,7 +320,7 @@ Friend Class AU2x5512
 
 #Region "Test"
     ''' <summary>
-    ''' A wrong answer is not an error: every scored outcome, right or wrong, returns ReadyTrue, and
+    ''' A wrong answer is not an error: every scored outcome, right or wrong, returns Ok, and
     ''' only exceptions signal failure.
     ''' </summary>
     Public Overrides Function Test(ByRef result As Client.Plugin.Interfaces.AssignedUnit.Result) As AssignedUnit.ReadyState
@@ -417,7 +417,7 @@ Friend Class AU2x5512
 
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' Files are closed only on ReadyFalse; any other non-ready state is passed back at
+                ' Files are closed only on None; any other non-ready state is passed back at
                 ' once.
                 If ReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
 

@@ -367,7 +367,7 @@ Friend Class AU2x5520
 
             rdsResult = My.Component.TestComplete.CommonTasks(Resources)
 
-            ' ContinueOnKo still closes the files in both folders before returning. If closing
+            ' None still closes the files in both folders before returning. If closing
             ' fails, the close result is returned instead of the original one. Any other non-Ok
             ' state returns without closing anything.
             If rdsResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then

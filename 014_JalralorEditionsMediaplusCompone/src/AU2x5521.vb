@@ -359,7 +359,7 @@ Friend Class AU2x5521
         Try
             ' Instructions communes à la méthode TestComplete
             pioReadyState = My.Component.TestComplete.CommonTasks(Resources)
-            ' Only a NotOk state triggers closing the files in the working folders before the
+            ' Only a None state triggers closing the files in the working folders before the
             ' original state is returned. Other non-Ok states are returned directly.
             If pioReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 If pioReadyState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then

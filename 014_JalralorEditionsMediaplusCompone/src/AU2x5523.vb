@@ -357,7 +357,7 @@ Friend Class AU2x5523 : Inherits AssignedUnitModel
 
             If loReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' On ManagedError the files in the working and template folders are closed. If
+                ' On None the files in the working and template folders are closed. If
                 ' that succeeds, its Ok state is what gets returned and the restore steps
                 ' below are skipped. Other non-Ok states are returned unchanged, with no
                 ' cleanup.

@@ -139,7 +139,7 @@ Public Overrides Function PreInit() As Client.Plugin.Base.AssignedUnit.ReadyStat
         cltTools.TraceHelp.FinTrace(Me.GetType.ToString, "PreInit")
 #End If
 
-    ' The base PreInit is reached only when every check returned ReturnOk.
+    ' The base PreInit is reached only when every check returned Ok.
     Return MyBase.PreInit()
 
 End Function
@@ -518,7 +518,7 @@ Public Overrides Function TestComplete() As Client.Plugin.Base.AssignedUnit.Read
             Return pioResult
         End If
 
-        ' FinalTasks runs only after every close above returned ReturnOk.
+        ' FinalTasks runs only after every close above returned Ok.
         pioResult = clt.Component.TestComplete.FinalTasks(Resources, Paths)
         If pioResult.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 #If TRACE Then

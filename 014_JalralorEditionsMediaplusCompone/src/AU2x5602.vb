@@ -335,7 +335,7 @@ Friend Class AU2x5602
             res = My.Component.TestComplete.CommonTasks(Resources)
             If res.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
 
-                ' On ProblemDetected, only files in the exercise folders are closed. The
+                ' On None, only files in the exercise folders are closed. The
                 ' restore steps below are skipped, and res is returned unless the close itself
                 ' fails.
                 If res.ReadyState = Base.AssignedUnit.ReadyState.EnuReadyState.None Then

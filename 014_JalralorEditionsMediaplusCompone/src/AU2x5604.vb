@@ -40,7 +40,7 @@ Inherits AssignedUnitModel
 
         Try
             Dim LoadState As AssignedUnit.ReadyState = My.Component.PreInit.initAU(Resources)
-            ' Each check returns its state as soon as it is not CanContinue, so the later steps,
+            ' Each check returns its state as soon as it is not Ok, so the later steps,
             ' including saving the user settings, are skipped.
             If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then Return LoadState
 
@@ -139,7 +139,7 @@ Inherits AssignedUnitModel
             My.Component.ApplicationManager.Application.CommandBars.ExecuteMso("FileSave")
 
             Dim ReadyState As AssignedUnit.ReadyState = My.Component.InitComplete.FinalTasks(Resources, Paths)
-            ' A non-CanContinue state from FinalTasks is returned as is and MyBase.InitComplete is
+            ' A non-Ok state from FinalTasks is returned as is and MyBase.InitComplete is
             ' skipped.
             If ReadyState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 TraceHelp.FinTrace(Me.GetType.ToString, "InitComplete")
@@ -197,7 +197,7 @@ Inherits AssignedUnitModel
         Try
             ' "#32770" is the Win32 class name of standard dialog boxes, so this matches any
             ' dialog carrying the expected title. A missing window scores 0 and a found one scores
-            ' 100. Both outcomes return CanContinue, so a wrong answer never stops the flow.
+            ' 100. Both outcomes return Ok, so a wrong answer never stops the flow.
             If pioDialogBox.IsWindowOpened("#32770", Resources.GetStringValue("Var_WindowTitle")) = False Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_A")
@@ -241,7 +241,7 @@ Inherits AssignedUnitModel
 
             LoadState = My.Component.TestComplete.CommonTasks(Resources)
             If LoadState.ReadyState <> AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' CanContinueAndTestComplete still needs the working folders emptied before
+                ' None still needs the working folders emptied before
                 ' returning. A failure while closing them is returned instead of LoadState.
                 If LoadState.ReadyState = AssignedUnit.ReadyState.EnuReadyState.None Then
                     CloseState = My.Component.TestComplete.CloseAllFilesInJalralorFolders(Paths.FullPersonalPath(Resources), Paths.FullTemplatePath(Resources), Resources)

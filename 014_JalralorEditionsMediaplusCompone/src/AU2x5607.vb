@@ -447,7 +447,7 @@ Friend Class AU2x5607
             'Etape 1 : Terminaison : Avant fermeture application
             Dim ReadyState As ReadyState = My.Component.TestComplete.CommonTasks(Resources)
             If ReadyState.ReadyState <> Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
-                ' With ErrorNoFilesToClose, the files in the working folders are still closed.
+                ' With None, the files in the working folders are still closed.
                 ' The original non-Ok status is then returned unless that close fails, in
                 ' which case its own status is returned. Either way, parameters are not
                 ' restored on this path.

@@ -60,7 +60,7 @@ Friend Class AU2x5609
            Try
                Dim ready As ReadyState
                ' The checks run in order: unit set up, application installed, no dialog box open.
-               ' The first state that is not ReadyMaterial ends PreInit.
+               ' The first state that is not Ok ends PreInit.
                ready = My.Component.PreInit.initAU(Resources)
                If ready.ReadyState <> ReadyState.EnuReadyState.Ok Then
                    Return ready
@@ -265,7 +265,7 @@ Friend Class AU2x5609
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_A")
                    TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Html_Response_A")
-                   ' A missing password is a valid wrong answer, not an error, so ReadyMaterial
+                   ' A missing password is a valid wrong answer, not an error, so Ok
                    ' is still returned along with the failure message.
                    Return New ReadyState(ReadyState.EnuReadyState.Ok)
                Else

@@ -191,7 +191,7 @@ Friend Class AU2x588008
             Throw toEx
         End Try
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
-        ' Test does not call the base Test. It reports readystate_ok whenever scoring completes
+        ' Test does not call the base Test. It reports Ok whenever scoring completes
         ' without an exception.
         Return New AssignedUnit.ReadyState(AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function

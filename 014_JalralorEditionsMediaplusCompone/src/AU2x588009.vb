@@ -273,7 +273,7 @@ Friend Class AU2x588009
         TraceHelp.FinTrace(Me.GetType().ToString(), "Test", "Ok")
 
         ' Success is returned directly instead of calling the base Test. A learner who fails
-        ' still gets COM_SUCCESS here, because failure is carried only by the score and
+        ' still gets Ok here, because failure is carried only by the score and
         ' message.
         Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function

@@ -35,7 +35,7 @@ Friend Class AU2x599003
         TraceHelp.DebutTrace(Me.GetType.ToString, "PreInit")
         Try
             Dim monInitAuReadyState As Client.Plugin.Base.AssignedUnit.ReadyState = My.Component.PreInit.initAU(Me.Resources)
-            ' Any state other than READY_FOR_NEXT_STEP stops the step here, before the page
+            ' Any state other than Ok stops the step here, before the page
             ' path is built.
             If monInitAuReadyState.ReadyState <> Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok Then
                 Return monInitAuReadyState
@@ -197,7 +197,7 @@ Friend Class AU2x599003
             Throw exp
         End Try
         TraceHelp.FinTrace(Me.GetType.ToString, "Test", "Ok")
-        ' Test always returns READY_FOR_NEXT_STEP when no exception occurs, whatever the
+        ' Test always returns Ok when no exception occurs, whatever the
         ' score.
         Return New Client.Plugin.Base.AssignedUnit.ReadyState(Client.Plugin.Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
     End Function
@@ -209,7 +209,7 @@ Friend Class AU2x599003
         Dim objCommon As New AssignedUnits.Tools.Common
         TraceHelp.DebutTrace(Me.GetType.ToString, "TestComplete")
         Try
-            ' When cleanup fails, this step returns ACTION_NEEDED with a warning box and skips
+            ' When cleanup fails, this step returns ShowDialogAndWaitForManualAction with a warning box and skips
             ' the base TestComplete. The HTML container stays open, because it is closed only
             ' after a successful delete.
             If objCommon.DeleteComplete(Me.Paths(Me.Resources)) = False Then

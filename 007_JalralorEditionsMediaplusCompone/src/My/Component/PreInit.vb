@@ -224,7 +224,7 @@ Namespace My.Component
                 ' A relative or malformed path makes the Uri constructor throw; it is wrapped
                 ' below with the IsHtmlFileExist error number.
                 uri = New Uri(sPathResource)
-                ' Only local file URIs are checked; http and other schemes return StartUp without
+                ' Only local file URIs are checked; http and other schemes return Ok without
                 ' any existence test.
                 If uri.Scheme = System.Uri.UriSchemeFile Then
                     Dim pathDoc = New IO.FileInfo(uri.LocalPath)

@@ -54,7 +54,7 @@ Namespace My.Component
 #End Region
 
         ''' <summary>
-        ''' Returns DialogBoxWithExit with a warning when the application is not installed.
+        ''' Returns ShowDialogAndExit with a warning when the application is not installed.
         ''' Otherwise it makes sure the application is running and returns OK.
         ''' </summary>
         Friend Shared Function CommonTasks(ByVal processName As String, ByVal resources As ResourceManager) As ReadyState
@@ -116,7 +116,7 @@ Namespace My.Component
         End Function
 
         ''' <summary>
-        ''' Returns DialogBoxWithExit with a warning when the running application is busy. Otherwise
+        ''' Returns ShowDialogAndExit with a warning when the running application is busy. Otherwise
         ''' it returns OK.
         ''' </summary>
         Friend Shared Function IsDialogBoxClosed(ByVal resources As ResourceManager) As ReadyState

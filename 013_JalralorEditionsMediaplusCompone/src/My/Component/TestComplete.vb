@@ -47,7 +47,7 @@ Namespace My.Component
         End Function
 
         ''' <summary>
-        ''' Excel occupé : l'apprenant attend ; Excel fermé : None (NOK), l'AU ferme alors les
+        ''' Excel occupé : l'apprenant attend ; Excel fermé : None (None), l'AU ferme alors les
         ''' fichiers des dossiers de l'exercice.
         ''' </summary>
         Friend Shared Function CommonTasks(ByVal resources As ResourceManager) As AssignedUnit.ReadyState
