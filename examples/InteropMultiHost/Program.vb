@@ -1,7 +1,7 @@
 ' Hosts the InteropMulti Manager as a COM caller would: creates it, adds a listener, starts a
 ' component folder with serialized SharedArgs and prints what the listener receives.
 '
-'   cd 006_JalralorEditionsMediaplusClientP/src/bin/Debug
+'   cd Jalralor.Editions.Mediaplus.Client.Plugin.Tests.WinApp/src/bin/Debug
 '   MONO_IOMAP=all xvfb-run -a mono InteropMultiHost.exe Office2010/Word 104,506 10
 '
 ' Arguments: the component folder (its config.xml names the component assembly with Type="IHM"),
