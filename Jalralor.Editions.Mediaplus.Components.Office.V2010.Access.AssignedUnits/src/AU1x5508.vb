@@ -340,7 +340,7 @@ Class AU1x5508
             Next
             If Not bReportOpen Then
                 ' Ouverture du report afin de tester les propriétés
-                ApplicationManager.Application.DoCmd.OpenReport(sReportName, Microsoft.Office.Interop.Access.AcView.acDesign)
+                ApplicationManager.Application.DoCmd.OpenReport(sReportName, Microsoft.Office.Interop.Access.AcView.acViewDesign)
             End If
             ' The loop above may leave oReport on another report or on Nothing, so the report
             ' is fetched again by name.

@@ -16,7 +16,6 @@ Namespace Microsoft.Office.Interop.Access
     Public Enum AcView
         acViewNormal = 0
         acViewDesign = 1
-        acDesign = 1
         acViewPreview = 2
         acViewPivotTable = 3
         acViewPivotChart = 4
