@@ -110,14 +110,14 @@ Namespace Microsoft.Office.Core
         Private ReadOnly _kerning As StandInValue(Of Single), _underline As StandInValue(Of MsoTextUnderlineType)
 
         Public Sub New(ByVal name As StandInValue(Of String), ByVal size As StandInValue(Of Single), ByVal bold As StandInValue(Of MsoTriState), ByVal italic As StandInValue(Of MsoTriState),
-                       ByVal kerning As StandInValue(Of Single), ByVal underline As StandInValue(Of MsoTextUnderlineType), ByVal shadow As ShadowFormat2, ByVal fill As FillFormat2)
+                       ByVal kerning As StandInValue(Of Single), ByVal underline As StandInValue(Of MsoTextUnderlineType), ByVal shadow As ShadowFormat, ByVal fill As FillFormat)
             _name = name : _size = size : _bold = bold : _italic = italic : _kerning = kerning : _underline = underline
             Me.Shadow = shadow
             Me.Fill = fill
         End Sub
 
-        Public ReadOnly Property Shadow As ShadowFormat2
-        Public ReadOnly Property Fill As FillFormat2
+        Public ReadOnly Property Shadow As ShadowFormat
+        Public ReadOnly Property Fill As FillFormat
 
         Public Property Name As String
             Get
@@ -170,7 +170,7 @@ Namespace Microsoft.Office.Core
     End Class
 
     ''' <summary>The shadow of text (Font2.Shadow).</summary>
-    Public Class ShadowFormat2
+    Public Class ShadowFormat
         Private ReadOnly _visible As StandInValue(Of MsoTriState), _style As StandInValue(Of MsoShadowStyle)
         Private ReadOnly _x As StandInValue(Of Single), _y As StandInValue(Of Single)
         Public Sub New(ByVal visible As StandInValue(Of MsoTriState), ByVal style As StandInValue(Of MsoShadowStyle), ByVal offsetX As StandInValue(Of Single), ByVal offsetY As StandInValue(Of Single))
@@ -211,14 +211,14 @@ Namespace Microsoft.Office.Core
     End Class
 
     ''' <summary>The fill of text (Font2.Fill): its fore colour.</summary>
-    Public Class FillFormat2
+    Public Class FillFormat
         Public Sub New(ByVal rgb As StandInValue(Of Integer))
-            ForeColor = New ColorFormat2(rgb)
+            ForeColor = New ColorFormat(rgb)
         End Sub
-        Public ReadOnly Property ForeColor As ColorFormat2
+        Public ReadOnly Property ForeColor As ColorFormat
     End Class
 
-    Public Class ColorFormat2
+    Public Class ColorFormat
         Private ReadOnly _rgb As StandInValue(Of Integer)
         Public Sub New(ByVal rgb As StandInValue(Of Integer))
             _rgb = rgb

@@ -757,11 +757,11 @@ Namespace Microsoft.Office.Interop.PowerPoint
                                                                                                                              d.UnderlineStyle = v
                                                                                                                              d.Underline = v <> MsoTextUnderlineType.msoNoUnderline
                                                                                                                          End Sub)),
-                                 New ShadowFormat2(New StandInValue(Of MsoTriState)(Function() f.Shadow, Sub(v) f.Shadow = v),
+                                 New Microsoft.Office.Core.ShadowFormat(New StandInValue(Of MsoTriState)(Function() f.Shadow, Sub(v) f.Shadow = v),
                                                    New StandInValue(Of MsoShadowStyle)(Function() first().ShadowStyle, Sub(v) apply(Sub(d) d.ShadowStyle = v)),
                                                    New StandInValue(Of Single)(Function() first().ShadowOffsetX, Sub(v) apply(Sub(d) d.ShadowOffsetX = v)),
                                                    New StandInValue(Of Single)(Function() first().ShadowOffsetY, Sub(v) apply(Sub(d) d.ShadowOffsetY = v))),
-                                 New FillFormat2(New StandInValue(Of Integer)(Function() first().Color, Sub(v) apply(Sub(d) d.Color = v))))
+                                 New Microsoft.Office.Core.FillFormat(New StandInValue(Of Integer)(Function() first().Color, Sub(v) apply(Sub(d) d.Color = v))))
             End Get
         End Property
         Public Overrides ReadOnly Property Count As Integer
