@@ -288,10 +288,9 @@ Friend Class AU1x5614
                     ' as one run, and no spaces are removed before this test.
                     If pioQuery.getHavings(liste, False).ToLower.Contains("count*>1") Then
 
+                        ' Every query passing this check is kept, so a later candidate is still
+                        ' graded when an earlier one fails the next stages.
                         alistQuery2.Add(liste)
-                        ' Only the first query passing this check is kept, so alistQuery2 holds at
-                        ' most one query and later candidates are never graded.
-                        Exit For
 
                     End If
                 End If

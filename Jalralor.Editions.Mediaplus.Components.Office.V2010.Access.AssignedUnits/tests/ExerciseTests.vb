@@ -106,6 +106,17 @@ Public Class ExerciseTests
     End Sub
 
     <Fact>
+    Public Sub DuplicateClientsFoundByALaterQueryAU1x5614()
+        DoneThenNotDone("AU1x5614",
+                        Sub(run)
+                            ' A first grouped query with a count filter but no subquery, then the right one.
+                            run.Database.QueryDefs("ReqClients").SQL = "SELECT Clients.Ville, Count(*) AS Nb FROM Clients GROUP BY Clients.Ville HAVING Count(*)>1;"
+                            run.Database.QueryDefs("ReqSupClients").SQL = "SELECT Clients.Nom, Clients.Adresse FROM Clients WHERE Clients.Nom In (SELECT Nom FROM Clients As Tmp GROUP BY Nom,Adresse HAVING Count(*)>1 And Adresse = Clients.Adresse);"
+                        End Sub,
+                        "Réponse A : la manipulation demandée n'a pas été réalisée.")
+    End Sub
+
+    <Fact>
     Public Sub PivotColumnsGroupedByWeeksAU1x5620()
         DoneThenNotDone("AU1x5620",
                         Sub(run)
