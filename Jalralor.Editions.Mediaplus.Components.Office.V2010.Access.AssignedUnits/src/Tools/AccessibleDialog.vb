@@ -650,8 +650,8 @@ Public Class AccessibleDialog
     End Function
 
     ''' <summary>
-    ''' Always returns True, and only after the Options item has been found. The loop polls with no
-    ''' delay or limit until the item appears after the tab is opened.
+    ''' True once the Options item has been found and clicked. The loop polls up to 100 tries 50 ms
+    ''' apart for the item after the tab is opened; False when the tab or the item is not found.
     ''' </summary>
     Public Function FindJALRALORGroup(ByVal GroupName As String) As Boolean
         Dim accMainWindow As Accessibility.IAccessible = Nothing
@@ -668,11 +668,21 @@ Public Class AccessibleDialog
         ' Refresh.
         accClient = SystemAccessibleObject.FromWindow(My.Component.ApplicationManager.getProcess.MainWindowHandle, AccessibleObjectID.OBJID_CLIENT)
         o = FindAccessibleItem2("Onglet Fichier", 43, accClient)
-        ' The tab must be found, because o is used here without a check.
+        If o Is Nothing Then
+            TraceHelp.FinTrace("AccessibleDialog", "FindJALRALORGroup")
+            Return False
+        End If
         o.DoDefaultAction()
+        Dim iTry As Integer = 0
         Do
             o = FindAccessibleItem2("Options", 12, accClient)
-        Loop While o Is Nothing
+            If o Is Nothing Then System.Threading.Thread.Sleep(50)
+            iTry += 1
+        Loop While o Is Nothing AndAlso iTry < 100
+        If o Is Nothing Then
+            TraceHelp.FinTrace("AccessibleDialog", "FindJALRALORGroup")
+            Return False
+        End If
         o.DoDefaultAction()
         TraceHelp.FinTrace("AccessibleDialog", "FindJALRALORGroup")
         Return True
