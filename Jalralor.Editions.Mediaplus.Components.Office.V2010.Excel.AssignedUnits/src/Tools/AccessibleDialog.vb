@@ -745,11 +745,18 @@ Public Class AccessibleDialog
       End If
       oAcc.DoDefaultAction()
 
-      ' Polls until Options appears after the File tab opens, with no pause and no limit. The call
-      ' does not return while the item is missing.
+      ' Polls until Options appears after the File tab opens, up to 100 tries 50 ms apart; False
+      ' when it never appears.
+      Dim iTry As Integer = 0
       Do
          oAcc = FindAccessibleItem2("Options", 12, oAccWord)
-      Loop While oAcc Is Nothing
+         If oAcc Is Nothing Then System.Threading.Thread.Sleep(50)
+         iTry += 1
+      Loop While oAcc Is Nothing AndAlso iTry < 100
+      If oAcc Is Nothing Then
+         TraceHelp.FinTrace(Me.GetType.ToString, "FindJALRALORGroup")
+         Return False
+      End If
       oAcc.DoDefaultAction()
 
       TraceHelp.FinTrace(Me.GetType.ToString, "FindJALRALORGroup")
