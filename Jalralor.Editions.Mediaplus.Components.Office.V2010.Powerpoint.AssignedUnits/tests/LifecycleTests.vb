@@ -67,6 +67,19 @@ Public Class LifecycleTests
     End Sub
 
     <Fact>
+    Public Sub DeletingALayoutTitleOfTheSecondDesignStartsTheUnitAgain()
+        ' AU2x5506 tags the first shape of every layout of its two designs; the second design's
+        ' layout 2 then starts with an untagged shape.
+        Using run As New PowerPointRun
+            run.Start("AU2x5506")
+            run.Presentation.Designs(2).SlideMaster.CustomLayouts(2).Shapes(1).Delete()
+            run.Click("cmdNext")
+            Assert.Equal({"Des objets de la présentation ont été supprimés ou ajoutés. L'exercice va recommencer."}, run.Dialogs)
+            Assert.Empty(run.Asked)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ClosingPowerPointStartsTheUnitAgainInANewPowerPoint()
         Using run As New PowerPointRun
             run.Start("AU2x5103")

@@ -500,12 +500,14 @@ Namespace Tools
         ''' </summary>
         Public Function CheckDesignLayoutSM(ByRef oPresentation As Presentation, Optional ByVal nNumMaster As Integer = 0) As SlideMasterState
             Dim iTAg As Integer = 0
+            Dim iTAgStart As Integer = 0
             Dim oReturn As New SlideMasterState
             TraceHelp.DebutTrace(Me.GetType().ToString(), "CheckDesignLayoutSM")
             Try
                 oReturn.SlideMasterOk = True
                 If nNumMaster = 0 Then
                     For i As Integer = 1 To oPresentation.Designs.Count
+                        iTAgStart = iTAg
                         For j As Integer = 1 To oPresentation.Designs(i).SlideMaster.CustomLayouts.Count
                             Try
                                 If oPresentation.Designs(i).SlideMaster.CustomLayouts(j).Shapes(1).Tags("Identite").IndexOf("JALRALOR") <> -1 Then
@@ -517,7 +519,7 @@ Namespace Tools
                                 oReturn.ValidSlide = oReturn.ValidSlide + 1
                             End If
                         Next
-                        If iTAg < oPresentation.Designs(i).SlideMaster.CustomLayouts.Count Then
+                        If iTAg - iTAgStart < oPresentation.Designs(i).SlideMaster.CustomLayouts.Count Then
                             Trace.TraceInformation("Retour SlideMasterOk : False")
                             oReturn.SlideMasterOk = False
                         End If
