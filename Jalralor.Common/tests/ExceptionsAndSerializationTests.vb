@@ -55,4 +55,13 @@ Public Class ExceptionsAndSerializationTests
         Assert.Throws(Of BaseException)(Sub() BinaryFormatter.Deserialize(Of Order)(target, Convert.ToBase64String(New Byte() {9, 9, 9})))
     End Sub
 
+    <Fact>
+    Public Sub BinaryFormatter_Deserialize_RefusesATypeNoMessageOfTheProgramCarries()
+        Dim text As String = Nothing
+        BinaryFormatter.Serialize(Of Text.StringBuilder)(New Text.StringBuilder("AU101"), text)
+        Dim back As Text.StringBuilder = Nothing
+        Assert.Throws(Of BaseException)(Sub() BinaryFormatter.Deserialize(Of Text.StringBuilder)(back, text))
+        Assert.Null(back)
+    End Sub
+
 End Class

@@ -57,6 +57,15 @@ Public Class SerializationTests
     End Sub
 
     <Fact>
+    Public Sub BinaryFormatter_Deserialize_RefusesATypeNoMessageOfTheProgramCarries()
+        Dim text As String = Nothing
+        BinaryFormatter.Serialize(Of Text.StringBuilder)(New Text.StringBuilder("AU101"), text)
+        Dim back As Text.StringBuilder = Nothing
+        Assert.Throws(Of BaseException)(Sub() BinaryFormatter.Deserialize(Of Text.StringBuilder)(back, text))
+        Assert.Null(back)
+    End Sub
+
+    <Fact>
     Public Sub GZip_StringAndObjectRoundTrips()
         Dim text As String = New String("x"c, 5000) & " é fin"
         Dim packed As String = Nothing

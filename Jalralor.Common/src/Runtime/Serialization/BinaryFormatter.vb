@@ -380,15 +380,33 @@ Namespace Runtime.Serialization
 	Class WeakToStrongNameBinder
 		Inherits SerializationBinder
 		Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+			Dim foundType As Type = Nothing
 			Try
 				Dim assName As String = assemblyName.Split(","c)(0)
 				Dim ass As System.Reflection.Assembly = System.Reflection.Assembly.Load(assName)
-				Dim foundType As Type = ass.GetType(typeName)
-				Return foundType
+				foundType = ass.GetType(typeName)
 			Catch ex As Exception
-				Return Nothing
 			End Try
+			'Type cherché par son nom complet si le nom court ne l'a pas trouvé, puis refusé s'il n'est pas dans la liste des types autorisés.
+			If foundType Is Nothing Then foundType = Type.GetType(typeName & ", " & assemblyName, False)
+			If foundType Is Nothing OrElse Not IsAllowed(foundType) Then Throw New SerializationException("Type non autorisé : " & typeName & ", " & assemblyName)
+			Return foundType
 
+		End Function
+
+		''' <summary>
+		''' Types que portent les messages du programme : ses propres classes, toute exception (exceptions internes),
+		''' et de mscorlib les collections, énumérations, Version et MemoryStream qu'ils contiennent.
+		''' </summary>
+		Private Shared Function IsAllowed(ByVal foundType As Type) As Boolean
+			If foundType.IsArray Then Return IsAllowed(foundType.GetElementType())
+			For Each argumentType As Type In foundType.GetGenericArguments()
+				If Not IsAllowed(argumentType) Then Return False
+			Next
+			If GetType(Exception).IsAssignableFrom(foundType) OrElse foundType.Assembly.GetName().Name.StartsWith("Jalralor", StringComparison.OrdinalIgnoreCase) Then Return True
+			If foundType.Assembly IsNot GetType(Object).Assembly Then Return False
+			Return foundType.IsPrimitive OrElse foundType.IsEnum OrElse foundType Is GetType(String) OrElse foundType Is GetType(Version) OrElse foundType Is GetType(MemoryStream) _
+				OrElse foundType.Namespace = "System.Collections" OrElse foundType.Namespace = "System.Collections.Generic" OrElse foundType.Namespace = "System.Collections.ObjectModel"
 		End Function
 
 	End Class
