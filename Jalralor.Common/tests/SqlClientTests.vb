@@ -184,4 +184,12 @@ Public Class SqlClientTests
         Assert.Equal(-1, writer.NbRowsAffected)
     End Sub
 
+    <Fact>
+    Public Sub WriteStateParameter_KeepsEveryState()
+        Dim state As New WriteStateParameter(Of UserState)(UserState.Active, UserState.Locked)
+        Assert.Equal("+1,+2", state.Value)
+        state.Remove(UserState.Active)
+        Assert.Equal("+1,+2,-1", state.Value)
+    End Sub
+
 End Class

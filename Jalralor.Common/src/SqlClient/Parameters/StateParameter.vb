@@ -59,14 +59,14 @@ Namespace SqlClient.Parameters
 		End Sub
 
 		Public Overridable Shadows Sub Add(ByVal value As T)
-			' Add stores "+" and the number, so 2 gives "+2". Remove stores "-2" and Replace
-			' stores "2".
-			Me._value = "+" & Convert.ToInt32(value).ToString()
+			' Add appends "+" and the number, so 2 gives "+2", then 4 gives "+2,+4". Remove appends
+			' "-2" the same way and Replace stores "2".
+			Me._value = If(String.IsNullOrEmpty(Me._value), "", Me._value & ",") & "+" & Convert.ToInt32(value).ToString()
 			Me._hasValue = True
 		End Sub
 
 		Public Overridable Shadows Sub Remove(ByVal value As T)
-			Me._value = "-" & Convert.ToInt32(value).ToString()
+			Me._value = If(String.IsNullOrEmpty(Me._value), "", Me._value & ",") & "-" & Convert.ToInt32(value).ToString()
 			Me._hasValue = True
 		End Sub
 
