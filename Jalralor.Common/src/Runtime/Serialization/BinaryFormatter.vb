@@ -395,8 +395,8 @@ Namespace Runtime.Serialization
 		End Function
 
 		''' <summary>
-		''' Types que portent les messages du programme : ses propres classes, toute exception (exceptions internes),
-		''' et de mscorlib les collections, énumérations, Version et MemoryStream qu'ils contiennent.
+		''' Types que portent les messages du programme : ses propres classes, toute exception (exceptions internes)
+		''' avec les erreurs d'une SqlException, et de mscorlib les collections, énumérations, Guid, Version et MemoryStream qu'ils contiennent.
 		''' </summary>
 		Private Shared Function IsAllowed(ByVal foundType As Type) As Boolean
 			If foundType.IsArray Then Return IsAllowed(foundType.GetElementType())
@@ -404,8 +404,9 @@ Namespace Runtime.Serialization
 				If Not IsAllowed(argumentType) Then Return False
 			Next
 			If GetType(Exception).IsAssignableFrom(foundType) OrElse foundType.Assembly.GetName().Name.StartsWith("Jalralor", StringComparison.OrdinalIgnoreCase) Then Return True
+			If foundType Is GetType(System.Data.SqlClient.SqlError) OrElse foundType Is GetType(System.Data.SqlClient.SqlErrorCollection) Then Return True
 			If foundType.Assembly IsNot GetType(Object).Assembly Then Return False
-			Return foundType.IsPrimitive OrElse foundType.IsEnum OrElse foundType Is GetType(String) OrElse foundType Is GetType(Version) OrElse foundType Is GetType(MemoryStream) _
+			Return foundType.IsPrimitive OrElse foundType.IsEnum OrElse foundType Is GetType(String) OrElse foundType Is GetType(Guid) OrElse foundType Is GetType(Version) OrElse foundType Is GetType(MemoryStream) _
 				OrElse foundType.Namespace = "System.Collections" OrElse foundType.Namespace = "System.Collections.Generic" OrElse foundType.Namespace = "System.Collections.ObjectModel"
 		End Function
 
