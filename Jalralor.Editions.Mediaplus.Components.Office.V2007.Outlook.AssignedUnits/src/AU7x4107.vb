@@ -455,16 +455,15 @@ Friend Class AU7x4107
                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
-               ' The signature paragraph must also differ from its baseline, or the attempt
-               ' scores 0.
-               If sInitSignature = sGetSignature Then
+               ' The signature paragraph, unlike the countries, must stay as it is in its baseline,
+               ' or the attempt scores 0.
+               If sInitSignature <> sGetSignature Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_B") ' "Ne pas modifier la signature dans le courrier, uniquement le corps du mail  d'apres la lettre remise."
                    Return New Base.AssignedUnit.ReadyState(Base.AssignedUnit.ReadyState.EnuReadyState.Ok)
                End If
 
-               ' These checks work the other way: both body paragraphs must equal their baselines
-               ' exactly, after stripping.
+               ' Both body paragraphs must likewise equal their baselines exactly, after stripping.
                If sInitMailBody1 <> sGetBodyMail Or sInitMailBody2 <> sGetMailBody2 Then
                    result.Score = 0
                    result.Message = Resources.GetStringValue("Html_Response_C") ' "Ne pas modifier le texte de base fourni dans le courrier original"

@@ -225,4 +225,17 @@ Public Class ExerciseTests
         End Using
     End Sub
 
+    ' Mail: the three countries of the new mail become a bulleted list; text and signature stay.
+    <Fact>
+    Public Sub CountriesAsABulletedListPassAU7x4107()
+        Using run As New OutlookRun
+            run.Start("AU7x4107")
+            Dim mail As MailItem = CType(run.Outlook.ActiveInspector().CurrentItem, MailItem)
+            ' The mail as first written, its body tag as Outlook writes it, the countries in a list.
+            mail.HTMLBody = "<HTML><BODY lang=FR link=blue vlink=purple><P>Voici la liste des pays visités :</P><UL><LI>France</LI><LI>Italie</LI><LI>Espagne.</LI></UL><P>Bonne lecture.</P><P>Apprenant JALRALOR</P></BODY></HTML>"
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
 End Class
