@@ -83,6 +83,17 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub TheResultsButtonBeforeAnyStartShowsNoUnit()
+        Dim lsShown As String = Nothing
+        Run(Sub(driver)
+                driver.Click("Button1")
+                lsShown = driver.CloseMessageBox()
+            End Sub)
+
+        Assert.Equal("", lsShown)
+    End Sub
+
+    <Fact>
     Public Sub ABadRangeShowsItsErrorAndStartsNothing()
         Dim lsShown As String = Nothing
         Dim received = Run(Sub(driver)

@@ -88,12 +88,14 @@ Public Class Main
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         'Récupération des SharedArgs sérialisés 
         'et dans ByRef jalralorSharedArgs vous trouvez la mise à jour du client
-        Dim jalralorSharedArgs As V1.Component.SharedArgs = Nothing
+        Dim jalralorSharedArgs As New V1.Component.SharedArgs
         Dim sResults As String
 
-        sResults = MyApp.Interop.GetResults
+        ' With no component running (none started, its start failed or it has quit) the results
+        ' are empty, and the box lists no unit.
+        sResults = If(MyApp.Interop Is Nothing, "", MyApp.Interop.GetResults)
 
-        BinaryFormatter.Deserialize(Of V1.Component.SharedArgs)(jalralorSharedArgs, sResults)
+        If sResults <> "" Then BinaryFormatter.Deserialize(Of V1.Component.SharedArgs)(jalralorSharedArgs, sResults)
 
         Dim sText As String = ""
         For Each jalralorAu As V1.AssignedUnit.SharedArgs In jalralorSharedArgs.AuList
