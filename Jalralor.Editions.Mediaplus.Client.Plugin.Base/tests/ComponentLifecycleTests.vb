@@ -198,6 +198,18 @@ Public Class ComponentLifecycleTests
         Assert.Contains("2.InitComplete", TestComponent.Manager.Log)
     End Sub
 
+    ' The wait dialog shown while a context initializes (closed here before its display delay).
+    <Fact>
+    Public Sub AClosedWaitDialogEndsItsThread()
+        Dim waitDialog As New Base.V1.Forms.WaitDialogManager
+        waitDialog.StartSplashScreen(Base.V1.Forms.WaitDialogManager.WaitDialogShowState.None, "Titre", "Texte", 1000, 1500)
+        Dim dialogThread = CType(GetType(Base.V1.Forms.WaitDialogManager).GetField("pioCurrentThread", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(waitDialog), Thread)
+
+        Assert.True(waitDialog.CloseSplashScreen(Base.V1.Forms.WaitDialogManager.WaitDialogShowState.None))
+
+        Assert.True(dialogThread.Join(5000))
+    End Sub
+
     ''' <summary>
     ''' SharedArgs as the WinApp builds them, serialized, then PreStart and Start.
     ''' </summary>

@@ -56,8 +56,8 @@ Partial Public Class WaitDialog67
             ' Stopped first so a pending tick cannot show the form while it closes.
             Me.TimerProgress.Stop()
 
-            ' If the form was never shown, it is only marked closed, so later ticks keep it
-            ' hidden.
+            ' If the form was never shown, it is marked closed, so later ticks keep it hidden,
+            ' and is closed below without the wait.
             If Not Me.Visible Then bCloseSplashScreen = True
 
             If Not bCloseSplashScreen Then
@@ -73,6 +73,8 @@ Partial Public Class WaitDialog67
                 bCloseSplashScreen = True
                 Me.Close()
             End If
+            ' Closing the form, shown or not, ends the message loop of its thread.
+            If Not Me.IsDisposed Then Me.Close()
 
         End If
     End Sub

@@ -132,13 +132,20 @@ Public Class WaitDialogManager
 
             isStarted = True
             pioWaitDialog = New Forms.WaitDialog67(sTitle, stext, iTimeToDisplay, iMinimumDisplayTime)
+            ' The handle is made on this thread, so every call from another thread, a close before
+            ' the form shows included, is posted here.
+            Dim hDialog As IntPtr = pioWaitDialog.Handle
+            ' The form becomes the loop's main form only as it closes (one given at the start
+            ' would be shown at once), so that its closing ends the loop.
+            Dim oLoopContext As New System.Windows.Forms.ApplicationContext
+            AddHandler pioWaitDialog.FormClosing, Sub(sender, e) oLoopContext.MainForm = CType(sender, Form)
             ' Lets the shared CloseWaitDialog reach the manager that last displayed a dialog.
             InternalWaitManager = Me
             pioWaitDialog.ShowSplashScreen()
             areThread.Set()
             ' A message loop with no main form; the form's timer and the calls posted to this
             ' thread need it.
-            If Not pioWaitDialog Is Nothing Then System.Windows.Forms.Application.Run()
+            If Not pioWaitDialog Is Nothing Then System.Windows.Forms.Application.Run(oLoopContext)
 
         End If
 
@@ -153,8 +160,8 @@ Public Class WaitDialogManager
             ' Returns True only when a dialog was closed. Clearing the field turns later updates
             ' into no-ops and lets a new start create a dialog.
             If Not pioWaitDialog Is Nothing AndAlso (ShowState = iShowState Or ShowState = WaitDialogShowState.ForceClose) Then
-                ' Once the form is shown, it posts this call to the dialog thread, so the minimal
-                ' display wait runs there and does not block this call.
+                ' The form posts this call to the dialog thread, so the minimal display wait runs
+                ' there and does not block this call.
                 pioWaitDialog.CloseSplashScreen()
                 pioWaitDialog = Nothing
 
@@ -235,6 +242,8 @@ Public Class WaitDialogManager
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
+                ' Closing the dialog on its thread ends that thread's message loop.
+                Me.CloseSplashScreen(WaitDialogShowState.ForceClose)
                 If Not pioWaitDialog Is Nothing Then pioWaitDialog.Dispose()
 
             End If
