@@ -377,7 +377,7 @@ Friend Class AU7x5105
 
             ' The scoring checks run in this order, and the first one that fails returns Ready
             ' with score 0 and its message. A means a country paragraph was left as it was. B
-            ' means the signature is unchanged. C means the text of body 1 or 2 was altered. D
+            ' means the signature was changed. C means the text of body 1 or 2 was altered. D
             ' means the formatting matches neither expected body. Countries are compared
             ' ignoring case. A key missing from both the baseline and the edit gives "" on
             ' both sides and counts as unchanged.
@@ -389,7 +389,7 @@ Friend Class AU7x5105
 
             ' Both sides are lowercased here because the strip helpers may have lowercased
             ' sBody, while the baselines were read without that step.
-            If sInitSignature.ToLower() = sSignature.ToLower Then
+            If sInitSignature.ToLower() <> sSignature.ToLower Then
                 result.Score = 0
                 result.Message = Resources.GetStringValue("Html_Response_B")
                 Return New naa.ReadyState(naa.ReadyState.EnuReadyState.Ok)
@@ -401,7 +401,7 @@ Friend Class AU7x5105
             nGetStart = 0
             sTempEdit = ""
             sTempInitEdit = ""
-            ' Unlike the countries and the signature, body 1 and 2 must match their baselines,
+            ' Like the signature and unlike the countries, body 1 and 2 must match their baselines,
             ' ignoring case and whitespace. Any text change there fails with C.
             If sInitMailBody1.ToLower <> sMailBody1.ToLower Or sInitMailBody2.ToLower <> sMailBody2.ToLower Then
                 result.Score = 0

@@ -25,6 +25,24 @@ Public Class GroupTests
     End Sub
 
     <Fact>
+    Public Sub MailCountriesAsABulletedList()
+        Using run As New OutlookRun
+            run.Start("AU7x5105")
+            run.Click("cmdNext")
+            Assert.Equal(0, run.LastResult.Score)
+            Assert.Contains("(A)", run.LastResult.Message)
+        End Using
+        Using run As New OutlookRun
+            run.Start("AU7x5105")
+            Dim mail As MailItem = CType(run.Outlook.ActiveInspector().CurrentItem, MailItem)
+            ' The mail as first written, the countries in a list, text and signature unchanged.
+            mail.HTMLBody = "<HTML><BODY lang=FR link=blue vlink=purple><P>Voici la liste des pays visités :</P><UL><LI>France</LI><LI>Italie</LI><LI>Espagne.</LI></UL><P>Bonne lecture.</P><P>Apprenant JALRALOR</P></BODY></HTML>"
+            run.Click("cmdNext")
+            Assert.Equal(100, run.LastResult.Score)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ContactsTakingACategory()
         Using run As New OutlookRun
             run.Start("AU7x5118")
