@@ -143,8 +143,8 @@ Public Class WaitDialogManager
             InternalWaitManager = Me
             pioWaitDialog.ShowSplashScreen()
             areThread.Set()
-            ' A message loop with no main form; the form's timer and the calls posted to this
-            ' thread need it.
+            ' The thread's message loop, which the form's timer and the calls posted to this
+            ' thread need; it ends as the form closes.
             If Not pioWaitDialog Is Nothing Then System.Windows.Forms.Application.Run(oLoopContext)
 
         End If
